@@ -1,0 +1,7 @@
+namespace Meltazo.IO.Acquisition
+{
+	/// <summary>
+	/// Receives the kind of acquisition event being reported.
+	/// </summary>
+	public delegate void AcquisitionCallback(AcquisitionNotification state);
+}

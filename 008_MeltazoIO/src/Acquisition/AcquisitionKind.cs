@@ -1,0 +1,11 @@
+namespace Meltazo.IO.Acquisition
+{
+    /// <summary>
+    /// Sets whether a capture is bounded by triggers or by time.
+    /// </summary>
+    public enum AcquisitionKind
+    {
+        TriggerBased,
+        TimeBased
+    };
+}

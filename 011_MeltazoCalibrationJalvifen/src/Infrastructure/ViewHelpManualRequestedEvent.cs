@@ -1,0 +1,9 @@
+using Microsoft.Practices.Prism.PubSubEvents;
+using System;
+
+namespace Meltazo.Calibration.Jalvifen.Infrastructure
+{
+    public class ViewHelpManualRequestedEvent : PubSubEvent<EventArgs>
+    {
+    }
+}

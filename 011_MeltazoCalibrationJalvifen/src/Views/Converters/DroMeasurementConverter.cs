@@ -1,0 +1,63 @@
+using System;
+using System.Diagnostics.CodeAnalysis;
+using System.Globalization;
+using System.Text;
+using System.Windows;
+using System.Windows.Data;
+
+using Meltazo.Calibration.UnitService.Interface;
+
+namespace Meltazo.Calibration.Jalvifen.Views.Converters
+{
+	/// <summary>
+	/// Formats a readout from two bindings: values[0] is the Measurement and values[1] the number
+	/// of decimal places as an int.
+	/// </summary>
+	public class DroMeasurementConverter : IMultiValueConverter
+	{
+		#region IMultiValueConverter implementation
+		[SuppressMessage ("Microsoft.Design", "CA1062:Validate arguments of public methods", MessageId = "0")]
+		public object Convert (object[] values, Type targetType, object parameter, CultureInfo culture)
+		{
+			Guard.ArgumentNotNull (values, nameof (values));
+
+			Measurement reading = (Measurement)values[0];
+		    int resolution = default(int);
+            // A direct cast, so an unset or non-int second binding throws here.
+            resolution = (int)values[1];
+
+            string formattedReading = string.Empty;
+
+            // Checked after the casts, so a bad values[1] throws even for an empty reading.
+            if (reading == Measurement.Null)
+			{
+				return DependencyProperty.UnsetValue;
+			}
+
+			// A NaN quantity becomes a dash placeholder of the same shape as a real reading. With
+			// resolution 3, a "." separator and unit "mm" it gives "-.---mm".
+			if (double.IsNaN (reading.Quantity))
+			{
+				var resolutionPaddingBuilder = new StringBuilder ();
+				for (int index = 0; index < resolution; index++)
+				{
+				    resolutionPaddingBuilder.Append ("-");
+				}
+
+				formattedReading = string.Format (CultureInfo.InvariantCulture, "-{0}{1}{2}", CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator,resolutionPaddingBuilder, reading.Unit.Symbol);
+			}
+			else
+			{
+				formattedReading = reading.ToString ("U", CultureInfo.CurrentCulture, resolution);
+			}
+
+            return formattedReading;
+        }
+
+		public object[] ConvertBack (object value, Type[] targetTypes, object parameter, CultureInfo culture)
+		{
+			throw new NotImplementedException ();
+		}
+        #endregion
+	}
+}

@@ -1,0 +1,70 @@
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+
+using Vallerix.Types;
+
+namespace Vallerix.Cmm.Server.Interface {
+
+	//#########################################################################
+	//#########################################################################
+	/// <summary>
+	/// ControllerSendQueryCommand - is a derived class from Command.  This command
+	/// sends a query made of a list of properties to the controller.
+	/// </summary>
+	//#########################################################################
+	//#########################################################################
+	public class ControllerSendQueryCommand : Command {
+
+			private List<OneProperty> props;
+
+		    /// <summary>
+		    /// This constructor leaves props null and does not call the tagged base constructor.
+		    /// </summary>
+		    public ControllerSendQueryCommand() {}
+
+		    public ControllerSendQueryCommand(int tgNum) : 
+				    base(tgNum, tagIdType.CommandTag, commandNameType.ControllerSendQuery) {
+				    this.props = new List<OneProperty>();
+		    }
+
+            public ControllerSendQueryCommand(int tgNum, List<OneProperty> inProps) : 
+				    base(tgNum, tagIdType.CommandTag, commandNameType.ControllerSendQuery) {
+				    this.props = inProps;
+		    }
+
+		    ~ControllerSendQueryCommand() { this.props = null; }
+
+		    public List<OneProperty> Props { get { return this.props; } set { this.props = value; } }
+
+		    /// <summary>
+		    /// Unlike ControllerSend, each property is written with ToString rather than
+		    /// KeysToString.
+		    /// </summary>
+		    public String getCommandStringT(String tagString) {
+			        bool needComma = false;
+                    String s;
+                    s = String.Format(NumberFormatInfo.InvariantInfo, "{0} ControllerSendQuery(", tagString);
+                    foreach (OneProperty prop in this.props) {
+                            if (needComma) s += ", ";
+                            s += prop.ToString();
+                            needComma = true;
+                    }
+                    s += ")";
+                    return s;
+		    }
+
+		/// <summary>
+		/// Every argument list is accepted. Props is not filled here; it comes from the constructor
+		/// or the setter.
+		/// </summary>
+		public override int CheckArguments(int argCount, double[] argDoubles,
+		                                   Tuple<int,Type>[] argKeywords, int argSize,
+				 						   String[] argStrings,
+										   argItemType[] argTypes) {
+				return 0;
+		}
+
+    } // END ControllerSendQueryCommand
+
+} // end Vallerix.Cmm.Server.Interface namespace

@@ -1,0 +1,50 @@
+using System;
+
+namespace Vallerix.Cmm.Server.Interface
+{
+    /// <summary>
+    /// The Disable Optimize Command
+    /// </summary>
+    public class DisableOptimizeCommand : Command
+    {
+        #region Public Methods
+
+        /// <summary>
+        /// DisableOptimize Command constructor
+        /// </summary>
+        /// <param name="tgNum">the tag number</param>
+        public DisableOptimizeCommand(int tgNum)
+            : base(tgNum, tagIdType.CommandTag, commandNameType.DisableOptimize)
+        {
+            return;
+        }
+
+        /// <summary>
+        /// DisableOptimize destructor
+        /// </summary>
+        ~DisableOptimizeCommand()
+        {
+            return;
+        }
+
+        /// <summary>
+        /// Check the DisableOptimize arguments
+        /// </summary>
+        /// <param name="argCount">the number os arguments</param>
+        /// <param name="argDoubles">the array of doubles</param>
+        /// <param name="argKeywords">the array of keywords</param>
+        /// <param name="argSize">the array size</param>
+        /// <param name="argStrings">the arrat of strings</param>
+        /// <param name="argTypes">the array of types</param>
+        public override int CheckArguments(int argCount, double[] argDoubles, Tuple<int, Type>[] argKeywords, int argSize,
+                                           string[] argStrings, argItemType[] argTypes)
+        {
+            // Takes no arguments. Any argument gives code 39, otherwise 0, and the arrays are not
+            // read.
+            if (argCount != 0)
+                return 39;
+            return 0;
+        }
+        #endregion
+    }
+}

@@ -1,0 +1,20 @@
+using Vallerix.Cmm.Driver.Devices;
+
+namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.LineScanController
+{
+    /// <summary>
+    /// Wraps the line-scan controller connection; only Ethernet is offered.
+    /// </summary>
+    class LineScanController : Property
+    {
+        private Connection.Connection connection;
+
+        public LineScanController(Cmc cmc) : base (cmc) {
+            connection = new Connection.Connection(cmc);
+        }
+
+        public Connection.Connection Connection {
+            get { return connection; }
+        }
+    }
+}

@@ -1,0 +1,3 @@
+Partial Friend NotInheritable Class ServiceSettings
+
+End Class

@@ -1,0 +1,9 @@
+namespace Meltazo.Calibration.UnitService.Interface.Constants
+{
+    /// <summary>
+    /// Command name constants
+    /// </summary>
+    public class CommandNames
+    {
+    }
+}

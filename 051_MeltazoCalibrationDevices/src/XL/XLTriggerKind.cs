@@ -1,0 +1,10 @@
+namespace Meltazo.Calibration.Devices.XL
+{
+    public enum XLTriggerKind
+    {
+        None = 0,
+        Slow,
+        Fast,
+        Double
+    }
+}

@@ -1,0 +1,13 @@
+namespace Meltazo.Calibration.Devices.XM
+{
+    public enum DiodeSelection
+    {
+        /// <summary>
+        /// Normal (0) and Off (3) sit on either side of the two single-diode values.
+        /// </summary>
+        Normal = 0,
+        Diode1 = 1,
+        Diode2 = 2,
+        Off = 3
+    }
+}

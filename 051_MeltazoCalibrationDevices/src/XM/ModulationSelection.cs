@@ -1,0 +1,12 @@
+namespace Meltazo.Calibration.Devices.XM
+{
+    public enum ModulationSelection
+    {
+        /// <summary>
+        /// Has the same numbering as DiodeSelection for Diode1 and Diode2.
+        /// </summary>
+        Off = 0,
+        Diode1 = 1,
+        Diode2 = 2,
+    }
+}

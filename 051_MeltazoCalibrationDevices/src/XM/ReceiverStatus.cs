@@ -1,0 +1,48 @@
+using System;
+using System.Diagnostics.CodeAnalysis;
+
+namespace Meltazo.Calibration.Devices.XM
+{
+    [SuppressMessage("Microsoft.Design", "CA1028:EnumStorageShouldBeInt32", Justification = "The status word has 20 bits, too wide for an int.")]
+    [Flags]
+    public enum ReceiverStatus : uint
+    {
+        None =                 0,
+        IntensityUnstable =    1 << 0,
+        BeamBreak =            1 << 1,
+        BeamLow =              1 << 2,
+        AmbientHigh =          1 << 3,
+        BlankPulseSampled =    1 << 4,
+        DiodeOneSampled =      1 << 5,
+        DiodeTwoSampled =      1 << 6,
+        /// <summary>
+        /// Mode overlaps bits 4 to 6, which are the three Sampled flags; read it as a field, not as
+        /// a flag.
+        /// </summary>
+        Mode =                   0b111 << 4,
+        StartOfMessage =       1 << 7,
+        EndOfMessage =         1 << 8,
+        SaturationX1 =         1 << 9,
+        SaturationX2 =         1 << 10,
+        SaturationY1 =         1 << 11,
+        SaturationY2 =         1 << 12,
+        SaturationR =          1 << 13,
+        /// <summary>
+        /// Covers bits 9 to 13, the five Saturation flags above.
+        /// </summary>
+        Saturation =             0b11111 << 9,
+        Triggered =            1 << 14,
+        LockFailed =           1 << 15,
+        NotAvailable =         1 << 16,
+        BatteryLow =           1 << 17,
+        Timeout =              1 << 18,
+        BufferOverflow =       1 << 19,
+        Failed =               1 << 20,
+        ConfigWarning =        1 << 21,
+        /// <summary>
+        /// Error and Warning share no bits, so a status can be checked against each one separately.
+        /// </summary>
+        Error = BeamBreak | LockFailed | NotAvailable | Timeout | BufferOverflow | Failed,
+        Warning = IntensityUnstable | BeamLow | AmbientHigh | Saturation | BatteryLow
+    }
+}

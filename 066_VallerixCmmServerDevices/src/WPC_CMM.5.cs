@@ -1,0 +1,37 @@
+using System;
+
+namespace Vallerix.Cmm.Server.Devices
+{
+    public partial class WPC_CMM : Vallerix.Cmm.Server.Devices.Interface.IWPC_CMM
+    {
+        /// <summary>
+        /// These events return values, so invoking one with several subscribers yields only the
+        /// last handler's result, and an event with no subscribers is null, so raising code must
+        /// check before invoking.
+        /// </summary>
+        public event Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> o_OpticalStopDataAcquisition;
+        public event Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> o_OpticalSetTriggersEnabled;
+
+        public event Vallerix.Cmm.Server.Devices.Interface.d_Cmc_ProbeHead_Send o_ProbeHeadSend;
+        /// <summary>
+        /// Calibrate and Qualify share the same signature, so a handler written for one can be
+        /// attached to the other without a compile error.
+        /// </summary>
+        public event Func<Vallerix.Cmm.Server.Devices.Interface.tCalibrationConfig, Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.tCmcPosition, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> o_Calibrate;
+        public event Func<Vallerix.Cmm.Server.Devices.Interface.tCalibrationConfig, Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.tCmcPosition, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> o_Qualify;
+        public event Func<Vallerix.Cmm.Server.Devices.Interface.tValidationConfig, Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.tCmcPosition, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> o_Validate;
+        public event Func<Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> o_SetTool;
+        public event Func<int, Vallerix.Cmm.Driver.Interface.v400.tProbePoint[], Vallerix.Cmm.Driver.Interface.v400.tLineScanPoint[], bool, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> o_Merge;
+        public event Func<int, Vallerix.Cmm.Driver.Interface.v400.tProbePoint[], bool, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> o_CompensatePoints;
+        /// <summary>
+        /// Abort reports a RETURN_CODE while the calibration hooks report CALIB_RETURN_CODE, so
+        /// their results are not interchangeable.
+        /// </summary>
+        public event Func<Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE> o_Abort;
+
+        public event Vallerix.Cmm.Server.Calibration.d_TransformDeflection o_TransformDeflection;
+        public event Vallerix.Cmm.Server.Calibration.d_TransformPoints o_TransformPoints;
+        public event Vallerix.Cmm.Server.Calibration.d_TransformVector o_TransformVector;
+        public event Vallerix.Cmm.Server.Calibration.d_TransformMatrix o_TransformMatrix;
+    }
+}

@@ -1,0 +1,19 @@
+using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
+using System.Windows.Controls;
+
+namespace Meltazo.Calibration.Valrevia.Presentation.UI.Analyses.ISO230_6
+{
+    /// <summary>
+    /// Interaction logic for ISO230_6_FaceDiagonalAnalysis.xaml
+    /// </summary>
+    public partial class ISO230_6_FaceDiagonalAnalysis : UserControl, IView
+    {
+        /// <summary>
+        /// Face diagonal analysis view with a graph between resizable side panels.
+        /// </summary>
+        public ISO230_6_FaceDiagonalAnalysis()
+        {
+            InitializeComponent();
+        }
+    }
+}

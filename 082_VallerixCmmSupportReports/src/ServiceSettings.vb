@@ -1,0 +1,3 @@
+Friend NotInheritable Partial Class ServiceSettings
+
+End Class

@@ -1,0 +1,4 @@
+Partial Class ToolBoxAxesStatus
+    Inherits Vallerix.Cmm.Support.Services.ServiceUI
+
+End Class
