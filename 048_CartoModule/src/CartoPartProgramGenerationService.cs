@@ -34,7 +34,7 @@ public class CartoPartProgramGenerationService : IPartProgramGenerationService
         // inputs.
         m_programGenerators = new Dictionary<TargetSequenceKind, IProgramGenerator>();
         m_programGenerators.Add(TargetSequenceKind.Linear, new LinearProgramGenerator());
-        m_programGenerators.Add(TargetSequenceKind.ISO10360, new Iso10360Generator());
+        m_programGenerators.Add(TargetSequenceKind.Iso10360, new Iso10360Generator());
         m_programGenerators.Add(TargetSequenceKind.Pendulum, new PendulumProgramGenerator());
         m_programGenerators.Add(TargetSequenceKind.Pilgrim, new PilgrimProgramGenerator());
     }

@@ -1,0 +1,31 @@
+using System;
+using System.Runtime.Serialization;
+
+namespace Meltazo.IO
+{
+    /// <summary>
+    /// An I/O failure on an instrument link (a halted pipe, a device that can't be acquired).
+    /// </summary>
+    [Serializable]
+    public class IOException : System.IO.IOException
+    {
+        public IOException()
+        {
+        }
+
+        public IOException(string message)
+            : base(message)
+        {
+        }
+
+        public IOException(string message, Exception innerException)
+            : base(message, innerException)
+        {
+        }
+
+        protected IOException(SerializationInfo info, StreamingContext context)
+            : base(info, context)
+        {
+        }
+    }
+}
