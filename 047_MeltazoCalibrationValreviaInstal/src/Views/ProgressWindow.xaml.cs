@@ -5,7 +5,7 @@ using System.Windows.Controls;
 using System.Windows.Ink;
 using System.Windows.Threading;
 
-namespace CustomMBA.Views
+namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper.Views
 {
   /// <summary>
   /// Interaction logic for ProgressWindow.xaml
