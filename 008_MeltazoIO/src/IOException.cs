@@ -4,7 +4,8 @@ using System.Runtime.Serialization;
 namespace Meltazo.IO
 {
     /// <summary>
-    /// An I/O failure on an instrument link (a halted pipe, a device that can't be acquired).
+    /// An I/O failure on an instrument link (a halted pipe, a device that can't be acquired);
+    /// HResult carries the driver's code and BytesTransferred what moved before the failure.
     /// </summary>
     [Serializable]
     public class IOException : System.IO.IOException
@@ -22,6 +23,13 @@ namespace Meltazo.IO
             : base(message, innerException)
         {
         }
+
+        public IOException(string message, int hresult)
+            : base(message, hresult)
+        {
+        }
+
+        public int BytesTransferred { get; set; }
 
         protected IOException(SerializationInfo info, StreamingContext context)
             : base(info, context)

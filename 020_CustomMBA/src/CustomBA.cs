@@ -6,6 +6,9 @@ namespace CustomMBA
     using CustomMBA.Properties;
     using CustomMBA.ViewModels;
     using CustomMBA.Views;
+    using Meltazo.Calibration.Valrevia.Installer.Bootstrapper.Model;
+    using Meltazo.Calibration.Valrevia.Installer.Bootstrapper.ViewModels;
+    using Meltazo.Calibration.Valrevia.Installer.Bootstrapper.Views;
     using Microsoft.Tools.WindowsInstallerXml.Bootstrapper;
     using System;
     using System.Globalization;
@@ -54,7 +57,7 @@ namespace CustomMBA
                 if (m_progressVm == null)
                     return m_registrationVm.IsCancelled;
 
-                return m_registrationVm.IsCancelled || m_progressVm.IsCancelled;
+                return m_registrationVm.IsCancelled || m_progressVm.IsCanceled;
             }
         }
 
@@ -432,7 +435,7 @@ namespace CustomMBA
                 // m_progressVm exists when the flag is set.
                 m_bootstrapperDispatcher.BeginInvoke(new Action(() =>
                 {
-                    m_progressVm.IsCancelled = true;
+                    m_progressVm.IsCanceled = true;
                 }));
                 // Exiting from registration still plans an install, but the cancelled flag makes
                 // the first progress callback return Cancel.
@@ -595,7 +598,7 @@ namespace CustomMBA
                         m_bootstrapperDispatcher.InvokeShutdown();
                     }));
                 }
-                else if (CustomMBA.Model.Hresult.Succeeded(e.Status))
+                else if (Hresult.Succeeded(e.Status))
                 {
                     Engine.Log(LogLevel.Verbose, "Automatically closing the window since apply is successful.");
                     m_bootstrapperDispatcher.BeginInvoke(new Action(() =>
@@ -607,7 +610,7 @@ namespace CustomMBA
                         m_shell.ShowView(view);
                     }));
                 }
-                else if (this.IsCancelled && !CustomMBA.Model.Hresult.Succeeded(e.Status))
+                else if (this.IsCancelled && !Hresult.Succeeded(e.Status))
                 {
                     if (IsCancelled)
                     {
@@ -626,7 +629,7 @@ namespace CustomMBA
                         m_shell.ShowView(view);
                     }));
                 }
-                else if (!CustomMBA.Model.Hresult.Succeeded(e.Status))
+                else if (!Hresult.Succeeded(e.Status))
                 {
                     // Reaching this branch means a failure the user did not cause, reported to the
                     // engine as Error.

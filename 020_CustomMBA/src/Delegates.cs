@@ -1,5 +1,3 @@
-using CustomMBA.Events;
-
 namespace CustomMBA
 {
     /// <summary>

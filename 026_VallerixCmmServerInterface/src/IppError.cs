@@ -45,17 +45,17 @@ namespace Vallerix.Cmm.Server.Interface
             return (int)getType();
         }
 
-        public errorNameType getType()
+        public virtual errorNameType getType()
         { 
             return nameType; 
         }
 
-        public int getSeverity() 
+        public virtual int getSeverity() 
         { 
             return severity; 
         }
 
-        public String getText() 
+        public virtual String getText() 
         { 
             return text; 
         }

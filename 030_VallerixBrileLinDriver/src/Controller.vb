@@ -595,7 +595,7 @@ Public Class Controller : Inherits Service : Implements IController
         Me._motors = Nothing
         Me._motors = New Motors
 
-        If CpuType >= PmacTypes.TURBOBRICK_GPASCII Then
+        If CpuType >= PmacTypes.TURBO1 Then
             For i As Integer = 1 To 32
                 _motors.Add(i, New Motor(Me, i))
             Next

@@ -309,7 +309,7 @@ Public Class DataBaseItem : Implements IDataItem, IComparable
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Property Item(ByVal plot_name As String) As ObservableCollection(Of System.Drawing.PointF)
+    Default Public Property Item(ByVal plot_name As String) As ObservableCollection(Of System.Drawing.PointF) Implements IDataItem.Item
         Get
             Dim p As ObservableCollection(Of PointF) = Nothing
             ' Reading an unknown plot name creates and stores an empty series, so a read can

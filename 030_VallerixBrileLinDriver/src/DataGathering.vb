@@ -25,7 +25,7 @@ Public Class DataGathering
         Get
             If _controller.CpuType = PmacTypes.PPMAC Then
                 Return _controller.SendQuery("Gather.Period")
-            ElseIf _controller.CpuType > PmacTypes.Geo Then
+            ElseIf _controller.CpuType > PmacTypes.PMACUL Then
                 Return _controller.SendQuery("I5049")
             Else
                 Return _controller.SendQuery("I19")
@@ -46,7 +46,7 @@ Public Class DataGathering
             End If
             If _controller.CpuType = PmacTypes.PPMAC Then
                 _controller.SendAssignment("Gather.Period", value)
-            ElseIf _controller.CpuType > PmacTypes.Geo Then
+            ElseIf _controller.CpuType > PmacTypes.PMACUL Then
                 _controller.SendAssignment("I5049", value)
             Else
                 _controller.SendAssignment("I19", value)
@@ -62,7 +62,7 @@ Public Class DataGathering
         Get
             If _controller.CpuType = PmacTypes.PPMAC Then
                 Return _controller.SendQuery("Gather.Items")
-            ElseIf _controller.CpuType > PmacTypes.Geo Then
+            ElseIf _controller.CpuType > PmacTypes.PMACUL Then
                 Return _controller.SendQuery("I5050")
             Else
                 Return _controller.SendQuery("I20")
@@ -71,7 +71,7 @@ Public Class DataGathering
         Set(ByVal value As Integer)
             If _controller.CpuType = PmacTypes.PPMAC Then
                 _controller.SendAssignment("Gather.Items", value)
-            ElseIf _controller.CpuType > PmacTypes.Geo Then
+            ElseIf _controller.CpuType > PmacTypes.PMACUL Then
                 _controller.SendAssignment("I5050", value)
             Else
                 _controller.SendAssignment("I20", value)
@@ -83,7 +83,7 @@ Public Class DataGathering
         Get
             If _controller.CpuType = PmacTypes.PPMAC Then
                 Return 0
-            ElseIf _controller.CpuType > PmacTypes.Geo Then
+            ElseIf _controller.CpuType > PmacTypes.PMACUL Then
                 Return _controller.SendQuery("I5051")
             Else
                 Return 0
@@ -93,7 +93,7 @@ Public Class DataGathering
             ' Only non-PPMAC types above Geo have a second mask; for the others the getter returns
             ' 0 and the setter does nothing.
             If Not _controller.CpuType = PmacTypes.PPMAC Then
-                If _controller.CpuType > PmacTypes.Geo Then
+                If _controller.CpuType > PmacTypes.PMACUL Then
                     _controller.SendAssignment("I5051", value)
                 End If
             End If
@@ -308,7 +308,7 @@ Public Class DataGathering
                 ' On PPMAC, mask1 is the item count written to Gather.Items, not a bit mask.
                 mask1 = mask1 + 1
             Next
-        ElseIf _controller.CpuType > PmacTypes.Geo Then
+        ElseIf _controller.CpuType > PmacTypes.PMACUL Then
             If dgis.Count > 48 Then
                 Vallerix.Diagnostics.Trace.TraceData(GetType(DataGathering).FullName, Controller.version, System.Diagnostics.TraceEventType.Warning, Controller.baseId + 9, "Can not gather more than " & 48 & " items, items count: " & dgis.Count)
                 Throw New Exception("Can not gather more than " & 48 & " sources")
@@ -328,7 +328,7 @@ Public Class DataGathering
             Next
             ' One bit per item. For 30 items, mask = 2^30 - 1 = &H3FFFFFFF, so mask1 = &HFFFFFF
             ' (items 1-24, for I5050) and mask2 = &H3F (items 25-30, for I5051).
-            mask = Math.Pow(2, mask) - 1
+            mask = System.Math.Pow(2, mask) - 1
             mask1 = mask And &HFFFFFF
             mask2 = (mask And &HFFFFFF000000) / &H1000000
         Else
@@ -350,7 +350,7 @@ Public Class DataGathering
                 mask = mask + 1
             Next
             ' Up to 24 items fit in the single mask; for example, 5 items give &H1F.
-            mask = Math.Pow(2, mask) - 1
+            mask = System.Math.Pow(2, mask) - 1
             mask1 = mask
             mask2 = 0
         End If
@@ -382,7 +382,7 @@ Public Class DataGathering
             ' Rounded up to whole servo cycles, so the real rate is never faster than requested,
             ' with at least one cycle. SampleRate 0.977 and _servoTime 0.4425 give ceil(2.21) = 3
             ' and SampleRate 1.3275; with 1024 samples, Time becomes 1359.36.
-            periodValue = Math.Ceiling(_dataItemSetSelected.SampleRate / _servoTime)
+            periodValue = System.Math.Ceiling(_dataItemSetSelected.SampleRate / _servoTime)
             If periodValue < 1 Then
                 periodValue = 1
                 _dataItemSetSelected.SampleRate = _servoTime
@@ -738,7 +738,7 @@ Public Class DataGathering
                         If _dataItemSetSelected.Samples = 0 Then
                             _controller.Send("Gather.MaxSamples=" & maxSamples)
                         Else
-                            _controller.Send("Gather.MaxSamples=" & Math.Min(_dataItemSetSelected.Samples, maxSamples))
+                            _controller.Send("Gather.MaxSamples=" & System.Math.Min(_dataItemSetSelected.Samples, maxSamples))
                         End If
                     End If
                 Else
@@ -1278,7 +1278,7 @@ Public Class DataGathering
         Try
             Dim s As Integer = _controller.SendQuery("Gather.Samples")
             Dim e As Integer = _controller.SendQuery("Gather.MaxLines")
-            s = Math.Min(s, e)
+            s = System.Math.Min(s, e)
             Dim n As Integer = _controller.SendQuery("Gather.Items")
             ' p is the total number of values and is used for progress.
             Dim p As Integer = s * n
@@ -1337,7 +1337,7 @@ Public Class DataGathering
                                 Dim offset As Integer = gatherType And &H1F
 
                                 Dim u As UInteger = Convert.ToUInt32(_controller.Send("Gather.Udata[" & l & "]"))
-                                Dim uu As UInteger = (Math.Pow(2, length) - 1) << offset
+                                Dim uu As UInteger = (System.Math.Pow(2, length) - 1) << offset
                                 u = u And uu
                                 u = u >> offset
                                 If length > 1 And unsigned Then
@@ -1374,7 +1374,7 @@ Public Class DataGathering
         Try
             Dim s As Integer = _controller.SendQuery("Gather.Samples")
             Dim e As Integer = _controller.SendQuery("Gather.MaxLines")
-            s = Math.Min(s, e)
+            s = System.Math.Min(s, e)
             Dim n As Integer = _controller.SendQuery("Gather.Items")
             Dim p As Integer = s * n
             wthread_upload_return_data = ""
@@ -1636,7 +1636,7 @@ Public Class DataGathering
     End Property
     Public Overrides ReadOnly Property Service_Priority() As Integer
         Get
-            Return Services.ThreadPriority.Idle
+            Return Services.SERVICE_PRIORITY.VALLERIX_BRILELIN_DRIVER_DATAGATHERING
         End Get
     End Property
     ''' <summary>

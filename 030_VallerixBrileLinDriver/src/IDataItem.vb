@@ -25,6 +25,10 @@ Public Interface IDataItem
     ''' </summary>
     Property Hide() As Boolean
     Property SetName() As String
+    ''' <summary>
+    ''' The points of the plot of the given name.
+    ''' </summary>
+    Default Property Item(ByVal plot_name As String) As Vallerix.Collections.ObservableCollection(Of PointF)
 
     'remove all sources
     Sub Clear()

@@ -5,7 +5,7 @@ using Meltazo.Net.DeviceIO;
 
 namespace Meltazo.IO.Usb
 {
-    public class ControlPipe : IControlPipe
+    public partial class ControlPipe : IControlPipe
     {
         /// <summary>
         /// Driver control codes passed to DeviceIOControl; each one names a single device operation

@@ -6,7 +6,7 @@ using Meltazo.Net.DeviceIO;
 namespace Meltazo.IO.Usb
 {
     /// <exclude />
-    public class ReadPipe : IReadPipe, IDisposable
+    public partial class ReadPipe : IReadPipe, IDisposable
     {
         DeviceStream m_stream;
         int m_endpointAddress;

@@ -16,19 +16,19 @@ namespace Vallerix.Geometry
         {
             _order = new EulerOrder(EulerOrders.XYZs);
         }
-        public EulerAngle(double ai, double aj, double ah, EulerOrders o)
+        public EulerAngle(double ai, double aj, double ah, EulerOrders o = EulerOrders.XYZs)
         {
             _o1 = ai;
             _o2 = aj;
             _o3 = ah;
             _order = new EulerOrder(o);
         }
-        public EulerAngle(Matrix3D m, EulerOrders o)
+        public EulerAngle(Matrix3D m, EulerOrders o = EulerOrders.XYZs)
         {
             _order = new EulerOrder(o);
             FromMatrix(m);
         }
-        public EulerAngle(Quaternion q, EulerOrders o)
+        public EulerAngle(Quaternion q, EulerOrders o = EulerOrders.XYZs)
         {
             _order = new EulerOrder(o);
             FromQuaternion(q);

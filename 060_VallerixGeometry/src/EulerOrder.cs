@@ -73,6 +73,13 @@ namespace Vallerix.Geometry
                 return (RotationType)_r;
             }
         }
+        /// <summary>
+        /// The order's name, e.g. XYZs.
+        /// </summary>
+        public override string ToString()
+        {
+            return _order.ToString();
+        }
         private void GetOrderComponents()
         {
             int n = (int)_order;

@@ -49,22 +49,24 @@ namespace Vallerix.Geometry
 			int h = (int)ea.Order.H;
 			q = new double[3];
             double a, b, d, s, x, y, z;
+            // Local copies, so the caller's EulerAngle is left as it was.
+            double o1 = ea.O1, o2 = ea.O2, o3 = ea.O3;
 
           // A rotating-frame order applies the same rotations in reverse sequence, so the first
           // and third angles are swapped before the shared formulas run.
           if (ea.Order.R == RotationType.R) {
-	            s = ea.O1; ea.O1 = ea.O3; ea.O3 = s;
+	            s = o1; o1 = o3; o3 = s;
 	        }
 	        
 	        // Odd axis orders are handled as their even counterpart by negating the middle angle
 	        // here and the middle component after the product.
-	        if (ea.Order.N == AxisPermutationParity.Odd) ea.O2 = -ea.O2;
+	        if (ea.Order.N == AxisPermutationParity.Odd) o2 = -o2;
 
 	        // A quaternion encodes half of each rotation angle, so each angle is halved before
 	        // taking sine and cosine.
-	        y = ea.O1 * 0.5f;
-	        z = ea.O2 * 0.5f;
-	        x = ea.O3 * 0.5f;
+	        y = o1 * 0.5f;
+	        z = o2 * 0.5f;
+	        x = o3 * 0.5f;
 
 	        c2 = Math.Cos(y);
 	        c3 = Math.Cos(z);

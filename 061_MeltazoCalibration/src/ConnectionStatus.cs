@@ -23,6 +23,30 @@ namespace Meltazo.Calibration
 		/// <summary>
 		/// The connection is fine.
 		/// </summary>
-		Ok
+		Ok,
+
+		// States named by the device drivers and the capture program.
+		Connected,
+		NotConnected,
+		Disconnected,
+		Attached,
+		Attempting,
+		Opening,
+		Waiting,
+		Reconnection,
+		Error,
+		Good,
+		Unstable,
+		Unreachable,
+		McuIdentified,
+		DetectedButUnconfigured,
+		FirmwareUpdating,
+		NotAvailable,
+		NotCalibrated,
+		NotInitialised,
+		Offline,
+		Orphaned,
+		Unknown,
+		Undefined
 	}
 }

@@ -11,7 +11,7 @@ namespace Meltazo.Calibration
     /// Inside this namespace, an unqualified Environment means this class rather than
     /// System.Environment.
     /// </summary>
-    public static class Environment
+    public static class NativeEnvironment
     {
         [ComVisible(true)]
         public enum KnownSpecialFolder : int

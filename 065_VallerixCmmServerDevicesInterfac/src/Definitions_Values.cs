@@ -365,6 +365,25 @@ namespace Vallerix.Cmm.Server.Devices.Interface
 		WPCERR_148 = 148,
 		WPCERR_149 = 149,
 		WPCERR_150 = 150
+		,
+		// Names that the device server uses for these codes.
+		NO_ERROR = WPCERR_NO_ERROR, EB_NO_ERROR = WPCERR_NO_ERROR, WPC_ERROR_NONE = WPCERR_NO_ERROR,
+		WPC_ERROR_NULL = WPCERR_NO_ERROR, WPC_ERROR_NR_NULL = WPCERR_NO_ERROR,
+		EB_STOP_REQUEST = WPCERR_OPERATOR_STOP,
+		COLLISION = WPCERR_PROBE_COLLISION,
+		EB_HARD_STOP = WPCERR_EME_LIMIT_SWITCH,
+		ERROR_MACHINE = WPCERR_INTERNAL_ERROR,
+		EB_AXIS_LIMIT = WPCERR_HW_LIMIT_SWITCH,
+		EB_MCC_COMMS = WPCERR_COUNTER,
+		EB_CHANGE_OF_AIR_ERROR = WPCERR_AIR,
+		EB_PH3_TORQUE = WPCERR_PHS_ERROR,
+		EB_CONFIG_ERROR = WPCERR_PARAMETER,
+		// Conditions that have no code of their own in the list above.
+		OUT_OF_TOL = 201, OUT_OF_TOL2, TIMEOUT, BAD_OBJECT, OBJECT_UNREF, CALIB_ARROW, BAD_PROBEGEOM, BAD_CALIB,
+		NC_ERROR, NC_NOT_INIT, BAD_MATERIAL, EB_EXTENSOMETER_BREAK, EB_WPC_PF_ERROR, EB_TUBE_BREAK, EB_TUBE_SHORTED,
+		EB_TUBE_CYCLING, EB_LETHAL, EB_RESET_REQUIRED, EB_LASER_MOVE_WITHOUT_POINT_CANCELLED, EB_LASER_TIMEOUT_CANCELLED,
+		EB_TRIP, EB_PLATFORM_UNAVAILABLE, EB_TRIP_UNAVAIL, EB_STANDBY, EW_ONE_OR_MORE_PROBES_NOT_READY, EB_PROBE_LOCKED,
+		EB_FABRICATION_TEMP_UNAVAILABLE, EB_SAFE_CUSTOMER_INTERFACE
 	};
 
     #endregion
@@ -499,6 +518,19 @@ namespace Vallerix.Cmm.Server.Devices.Interface
 		/// Scanning Mode in the Error Panel
 		/// </summary>
 		CMM_PROBE_TYPE_TOUCH_SCAN,
+		// Names used by the tool catalogue, the calibration server and the calibration tool; one
+		// probe carries the names that each of them gives it.
+		TTP, TACTILE_TOUCH = TTP, TIP_VIRTUAL = TTP, PROBE_TYPE_EAGLE_TOUCH = TTP,
+		optical, OPTICL = optical, NORMAL = optical, CPT_LASER = optical,
+		TIP_E3, CPT25_1 = TIP_E3, TIP60 = TIP_E3, PROBE_TYPE_SP25_SH25_1 = TIP_E3,
+		TIP_ES4, CPT25_2 = TIP_ES4, TIP80 = TIP_ES4, PROBE_TYPE_SP25_SH25_2 = TIP_ES4,
+		TIP_CS3, CPT25_3 = TIP_CS3, TIP80_LONG = TIP_CS3, PROBE_TYPE_SP25_SH25_3 = TIP_CS3,
+		TIP_CS4, CPT25_4 = TIP_CS4, TLC = TIP_CS4, PROBE_TYPE_SP25_SH25_4 = TIP_CS4,
+		TIP_CP3, CPT40 = TIP_CP3, PROBE_TYPE_SP600 = TIP_CP3,
+		TIP_CP6, CPT80 = TIP_CP6, PROBE_TYPE_SP80 = TIP_CP6,
+		TIP_LP1_V, CPTTLSPX1 = TIP_LP1_V, PROBE_TYPE_EAGLE_SCAN = TIP_LP1_V,
+		none, calibsphere, rigid, scanning, videoprobe, watchprobe, Unknown,
+		Ball, Disk, Scanning, Star, Touch, TreeTip, Cylinder,
 	}
 
     /// <summary>
@@ -522,7 +554,10 @@ namespace Vallerix.Cmm.Server.Devices.Interface
         CMM_VALIDATION_Y_NEG,
 
         CMM_VALIDATION_Z_POS,
-        CMM_VALIDATION_Z_NEG
+        CMM_VALIDATION_Z_NEG,
+        CMM_VALIDATION_LSP,
+        CMM_VALIDATION_SCANNING,
+        CMM_VALIDATION_SPHERE
     };
 
     /// <summary>
@@ -596,6 +631,12 @@ namespace Vallerix.Cmm.Server.Devices.Interface
         /// CMC has not enabled the user
         /// </summary>
         ERROR_ENABLING_USER = 15,		//	ZRZ..Error : during user enabling
+        // Names used by the test server.
+        RC_NO_ERROR = NO_ERROR, EXECUTED = ZRZTEST_COMPLETED, USER_CANCELLED = ABORTED,
+        ZRZ_TEST_INTERNAL_ERROR = GENERIC_ERROR, ZRZ_COMP_NOT_AVAILABLE = ERROR_INITIALIZATION_PROBLEM,
+        ZRZ_TEST_EVENT_SETUP_ERROR = ERROR_IN_EVENT_SETUP, ZRZ_TEST_ALREADY_IN_PROGRESS = ZRZTEST_IN_PROGRESS,
+        REPETITION_COUNT_IS_ZERO = ZRZTEST_INVALID_CONFIG_PARAMETER, NO_POINT_PROBED = ERROR_BAD_MEASUREMENT,
+        INVALID_POINTS_VOLUNTEERED = ERROR_INCORRECT_NUMBER_OF_POINTS, NOT_READY_TO_PROBE = ERROR_ENABLING_USER,
     };
 
     /// <summary>
@@ -620,6 +661,8 @@ namespace Vallerix.Cmm.Server.Devices.Interface
         /// Unknown test status
         /// </summary>
         UNDEFINED,
+        CALIBRATING,
+        IDLE = UNDEFINED, EXECUTING = IN_PROGRESS, DATAVALID = COMPLETED,
     }
 
     #endregion
@@ -636,6 +679,8 @@ namespace Vallerix.Cmm.Server.Devices.Interface
         /// </summary>
         FIVE_TIMES,
         THREE_TIMES,
+        ISOTEST_NONE,
+        ISOTEST_10360_2 = FIVE_TIMES,
     };
 
     #region Structure Definitions

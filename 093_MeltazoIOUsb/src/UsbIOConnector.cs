@@ -8,6 +8,7 @@ using System.Diagnostics;
 using System.Globalization;
 using System.Runtime.InteropServices;
 using System.Threading;
+using Meltazo.Net.DeviceIO;
 
 public partial class UsbIOConnector : IDisposable
 {
@@ -82,7 +83,7 @@ public partial class UsbIOConnector : IDisposable
                             Trace.WriteLine(enumerator.Current);
                             // Notification registration happens on every successful connect, for
                             // this connector's class guid.
-                            Meltazo.IO.Usb.DeviceEvents.RegisterDevice(this.m_guid);
+                            DeviceEvents.RegisterDevice(this.m_guid);
                         }
                     }
                 }
@@ -153,8 +154,8 @@ public partial class UsbIOConnector : IDisposable
         }
         this.m_deviceCreator = deviceCreator;
         this.m_connections = new Dictionary<string, UsbIODevice>();
-        Meltazo.IO.Usb.DeviceEvents.DeviceAttachedEvent += new EventHandler<DeviceChangedEventArgs>(this.DeviceAttached);
-        Meltazo.IO.Usb.DeviceEvents.DeviceDetachedEvent += new EventHandler<DeviceChangedEventArgs>(this.DeviceDetached);
+        DeviceEvents.DeviceAttachedEvent += new EventHandler<DeviceChangedEventArgs>(this.DeviceAttached);
+        DeviceEvents.DeviceDetachedEvent += new EventHandler<DeviceChangedEventArgs>(this.DeviceDetached);
     }
 
     private static UsbIODevice CreateUsbIODevice(string devicePath)
@@ -234,7 +235,7 @@ public partial class UsbIOConnector : IDisposable
                 // registers again.
                 if (this.m_connections.Count == 0)
                 {
-                    Meltazo.IO.Usb.DeviceEvents.UnregisterAllDevices();
+                    DeviceEvents.UnregisterAllDevices();
                 }
             }
             finally

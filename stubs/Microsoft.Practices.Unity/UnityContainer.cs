@@ -10,8 +10,8 @@ namespace Microsoft.Practices.Unity
     {
         IUnityContainer RegisterType(Type from, Type to, string name, LifetimeManager lifetimeManager, params InjectionMember[] injectionMembers);
         IUnityContainer RegisterInstance(Type t, string name, object instance, LifetimeManager lifetime);
-        object Resolve(Type t, string name, params ResolverOverride[] resolverOverrides);
-        IEnumerable<object> ResolveAll(Type t, params ResolverOverride[] resolverOverrides);
+        object Resolve(Type t, string name);
+        IEnumerable<object> ResolveAll(Type t);
         IEnumerable<ContainerRegistration> Registrations { get; }
     }
 
@@ -28,7 +28,7 @@ namespace Microsoft.Practices.Unity
         public IUnityContainer RegisterType(Type from, Type to, string name, LifetimeManager lifetimeManager, params InjectionMember[] injectionMembers)
         {
             var members = (injectionMembers ?? new InjectionMember[0]).Select(m => m.ToUnity()).ToArray();
-            m_inner.RegisterType(from ?? to, to, name, lifetimeManager == null ? null : (global::Unity.Lifetime.ITypeLifetimeManager)lifetimeManager.ToUnity(), members);
+            m_inner.RegisterType(from ?? to, to ?? from, name, lifetimeManager == null ? null : (global::Unity.Lifetime.ITypeLifetimeManager)lifetimeManager.ToUnity(), members);
             return this;
         }
 
@@ -38,7 +38,7 @@ namespace Microsoft.Practices.Unity
             return this;
         }
 
-        public object Resolve(Type t, string name, params ResolverOverride[] resolverOverrides)
+        public object Resolve(Type t, string name)
         {
             try
             {
@@ -50,7 +50,7 @@ namespace Microsoft.Practices.Unity
             }
         }
 
-        public IEnumerable<object> ResolveAll(Type t, params ResolverOverride[] resolverOverrides)
+        public IEnumerable<object> ResolveAll(Type t)
         {
             try
             {
@@ -135,10 +135,6 @@ namespace Microsoft.Practices.Unity
         }
     }
 
-    public abstract class ResolverOverride
-    {
-    }
-
     public class ResolutionFailedException : Exception
     {
         public ResolutionFailedException(Type typeRequested, string nameRequested, string message, Exception innerException)
@@ -154,17 +150,8 @@ namespace Microsoft.Practices.Unity
 
     public static class UnityContainerExtensions
     {
-        public static IUnityContainer RegisterType<T>(this IUnityContainer container, params InjectionMember[] injectionMembers)
-        { return container.RegisterType(typeof(T), null, null, null, injectionMembers); }
-
         public static IUnityContainer RegisterType<T>(this IUnityContainer container, LifetimeManager lifetimeManager, params InjectionMember[] injectionMembers)
         { return container.RegisterType(typeof(T), null, null, lifetimeManager, injectionMembers); }
-
-        public static IUnityContainer RegisterType<T>(this IUnityContainer container, string name, params InjectionMember[] injectionMembers)
-        { return container.RegisterType(typeof(T), null, name, null, injectionMembers); }
-
-        public static IUnityContainer RegisterType<T>(this IUnityContainer container, string name, LifetimeManager lifetimeManager, params InjectionMember[] injectionMembers)
-        { return container.RegisterType(typeof(T), null, name, lifetimeManager, injectionMembers); }
 
         public static IUnityContainer RegisterType<TFrom, TTo>(this IUnityContainer container, params InjectionMember[] injectionMembers) where TTo : TFrom
         { return container.RegisterType(typeof(TFrom), typeof(TTo), null, null, injectionMembers); }
@@ -175,17 +162,8 @@ namespace Microsoft.Practices.Unity
         public static IUnityContainer RegisterType<TFrom, TTo>(this IUnityContainer container, string name, params InjectionMember[] injectionMembers) where TTo : TFrom
         { return container.RegisterType(typeof(TFrom), typeof(TTo), name, null, injectionMembers); }
 
-        public static IUnityContainer RegisterType<TFrom, TTo>(this IUnityContainer container, string name, LifetimeManager lifetimeManager, params InjectionMember[] injectionMembers) where TTo : TFrom
-        { return container.RegisterType(typeof(TFrom), typeof(TTo), name, lifetimeManager, injectionMembers); }
-
-        public static IUnityContainer RegisterType(this IUnityContainer container, Type from, Type to, params InjectionMember[] injectionMembers)
-        { return container.RegisterType(from, to, null, null, injectionMembers); }
-
         public static IUnityContainer RegisterType(this IUnityContainer container, Type from, Type to, string name, params InjectionMember[] injectionMembers)
         { return container.RegisterType(from, to, name, null, injectionMembers); }
-
-        public static IUnityContainer RegisterType(this IUnityContainer container, Type from, Type to, LifetimeManager lifetimeManager, params InjectionMember[] injectionMembers)
-        { return container.RegisterType(from, to, null, lifetimeManager, injectionMembers); }
 
         public static IUnityContainer RegisterInstance<T>(this IUnityContainer container, T instance)
         { return container.RegisterInstance(typeof(T), null, instance, new ContainerControlledLifetimeManager()); }
@@ -193,32 +171,20 @@ namespace Microsoft.Practices.Unity
         public static IUnityContainer RegisterInstance<T>(this IUnityContainer container, T instance, LifetimeManager lifetimeManager)
         { return container.RegisterInstance(typeof(T), null, instance, lifetimeManager); }
 
-        public static IUnityContainer RegisterInstance<T>(this IUnityContainer container, string name, T instance)
-        { return container.RegisterInstance(typeof(T), name, instance, new ContainerControlledLifetimeManager()); }
-
-        public static IUnityContainer RegisterInstance<T>(this IUnityContainer container, string name, T instance, LifetimeManager lifetimeManager)
-        { return container.RegisterInstance(typeof(T), name, instance, lifetimeManager); }
-
         public static IUnityContainer RegisterInstance(this IUnityContainer container, Type t, object instance)
         { return container.RegisterInstance(t, null, instance, new ContainerControlledLifetimeManager()); }
 
         public static IUnityContainer RegisterInstance(this IUnityContainer container, Type t, object instance, LifetimeManager lifetimeManager)
         { return container.RegisterInstance(t, null, instance, lifetimeManager); }
 
-        public static IUnityContainer RegisterInstance(this IUnityContainer container, Type t, string name, object instance)
-        { return container.RegisterInstance(t, name, instance, new ContainerControlledLifetimeManager()); }
+        public static T Resolve<T>(this IUnityContainer container)
+        { return (T)container.Resolve(typeof(T), null); }
 
-        public static T Resolve<T>(this IUnityContainer container, params ResolverOverride[] overrides)
-        { return (T)container.Resolve(typeof(T), null, overrides); }
+        public static T Resolve<T>(this IUnityContainer container, string name)
+        { return (T)container.Resolve(typeof(T), name); }
 
-        public static T Resolve<T>(this IUnityContainer container, string name, params ResolverOverride[] overrides)
-        { return (T)container.Resolve(typeof(T), name, overrides); }
-
-        public static object Resolve(this IUnityContainer container, Type t, params ResolverOverride[] overrides)
-        { return container.Resolve(t, null, overrides); }
-
-        public static IEnumerable<T> ResolveAll<T>(this IUnityContainer container, params ResolverOverride[] resolverOverrides)
-        { return container.ResolveAll(typeof(T), resolverOverrides).Cast<T>(); }
+        public static IEnumerable<T> ResolveAll<T>(this IUnityContainer container)
+        { return container.ResolveAll(typeof(T)).Cast<T>(); }
 
         public static bool IsRegistered<T>(this IUnityContainer container)
         { return container.IsRegistered(typeof(T), null); }

@@ -34,7 +34,7 @@ Friend Class ClientOffLine
             _controller_type = pConfiguration.Controller_Type
             _controller_model = pConfiguration.Controller_Opt
             Select Case _controller_type
-                Case Controller_Types.WPC2030, Controller_Types.WPC2031, Controller_Types.CARRERA, Controller_Types.PC4
+                Case Controller_Types.WPC2030
                     _commands = pData.WPC2030_Commands
                     _command_prefixes = pData.WPC2030_Command_prefixes
                     _variables = pData.WPC2030_Variables
@@ -49,7 +49,7 @@ Friend Class ClientOffLine
                     _variables_temp = New Collections.ObservableDictionary(Of String, Double)
                     ' Entries from the option table replace same-named entries already loaded and
                     ' add the missing ones.
-                    If pConfiguration.Controller_Opt = PmacOffLineData.Controller_Opts.AdvancedBasicProgramming Then
+                    If pConfiguration.Controller_Opt = Controller_Opt.PRO Then
                         For Each key As String In pData.PRO_Variables.Keys
                             If _variables.ContainsKey(key) Then
                                 _variables.Item(key) = pData.PRO_Variables.Item(key)
@@ -846,7 +846,7 @@ Friend Class ClientOffLine
                 Else
                     ' GetResponse does not catch this exception. It reaches the caller, no reply
                     ' is produced for the buffer, and resp is left unassigned.
-                    Throw New Vallerix.Exception(Controller.baseId, "Illegal parameter", "ProcessQuery(" & cmd & ")")
+                    Throw New Exception(Controller.baseId, "Illegal parameter", "ProcessQuery(" & cmd & ")")
                 End If
         End Select
         Trace.TraceEvent(source, version, TraceEventType.Verbose, baseId + 10, "ClientOffLine ProcessQuery(" & cmd & ") = (" & processed_cmd.Replace(vbCr, "<CR>") & ")")
@@ -896,7 +896,7 @@ Friend Class ClientOffLine
             ' An empty value, as in "P5=", stores 0.
             _variables_temp(UCase(s_s(0))) = StringToDouble(s_s(1))
         Else
-            Throw New Vallerix.Exception(Controller.baseId, "Illegal parameter", "ProcessAssignment(" & cmd & ")")
+            Throw New Exception(Controller.baseId, "Illegal parameter", "ProcessAssignment(" & cmd & ")")
         End If
         processed_cmd = Nothing
         Trace.TraceEvent(source, version, TraceEventType.Verbose, baseId + 10, "ClientOffLine ProcessAssignment(" & cmd & ") = (" & processed_cmd & ")")

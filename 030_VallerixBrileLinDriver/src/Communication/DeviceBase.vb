@@ -13,6 +13,8 @@ Namespace Communication
 
 
     Friend Event ControllerTypeChanged(ByVal sender As IDevice, ByVal e As EventArgs)
+    Public Shared version As String = System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString
+    Public Shared baseId As Integer = 3000
     Friend pmacVersion As PmacVersion
     Private _pmacType As PmacType
     Friend pmacCpuModel As String

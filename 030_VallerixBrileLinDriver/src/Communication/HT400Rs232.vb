@@ -262,7 +262,7 @@ Namespace Communication
             ' Re-entry while an open is in progress throws instead of opening the port twice. The
             ' flag is reset in Finally, so a failed open does not leave it set.
             If onOpenGeneralLock Then
-                Trace.TraceData(Me.GetType.FullName, Devices.Controller.version, TraceEventType.Error, Controller.baseId + 122, "Thread already in, possible recursive call")
+                Trace.TraceData(Me.GetType.FullName, Controller.version, TraceEventType.Error, Controller.baseId + 122, "Thread already in, possible recursive call")
                 Throw New Exception(Controller.baseId + 122, "Thread already in, possible recursive call", "OnOpen()")
             End If
 
@@ -307,7 +307,7 @@ Namespace Communication
 
                     Return True ' return value
                 Else
-                    Trace.TraceData(Me.GetType.FullName, Devices.Controller.version, TraceEventType.Verbose, Controller.baseId + 120, "Open command failed, PMAC not found")
+                    Trace.TraceData(Me.GetType.FullName, Controller.version, TraceEventType.Verbose, Controller.baseId + 120, "Open command failed, PMAC not found")
                     Return False
                 End If
 
@@ -354,7 +354,7 @@ Namespace Communication
         Private Function _OnSend(ByVal command As String, ByRef response As String, ByVal timeWaitAck As Long) As Boolean
             ' Re-entry guard as in OnOpen; the flag is reset in Finally even when the send throws.
             If onSendGeneralLock Then
-                Trace.TraceEvent(Me.GetType.FullName, Devices.Controller.version, TraceEventType.Error, Controller.baseId + 105, "Thread already in, possible recursive call")
+                Trace.TraceEvent(Me.GetType.FullName, Controller.version, TraceEventType.Error, Controller.baseId + 105, "Thread already in, possible recursive call")
                 Throw New Exception(Controller.baseId + 105, "Thread already in, possible recursive call", "Send(" & command & ", " & response & ", " & timeWaitAck & ")")
             End If
 
@@ -382,7 +382,7 @@ Namespace Communication
                         watch.Stop()
 
                         ' tmpByte holds only the last chunk read, not all discarded input.
-                        Trace.TraceData(Me.GetType.FullName, Devices.Controller.version, TraceEventType.Warning, Controller.baseId + 106, "Buffer not empty before send command  ", tmpByte)
+                        Trace.TraceData(Me.GetType.FullName, Controller.version, TraceEventType.Warning, Controller.baseId + 106, "Buffer not empty before send command  ", tmpByte)
                     End If
 
                     ' Write RS232 message
@@ -390,7 +390,7 @@ Namespace Communication
 
                     Return True ' return value
                 Else
-                    Trace.TraceData(Me.GetType.FullName, Devices.Controller.version, TraceEventType.Warning, Controller.baseId + 104, "Connection is closed")
+                    Trace.TraceData(Me.GetType.FullName, Controller.version, TraceEventType.Warning, Controller.baseId + 104, "Connection is closed")
                     Return False
                 End If
             Catch ex As System.Exception
@@ -408,7 +408,7 @@ Namespace Communication
         Private onFlushGeneralLock As Boolean
         Protected Overrides Function OnFlush(ByVal duration As Long) As Boolean
             If onFlushGeneralLock Then
-                Trace.TraceEvent(Me.GetType.FullName, Devices.Controller.version, TraceEventType.Error, Controller.baseId + 118, "Thread already in, possible recursive call") 'throwing
+                Trace.TraceEvent(Me.GetType.FullName, Controller.version, TraceEventType.Error, Controller.baseId + 118, "Thread already in, possible recursive call") 'throwing
                 Throw New Exception(Controller.baseId + 118, "Thread already in, possible recursive call", "Flush(" & duration & ")")
             End If
 
@@ -437,7 +437,7 @@ Namespace Communication
                     End If
                     Return True ' return value
                 Else
-                    Trace.TraceData(Me.GetType.FullName, Devices.Controller.version, TraceEventType.Error, Controller.baseId + 119, "Connection is closed") 'throwing
+                    Trace.TraceData(Me.GetType.FullName, Controller.version, TraceEventType.Error, Controller.baseId + 119, "Connection is closed") 'throwing
                     Throw New Exception(Controller.baseId + 119, "Connection is closed", "Flush(" & duration & ")")
                 End If
 
@@ -503,7 +503,7 @@ Namespace Communication
             Catch ex As System.Exception
                 ' Exceptions are traced and not rethrown, so they do not escape into the serial
                 ' port thread.
-                Trace.TraceData(Me.GetType.FullName, Devices.Controller.version, TraceEventType.Error, Controller.baseId + 2, ex.ToString)
+                Trace.TraceData(Me.GetType.FullName, Controller.version, TraceEventType.Error, Controller.baseId + 2, ex.ToString)
             End Try
         End Sub
     End Class

@@ -68,7 +68,7 @@ Public Class PH10Communication
       End If
 
       Select Case CommunicationSetting.Connection.Type
-        Case Cmm.Server.Interface.Properties.Configuration.Devices.ProbeHead.Connection.ConnectionType.Rs232
+        Case Cmm.Server.Interface.Properties.Configuration.Devices.ProbeHead.Connection.Types.Rs232
           ' Device objects are created once and reused on later calls, so the handlers are
           ' attached only here and are never duplicated.
           If mRs232 Is Nothing Then
@@ -83,7 +83,7 @@ Public Class PH10Communication
           mRs232.Configuration = CommunicationSetting.Connection.Rs232
           mDevice = mRs232
 
-        Case Cmm.Server.Interface.Properties.Configuration.Devices.ProbeHead.Connection.ConnectionType.Ethernet
+        Case Cmm.Server.Interface.Properties.Configuration.Devices.ProbeHead.Connection.Types.Ethernet
 
           If mEthernet Is Nothing Then
             mEthernet = New PH10Ethernet(CommunicationSetting.Connection.Ethernet)

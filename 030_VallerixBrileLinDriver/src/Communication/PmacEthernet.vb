@@ -80,7 +80,7 @@ Partial Friend Class PmacEthernet
     ''' <value>readonly</value>    
     Public Overrides ReadOnly Property Type As Integer
         Get
-            Return DeviceType.Ethernet
+            Return DeviceTypes.Ethernet
         End Get
     End Property
 
@@ -257,7 +257,7 @@ Partial Friend Class PmacEthernet
 
         Try
 
-            Dim nQueue As Collections.Generic.Queue(Of Byte)
+            Dim nQueue As System.Collections.Generic.Queue(Of Byte)
             Dim by As Byte
 
             Dim getchar As Integer
@@ -287,7 +287,7 @@ Partial Friend Class PmacEthernet
                 For Each strCommand In sAdd
                     If (strCommand <> "") Then
 
-                        nQueue = New Collections.Generic.Queue(Of Byte)
+                        nQueue = New System.Collections.Generic.Queue(Of Byte)
 
                         ' Each command is NUL-terminated before ASCII encoding. Characters outside
                         ' ASCII are encoded as "?".

@@ -13,7 +13,7 @@ Imports Vallerix.BrileLin.Driver.Configuration
 Namespace Communication
 
     Friend Class PmacOffLine
-        Inherits Devices.DeviceBase
+        Inherits DeviceBase
 
         Private pConfiguration As OffLine
         Friend Event CommunicationOpened(ByVal sender As IDevice, ByVal e As SettingsEventArgs)
@@ -114,7 +114,7 @@ Namespace Communication
                     ' This check reads PmacType, so it must stay after the "typ" query whose reply
                     ' goes to SetPmac. Only the listed Turbo types and PPMAC are asked for "cpu".
                     ' For other types pmacCpuModel is left as it was.
-                    If (Me.PmacType = Devices.PmacTypes.TURBO1 Or Me.PmacType = Devices.PmacTypes.TURBO2 Or Me.PmacType = Devices.PmacTypes.TURBOU Or Me.PmacType = Devices.PmacTypes.PPMAC) Then ' Turbo CPU
+                    If (Me.PmacType = PmacTypes.TURBO1 Or Me.PmacType = PmacTypes.TURBO2 Or Me.PmacType = PmacTypes.TURBOU Or Me.PmacType = PmacTypes.PPMAC) Then ' Turbo CPU
                         If Send("cpu", value) Then
                             value = Replace(value, Chr(13), "")
                             value = Replace(value, Chr(10), "")

@@ -101,13 +101,13 @@ Namespace Communication
                                 If Val(response) <> pConfiguration.Protocol Then
                                     Select Case value
                                         ' Mapping used for I3: PMAC2=0, PMAC3=1, PMAC5=2, PMAC6=3.
-                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.Protocols.PMAC2
+                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.Protocols.P0
                                             command = "I3=0"
-                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.Protocols.PMAC3
+                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.Protocols.P1
                                             command = "I3=1"
-                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.Protocols.PMAC5
+                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.Protocols.P2
                                             command = "I3=2"
-                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.Protocols.PMAC6
+                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.Protocols.P3
                                             command = "I3=3"
                                     End Select
 
@@ -189,13 +189,13 @@ Namespace Communication
                                     Select Case value
                                         ' Mapping used for I1: the four modes map to 0 to 3 in the
                                         ' order listed.
-                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.SerialPortModes.AllDataToChar_8BitEnabled
+                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.SerialPortModes.SPM0
                                             command = "I1=0"
-                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.SerialPortModes.AllDataToChar_8BitDisabled
+                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.SerialPortModes.SPM1
                                             command = "I1=1"
-                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.SerialPortModes.NL_Terminated_8BitEnabled
+                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.SerialPortModes.SPM2
                                             command = "I1=2"
-                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.SerialPortModes.NL_Terminated_8BitDisabled
+                                        Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.SerialPortModes.SPM3
                                             command = "I1=3"
                                     End Select
 
@@ -247,7 +247,7 @@ Namespace Communication
 
         Public Overrides ReadOnly Property Type() As Integer
             Get
-                Return EnumCommunicationType.Rs232
+                Return DeviceTypes.SerialPort
             End Get
         End Property
 
@@ -516,16 +516,16 @@ Namespace Communication
                             ' PMAC3/5/6 wait for a terminator (LF or ACK); PMAC2 and unknown
                             ' values only wait for the line to fall silent.
                             Select Case protocol
-                                Case EnumProtocol.PMAC2
+                                Case Protocols.P0
                                     waitAckEnabled = False
-                                Case EnumProtocol.PMAC3
+                                Case Protocols.P1
                                     waitAckEnabled = True
                                     ' noLF is cleared only for PMAC3. Under PMAC6 its value
                                     ' carries over between retries within this call.
                                     noLF = False
-                                Case EnumProtocol.PMAC5
+                                Case Protocols.P2
                                     waitAckEnabled = True
-                                Case EnumProtocol.PMAC6
+                                Case Protocols.P3
                                     waitAckEnabled = True
                                 Case Else
                                     waitAckEnabled = False
@@ -579,10 +579,10 @@ Namespace Communication
                                             data.Enqueue(actual_byte)
                                         Else
                                             Select Case protocol
-                                                Case EnumProtocol.PMAC2
+                                                Case Protocols.P0
                                                     'Scrittura su buffer raw data'
                                                     data.Enqueue(actual_byte)
-                                                Case EnumProtocol.PMAC3
+                                                Case Protocols.P1
                                                     ' Byte 10 is LF. Under PMAC3, bytes before it are
                                                     ' dropped with a warning, and only bytes after it
                                                     ' form the reply.
@@ -600,7 +600,7 @@ Namespace Communication
                                                                             "Receiving data before <LF>", "Protocol", protocol, "Data", actual_byte)
                                                         End If
                                                     End If
-                                                Case EnumProtocol.PMAC5
+                                                Case Protocols.P2
                                                     ' Under PMAC5 each ACK (6) closes one command. The
                                                     ' transaction completes when the count reaches
                                                     ' totCommands, and every other byte is reply data.
@@ -614,7 +614,7 @@ Namespace Communication
                                                         'Scrittura su buffer raw data'
                                                         data.Enqueue(actual_byte)
                                                     End If
-                                                Case EnumProtocol.PMAC6
+                                                Case Protocols.P3
                                                     ' PMAC6 accepts either completion signal: the ACK
                                                     ' count reaching totCommands or an LF. Bytes are
                                                     ' kept only after an LF.

@@ -113,7 +113,7 @@ Namespace Communication
                 Return Text.Encoding.ASCII.GetBytes(temp)
             Catch ex As Exception
                 Trace.TraceData(Me.GetType().FullName, Controller.version, TraceEventType.Error, Controller.baseId + 2, ex)
-                Throw New Exceptions.Exception(Controller.baseId + 6, "MSCommInput error, see innerException for details.", "MSCommInput()" & temp, ex)
+                Throw New Exception(Controller.baseId + 6, "MSCommInput error, see innerException for details.", "MSCommInput()" & temp, ex)
             End Try
         End Function
 
@@ -134,7 +134,7 @@ Namespace Communication
                 Trace.TraceData(Me.GetType().FullName, Controller.version, TraceEventType.Verbose, Controller.baseId + 3, value)
             Catch ex As Exception
                 Trace.TraceData(Me.GetType().FullName, Controller.version, TraceEventType.Error, Controller.baseId + 4, ex)
-                Throw New Exceptions.Exception(Controller.baseId + 7, "MSCommOutput error, see innerException for details.", "MSCommOutput(" & value & ")", ex)
+                Throw New Exception(Controller.baseId + 7, "MSCommOutput error, see innerException for details.", "MSCommOutput(" & value & ")", ex)
             End Try
         End Sub
 

@@ -21,6 +21,10 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper.ViewModels {
       /// The title of the current progress window.
       /// </summary>
       private string m_title;
+
+      private bool m_isCanceled;
+
+      private DelegateCommand m_cancelCommand;
       #endregion
 
       #region Construction
@@ -43,7 +47,8 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper.ViewModels {
          }
 
          ExitCommand = new DelegateCommand(HandleExit);
-         CancelCommand = new DelegateCommand(HandleCancel);
+         m_cancelCommand = new DelegateCommand(HandleCancel, CanCancel);
+         CancelCommand = m_cancelCommand;
       }
       #endregion
 
@@ -79,8 +84,16 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper.ViewModels {
       /// Gets or sets a value indicating whether the setup has been cancelled.
       /// </summary>
       public bool IsCanceled {
-         get;
-         set;
+         get {
+            return m_isCanceled;
+         }
+
+         set {
+            m_isCanceled = value;
+            // Once cancelled, the cancel button is disabled (the constructor sets this before the
+            // command exists).
+            m_cancelCommand?.RaiseCanExecuteChanged();
+         }
       }
 
       /// <summary>
@@ -140,17 +153,24 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper.ViewModels {
 
       #region Methods
 
+      private bool CanCancel() {
+         return !IsCanceled;
+      }
+
       /// <summary>
       /// Called by the command to cancel the setup.
       /// </summary>
       private void HandleCancel() {
-         // The lock serialises cancel requests on this instance. IsCanceled itself is an unlocked
-         // auto-property, so readers elsewhere do not take this lock.
+         // The lock serialises cancel requests on this instance. IsCanceled itself is not
+         // locked, so readers elsewhere do not take this lock.
          lock (this) {
             MessageBoxResult answer = MessageBox.Show(Resources.CancelConfirmation, Resources.LblCancel, MessageBoxButton.YesNo);
             // Answering No writes false, which clears an earlier cancel rather than leaving it in
             // place.
             this.IsCanceled = (answer == MessageBoxResult.Yes);
+            if (this.IsCanceled) {
+               Title = Resources.MB_Cancelling;
+            }
          }
       }
 

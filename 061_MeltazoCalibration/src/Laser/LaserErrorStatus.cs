@@ -82,6 +82,31 @@ namespace Meltazo.Calibration.Laser
 		/// <summary>
 		/// Not ready flags
 		/// </summary>
-		NotReady = Preheat | DataLoss | BeamLoss | Overspeed | Unstable | Overflow | NotAvailable | CommunicationsError | ResetPending
+		NotReady = Preheat | DataLoss | BeamLoss | Overspeed | Unstable | Overflow | NotAvailable | CommunicationsError | ResetPending,
+
+		// Other names for the flags above, as the device drivers and the capture program spell them.
+		NoError = None,
+		LaserReady = None,
+		Initializing = Preheat,
+		PreheatStabilisation = Preheat,
+		HeadNotStable = Unstable,
+		VeryLowSignal = Unstable,
+		Reset = ResetPending,
+		CommsError = CommunicationsError,
+		BeamBlocked = BeamLoss,
+		MaxSpeedExceeded = Overspeed,
+		BufferOverflow = Overflow,
+		LaserBeamWarning = BeamLow,
+		LaserInCavitation = Saturation,
+		ServoError = NotAvailable,
+		Unavailable = NotAvailable,
+
+		// Signal and head errors that the capture program tests.
+		SignalOverload = 2048,
+		RateError = 4096,
+		SignalTooLow = 8192,
+		PacketFrequencyNonOne = 16384,
+		PowerFailureError = 32768,
+		CalculationRequired = 65536
 	}
 }

@@ -28,6 +28,34 @@ namespace Meltazo.Calibration.Sensors
 		/// <summary>
 		/// Not supported
 		/// </summary>
-		NotSupported
+		NotSupported,
+
+		// Other names for a good reading, as the device drivers and the capture program spell it.
+		OK = Ok,
+		Good = Ok,
+		SensorOk = Ok,
+		Nominal = Ok,
+		None = Ok,
+
+		// Port and reading states named by the device drivers and the capture program.
+		Unknown = NotSupported + 1,
+		Setup,
+		InitialisingSensor,
+		Uninitialized,
+		Override,
+		OutOfRange,
+		Underrange,
+		NotCalibrated,
+		FactorySetDefault,
+		Faulty,
+		Offline,
+		NotConnected,
+		NotFitted,
+		CommunicationLost,
+		Invalid,
+		ReadingInvalid,
+		PortReadFail,
+		SensorHardwareError,
+		OriginalSensorNotConnected
 	}
 }

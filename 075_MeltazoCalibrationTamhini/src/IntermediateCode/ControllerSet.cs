@@ -82,6 +82,8 @@ namespace Meltazo.Calibration.Tamhini.IntermediateCode
                     
                     var contollersFolder = defaultDocumentsFolder + Path.DirectorySeparatorChar + "Meltazo CARTO - Generate" +
                                            Path.DirectorySeparatorChar + "Controllers";
+                    // A ControllersFolder setting in the host's config file, where given, names the folder instead.
+                    contollersFolder = System.Configuration.ConfigurationManager.AppSettings["ControllersFolder"] ?? contollersFolder;
                     if (Directory.Exists(contollersFolder))
                     {
                         // Only *.json files directly in the folder are read; subfolders are

@@ -728,7 +728,7 @@ namespace Vallerix.Pmac.Client
                                 // This builds width ones shifted up to the field's start. With
                                 // width 24 and lowbit 8, it gives (2^24 - 1) << 8, which is
                                 // 0xFFFFFF00.
-                                mask = BitConverter.ToUInt32(BitConverter.GetBytes((int)(Math.Pow(2, highbit) - 1) << lowbit), 0);
+                                mask = BitConverter.ToUInt32(BitConverter.GetBytes((int)(System.Math.Pow(2, highbit) - 1) << lowbit), 0);
                                 res_uint &= mask;
                                 res_uint >>= lowbit;                       // move to position and cast for << operations
 

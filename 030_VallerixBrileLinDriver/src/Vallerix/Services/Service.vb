@@ -2,6 +2,7 @@ Imports Vallerix.BrileLin.Driver
 Imports System.Reflection
 Imports Vallerix.Collections
 Imports Vallerix.BrileLin.Driver.Communication
+Imports Exception = System.Exception
 
 Namespace Global.Vallerix.Services
   ''' <summary>

@@ -95,10 +95,10 @@ Namespace Global.Vallerix.Services
                     ' turns n * 0x1000 into n, because 0x1000 = 0xFFF + 1. For example 4611
                     ' (0x1203) gives major 1, minor 2, revision 3. Math.Round rounds halves to
                     ' even.
-                    versionObj._major = CShort((Math.Round(version) And &HF000) Mod &HFFF)
-                    versionObj._minor = CShort((Math.Round(version) And &HF00) Mod &HFF)
-                    versionObj._revision = CShort(Math.Round(version) And &HFF)
-                    versionObj._svn = CShort(Math.Round(svn))
+                    versionObj._major = CShort((System.Math.Round(version) And &HF000) Mod &HFFF)
+                    versionObj._minor = CShort((System.Math.Round(version) And &HF00) Mod &HFF)
+                    versionObj._revision = CShort(System.Math.Round(version) And &HFF)
+                    versionObj._svn = CShort(System.Math.Round(svn))
                     Return True
                 End If
 
@@ -226,10 +226,10 @@ Namespace Global.Vallerix.Services
                     ' Major, minor and revision take 8, 8 and 16 bits, so 0x01020003 gives 1, 2,
                     ' 3. The modulo works as in NiosVersion. A revision or SVN above 32767 throws
                     ' from CShort.
-                    versionObj._major = CShort((Math.Round(version) And &HFF000000) Mod &HFFFFFF)
-                    versionObj._minor = CShort((Math.Round(version) And &HFF0000) Mod &HFFFF)
-                    versionObj._revision = CShort(Math.Round(version) And &HFFFF)
-                    versionObj._svn = CShort(Math.Round(svn))
+                    versionObj._major = CShort((System.Math.Round(version) And &HFF000000) Mod &HFFFFFF)
+                    versionObj._minor = CShort((System.Math.Round(version) And &HFF0000) Mod &HFFFF)
+                    versionObj._revision = CShort(System.Math.Round(version) And &HFFFF)
+                    versionObj._svn = CShort(System.Math.Round(svn))
                     Return True
                 End If
             End If

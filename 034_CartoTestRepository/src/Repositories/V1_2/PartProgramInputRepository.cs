@@ -121,8 +121,8 @@ namespace CartoTestRepository.Repositories.V1_2
 
 			partProgramInput.NumberOfRuns = method.NumberOfRuns;
 
-			// Careful, MotionType is coded to be  Displacement only
-			partProgramInput.MotionType = MotionType.Displacement;
+			// Careful, MotionType is coded to be Linear only
+			partProgramInput.MotionType = MotionType.Linear;
 
 			partProgramInput.IsBidirectional = method.IsBidirectional;
 			partProgramInput.TargetSequenceKind = this.GetTargetSequenceKind(method.TargetSequenceKind);
@@ -137,9 +137,9 @@ namespace CartoTestRepository.Repositories.V1_2
 
 
 			// NOTE: Target Velocities is not recorded in the method, and as a result a constant value is used instead.
-			partProgramInput.MovementType = MovementType.E0;   // Careful, MovementType is coded to be E0 only
+			partProgramInput.MovementType = MovementType.Absolute;   // Careful, MovementType is coded to be Absolute only
 
-			partProgramInput.FeedrateUnit = FeedrateUnit.MillimetresPerSecond;   // Careful, FeedrateUnit is coded to be MillimetresPerSecond only
+			partProgramInput.FeedrateUnit = FeedrateUnit.UnitsPerMinute;   // Careful, FeedrateUnit is coded to be UnitsPerMinute only
 
 			return partProgramInput;
 		}

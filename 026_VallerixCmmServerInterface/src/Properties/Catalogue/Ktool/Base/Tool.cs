@@ -66,7 +66,7 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.Base
                     IKbase tmp = Kbase.Base.Find(modname, null);
                     if (tmp != null)
                     {
-                        Catalogue.Kmodule.Module m = tmp as Catalogue.Kmodule.Module;
+                        Kmodule.Module m = tmp as Kmodule.Module;
                         if (m != null)
                         {
                             IKbase copy = m.Clone(modname, ID);
@@ -123,16 +123,16 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.Base
         /// <summary>
         /// Gets ListSerializable of modules as IKmodule elements
         /// </summary>
-        public ListSerializable<Catalogue.Kmodule.Module> Module
+        public ListSerializable<Kmodule.Module> Module
         {
             get
             {
                 // A fresh list is built on each read, so adding to it does not change the tool;
                 // non-module entries appear as null.
-                ListSerializable<Catalogue.Kmodule.Module> tmp = new ListSerializable<Catalogue.Kmodule.Module>();
+                ListSerializable<Kmodule.Module> tmp = new ListSerializable<Kmodule.Module>();
                 foreach (IKbase el in sub_objects)
                 {
-                    tmp.Add(el as Catalogue.Kmodule.Module);
+                    tmp.Add(el as Kmodule.Module);
                 }
                 return tmp;
             }
@@ -148,7 +148,7 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.Base
                 sub_objects = tmp;
                 foreach (IKbase el in sub_objects)
                 {
-                    Catalogue.Kmodule.Module m = el as Catalogue.Kmodule.Module;
+                    Kmodule.Module m = el as Kmodule.Module;
                     if (m != null)
                         m.UpdateJoints();
                 }
@@ -159,17 +159,17 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.Base
         /// Returns the first module that is a head, or null
         /// </summary>
         /// <returns>head module</returns>
-        public Catalogue.Kmodule.Module getHead()
+        public Kmodule.Module getHead()
         {
             // Returns null when no module is a head, including when the tool has no modules.
             IKhead head = null;
-            foreach (Catalogue.Kmodule.Module mod in Module)
+            foreach (Kmodule.Module mod in Module)
             {
                 head = mod as IKhead;
                 if (head != null)
                     break;
             }
-            return head as Catalogue.Kmodule.Module;
+            return head as Kmodule.Module;
         }
 
         #endregion

@@ -2,7 +2,7 @@ using System.Xml.Serialization;
 
 namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.Meas.Qualification
 {
-    public class Qualification : Catalogue.Ktool.Qualification.Qualification
+    public class Qualification : Ktool.Qualification.Qualification
     {
         /// <summary>
         /// Calibrated tip radius, used only when IsQualified is set.

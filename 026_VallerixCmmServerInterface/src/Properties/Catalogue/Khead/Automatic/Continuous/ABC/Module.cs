@@ -16,6 +16,6 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Automatic.Con
             JointsUpdated += this.Head.RefreshJoints;
         }
 
-        public Catalogue.Khead.Head Head { get; private set; }
+        public Khead.Head Head { get; private set; }
     }
 }

@@ -1,15 +1,15 @@
 namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Automatic.Continuous.AB.Head
 {
-    public class Head : Catalogue.Khead.Head
+    public class Head : Khead.Head
     {
         public Head(string parent) :base(parent)
         {
-            this.A = new A(parent);
-            this.B = new B(parent);
+            this.A = new Khead.A(parent);
+            this.B = new Khead.B(parent);
         }
 
-        public A A { get; private set; }
-        public B B { get; private set; }
+        public Khead.A A { get; private set; }
+        public Khead.B B { get; private set; }
 
         public override void RefreshJoints()
         {

@@ -11,9 +11,8 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Automatic.Ind
             : base(parent)
         {
             this.A = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.A(parent);
-            // B and C are this variant's own types, while A is shared.
-            this.B = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Automatic.Indexable.ABC.Head.B(parent);
-            this.C = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Automatic.Indexable.ABC.Head.C(parent);
+            this.B = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.B(parent);
+            this.C = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.C(parent);
         }
 
         public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.A A
@@ -21,12 +20,12 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Automatic.Ind
             get;
             private set;
         }
-        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Automatic.Indexable.ABC.Head.B B
+        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.B B
         {
             get;
             private set;
         }
-        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Automatic.Indexable.ABC.Head.C C
+        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.C C
         {
             get;
             private set;

@@ -8,8 +8,7 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Contin
             : base(parent)
         {
             this.A = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.A(parent);
-            // B is this variant's own type, while A is the shared Khead.A.
-            this.B = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Continuous.AB.Head.B(parent);
+            this.B = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.B(parent);
         }
 
         public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.A A
@@ -17,7 +16,7 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Contin
             get;
             private set;
         }
-        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Continuous.AB.Head.B B
+        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.B B
         {
             get;
             private set;

@@ -8,10 +8,9 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Contin
             : base(parent)
         {
             this.A = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.A(parent);
-            // B and C come from this variant's namespace, and A is shared. Each gets the module ID
-            // as parent.
-            this.B = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Continuous.ABC.Head.B(parent);
-            this.C = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Continuous.ABC.Head.C(parent);
+            // Each gets the module ID as parent.
+            this.B = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.B(parent);
+            this.C = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.C(parent);
         }
 
         public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.A A
@@ -19,12 +18,12 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Contin
             get;
             private set;
         }
-        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Continuous.ABC.Head.B B
+        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.B B
         {
             get;
             private set;
         }
-        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Continuous.ABC.Head.C C
+        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.C C
         {
             get;
             private set;

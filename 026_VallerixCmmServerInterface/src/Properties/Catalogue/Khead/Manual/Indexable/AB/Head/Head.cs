@@ -8,8 +8,7 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Indexa
             : base(parent)
         {
             this.A = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.A(parent);
-            // B comes from this variant's own namespace, while A is the shared Khead.A type.
-            this.B = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Indexable.AB.Head.B(parent);
+            this.B = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.B(parent);
         }
 
         public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.A A
@@ -17,7 +16,7 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Indexa
             get;
             private set;
         }
-        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Indexable.AB.Head.B B
+        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.B B
         {
             get;
             private set;

@@ -8,10 +8,9 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Indexa
             : base(parent)
         {
             this.A = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.A(parent);
-            // B and C are this variant's own types, while A is shared by all variants. All three
-            // get the module ID as parent.
-            this.B = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Indexable.ABC.Head.B(parent);
-            this.C = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Indexable.ABC.Head.C(parent);
+            // All three get the module ID as parent.
+            this.B = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.B(parent);
+            this.C = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.C(parent);
         }
 
         public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.A A
@@ -19,12 +18,12 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Indexa
             get;
             private set;
         }
-        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Indexable.ABC.Head.B B
+        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.B B
         {
             get;
             private set;
         }
-        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Manual.Indexable.ABC.Head.C C
+        public Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.C C
         {
             get;
             private set;

@@ -1,0 +1,4 @@
+// Namespace that the readings files import; its types (Reading<T>) stand in Meltazo.Calibration.
+namespace Meltazo.Calibration.Utility
+{
+}

@@ -1,0 +1,43 @@
+using System;
+using System.IO;
+using System.Threading;
+using Meltazo.IO;
+using Xunit;
+
+namespace MeltazoIO.Tests
+{
+    public class IOTests
+    {
+        [Fact]
+        public void ActiveReaderDecodesStreamAndReportsItsEnd()
+        {
+            var source = new MemoryStream(LittleEndianMarshaler.GetBytes(0x12345678));
+            Exception error = null;
+            var done = new ManualResetEvent(false);
+            var reader = new ActiveBinaryReader(source) { LowWaterMark = 4 };
+            reader.ErrorOccurred += (s, e) => { error = e.GetException(); done.Set(); };
+
+            reader.StartReading(2);
+
+            Assert.True(done.WaitOne(5000));
+            Assert.IsType<EndOfStreamException>(error);
+            Assert.True(reader.LowWatermarkBreachedWaitHandle.WaitOne(0));
+            Assert.Equal(0x12345678, reader.ReadInt32());
+            Assert.False(reader.LowWatermarkBreachedWaitHandle.WaitOne(0));
+            Assert.Throws<InvalidOperationException>(() => reader.StartReading(2));
+        }
+
+        [Fact]
+        public void LittleEndianMarshalerRules()
+        {
+            var marshaler = LittleEndianMarshaler.CreateInstance();
+            Assert.Equal(new byte[] { 0xFE, 0xFF }, marshaler.GetBytes((short)-2));
+            Assert.Equal(-2L, marshaler.ToInt64(new byte[] { 0xFE, 0xFF, 0xFF, 0xFF, 0xFF, 0xFF, 0xFF, 0xFF }, 0));
+            Assert.Equal(0x0201, LittleEndianMarshaler.ToUInt16(new byte[] { 0, 1, 2 }, 1));
+            Assert.Equal(1.5, marshaler.ToDouble(marshaler.GetBytes(1.5), 0));
+            Assert.Throws<ArgumentOutOfRangeException>(() => LittleEndianMarshaler.ToInt32(new byte[4], 4));
+            var tooShort = Assert.Throws<ArgumentException>(() => LittleEndianMarshaler.ToInt32(new byte[4], 1));
+            Assert.False(string.IsNullOrEmpty(tooShort.Message));
+        }
+    }
+}
