@@ -1,6 +1,7 @@
 namespace Meltazo.IO.Usb;
 
 using System;
+using IOException = Meltazo.IO.IOException;
 using System.IO;
 
 public class EndpointWriter : EndpointBase

@@ -2,6 +2,7 @@ namespace Meltazo.IO.Usb;
 
 using Meltazo.IO;
 using System;
+using IOException = Meltazo.IO.IOException;
 using System.IO;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;

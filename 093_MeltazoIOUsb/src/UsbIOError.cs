@@ -8,6 +8,8 @@ namespace Meltazo.IO.Usb
 		/// <summary>No error.</summary>
 		None = 0,
 
+		SystemErrorMask = unchecked( ( int ) 0xE0000000 ),
+
 		/// <summary>(USBD) Canceled request.</summary>
 		Canceled = unchecked( ( int ) 0xE0010000 ),
 		/// <summary>(USBD) Status not mapped.</summary>

@@ -69,36 +69,15 @@ namespace Meltazo.Win32
         }
 
         /// <summary>
-        /// Throws the exception that fits a Win32 error; an I/O error carries the byte count of
-        /// the failed transfer.
+        /// Throws the Meltazo.IO.IOException of a Win32 error, with the byte count of the failed
+        /// transfer.
         /// </summary>
         internal static void WinIOError(int errorCode, int numBytes)
         {
-            string message = new Win32Exception(errorCode).Message;
-            Exception exception;
-            switch (errorCode)
-            {
-                case Error.ERROR_FILE_NOT_FOUND:
-                    exception = new FileNotFoundException(message);
-                    break;
-                case Error.ERROR_PATH_NOT_FOUND:
-                    exception = new DirectoryNotFoundException(message);
-                    break;
-                case Error.ERROR_ACCESS_DENIED:
-                    exception = new UnauthorizedAccessException(message);
-                    break;
-                case Error.ERROR_OPERATION_ABORTED:
-                    exception = new OperationCanceledException(message);
-                    break;
-                default:
-                    // A driver's own code (severity and customer bits set) is kept as it is; a
-                    // system error becomes its HRESULT.
-                    int hresult = (errorCode & unchecked((int)0xE0000000)) == unchecked((int)0xE0000000) ? errorCode : unchecked((int)0x80070000 | errorCode);
-                    exception = new Meltazo.IO.IOException(message, hresult) { BytesTransferred = numBytes };
-                    break;
-            }
-
-            throw exception;
+            // A driver's own code (severity and customer bits set) is kept as it is; a system
+            // error becomes its HRESULT.
+            int hresult = (errorCode & unchecked((int)0xE0000000)) == unchecked((int)0xE0000000) ? errorCode : unchecked((int)0x80070000 | errorCode);
+            throw new Meltazo.IO.IOException(new Win32Exception(errorCode).Message, hresult) { BytesTransferred = numBytes };
         }
     }
 }
