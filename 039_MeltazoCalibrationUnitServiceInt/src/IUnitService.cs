@@ -102,5 +102,25 @@ namespace Meltazo.Calibration.UnitService.Interface
         /// <paramref name="unitPreferences"/> is <see langword="null"/> or empty.
         /// </exception>
         void SaveUnitPreferences(IList<IUnit> unitPreferences);
+
+        /// <summary>
+        /// Creates a measurement in the named unit of the named dimension.
+        /// </summary>
+        Measurement CreateMeasurement(double value, string unitName, string dimensionName);
+
+        /// <summary>
+        /// Creates a measurement in the named unit of the named scale of the dimension.
+        /// </summary>
+        Measurement CreateMeasurement(double value, string unitName, string dimensionName, string scaleName);
+
+        /// <summary>
+        /// Creates a measurement in the locale unit of the named dimension.
+        /// </summary>
+        Measurement CreateLocaleMeasurement(double value, string dimensionName);
+
+        /// <summary>
+        /// Creates a measurement in the locale unit of the named scale of the dimension.
+        /// </summary>
+        Measurement CreateLocaleMeasurement(double value, string dimensionName, string scaleName);
     }
 }

@@ -1131,6 +1131,60 @@ namespace Meltazo.Calibration.UnitService.Interface
             // the unit.
             return this.ToUnit(unit);
         }
+
+        /// <summary>
+        /// Returns a new <see cref="Measurement"/> in the locale unit of this measurement's scale.
+        /// </summary>
+        /// <returns>The measurement expressed in the locale unit.</returns>
+        /// <exception cref="System.InvalidOperationException">
+        /// <see cref="Unit"/> is unspecified.
+        /// </exception>
+        public Measurement ToLocale()
+        {
+            if (this.unit == null)
+            {
+                throw new InvalidOperationException(Resources.InvalidOp_MeasurementNotInitialised);
+            }
+
+            return this.ToUnit(this.unit.ParentScale.LocaleUnit);
+        }
+
+        /// <summary>
+        /// Returns a new <see cref="Measurement"/> in the corresponding unit of the named scale.
+        /// </summary>
+        /// <param name="name">The name of the scale.</param>
+        /// <returns>The measurement expressed in a unit of the scale.</returns>
+        /// <exception cref="System.InvalidOperationException">
+        /// <see cref="Unit"/> is unspecified.
+        /// </exception>
+        /// <exception cref="System.ArgumentNullException">
+        /// <paramref name="name"/> is <see langword="null"/> or empty.
+        /// </exception>
+        /// <exception cref="System.ArgumentException">
+        /// <paramref name="name"/> is not the name of a scale for the <see cref="Unit"/>.
+        /// </exception>
+        public Measurement ToScale(string name)
+        {
+            if (this.unit == null)
+            {
+                throw new InvalidOperationException(Resources.InvalidOp_MeasurementNotInitialised);
+            }
+
+            if (string.IsNullOrEmpty(name))
+            {
+                throw new ArgumentNullException("name");
+            }
+
+            if (!this.unit.ParentDimension.Scales.ContainsKey(name))
+            {
+                throw new ArgumentException("name");
+            }
+
+            // As in MeasurementCollection.ToScale: the unit of the same name in the scale, else
+            // the scale's locale unit.
+            IScale scale = this.unit.ParentDimension.Scales[name];
+            return this.ToUnit(scale.Units.ContainsKey(this.unit.Name) ? scale.Units[this.unit.Name] : scale.LocaleUnit);
+        }
         #endregion Methods
     }
 }

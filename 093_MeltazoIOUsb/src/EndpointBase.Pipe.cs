@@ -24,7 +24,7 @@ namespace Meltazo.IO.Usb
         }
 
         /// <summary>True while the endpoint's status word has its halt bit set.</summary>
-        public bool IsHalted()
+        public bool IsHaltSet()
         {
             // USBIO_STATUS_REQUEST: recipient (endpoint) and index (endpoint address); the answer
             // is the 16-bit status word.

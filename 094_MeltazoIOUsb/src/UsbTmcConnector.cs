@@ -13,6 +13,14 @@ namespace Meltazo.IO.Usb
 		private UsbIOConnector m_usbIOConnector;
 
 		/// <summary>
+		/// Connects to the USBTMC devices of the interface class <paramref name="guid"/>.
+		/// </summary>
+		public UsbTmcConnector(Guid guid)
+		{
+			m_usbIOConnector = new UsbIOConnector(guid, new UsbIODeviceCreator(CreateUsbTmcDevice));
+		}
+
+		/// <summary>
 		/// Disposes the wrapped connector if one is set; a null connector is skipped.
 		/// </summary>
 		private void dispose()

@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using Meltazo.Net.DeviceIO;
 using System.Diagnostics.CodeAnalysis;
 using System.Security.Permissions;
 

@@ -3,7 +3,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Diagnostics.Contracts;
 using System.Diagnostics;
-using UsbIO;
 
 namespace Meltazo.IO.Usb
 {

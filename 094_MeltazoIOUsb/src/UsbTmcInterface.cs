@@ -1,7 +1,6 @@
 using System;
 using System.Text;
 using System.Threading;
-using UsbIO;
 
 namespace Meltazo.IO.Usb
 {
@@ -348,7 +347,7 @@ namespace Meltazo.IO.Usb
 
             for (idxPipe = 0; idxPipe < info.NumberOfPipes; ++idxPipe)
             {
-                UsbIOPipeConfigurationInfo pipeInfo = info.get_PipeInfo((int) idxPipe);
+                UsbIOPipeConfigurationInfo pipeInfo = info[(int) idxPipe];
 
                 if (pipeInfo.InterfaceNumber == m_idxInterface)
                 {

@@ -4,7 +4,6 @@ using System.Threading;
 using Meltazo;
 using Meltazo.IO;
 using System.Security.Permissions;
-using Meltazo.IO.Interop;
 using System.Runtime.InteropServices;
 using Microsoft.Win32.SafeHandles;
 using System.Diagnostics.CodeAnalysis;
@@ -15,7 +14,7 @@ namespace Meltazo.IO.Usb
 	/// Interface that streams bulk-in data in the background into a FIFO receive stream; only one
 	/// streaming operation may run at a time.
 	/// </summary>
-	public class UsbTmcStreamInterface : UsbTmcInterface
+	public partial class UsbTmcStreamInterface : UsbTmcInterface
 	{
 		private AsyncEndpointReader m_reader;
 

@@ -12,7 +12,7 @@ namespace UnitService.Tests
   public class XmlUnitServiceTests
   {
     private static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
-    private readonly XmlUnitService m_service;
+    private readonly IUnitService m_service;
 
     public XmlUnitServiceTests()
     {
@@ -36,6 +36,11 @@ namespace UnitService.Tests
       Measurement deg = m_service.CreateMeasurement(90, "degrees", "UT_ANGLE");
       Assert.Equal(Math.PI / 2, deg.ToUnit("radians").Quantity, 12);
       Assert.Equal(324000, deg.ToUnit("arcseconds").Quantity, 6);
+
+      // A length moved to the target scale and shown in its locale unit (millimetres).
+      Measurement target = m_service.CreateMeasurement(1, "metres", "UT_LENGTH").ToScale("Target");
+      Assert.Equal("Target", target.Unit.ParentScale.Name);
+      Assert.Equal("1000.000", target.ToLocale().ToString(Inv));
 
       // Sums and comparisons hold across units of one dimension.
       Measurement sum = mm + m_service.CreateMeasurement(1, "metres", "UT_LENGTH");
@@ -91,6 +96,7 @@ namespace UnitService.Tests
 
       Measurement mm = m_service.CreateMeasurement(1, "millimetres", "UT_LENGTH");
       Assert.Throws<ArgumentException>(() => mm.ToUnit("furlongs"));
+      Assert.Throws<ArgumentException>(() => mm.ToScale("NoScale"));
       Assert.Throws<ArgumentException>(() => mm.ToUnit(m_service.FindUnit("degrees", "UT_ANGLE")));
       Assert.Throws<ArgumentException>(() => mm + m_service.CreateMeasurement(1, "degrees", "UT_ANGLE"));
       Assert.Throws<ArgumentException>(() => new MeasurementTypeConverter().ConvertFrom(null, Inv, "1,furlongs,UT_LENGTH"));

@@ -95,6 +95,14 @@ namespace Vallerix
                         return this.tag.GetHashCode();
                     }
                     #endregion
+                    /// <summary>
+                    /// Coordinate systems that a command may name.
+                    /// </summary>
+                    public enum coordSysType
+                    {
+                        cdMachineCsy, cdStageCsy, cdWorkpieceCsy, cdSheetCsy, cdBasisCsy,
+                        cdWorkpieceCsyTmp, cdSheetCsyTmp, cdBasisCsyTmp
+                    }
                     public const int TAGSTRINGSIZE = 6;
                     public const int IPPSIZE = 65536;
                     private commandNameType commandName;

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using Meltazo.Calibration.Valrevia.Model.Constants;
+using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Model.Library;
 using Meltazo.Calibration.Valrevia.Model.Test;
 using Meltazo.Calibration.UnitService.Interface;

@@ -175,24 +175,24 @@ namespace Meltazo.Calibration.Valrevia.Model.Test
                 {
                     // The second argument is always 0, so the entry carries no per-reading
                     // uncertainty whatever was logged.
-                    envLogEntry.AirTemperature = new SensorReading<Measurement>(logEntry.Value[index].Value.ValueOf, (float) 0);
+                    envLogEntry.AirTemperature = new SensorReading<Measurement>(logEntry.Value[index].Value.ValueOf, 0);
                 }
 
                 if (logEntry.Key == "AirPressure")
                 {
-                    envLogEntry.AirPressure = new SensorReading<Measurement>(logEntry.Value[index].Value.ValueOf, (float) 0);
+                    envLogEntry.AirPressure = new SensorReading<Measurement>(logEntry.Value[index].Value.ValueOf, 0);
                 }
 
                 if (logEntry.Key == "AirHumidity")
                 {
-                    envLogEntry.AirHumidity = new SensorReading<Measurement>(logEntry.Value[index].Value.ValueOf, (float) 0);
+                    envLogEntry.AirHumidity = new SensorReading<Measurement>(logEntry.Value[index].Value.ValueOf, 0);
                 }
 
                 // Every key starting with this prefix adds one entry, so several material sensors
                 // appear in dictionary enumeration order.
                 if (logEntry.Key.StartsWith("MaterialTemperature"))
                 {
-                    envLogEntry.MaterialTemperature.Add(new SensorReading<Measurement>(logEntry.Value[index].Value.ValueOf, (float) 0));
+                    envLogEntry.MaterialTemperature.Add(new SensorReading<Measurement>(logEntry.Value[index].Value.ValueOf, 0));
                 }              
             }
             

@@ -9,7 +9,7 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Server
     /// Root of the server settings tree. Both children are created when the object is built, so a
     /// new Server returns a non-null TCPServer and Form unless a caller assigns null.
     /// </summary>
-    public class Server : Vallerix.Cmm.Server.Interface.Properties.Property
+    public class Server : Vallerix.Cmm.Server.Interface.Property
     {
         //TCP Server
         private Vallerix.Cmm.Server.Interface.Properties.Server.TCPServer.TCPServer tcpserver = new Vallerix.Cmm.Server.Interface.Properties.Server.TCPServer.TCPServer();

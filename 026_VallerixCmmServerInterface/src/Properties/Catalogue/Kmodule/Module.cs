@@ -10,7 +10,7 @@ using Joint = Vallerix.Cmm.Server.Interface.Properties.Catalogue.Kjoint.Joint;
 
 namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Kmodule
 {
-    public class Module : Base, IKmodule
+    public class Module : Kbase.Base, IKmodule
     {
         /// <summary>
         /// Builds a module with no joints, registered with a null name and parent.

@@ -7,7 +7,7 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Server.Form
     /// Window display options. All three flags start false, so the debug window, balloon tips and
     /// notify icon stay hidden until a caller sets them true.
     /// </summary>
-    public class Form : Vallerix.Cmm.Server.Interface.Properties.Property
+    public class Form : Vallerix.Cmm.Server.Interface.Property
     {
         private bool isDebugWindowVisible;
         /// <summary>

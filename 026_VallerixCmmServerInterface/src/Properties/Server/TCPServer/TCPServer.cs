@@ -8,7 +8,7 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Server.TCPServer
     /// Holds only the TCP settings node. It is created with the object, so TCP is non-null on a new
     /// instance.
     /// </summary>
-    public class TCPServer : Vallerix.Cmm.Server.Interface.Properties.Property
+    public class TCPServer : Vallerix.Cmm.Server.Interface.Property
     {
         //TCP settings
         private Vallerix.Cmm.Server.Interface.Properties.Server.TCPServer.TCP.TCP tcp = new Vallerix.Cmm.Server.Interface.Properties.Server.TCPServer.TCP.TCP();

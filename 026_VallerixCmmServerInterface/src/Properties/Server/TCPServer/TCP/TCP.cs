@@ -3,7 +3,7 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Server.TCPServer.TCP
     using Vallerix.Cmm;
     using System.Xml.Serialization;
 
-    public class TCP : Vallerix.Cmm.Server.Interface.Properties.Property
+    public class TCP : Vallerix.Cmm.Server.Interface.Property
     {
         /// <summary>
         /// Default listening port, kept until another value is assigned.

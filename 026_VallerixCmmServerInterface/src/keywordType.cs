@@ -1,0 +1,24 @@
+namespace Vallerix.Cmm.Server.Interface
+{
+    /// <summary>
+    /// Keywords that the commands look for among the parsed arguments. Each carries the number
+    /// of the keyword enum that the parser takes it from, so it compares with the parsed value.
+    /// </summary>
+    public enum keywordType
+    {
+        A = targetPosType.A,
+        B = targetPosType.B,
+        C = targetPosType.C,
+        R = targetPosType.R,
+        X = targetPosType.X,
+        Y = targetPosType.Y,
+        Z = targetPosType.Z,
+        IJK = targetPosType.IJK,
+        ER = otherKeyType.ER,
+        Q = otherKeyType.Q,
+        TOOL = otherKeyType.Tool,
+        Qualify = commandNameType.Qualify,
+        // No keyword enum holds this name, so it stays apart from every parsed value.
+        Properties = -2,
+    }
+}
