@@ -47,7 +47,7 @@ namespace Vallerix.Cmm.Server.Interface
             // The reflection lookup and the type check are left to the object overload. Any error
             // it reports is passed back unchanged.
             rsp = GetProp(root, name, ref val);
-            if (rsp.Code == RETURN_CODES.Error) return rsp;
+            if (rsp.Code == RETURN_CODES.RC_ERROR) return rsp;
             if (val != null)
             {
                 try
@@ -122,7 +122,7 @@ namespace Vallerix.Cmm.Server.Interface
                         }
                         catch
                         {
-                            rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "GetProp";
+                            rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "GetProp";
                             rsp.ErrorResponse.Text = "Property " + prop + ": could not convert value " + value.ToString() + " into property type " + val.GetType().Name;
                         }
                     }
@@ -130,13 +130,13 @@ namespace Vallerix.Cmm.Server.Interface
                     {
                         // Only double, int, string, bool, enums and their supported arrays have a
                         // text form. Any other type is reported as an error.
-                        rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "GetProp";
+                        rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "GetProp";
                         rsp.ErrorResponse.Text = "Property " + prop + ": property type " + val.GetType().Name + "  is not supported";
                     }
                 }
                 catch (Exception exc)
                 {
-                    rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "GetProp";
+                    rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "GetProp";
                     string errmsg = null;
                     if (exc.InnerException != null)
                         errmsg = exc.InnerException.Message;
@@ -149,7 +149,7 @@ namespace Vallerix.Cmm.Server.Interface
             {
                 // A null value is treated as a failure, not as empty text, so callers never get a
                 // success response without a value.
-                rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "GetProp";
+                rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "GetProp";
                 rsp.ErrorResponse.Text = "Property " + prop + ": getting property succeeded but returned value is null, it can not be parsed to a string";
             }
             return rsp;
@@ -194,7 +194,7 @@ namespace Vallerix.Cmm.Server.Interface
             }
 
             rsp = FindProp(root, name, ref prop, ref obj);
-            if (rsp.Code == RETURN_CODES.Error) return rsp;
+            if (rsp.Code == RETURN_CODES.RC_ERROR) return rsp;
             if (prop != null)
             {
                 // A property whose type is itself a Property object has no direct value. Reading
@@ -226,13 +226,13 @@ namespace Vallerix.Cmm.Server.Interface
                         }
                         else
                         {
-                            rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "GetProp";
+                            rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "GetProp";
                             rsp.ErrorResponse.Text = "Property " + prp + ": property type " + prop.PropertyType.Name + "  is not supported";
                         }
                     }
                     catch (Exception exc)
                     {
-                        rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "GetProp";
+                        rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "GetProp";
                         string errmsg = null;
                         if (exc.InnerException != null)
                             errmsg = exc.InnerException.Message;
@@ -243,13 +243,13 @@ namespace Vallerix.Cmm.Server.Interface
                 }
                 else
                 {
-                    rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "GetProp";
+                    rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "GetProp";
                     rsp.ErrorResponse.Text = "Property " + prp + ": can not read property, no read access";
                 }
             }
             else
             {
-                rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "GetProp";
+                rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "GetProp";
                 rsp.ErrorResponse.Text = "Property " + prp + ": property search succeeded but returned prop is null";
             }
             return rsp;
@@ -295,7 +295,7 @@ namespace Vallerix.Cmm.Server.Interface
             }
 
             rsp = FindProp(root, name, ref prop, ref obj);
-            if (rsp.Code == RETURN_CODES.Error) return rsp;
+            if (rsp.Code == RETURN_CODES.RC_ERROR) return rsp;
             if (prop != null)
             {
                 if (prop.PropertyType.GetInterface(typeof(IProperty).Name) != null)
@@ -339,13 +339,13 @@ namespace Vallerix.Cmm.Server.Interface
 
                             if (!founded)
                             {
-                                rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "SetProp";
+                                rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "SetProp";
                                 rsp.ErrorResponse.Text = "Property " + prp + ": can not write property or non public members, no write access";
                             }
                         }
                         // An error set here means no backing field was found. Every conversion
                         // below is skipped in that case.
-                        if (rsp.Code != RETURN_CODES.Error)
+                        if (rsp.Code != RETURN_CODES.RC_ERROR)
                         {
                             try
                             {
@@ -363,11 +363,11 @@ namespace Vallerix.Cmm.Server.Interface
                                         }
                                         else
                                         {
-                                            rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "SetProp";
+                                            rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "SetProp";
                                             rsp.ErrorResponse.Text = "Property " + prp + ": could not convert value " + value.ToString() + " into property type " + prop.PropertyType.Name;
                                         }
                                     }
-                                    if (rsp.Code != RETURN_CODES.Error)
+                                    if (rsp.Code != RETURN_CODES.RC_ERROR)
                                     {
                                         if (field != null)
                                         {
@@ -393,11 +393,11 @@ namespace Vallerix.Cmm.Server.Interface
                                         }
                                         else
                                         {
-                                            rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "SetProp";
+                                            rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "SetProp";
                                             rsp.ErrorResponse.Text = "Property " + prp + ": could not convert value " + value.ToString() + " into property type " + prop.PropertyType.Name;
                                         }
                                     }
-                                    if (rsp.Code != RETURN_CODES.Error)
+                                    if (rsp.Code != RETURN_CODES.RC_ERROR)
                                     {
                                         if (field != null)
                                         {
@@ -436,11 +436,11 @@ namespace Vallerix.Cmm.Server.Interface
                                         }
                                         else
                                         {
-                                            rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "SetProp";
+                                            rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "SetProp";
                                             rsp.ErrorResponse.Text = "Property " + prp + ": could not convert value " + value.ToString() + " into property type " + prop.PropertyType.Name;
                                         }
                                     }
-                                    if (rsp.Code != RETURN_CODES.Error)
+                                    if (rsp.Code != RETURN_CODES.RC_ERROR)
                                     {
                                         if (field != null)
                                         {
@@ -474,12 +474,12 @@ namespace Vallerix.Cmm.Server.Interface
                                             }
                                             else
                                             {
-                                                rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "SetProp";
+                                                rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "SetProp";
                                                 rsp.ErrorResponse.Text = "Property " + prp + ": could not convert value " + str + " into property type " + typeof(double).Name;
                                                 break;
                                             }
                                         }
-                                        if (rsp.Code == RETURN_CODES.Success)
+                                        if (rsp.Code == RETURN_CODES.RC_OK)
                                         {
                                             value = vals.ToArray();
                                         }
@@ -497,7 +497,7 @@ namespace Vallerix.Cmm.Server.Interface
                                         }
                                         value = vals;
                                     }
-                                    if (rsp.Code != RETURN_CODES.Error)
+                                    if (rsp.Code != RETURN_CODES.RC_ERROR)
                                     {
                                         if (field != null)
                                         {
@@ -528,12 +528,12 @@ namespace Vallerix.Cmm.Server.Interface
                                             }
                                             else
                                             {
-                                                rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "SetProp";
+                                                rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "SetProp";
                                                 rsp.ErrorResponse.Text = "Property " + prp + ": could not convert value " + str + " into property type " + typeof(int).Name;
                                                 break;
                                             }
                                         }
-                                        if (rsp.Code == RETURN_CODES.Success)
+                                        if (rsp.Code == RETURN_CODES.RC_OK)
                                         {
                                             value = vals.ToArray();
                                         }
@@ -550,7 +550,7 @@ namespace Vallerix.Cmm.Server.Interface
                                         }
                                         value = vals;
                                     }
-                                    if (rsp.Code != RETURN_CODES.Error)
+                                    if (rsp.Code != RETURN_CODES.RC_ERROR)
                                     {
                                         if (field != null)
                                         {
@@ -605,7 +605,7 @@ namespace Vallerix.Cmm.Server.Interface
                                         }
                                         catch
                                         {
-                                            rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "SetProp";
+                                            rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "SetProp";
                                             rsp.ErrorResponse.Text = "Property " + prp + ": could not convert value " + value + " into property type " + prop.PropertyType.Name;
                                         }
                                     }
@@ -619,11 +619,11 @@ namespace Vallerix.Cmm.Server.Interface
                                     }
                                     else
                                     {
-                                        rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "SetProp";
+                                        rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "SetProp";
                                         rsp.ErrorResponse.Text = "Property " + prp + ": could not convert value " + value + " into property type " + prop.PropertyType.Name;
                                     }
 
-                                    if (rsp.Code != RETURN_CODES.Error)
+                                    if (rsp.Code != RETURN_CODES.RC_ERROR)
                                     {
                                         if (field != null)
                                         {
@@ -639,13 +639,13 @@ namespace Vallerix.Cmm.Server.Interface
                                 }
                                 else
                                 {
-                                    rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "SetProp";
+                                    rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "SetProp";
                                     rsp.ErrorResponse.Text = "Property " + prp + ": property type " + prop.PropertyType.Name + "  is not supported";
                                 }
                             }
                             catch (Exception exc)
                             {
-                                rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "SetProp";
+                                rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "SetProp";
                                 string errmsg = null;
                                 if (exc.InnerException != null)
                                     errmsg = exc.InnerException.Message;
@@ -657,14 +657,14 @@ namespace Vallerix.Cmm.Server.Interface
                     }
                     else
                     {
-                        rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "SetProp";
+                        rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "SetProp";
                         rsp.ErrorResponse.Text = "Property " + prp + ": can not write property, no write access";
                     }
                 }
             }
             else
             {
-                rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "SetProp";
+                rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "SetProp";
                 rsp.ErrorResponse.Text = "Property " + prp + ": property search succeeded but returned prop is null";
             }
             return rsp;
@@ -801,12 +801,12 @@ namespace Vallerix.Cmm.Server.Interface
             }
             if (names[0] != this.GetType().Name)
             {
-                rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "FindProp";
+                rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "FindProp";
                 rsp.ErrorResponse.Text = "Property " + prp + ": property " + names[0] + " does not match with actual property object name " + this.GetType().Name;
             }
             else if (names.Length < 2)
             {
-                rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "FindProp";
+                rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "FindProp";
                 rsp.ErrorResponse.Text = "Property " + prp + ": property names have less than two components";
             }
             else
@@ -860,14 +860,14 @@ namespace Vallerix.Cmm.Server.Interface
                                 {
                                     // An empty list cannot be checked for its element type, so
                                     // even a valid index fails here.
-                                    rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "FindProp";
+                                    rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "FindProp";
                                     rsp.ErrorResponse.Text = "Property " + prp + ": is an array but it is empty, can not determine the type of the array";
                                 }
                             }
                         }
                         catch (Exception exc)
                         {
-                            rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "FindProp";
+                            rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "FindProp";
                             string errmsg = null;
                             if (exc.InnerException != null)
                                 errmsg = exc.InnerException.Message;
@@ -908,19 +908,19 @@ namespace Vallerix.Cmm.Server.Interface
                                     }
                                     else
                                     {
-                                        rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "FindProp";
+                                        rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "FindProp";
                                         rsp.ErrorResponse.Text = "Property " + prp + ": index " + index + " out of range for the sub property " + names[0] + ", set the index to an integer value not greater than the number of elements in the array";
                                     }
                                 }
                                 else
                                 {
-                                    rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "FindProp";
+                                    rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "FindProp";
                                     rsp.ErrorResponse.Text = "Property " + prp + ": could not parse index for the sub property " + names[0] + ", use square brakets [n] after the sub property name to set the index and set n to an integer value";
                                 }
                             }
                             else
                             {
-                                rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "FindProp";
+                                rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "FindProp";
                                 rsp.ErrorResponse.Text = "Property " + prp + ": the sub property " + names[0] + " is an array but the sub property index was not set, use square brakets [n] after the sub property name to set the index and set n to an integer value";
                             }
                         }
@@ -946,13 +946,13 @@ namespace Vallerix.Cmm.Server.Interface
                                 }
                                 else
                                 {
-                                    rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "FindProp";
+                                    rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "FindProp";
                                     rsp.ErrorResponse.Text = "Property " + prp + ": the object " + names[0] + " is not initialized";
                                 }
                             }
                             catch (Exception exc)
                             {
-                                rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "FindProp";
+                                rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "FindProp";
                                 string errmsg = null;
                                 if (exc.InnerException != null)
                                     errmsg = exc.InnerException.Message;
@@ -974,9 +974,9 @@ namespace Vallerix.Cmm.Server.Interface
                     }
                 }
             }
-            if (rsp.Code == RETURN_CODES.Success && !found)
+            if (rsp.Code == RETURN_CODES.RC_OK && !found)
             {
-                rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "FindProp";
+                rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "FindProp";
                 rsp.ErrorResponse.Text = "Property " + prp + ": was not found";
             }
 
@@ -1042,7 +1042,7 @@ namespace Vallerix.Cmm.Server.Interface
                             // Element prefixes use 1-based indexes, matching what FindProp
                             // accepts.
                             rsp = ((Property)iProp).EnumPropChild(str + "[" + i + "]", lprops, all);
-                            if (rsp.Code == RETURN_CODES.Error) break;
+                            if (rsp.Code == RETURN_CODES.RC_ERROR) break;
                         }
                     }
                     else
@@ -1063,11 +1063,11 @@ namespace Vallerix.Cmm.Server.Interface
                             // into an error and stops listing the remaining properties.
                             Property auxObj = (Property)pr.GetValue(this, null);
                             rsp = auxObj.EnumPropChild(str, lprops, all);
-                            if (rsp.Code == RETURN_CODES.Error) break;
+                            if (rsp.Code == RETURN_CODES.RC_ERROR) break;
                         }
                         catch (Exception exc)
                         {
-                            rsp.Code = RETURN_CODES.Error; rsp.ErrorResponse.Method = "EnumPropChild";
+                            rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "EnumPropChild";
                             string errmsg = null;
                             if (exc.InnerException != null)
                                 errmsg = exc.InnerException.Message;
@@ -1091,7 +1091,7 @@ namespace Vallerix.Cmm.Server.Interface
                             Property auxObj = (Property)pr.GetValue(this, null);
                             // The lookup uses the property name as the first segment, so this
                             // succeeds only when the child's type name equals the property name.
-                            if (auxObj.FindProp(null, pr.Name + ".Act", ref valInfo, ref valObj).Code != RETURN_CODES.Error)
+                            if (auxObj.FindProp(null, pr.Name + ".Act", ref valInfo, ref valObj).Code != RETURN_CODES.RC_ERROR)
                             {
                                 if (valInfo.PropertyType == typeof(int) ||
                                     valInfo.PropertyType == typeof(double))

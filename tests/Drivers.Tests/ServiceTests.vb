@@ -8,12 +8,11 @@ Public Class ServiceTests
         Dim configs As New Dictionary(Of String, String)
         Service.CreateServices(401, configs)
         Dim running = Service.RunningServices(401)
-        IO.File.WriteAllText("/tmp/drv/svc.txt", String.Join(",", running.Keys.Select(Function(t) t.FullName)) & " " & My.Application.Info.DirectoryPath)
-        Dim c = CType(running(GetType(Controller)), Controller)
-        Assert.True(c.Service_Loaded)
+        Assert.True(running.ContainsKey(GetType(Controller)))
         Assert.True(running.ContainsKey(GetType(DataGathering)))
         Assert.True(running.ContainsKey(GetType(ProbeHead)))
         Assert.True(running.ContainsKey(GetType(HandTerminal)))
+        Assert.True(running.Values.All(Function(s) s.Service_Loaded))
     End Sub
 
 End Class

@@ -31,7 +31,7 @@ namespace Meltazo.Net.SerialPort
     /// Each call returns zero on failure. SetLastError lets callers read the cause with
     /// Marshal.GetLastWin32Error, but only before any other interop call.
     /// </summary>
-    internal static unsafe class NativeMethods
+    internal static unsafe partial class NativeMethods
     {
         [DllImport("kernel32.dll", SetLastError = true)]
         internal static extern int PurgeComm(void* hFile, uint dwFlags);

@@ -208,6 +208,7 @@ namespace Meltazo.Net.SerialPort
         public int BaudRate
         {
             get { return m_baudRate; }
+            set { m_baudRate = value; UpdateCommState(); }
         }
 
         /// <summary>
@@ -259,6 +260,7 @@ namespace Meltazo.Net.SerialPort
         public int DataBits
         {
             get { return m_dataBits; }
+            set { m_dataBits = value; UpdateCommState(); }
         }
 
         public bool DiscardNull
@@ -269,11 +271,13 @@ namespace Meltazo.Net.SerialPort
         public Handshake Handshake
         {
             get { return m_handshake; }
+            set { m_handshake = value; UpdateCommState(); }
         }
 
         public Parity Parity
         {
             get { return m_parity; }
+            set { m_parity = value; UpdateCommState(); }
         }
 
         public byte ParityReplace
@@ -298,6 +302,7 @@ namespace Meltazo.Net.SerialPort
         public StopBits StopBits
         {
             get { return m_stopBits; }
+            set { m_stopBits = value; UpdateCommState(); }
         }
 
         unsafe public override void Flush()

@@ -163,7 +163,7 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Kbase
                 List<tProperty> props_failed = new List<tProperty>();
                 // Properties are enumerated by this object's runtime class name.
                 cmmResponse = base.EnumAllProp(null, GetType().Name, props_all);
-                if (cmmResponse.Code != ResultType.rtNOERROR)
+                if (cmmResponse.Code != RETURN_CODES.RC_OK)
                 {
                     throw new Exception("error occurred while cloning part type " + this.Type + " with the name " + this.Name + " (" + cmmResponse.ErrorResponse.Text + ")");
                 }
@@ -173,10 +173,10 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Kbase
                     {
                         object val = null;
                         cmmResponse = base.GetProp(null, prop.Name, ref val);
-                        if (cmmResponse.Code == ResultType.rtNOERROR)
+                        if (cmmResponse.Code == RETURN_CODES.RC_OK)
                         {
                             cmmResponse = clone.SetProp(null, prop.Name, val);
-                            if (cmmResponse.Code != ResultType.rtNOERROR)
+                            if (cmmResponse.Code != RETURN_CODES.RC_OK)
                             {
                                 props_failed.Add(prop);
                             }
@@ -195,10 +195,10 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Kbase
                     {
                         object val = null;
                         cmmResponse = base.GetProp(null, prop.Name, ref val);
-                        if (cmmResponse.Code == ResultType.rtNOERROR)
+                        if (cmmResponse.Code == RETURN_CODES.RC_OK)
                         {
                             cmmResponse = clone.SetProp(null, prop.Name, val);
-                            if (cmmResponse.Code != ResultType.rtNOERROR)
+                            if (cmmResponse.Code != RETURN_CODES.RC_OK)
                             {
                                 failProps += prop.Name + "\r";
                             }

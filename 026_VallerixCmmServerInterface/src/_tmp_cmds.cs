@@ -1,0 +1,19 @@
+namespace Vallerix.Cmm.Server.Interface {
+public class CenterPartCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class ChangeToolCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class EnumAllPropCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class EnumPropCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class FindToolCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class GetCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class GetChangeToolActionCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class GetCsyTransformationCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class GetErrorInfoCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class GetPropCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class GetPropECommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class GoToCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class LockAxisCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class OnMoveReportECommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class ScanInCylEndIsPlaneCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class ScanInCylEndIsSphereCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+public class ScanInPlaneEndIsCylCommand : Command { public string getCommandStringT(string t){return null;} public bool getHasToolA(){return false;} public bool getHasToolB(){return false;} public bool getHasToolC(){return false;} }
+}
