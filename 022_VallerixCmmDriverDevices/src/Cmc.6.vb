@@ -18,39 +18,6 @@ Imports System.Diagnostics
 Partial Public Class Cmc
     Inherits Service
 
-    ''' <summary>
-    ''' When True, GetStatus passes x, y and z through CAACompensate.
-    ''' </summary>
-    Private _gecActive As Boolean
-
-    ''' <summary>
-    ''' 1 adds the DPR queue's moves to the reported move buffer count.
-    ''' </summary>
-    Private dprPutQueueEnabled As Int32
-
-    ''' <summary>
-    ''' Number of DPR words per move. When it is 0, the DPR moves are counted as 0.
-    ''' </summary>
-    Private mpb_MP_Size As Int64
-    ''' <summary>
-    ''' The start is the buffer base plus one point size, as set in
-    ''' InitializationProbePointBuffer.
-    ''' </summary>
-    Private ppb_Start_Address As Int64
-    Private ppb_Length As Int64
-    Private ppb_PP_Size As Int64
-    ''' <summary>
-    ''' -1 means not read yet, 1 selects the fast probe point path, and any other value selects
-    ''' the P-variable path.
-    ''' </summary>
-    Private dprGetQueueEnabled As Int32
-
-    Public Shared version As String
-    ''' <summary>
-    ''' Base for trace event ids; probe point read errors use baseId + 55.
-    ''' </summary>
-    Public Shared baseId As Integer
-
 
     ''' <summary>
     ''' Provides information about the composite status of the device.

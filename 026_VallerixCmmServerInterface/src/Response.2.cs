@@ -18,13 +18,13 @@ namespace Vallerix.Cmm.Server.Interface
         private bool isAlignable;
 
         public IsAlignableResponse(int inTagNumber)
-            : base(inTagNumber, Response.tagIdType.CommandTag, Response.responseNameType.DataIsAlignable)
+            : base(inTagNumber, tagIdType.CommandTag, responseNameType.DataIsAlignable)
         {
             // Construction
         }
 
         public IsAlignableResponse(int inTagNumber, bool inIsAlignable)
-            : base(inTagNumber, Response.tagIdType.CommandTag, Response.responseNameType.DataIsAlignable) 
+            : base(inTagNumber, tagIdType.CommandTag, responseNameType.DataIsAlignable) 
         {
             // Construction
             this.isAlignable = inIsAlignable;

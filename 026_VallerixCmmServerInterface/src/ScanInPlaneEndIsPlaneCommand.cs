@@ -38,7 +38,7 @@ namespace Vallerix.Cmm.Server.Interface
 		/// CheckArguments.
 		/// </summary>
 		public ScanInPlaneEndIsPlaneCommand(int tgNum)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanInPlaneEndIsPlane)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanInPlaneEndIsPlane)
 		{
 		}
 		public ScanInPlaneEndIsPlaneCommand(
@@ -51,7 +51,7 @@ namespace Vallerix.Cmm.Server.Interface
 			double inPI, double inPJ, double inPK,
 			int inNum, double inEI, double inEJ, double inEK
 		)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanInPlaneEndIsPlane)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanInPlaneEndIsPlane)
 		{
 			sx = inSx;
 			sy = inSy;

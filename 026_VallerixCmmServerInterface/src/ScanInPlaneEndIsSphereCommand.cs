@@ -38,7 +38,7 @@ namespace Vallerix.Cmm.Server.Interface
 		#region public members
 		#region Constructor(s)
 		public ScanInPlaneEndIsSphereCommand(int tgNum)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanInPlaneEndIsSphere)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanInPlaneEndIsSphere)
 		{
 		}
 		public ScanInPlaneEndIsSphereCommand(
@@ -51,7 +51,7 @@ namespace Vallerix.Cmm.Server.Interface
 			double inDia, double inNum,
 			double inEI, double inEJ, double inEK
 		)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanInPlaneEndIsSphere)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanInPlaneEndIsSphere)
 		{
 			sx = inSx;
 			sy = inSy;

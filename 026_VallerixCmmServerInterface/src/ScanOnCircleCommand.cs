@@ -29,7 +29,7 @@ namespace Vallerix.Cmm.Server.Interface
 		#region public members
 		#region Constructor(s)
 		public ScanOnCircleCommand(int tgNum)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanOnCircle)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanOnCircle)
 		{
 		}
 		public ScanOnCircleCommand(
@@ -41,7 +41,7 @@ namespace Vallerix.Cmm.Server.Interface
 			double inSfa,
 			double inStepW
 		)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanOnCircle)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanOnCircle)
 		{
 			cx = inCx;
 			cy = inCy;

@@ -20,11 +20,11 @@ namespace Vallerix.Cmm.Server.Interface
 		#region public members
 		#region Constructor(s)
 		public ScanOnCircleHintCommand(int tgNum)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanOnCircleHint)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanOnCircleHint)
 		{
 		}
 		public ScanOnCircleHintCommand(int tgNum, double inDisplacement, double inForm)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanOnCircleHint)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanOnCircleHint)
 		{
 			displacement = inDisplacement;
 			form = inForm;

@@ -27,7 +27,7 @@ namespace Vallerix.Cmm.Server.Interface
 		#region public members
 		#region Constructor(s)
 		public ScanOnLineCommand(int tgNum)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanOnLine)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanOnLine)
 		{
 		}
 		public ScanOnLineCommand(
@@ -37,7 +37,7 @@ namespace Vallerix.Cmm.Server.Interface
 			double inI, double inJ, double inK,
 			double inStepW
 		)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanOnLine)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanOnLine)
 		{
 			sx = inSx;
 			sy = inSy;

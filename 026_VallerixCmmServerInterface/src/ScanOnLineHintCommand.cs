@@ -20,11 +20,11 @@ namespace Vallerix.Cmm.Server.Interface
 		#region public members
 		#region Constructor(s)
 		public ScanOnLineHintCommand(int tgNum)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanOnLineHint)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanOnLineHint)
 		{
 		}
 		public ScanOnLineHintCommand(int tgNum, double inAngle, double inForm)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanOnLineHint)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanOnLineHint)
 		{
 			angle = inAngle;
 			form = inForm;

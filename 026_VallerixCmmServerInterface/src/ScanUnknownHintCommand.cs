@@ -19,11 +19,11 @@ namespace Vallerix.Cmm.Server.Interface
 		#region public members
 		#region Constructor(s)
 		public ScanUnknownHintCommand(int tgNum)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanUnknownHint)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanUnknownHint)
 		{
 		}
 		public ScanUnknownHintCommand(int tgNum, double inMinRadius)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.ScanUnknownHint)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.ScanUnknownHint)
 		{
 			minRadius = inMinRadius;
 		}

@@ -19,11 +19,11 @@ namespace Vallerix.Cmm.Server.Interface
 		#region public members
 		#region Constructor(s)
 		public SetCoordSystemCommand(int tgNum)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.SetCoordSystem)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.SetCoordSystem)
 		{
 		}
 		public SetCoordSystemCommand(int tgNum, Command.coordSysType inCoordSys)
-			: base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.SetCoordSystem)
+			: base(tgNum, tagIdType.CommandTag, commandNameType.SetCoordSystem)
 		{
 			coordSys = inCoordSys;
 		}

@@ -25,11 +25,11 @@ namespace Vallerix.Cmm.Server.Interface
         #region public members
         #region Constructor(s)
         public SetCsyTransformationCommand(int tgNum)
-            : base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.SetCsyTransformation)
+            : base(tgNum, tagIdType.CommandTag, commandNameType.SetCsyTransformation)
         {
         }
         public SetCsyTransformationCommand(int tgNum, Command.coordSysType inCoordSys, double inX0, double inY0, double inZ0, double inTheta, double inPsi, double inPhi)
-            : base(tgNum, Command.tagIdType.CommandTag, Command.commandNameType.SetCsyTransformation)
+            : base(tgNum, tagIdType.CommandTag, commandNameType.SetCsyTransformation)
         {
             coordSys = inCoordSys;
             x0 = inX0;

@@ -88,6 +88,10 @@ namespace Vallerix.Cmm.Server.Interface
 		si,
 		sj,
 		sk,
-		Data
+		Data,
+		// Keywords that the commands check for by these names.
+		KeywordAt, noneType, FeatureType, GeometryElementTypeSphereDiameter, GeometryElementTypeSphereRadius,
+		Sphere_Diameter, Bore_Diameter, Sphere_Center, FEATURE_EXTRACT, FEATURE, ROI, TYPE_OF_REPORT,
+		CALC_TOOL_ANGLES, CALC_TOOL_ALIGNMENT, CALC_STYLUS_ALIGNMENT
 	};
 }

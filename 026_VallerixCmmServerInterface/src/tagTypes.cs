@@ -38,7 +38,15 @@ namespace Vallerix.Cmm.Server.Interface
         /// <summary>
         /// String : 'abcABC', "daDFGS", etc.
         /// </summary>
-        ARGSTRING
+        ARGSTRING,
+        /// <summary>
+        /// Separator between properties : $
+        /// </summary>
+        ARGDOLLAR,
+        /// <summary>
+        /// Blank between items
+        /// </summary>
+        ARGBLANK
     }
 
     public enum ToolTypes

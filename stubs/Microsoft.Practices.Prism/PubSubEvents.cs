@@ -1,9 +1,8 @@
 // Stand-in for Prism 5's Microsoft.Practices.Prism.PubSubEvents: an event aggregator whose events call their
-// subscribers on the publisher's thread (or the subscriber's SynchronizationContext for ThreadOption.UIThread).
+// subscribers on the publisher's thread, in the order they subscribed.
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using System.Threading;
 
 namespace Microsoft.Practices.Prism.PubSubEvents
 {
@@ -12,10 +11,10 @@ namespace Microsoft.Practices.Prism.PubSubEvents
         TEventType GetEvent<TEventType>() where TEventType : EventBase, new();
     }
 
+    /// <summary>One event object per event type.</summary>
     public class EventAggregator : IEventAggregator
     {
         private readonly Dictionary<Type, EventBase> m_events = new Dictionary<Type, EventBase>();
-        private readonly SynchronizationContext m_context = SynchronizationContext.Current;
 
         public TEventType GetEvent<TEventType>() where TEventType : EventBase, new()
         {
@@ -24,7 +23,7 @@ namespace Microsoft.Practices.Prism.PubSubEvents
                 EventBase existing;
                 if (!m_events.TryGetValue(typeof(TEventType), out existing))
                 {
-                    existing = new TEventType { SynchronizationContext = m_context };
+                    existing = new TEventType();
                     m_events[typeof(TEventType)] = existing;
                 }
                 return (TEventType)existing;
@@ -32,150 +31,63 @@ namespace Microsoft.Practices.Prism.PubSubEvents
         }
     }
 
-    public enum ThreadOption
+    public sealed class SubscriptionToken
     {
-        PublisherThread,
-        UIThread,
-        BackgroundThread
-    }
-
-    public sealed class SubscriptionToken : IEquatable<SubscriptionToken>, IDisposable
-    {
-        private readonly Guid m_token = Guid.NewGuid();
-        private Action<SubscriptionToken> m_unsubscribe;
-
-        public SubscriptionToken(Action<SubscriptionToken> unsubscribeAction)
-        {
-            m_unsubscribe = unsubscribeAction;
-        }
-
-        public bool Equals(SubscriptionToken other) { return other != null && m_token == other.m_token; }
-
-        public override bool Equals(object obj) { return Equals(obj as SubscriptionToken); }
-
-        public override int GetHashCode() { return m_token.GetHashCode(); }
-
-        public void Dispose()
-        {
-            if (m_unsubscribe != null)
-            {
-                m_unsubscribe(this);
-                m_unsubscribe = null;
-            }
-        }
     }
 
     public abstract class EventBase
     {
-        private readonly List<Subscription> m_subscriptions = new List<Subscription>();
+        private readonly List<KeyValuePair<SubscriptionToken, Delegate>> m_subscriptions = new List<KeyValuePair<SubscriptionToken, Delegate>>();
 
-        public SynchronizationContext SynchronizationContext { get; set; }
-
-        internal sealed class Subscription
-        {
-            public SubscriptionToken Token;
-            public Delegate Action;
-            public Delegate Filter;
-            public ThreadOption ThreadOption;
-        }
-
-        internal SubscriptionToken AddSubscription(Delegate action, Delegate filter, ThreadOption threadOption)
+        internal SubscriptionToken AddSubscription(Delegate action)
         {
             if (action == null)
                 throw new ArgumentNullException("action");
-            if (threadOption == ThreadOption.UIThread && SynchronizationContext == null)
-                throw new InvalidOperationException("To use the UIThread option for subscribing, the EventAggregator must be constructed on the UI thread.");
-            var token = new SubscriptionToken(Unsubscribe);
+            var token = new SubscriptionToken();
             lock (m_subscriptions)
-                m_subscriptions.Add(new Subscription { Token = token, Action = action, Filter = filter, ThreadOption = threadOption });
+                m_subscriptions.Add(new KeyValuePair<SubscriptionToken, Delegate>(token, action));
             return token;
         }
 
-        internal List<Subscription> Snapshot()
+        internal List<Delegate> Subscribers()
         {
             lock (m_subscriptions)
-                return m_subscriptions.ToList();
+                return m_subscriptions.Select(s => s.Value).ToList();
         }
 
-        internal void RemoveWhere(Predicate<Subscription> match)
+        internal void RemoveFirst(Func<KeyValuePair<SubscriptionToken, Delegate>, bool> match)
         {
             lock (m_subscriptions)
-                m_subscriptions.RemoveAll(match);
+            {
+                int index = m_subscriptions.FindIndex(s => match(s));
+                if (index >= 0)
+                    m_subscriptions.RemoveAt(index);
+            }
         }
 
-        public virtual void Unsubscribe(SubscriptionToken token)
+        public void Unsubscribe(SubscriptionToken token)
         {
-            RemoveWhere(s => s.Token.Equals(token));
-        }
-
-        public virtual bool Contains(SubscriptionToken token)
-        {
-            return Snapshot().Any(s => s.Token.Equals(token));
+            RemoveFirst(s => ReferenceEquals(s.Key, token));
         }
     }
 
     public class PubSubEvent<TPayload> : EventBase
     {
+        /// <summary>Subscribers are held strongly until they unsubscribe.</summary>
         public SubscriptionToken Subscribe(Action<TPayload> action)
         {
-            return Subscribe(action, ThreadOption.PublisherThread, false, null);
+            return AddSubscription(action);
         }
 
-        public SubscriptionToken Subscribe(Action<TPayload> action, ThreadOption threadOption)
+        public void Publish(TPayload payload)
         {
-            return Subscribe(action, threadOption, false, null);
+            foreach (Action<TPayload> action in Subscribers())
+                action(payload);
         }
 
-        public SubscriptionToken Subscribe(Action<TPayload> action, bool keepSubscriberReferenceAlive)
+        public void Unsubscribe(Action<TPayload> subscriber)
         {
-            return Subscribe(action, ThreadOption.PublisherThread, keepSubscriberReferenceAlive, null);
-        }
-
-        public SubscriptionToken Subscribe(Action<TPayload> action, ThreadOption threadOption, bool keepSubscriberReferenceAlive)
-        {
-            return Subscribe(action, threadOption, keepSubscriberReferenceAlive, null);
-        }
-
-        /// <summary>Subscribers are held strongly whatever keepSubscriberReferenceAlive says; Unsubscribe releases them.</summary>
-        public virtual SubscriptionToken Subscribe(Action<TPayload> action, ThreadOption threadOption, bool keepSubscriberReferenceAlive, Predicate<TPayload> filter)
-        {
-            return AddSubscription(action, filter, threadOption);
-        }
-
-        public virtual void Publish(TPayload payload)
-        {
-            foreach (var subscription in Snapshot())
-            {
-                var filter = (Predicate<TPayload>)subscription.Filter;
-                if (filter != null && !filter(payload))
-                    continue;
-                var action = (Action<TPayload>)subscription.Action;
-                switch (subscription.ThreadOption)
-                {
-                    case ThreadOption.UIThread:
-                        if (SynchronizationContext.Current == SynchronizationContext)
-                            action(payload);
-                        else
-                            SynchronizationContext.Post(o => action((TPayload)o), payload);
-                        break;
-                    case ThreadOption.BackgroundThread:
-                        ThreadPool.QueueUserWorkItem(o => action((TPayload)o), payload);
-                        break;
-                    default:
-                        action(payload);
-                        break;
-                }
-            }
-        }
-
-        public virtual void Unsubscribe(Action<TPayload> subscriber)
-        {
-            RemoveWhere(s => Equals(s.Action, subscriber));
-        }
-
-        public virtual bool Contains(Action<TPayload> subscriber)
-        {
-            return Snapshot().Any(s => Equals(s.Action, subscriber));
+            RemoveFirst(s => Equals(s.Value, subscriber));
         }
     }
 }
