@@ -464,7 +464,7 @@ Public Class Axis
             Dim val% = 0
             Dim ifler%
             Select Case _controller.CpuType
-                Case PmacTypes.PmacNC1
+                Case PmacTypes.PMAC1
                     Select Case n
                         Case CmcAxes.X
                             str = "I900"
@@ -475,7 +475,7 @@ Public Class Axis
                         Case CmcAxes.R
                             str = "I915"
                     End Select
-                Case PmacTypes.PmacNC2
+                Case PmacTypes.PMAC2
                     Select Case n
                         Case CmcAxes.X
                             str = "I7010"
@@ -548,7 +548,7 @@ Public Class Axis
             Dim val% = 0
             Dim bits%
             Select Case _controller.CpuType
-                Case PmacTypes.PmacNC1
+                Case PmacTypes.PMAC1
                     Select Case n
                         Case CmcAxes.X
                             str = "I900"
@@ -559,7 +559,7 @@ Public Class Axis
                         Case CmcAxes.R
                             str = "I915"
                     End Select
-                Case PmacTypes.PmacNC2
+                Case PmacTypes.PMAC2
                     Select Case n
                         Case CmcAxes.X
                             str = "I7010"
@@ -623,7 +623,7 @@ Public Class Axis
                     bits = bits And 11
                 End If
                 Select Case _controller.CpuType
-                    Case PmacTypes.PmacNC1
+                    Case PmacTypes.PMAC1
                         Select Case n
                             Case CmcAxes.X
                                 str = "I900=v"
@@ -634,7 +634,7 @@ Public Class Axis
                             Case CmcAxes.R
                                 str = "I915=v"
                         End Select
-                    Case PmacTypes.PmacNC2
+                    Case PmacTypes.PMAC2
                         Select Case n
                             Case CmcAxes.X
                                 str = "I7010=v"
@@ -704,7 +704,7 @@ Public Class Axis
             Dim val% = 0
             Dim ifler%
             Select Case _controller.CpuType
-                Case PmacTypes.PmacNC1
+                Case PmacTypes.PMAC1
                     Select Case n
                         Case CmcAxes.X
                             str = "I900"
@@ -715,7 +715,7 @@ Public Class Axis
                         Case CmcAxes.R
                             str = "I915"
                     End Select
-                Case PmacTypes.PmacNC2
+                Case PmacTypes.PMAC2
                     Select Case n
                         Case CmcAxes.X
                             str = "I7010"
@@ -778,7 +778,7 @@ Public Class Axis
             Dim val% = 0
             Dim bits%
             Select Case _controller.CpuType
-                Case PmacTypes.PmacNC1
+                Case PmacTypes.PMAC1
                     Select Case n
                         Case CmcAxes.X
                             str = "I900"
@@ -789,7 +789,7 @@ Public Class Axis
                         Case CmcAxes.R
                             str = "I915"
                     End Select
-                Case PmacTypes.PmacNC2
+                Case PmacTypes.PMAC2
                     Select Case n
                         Case CmcAxes.X
                             str = "I7010"
@@ -846,7 +846,7 @@ Public Class Axis
                     bits = bits And 13
                 End If
                 Select Case _controller.CpuType
-                    Case PmacTypes.PmacNC1
+                    Case PmacTypes.PMAC1
                         Select Case n
                             Case CmcAxes.X
                                 str = "I900=v"
@@ -857,7 +857,7 @@ Public Class Axis
                             Case CmcAxes.R
                                 str = "I915=v"
                         End Select
-                    Case PmacTypes.PmacNC2
+                    Case PmacTypes.PMAC2
                         Select Case n
                             Case CmcAxes.X
                                 str = "I7010=v"
@@ -920,7 +920,7 @@ Public Class Axis
             Dim val% = 0
             Dim ifler%
             Select Case _controller.CpuType
-                Case PmacTypes.PmacNC1
+                Case PmacTypes.PMAC1
                     Select Case n
                         Case CmcAxes.X
                             str = "I900"
@@ -931,7 +931,7 @@ Public Class Axis
                         Case CmcAxes.R
                             str = "I915"
                     End Select
-                Case PmacTypes.PmacNC2
+                Case PmacTypes.PMAC2
                     Select Case n
                         Case CmcAxes.X
                             str = "I7010"
@@ -995,7 +995,7 @@ Public Class Axis
             Dim val% = 0
             Dim bits%
             Select Case _controller.CpuType
-                Case PmacTypes.PmacNC1
+                Case PmacTypes.PMAC1
                     Select Case n
                         Case CmcAxes.X
                             str = "I900"
@@ -1006,7 +1006,7 @@ Public Class Axis
                         Case CmcAxes.R
                             str = "I915"
                     End Select
-                Case PmacTypes.PmacNC2
+                Case PmacTypes.PMAC2
                     Select Case n
                         Case CmcAxes.X
                             str = "I7010"
@@ -1064,7 +1064,7 @@ Public Class Axis
                     bits = bits And 14
                 End If
                 Select Case _controller.CpuType
-                    Case PmacTypes.PmacNC1
+                    Case PmacTypes.PMAC1
                         Select Case n
                             Case CmcAxes.X
                                 str = "I900=v"
@@ -1075,7 +1075,7 @@ Public Class Axis
                             Case CmcAxes.R
                                 str = "I915=v"
                         End Select
-                    Case PmacTypes.PmacNC2
+                    Case PmacTypes.PMAC2
                         Select Case n
                             Case CmcAxes.X
                                 str = "I7010=v"
@@ -1144,7 +1144,7 @@ Public Class Axis
             Dim str As String = ""
             Dim val% = 0
             Select Case _controller.CpuType
-                Case PmacTypes.PmacNC2
+                Case PmacTypes.PMAC2
                     Select Case n
                         Case CmcAxes.M11
                             str = "M1344"
@@ -1172,7 +1172,7 @@ Public Class Axis
             Dim str As String = ""
             Dim val% = 0
             Select Case _controller.CpuType
-                Case PmacTypes.PmacNC2
+                Case PmacTypes.PMAC2
                     Select Case n
                         Case CmcAxes.M11
                             str = "M1344"
@@ -1196,7 +1196,7 @@ Public Class Axis
                     val = val And 7
                 End If
                 Select Case _controller.CpuType
-                    Case PmacTypes.PmacNC2
+                    Case PmacTypes.PMAC2
                         Select Case n
                             Case CmcAxes.M11
                                 ' Also mirrors the word to P4102 (P4202 for M12); the getter reads

@@ -56,7 +56,7 @@ Partial Public Class Cmc
       ' counter beyond Integer range throws, and the Catch returns the standard text.
       If sCounter.Length >= 2 Then iCounter = Convert.ToInt32(sCounter)
       tmpReturn = sVersion
-      If Me.Controller.CpuType = BrileLin.Driver.PmacTypes.r6 Then
+      If Me.Controller.CpuType = BrileLin.Driver.PmacTypes.PPMAC Then
         tmpReturn &= String.Format(Globalization.NumberFormatInfo.InvariantInfo, ".{0} ({1})", sSystem, Me.SoftwareSvn)
         tmpReturn &= String.Format(Globalization.NumberFormatInfo.InvariantInfo, " {0:F4}", Me.SoftwareDate)
         If iCounter > 0 Then tmpReturn &= String.Format(Globalization.NumberFormatInfo.InvariantInfo, " [Test:{0:000}]", iCounter)
@@ -151,7 +151,7 @@ Partial Public Class Cmc
   Public ReadOnly Property ServoClockRunning() As Boolean
     Get
       Dim servoCountVar As String = ""
-      If Me.Controller.CpuType = Vallerix.BrileLin.Driver.PmacTypes.r6 Then
+      If Me.Controller.CpuType = Vallerix.BrileLin.Driver.PmacTypes.PPMAC Then
         servoCountVar = "Sys.ServoCount"
       Else
         servoCountVar = "M199"
@@ -387,7 +387,7 @@ Partial Public Class Cmc
       Dim iValue As Double
       ' On r9yag and later the flag is inverted, and M1042 = 0 means power on. Older CPUs report
       ' on with M975 = 1.
-      If Me.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.r9yag Then
+      If Me.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
         iValue = Me.Controller.SendQuery("M1042")
         If iValue = 0 Then
           Return True
@@ -410,7 +410,7 @@ Partial Public Class Cmc
       If ctx_updateforced Then
         Dim ivalue As Boolean
         ' On CPUs before r9yag nothing is queried and the value stays False.
-        If (Me.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.r9yag) Then
+        If (Me.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
           If Me.Controller.SendQuery("P22") = 1 Then
             ivalue = True
           Else
@@ -427,7 +427,7 @@ Partial Public Class Cmc
     Set(ByVal value As Boolean)
       ' Older CPUs receive no write, yet the cached value still changes and the event still
       ' fires.
-      If (Me.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.r9yag) Then
+      If (Me.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
         If value Then
           Me.Controller.Send("P22=1")
         Else
@@ -456,7 +456,7 @@ Partial Public Class Cmc
       If ctx_updateforced Then
         Dim ivalue As Boolean
         ' AndAlso keeps P500 from being queried on CPUs before r9yag.
-        If (Me.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.r9yag) AndAlso (Me.Controller.SendQuery("P500") > 0) Then
+        If (Me.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TURBO1) AndAlso (Me.Controller.SendQuery("P500") > 0) Then
           ivalue = True
         End If
         If ivalue.Equals(ctx_wpcFamily) = False Then ctx_changed = True
@@ -735,9 +735,9 @@ Partial Public Class Cmc
     If CInt(errorNumber) > 0 Then
       ' The list depends on the CPU and the application, and on non-r6 CPUs also on whether the
       ' firmware is 30.0 or later.
-      If Me.Controller.CpuType = BrileLin.Driver.PmacTypes.r6 Then
-        If Me.SoftwareApp = AppTypes.Pelnenix Then
-          If ServiceSettings.Default.ErrorNames_r6_pelnenix.Count > CInt(errorNumber) Then tmp = ServiceSettings.Default.ErrorNames_r6_pelnenix.Item(CInt(errorNumber))
+      If Me.Controller.CpuType = BrileLin.Driver.PmacTypes.PPMAC Then
+        If Me.SoftwareApp = AppTypes.FISCHER Then
+          If ServiceSettings.Default.ErrorNames_r6_fischer.Count > CInt(errorNumber) Then tmp = ServiceSettings.Default.ErrorNames_r6_fischer.Item(CInt(errorNumber))
         ElseIf Me.SoftwareApp = AppTypes.Marvin Then
           If ServiceSettings.Default.ErrorNames_r6_marvin.Count > CInt(errorNumber) Then tmp = ServiceSettings.Default.ErrorNames_r6_marvin.Item(CInt(errorNumber))
         ElseIf Me.SoftwareApp = AppTypes.CT Then

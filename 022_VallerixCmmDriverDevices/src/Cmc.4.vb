@@ -71,7 +71,7 @@ Partial Public Class Cmc
         Controller.Send("SAVE", 10000)
         ' On PowerPMAC with the servo clock stopped, a restart follows the save, and no wait for
         ' reconnection happens here. The result is always True whatever the sends did.
-        If Controller.CpuType = PmacTypes.PmacPowerPMAC AndAlso (Me.ServoClockRunning = False) Then
+        If Controller.CpuType = PmacTypes.PPMAC AndAlso (Me.ServoClockRunning = False) Then
             Controller.Send("$$$", 3000, 0, -1)
         End If
         Return True
@@ -90,7 +90,7 @@ Partial Public Class Cmc
         ' blocks until then. Save and Initialize take the same lock again, which works because a
         ' Monitor lock is reentrant on the same thread.
         SyncLock (Me.Controller.Communication.Device.SyncLockObject)
-            If (Me.Controller.CpuType = PmacTypes.PmacPowerPMAC) Then
+            If (Me.Controller.CpuType = PmacTypes.PPMAC) Then
                 Controller.Send("$$$***", 3000, 0, -1)
                 Dim stopper As New Stopwatch
                 stopper.Start()
@@ -101,7 +101,7 @@ Partial Public Class Cmc
                     Application.DoEvents()
                     ' Over a serial port the link has to be reopened, so Connect is called on
                     ' every pass. Other device types only poll IsConnected.
-                    If (Me.Controller.Communication.Device.Type = DeviceTypes.SerialPort) Then
+                    If (Me.Controller.Communication.Device.Type = BrileLin.Driver.Communication.DeviceTypes.SerialPort) Then
                         status = Me.Connect
                     Else
                         status = Me.IsConnected
@@ -117,7 +117,7 @@ Partial Public Class Cmc
                     Do
                         System.Threading.Thread.Sleep(1)
                         Application.DoEvents()
-                        If (Me.Controller.Communication.Device.Type = DeviceTypes.SerialPort) Then
+                        If (Me.Controller.Communication.Device.Type = BrileLin.Driver.Communication.DeviceTypes.SerialPort) Then
                             status = Me.Connect
                         Else
                             status = Me.IsConnected
@@ -131,14 +131,14 @@ Partial Public Class Cmc
                 End If
 
 
-            ElseIf Me.Controller.CpuType >= PmacTypes.PmacUltralite Then
+            ElseIf Me.Controller.CpuType >= PmacTypes.PMACUL Then
                 Me.Controller.Send("$$$***", 3000, 0, -1)
                 Dim stopper As New Stopwatch
                 stopper.Start()
                 Do
                     System.Threading.Thread.Sleep(1)
                     Application.DoEvents()
-                    If (Me.Controller.Communication.Device.Type = DeviceTypes.SerialPort) Then
+                    If (Me.Controller.Communication.Device.Type = BrileLin.Driver.Communication.DeviceTypes.SerialPort) Then
                         status = Me.Connect
                     Else
                         status = Me.IsConnected
@@ -170,7 +170,7 @@ Partial Public Class Cmc
                 Do
                     System.Threading.Thread.Sleep(1)
                     Application.DoEvents()
-                    If (Me.Controller.Communication.Device.Type = DeviceTypes.SerialPort) Then
+                    If (Me.Controller.Communication.Device.Type = BrileLin.Driver.Communication.DeviceTypes.SerialPort) Then
                         status = Me.Connect
                     Else
                         status = Me.IsConnected
@@ -213,7 +213,7 @@ Partial Public Class Cmc
                 System.Threading.Thread.Sleep(1)
                 Application.DoEvents()
                 'if type is serialport then connect else checkconnectivity
-                If (Me.Controller.Communication.Device.Type = DeviceTypes.SerialPort) Then
+                If (Me.Controller.Communication.Device.Type = BrileLin.Driver.Communication.DeviceTypes.SerialPort) Then
                     connected = Me.Connect
                 Else
                     connected = Me.IsConnected
@@ -340,7 +340,7 @@ Partial Public Class Cmc
         Dim comp_set() As Double
         Dim raw_set() As Double
         ' CPUs below Ultralite return only the four values P175 to P178.
-        If Me.Controller.CpuType >= PmacTypes.PmacUltralite Then
+        If Me.Controller.CpuType >= PmacTypes.PMACUL Then
             results = Me.Controller.SendQuery("P175", "P176", "P177", "P178", "P1190", "P1191", "P1192", "P1193")
         Else
             results = Me.Controller.SendQuery("P175", "P176", "P177", "P178")
@@ -348,7 +348,7 @@ Partial Public Class Cmc
 
         ' The CPU check here also guarantees that indices 4 to 7 exist, since only the longer
         ' query returns eight values.
-        If Me.SoftwareVersion >= 31.4503 And Me.Options.CAA.Enabled = True And Me.Controller.CpuType >= PmacTypes.PmacUltralite Then
+        If Me.SoftwareVersion >= 31.4503 And Me.Options.CAA.Enabled = True And Me.Controller.CpuType >= PmacTypes.PMACUL Then
 
             'for CC-3
             'return values for both compensated raw axis ( xr, yr, zr, rr )
@@ -420,7 +420,7 @@ Partial Public Class Cmc
         Dim comp_set() As Double
         Dim raw_set() As Double
         Dim p360, p1009, p388, p4100, p4200 As Integer
-        If Me.Controller.CpuType >= PmacTypes.PmacUltralite Then
+        If Me.Controller.CpuType >= PmacTypes.PMACUL Then
             ' The Circles query adds P179 as a 15th value, and it reads P175 to P178 even when GEC
             ' is off.
             If (Me.SoftwareApp = AppTypes.Circles) Then

@@ -50,7 +50,7 @@ Partial Public Class Cmc
         Dim rs() As String
         Dim Query() As String
 
-        If Me.Controller.CpuType >= PmacTypes.PowerPMAC Then
+        If Me.Controller.CpuType >= PmacTypes.PPMAC Then
             Query = New String() {"P175", "P176", "P177", "P178", "P360", "P1009", _
                                   "P378", "P987", "P988", "P1661", "P1641", "P4100", "P4200", _
                                   "P388", "P1190", "P1191", "P1192", "P1193", "P179", "P2014"}
@@ -126,7 +126,7 @@ Partial Public Class Cmc
 
         GetPositionUnits(r1, kmao, r2, xu, yu, zu, ru, du, eu, r3, k, m11u, m12u, z2u)
 
-        If Controller.CpuType = PmacTypes.TurboPMAC Then
+        If Controller.CpuType = PmacTypes.TURBO2 Then
 
             ' Reply order follows the motor list: 1..4 are X, Y, Z, R; motor 6 is Z2; motors 9..12
             ' are D, E, M11, M12.
@@ -158,7 +158,7 @@ Partial Public Class Cmc
             vr = Val(rs(3))
             vz2 = Val(rs(5))
 
-            If Me.Controller.CpuType >= PmacTypes.PowerPMAC Then
+            If Me.Controller.CpuType >= PmacTypes.PPMAC Then
                 ' The reply of the next query is read while "##1" is in effect. "##0" is sent
                 ' right after the query, so later commands again run under 0.
                 Me.Controller.Send("##1")
@@ -184,9 +184,9 @@ Partial Public Class Cmc
         ' time of 16384 gives 512. A zero time gives Infinity, not an exception.
         mv22 = 8388608.0 / mv22
 
-        If Controller.CpuType = PmacTypes.TurboPMAC Then
+        If Controller.CpuType = PmacTypes.TURBO2 Then
             '--- velocity_clock_mult is already included
-        ElseIf Controller.CpuType >= PmacTypes.PowerPMAC Then
+        ElseIf Controller.CpuType >= PmacTypes.PPMAC Then
             ' PowerPMAC velocities still need the clock factor; Turbo replies already include it.
             vx = vx *
                  mv22
@@ -215,7 +215,7 @@ Partial Public Class Cmc
         vx = vx * (_motors(CmcMotors.X).ScaleResBuffered * 1000)
         vy = vy * (_motors(CmcMotors.Y).ScaleResBuffered * 1000)
         vz = vz * (_motors(CmcMotors.Z).ScaleResBuffered * 1000)
-        If Me.Controller.CpuType >= PmacTypes.PowerPMAC Then
+        If Me.Controller.CpuType >= PmacTypes.PPMAC Then
             vz2 = vz2 * (_motors(CmcMotors.V).ScaleResBuffered * 1000)
         Else
             ' Z2 velocity is forced to 0 below PowerPMAC, even on Turbo, where rs(4) was read.
@@ -229,11 +229,11 @@ Partial Public Class Cmc
         End If
 
         If r2 = 1 Then
-            If Controller.CpuType = PmacTypes.TurboPMAC Then
+            If Controller.CpuType = PmacTypes.TURBO2 Then
                 '--- velocity_clock_mult is already included
                 vd = vd * (_motors(CmcMotors.D).ScaleResBuffered * 1000)
                 ve = ve * (_motors(CmcMotors.E).ScaleResBuffered * 1000)
-            ElseIf Controller.CpuType >= PmacTypes.PowerPMAC Then
+            ElseIf Controller.CpuType >= PmacTypes.PPMAC Then
                 vd = vd * mv22
                 ve = ve * mv22
                 vd = vd * (_motors(CmcMotors.D).ScaleResBuffered * 1000)
@@ -249,7 +249,7 @@ Partial Public Class Cmc
         End If
 
         If r3 > 0 Then
-            If Controller.CpuType = PmacTypes.TurboPMAC Then
+            If Controller.CpuType = PmacTypes.TURBO2 Then
                 '--- velocity_clock_mult is already included
             Else
                 vm11 = vm11 * mv22
@@ -259,7 +259,7 @@ Partial Public Class Cmc
 
 
         If k > 0 Then
-            If Controller.CpuType = PmacTypes.TurboPMAC Then
+            If Controller.CpuType = PmacTypes.TURBO2 Then
                 '--- velocity_clock_mult is already included
             Else
                 vm12 = vm12 * mv22
@@ -269,7 +269,7 @@ Partial Public Class Cmc
 
         GetVelocityUnits(r1, kmao, r2, vxu, vyu, vzu, vru, vdu, veu, r3, k, vm11u, vm12u, vz2u)
 
-        If Controller.CpuType = PmacTypes.TurboPMAC Then
+        If Controller.CpuType = PmacTypes.TURBO2 Then
             retVal = Controller.Send("#1..4,6,9..12f")
             rs = Split(retVal)
             fx = Val(rs(0))
@@ -294,7 +294,7 @@ Partial Public Class Cmc
             fr = Val(rs(3))
             fz2 = Val(rs(5))
 
-            If Me.Controller.CpuType >= PmacTypes.PowerPMAC Then
+            If Me.Controller.CpuType >= PmacTypes.PPMAC Then
                 Me.Controller.Send("##1")
                 retVal = Controller.Send("" & Chr(6))
                 rs = Split(retVal)
@@ -315,7 +315,7 @@ Partial Public Class Cmc
         fx = fx * _motors(CmcMotors.X).ScaleResBuffered
         fy = fy * _motors(CmcMotors.Y).ScaleResBuffered
         fz = fz * _motors(CmcMotors.Z).ScaleResBuffered
-        If Me.Controller.CpuType >= PmacTypes.PowerPMAC Then
+        If Me.Controller.CpuType >= PmacTypes.PPMAC Then
             fz2 = fz2 * _motors(CmcMotors.V).ScaleResBuffered
         Else
             fz2 = 0

@@ -92,7 +92,7 @@ Partial Public Class Cmc
                 j = values(12)
                 k = values(13)
                 ' P492 is floored to a whole point count, so 2.7 gives 2.
-                rcpj = Math.Floor(mpb_MPrcp)
+                rcpj = System.Math.Floor(mpb_MPrcp)
                 rcpa = 0
             Else
                 status = {"M883", "P175", "P176", "P177", "P178", "P360", "P1009", "P378", "P987", "P988", "P492", "M951", "P180", "P181", "P182", "M355", "M356", "M357"}
@@ -124,7 +124,7 @@ Partial Public Class Cmc
                 Else
                     rcpa = 0
                 End If
-                rcpj = Math.Floor(mpb_MPrcp)
+                rcpj = System.Math.Floor(mpb_MPrcp)
             End If
 
             ' Bit 1 (value 2) is not read here.
@@ -260,7 +260,7 @@ Partial Public Class Cmc
             Dim probeY As Double
             Dim probeZ As Double
 
-            If Controller.CpuType >= PmacTypes.Pmac3 Then
+            If Controller.CpuType >= PmacTypes.PMAC2 Then
                 If SoftwareVersion >= 30.03 And Me.dprGetQueueEnabled = 1 Then
                     ' M2586 (index 21) carries the DPR move words and P492 (index 22) the
                     ' buffered probe point count.
@@ -784,7 +784,7 @@ Partial Public Class Cmc
         Dim locomotives As Int32
         Dim vv As Int32()
 
-        If Controller.CpuType >= PmacTypes.Pmac3 Then
+        If Controller.CpuType >= PmacTypes.PMAC2 Then
             vv = Controller.SendQueryInt("P360", "P1009", "P4100", "P4200", "P388")
             motorofficial = vv(0)
             kincount = vv(1)

@@ -124,7 +124,7 @@ Partial Public Class Cmc
         Dim data() As String
 
         ' to get following errors all in counts at once
-        If Controller.CpuType = BrileLin.Driver.PmacTypes.Pmac4 Then
+        If Controller.CpuType = BrileLin.Driver.PmacTypes.PMACUL Then
             ' Reply order is motors 1 to 4, 6 and 9 to 12, mapped to x, y, z, r, z2, d, e, m11,
             ' m12. There is no padding here, so a reply with fewer than nine fields throws
             ' IndexOutOfRangeException.
@@ -155,7 +155,7 @@ Partial Public Class Cmc
             z2 = Val(data(5))
             ' Pmac4 was handled above. This relies on every Turbo type ordering at or after
             ' TurboSingle in PmacTypes.
-            If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TurboSingle Then
+            If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
                 ' The motor context is switched so the next ^F returns the values for d, e, m11
                 ' and m12. It must be set back with "##0" straight after that read, or later
                 ' single-character commands act on the wrong motor group.
@@ -192,7 +192,7 @@ Partial Public Class Cmc
 
         ' The order of the names fixes the indexes of F. Non-Turbo CPUs query only P360 and P1009.
         ' Forcing P4100, P4200 and T388 to 0 leaves m11 and m12 unscaled and their units empty.
-        If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TurboSingle Then
+        If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
             F = Controller.SendQueryInt("P360", _
                 "P1009", "P4100", "P4200", "P388")
             P360 = F(0)
@@ -246,7 +246,7 @@ Partial Public Class Cmc
         Optional ByRef m12u As String = "", _
         Optional ByRef z2u As String = "")
         Dim F() As Integer
-        If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TurboSingle Then
+        If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
             F = Controller.SendQueryInt("P360", _
                 "P1009", "P4100", "P4200", "P388")
             Dim P360 As Integer = F(0)
@@ -380,7 +380,7 @@ Partial Public Class Cmc
         Dim data() As String
 
         ' to get velocities all in counts at once
-        If Controller.CpuType = BrileLin.Driver.PmacTypes.Pmac4 Then
+        If Controller.CpuType = BrileLin.Driver.PmacTypes.PMACUL Then
             replyString = Controller.Send("#1..4,6,9..12v")
             data = Split(replyString)
             x = Val(data(0))
@@ -402,7 +402,7 @@ Partial Public Class Cmc
             z = Val(data(2))
             r = Val(data(3))
             z2 = Val(data(5))
-            If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TurboSingle Then
+            If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
                 Controller.Send("##1")
                 replyString = Controller.Send(Chr(22)) ' ^V
                 data = Split(replyString)
@@ -429,7 +429,7 @@ Partial Public Class Cmc
         servodTimeout = 8388608 / servodTimeout
 
 
-        If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TurboSingle Then
+        If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
             x *= servodTimeout
             y *= servodTimeout
             z *= servodTimeout
@@ -459,7 +459,7 @@ Partial Public Class Cmc
         Dim P4200 As Integer
         Dim T388 As Integer
 
-        If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TurboSingle Then
+        If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
             F = Controller.SendQueryInt("P360", _
                 "P1009", "P4100", "P4200", "P388")
             P360 = F(0)
@@ -481,7 +481,7 @@ Partial Public Class Cmc
         End If
 
         If P1009 = 1 Then
-            If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TurboSingle Then
+            If Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
                 d *= servodTimeout
                 e *= servodTimeout
                 d *= (Me._motors(CmcMotors.D).ScaleResBuffered * 1000.0)
@@ -555,7 +555,7 @@ Partial Public Class Cmc
     End Sub
 
     Public Sub AbortAllPrograms()
-        If Controller.CpuType = Vallerix.BrileLin.Driver.PmacTypes.Pmac4 Then
+        If Controller.CpuType = Vallerix.BrileLin.Driver.PmacTypes.PMACUL Then
             ' Aborts programs in all coordinate systems.
             Controller.Send("&*a") 'also programs on other coodinate systems
         Else
@@ -564,7 +564,7 @@ Partial Public Class Cmc
     End Sub
 
     Public Sub StopAllPlcs()
-        If Controller.CpuType = Vallerix.BrileLin.Driver.PmacTypes.Pmac4 Then
+        If Controller.CpuType = Vallerix.BrileLin.Driver.PmacTypes.PMACUL Then
             ' Pmac4 needs separate commands for the real-time, foreground 0 to 31 and background 0
             ' to 31 PLCs.
             Controller.Send("disable rticplc")
@@ -576,7 +576,7 @@ Partial Public Class Cmc
     End Sub
 
     Public Sub KillAllMotors()
-        If Controller.CpuType = Vallerix.BrileLin.Driver.PmacTypes.Pmac4 Then
+        If Controller.CpuType = Vallerix.BrileLin.Driver.PmacTypes.PMACUL Then
             Controller.Send("#*k")
         Else
             Controller.Send(Chr(11))  'Kill all motors (ctrl K)

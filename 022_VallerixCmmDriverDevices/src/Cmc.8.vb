@@ -320,7 +320,7 @@ Partial Public Class Cmc
 
     Public Overrides ReadOnly Property Service_Priority() As Integer
         Get
-            Return Vallerix.Services.ServicePriorities.High
+            Return Vallerix.Services.SERVICE_PRIORITY.VALLERIX_CMM_DRIVER_CMC
         End Get
     End Property
 

@@ -162,7 +162,7 @@ Partial Public Class Cmc
                 axes.Add(axis)
 
 
-                If _controller.CpuType >= PmacTypes.Turbo Then
+                If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                     Dim axis2 As New Axis(Me, CType(num + 20, CmcAxes), _axes)
                     axis2.Type = CmcAxisType.IncrementalEncoder
                     axes.Add(axis2)
@@ -171,7 +171,7 @@ Partial Public Class Cmc
                 _motors.Add(CType(num, CmcMotors), New Motor(Me, CType(num, CmcMotors), 1, axes))
             Next
 
-            If _controller.CpuType >= PmacTypes.Turbo Then
+            If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 ' Motors 9 and 10 form group 2 and have no encoder axis.
                 For num = 9 To 10
                     axes.Clear()
@@ -266,7 +266,7 @@ Partial Public Class Cmc
 
             ' PPMAC is tested before the ">= Turbo" branch, so it always gets its own IO layout
             ' wherever it ranks among the CPU types.
-            If _controller.CpuType = PmacTypes.PPMAC Then
+            If _controller.CpuType = BrileLin.Driver.PmacTypes.PPMAC Then
                 If (AVBoardDetected = True) Then
                     ' Condor SSi configuration is compatible to PPmac config.
                     If (ProBoardDetected = True) Then
@@ -281,7 +281,7 @@ Partial Public Class Cmc
                         _ios = IO.IOs.CreateIOsBasicPPMAC(SoftwareVersion, SoftwareApp, Me.Controller)
                     End If
                 End If
-            ElseIf _controller.CpuType >= PmacTypes.Turbo Then
+            ElseIf _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 If (AVBoardDetected = True) Then
                     ' Condor SSi
                     If (ProBoardDetected = True) Then

@@ -47,7 +47,7 @@ Public Class CompTable1D
         ' Span in encoder counts. Example: 7 entries of 5 mm at 0.0001 mm per count give
         ' 350000. Math.Round rounds halves to even, and a result beyond the Integer range
         ' throws OverflowException on assignment.
-        Range = Math.Round(dimension * stepsize / scaleResSource, 0)
+        Range = System.Math.Round(dimension * stepsize / scaleResSource, 0)
         If endCoord < startCoord Then Throw New NotImplementedException()
         Dim som_neg As Integer = 0
         Dim temp As Double
@@ -72,33 +72,33 @@ Public Class CompTable1D
         ' Grid points above zero come first. The last sample, at endCoord, is handled below
         ' because it may lie off the grid.
         For temp1 = som_neg + 1 To corr.Count - 2
-            Corrections.Add(CInt(Math.Round(((corr(temp1) - table_zero_Sinc) / scaleResSource * pmacres), 0)))
+            Corrections.Add(CInt(System.Math.Round(((corr(temp1) - table_zero_Sinc) / scaleResSource * pmacres), 0)))
         Next
 
         ' endCoord off the grid: the slope between the last grid point and endCoord is
         ' stretched to a full step, so the entry stands for the next grid point beyond
         ' endCoord. Example: last grid point 10, endCoord 12, step 5 gives delta_pos 0.4 and a
         ' value for 15.
-        If (Math.Abs(endCoord Mod stepsize)) > (0.0) Then
+        If (System.Math.Abs(endCoord Mod stepsize)) > (0.0) Then
             Dim delta_pos As Double = endCoord - (corr.Count - 2 - som_neg) * stepsize
             delta_pos = delta_pos / stepsize
             Dim addSteps As Double = ((corr(corr.Count - 1) - corr(corr.Count - 2)) / delta_pos)
             Dim limitCorr As Double = corr(corr.Count - 2) + addSteps
-            Corrections.Add(CInt(Math.Round(((limitCorr - table_zero_Sinc) / scaleResSource * pmacres), 0)))
-        ElseIf (Math.Abs(endCoord)) > (0.0) Then
-            Corrections.Add(CInt(Math.Round(((corr(corr.Count - 1) - table_zero_Sinc) / scaleResSource * pmacres), 0)))
+            Corrections.Add(CInt(System.Math.Round(((limitCorr - table_zero_Sinc) / scaleResSource * pmacres), 0)))
+        ElseIf (System.Math.Abs(endCoord)) > (0.0) Then
+            Corrections.Add(CInt(System.Math.Round(((corr(corr.Count - 1) - table_zero_Sinc) / scaleResSource * pmacres), 0)))
         End If
 
         ' Same extrapolation outward past startCoord. delta_neg is negative: start -12 with
         ' first grid point -10 gives -0.4, so the entry stands for -15.
-        If (Math.Abs(startCoord Mod stepsize)) > (0.0) Then
+        If (System.Math.Abs(startCoord Mod stepsize)) > (0.0) Then
             Dim delta_neg As Double = startCoord - (1 - som_neg) * stepsize
             delta_neg = delta_neg / stepsize
             Dim addSteps As Double = ((corr(1) - corr(0)) / delta_neg)
             Dim limitCorr As Double = corr(1) + addSteps
-            Corrections.Add(CInt(Math.Round(((limitCorr - table_zero_Sinc) / scaleResSource * pmacres), 0)))
+            Corrections.Add(CInt(System.Math.Round(((limitCorr - table_zero_Sinc) / scaleResSource * pmacres), 0)))
         Else
-            Corrections.Add(CInt(Math.Round(((corr(0) - table_zero_Sinc) / scaleResSource * pmacres), 0)))
+            Corrections.Add(CInt(System.Math.Round(((corr(0) - table_zero_Sinc) / scaleResSource * pmacres), 0)))
         End If
 
         Dim temp4000 As Integer
@@ -107,7 +107,7 @@ Public Class CompTable1D
         ' it holds corr.Count entries, and dimension must match that count for ToPMACFormat to
         ' accept it.
         For temp4000 = 1 To som_neg
-            Corrections.Add(CInt(Math.Round(((corr(temp4000) - table_zero_Sinc) / scaleResSource * pmacres), 0)))
+            Corrections.Add(CInt(System.Math.Round(((corr(temp4000) - table_zero_Sinc) / scaleResSource * pmacres), 0)))
         Next
 
     End Sub
@@ -263,13 +263,13 @@ Public Class CompTable1D
             Dim conv As Double = scaleRes / pmacres
             ' In a two-entry table the zero point is always index 1, whichever end lies at
             ' zero.
-            If Math.Abs(coord_min) < tablebasepoint Then
+            If System.Math.Abs(coord_min) < tablebasepoint Then
                 map(entrycount_inx, 0) = coord_min
                 map(entrycount_inx, 1) = corr(1) * conv
                 entrycount_inx += 1
                 map(entrycount_inx, 0) = coord_max
                 map(entrycount_inx, 1) = corr(0) * conv
-            ElseIf Math.Abs(coord_max) < tablebasepoint Then
+            ElseIf System.Math.Abs(coord_max) < tablebasepoint Then
                 map(entrycount_inx, 0) = coord_min
                 map(entrycount_inx, 1) = corr(0) * conv
                 entrycount_inx += 1
@@ -280,7 +280,7 @@ Public Class CompTable1D
         ElseIf dimension = 3 Then
             entrycount_inx = 0
             Dim conv As Double = scaleRes / pmacres
-            If Math.Abs(coord_min) < tablebasepoint Then
+            If System.Math.Abs(coord_min) < tablebasepoint Then
                 map(entrycount_inx, 0) = coord_min
                 map(entrycount_inx, 1) = corr(2) * conv
                 entrycount_inx += 1
@@ -289,7 +289,7 @@ Public Class CompTable1D
                 entrycount_inx += 1
                 map(entrycount_inx, 0) = coord_max
                 map(entrycount_inx, 1) = corr(1) * conv
-            ElseIf Math.Abs(coord_max) < tablebasepoint Then
+            ElseIf System.Math.Abs(coord_max) < tablebasepoint Then
                 map(entrycount_inx, 0) = coord_min
                 map(entrycount_inx, 1) = ((coord_min + dstep * neg_entries) / dstep * (corr(2) - corr(1)))
                 map(entrycount_inx, 1) = corr(0) + map(entrycount_inx, 1)

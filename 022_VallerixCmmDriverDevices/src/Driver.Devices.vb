@@ -66,7 +66,13 @@ Public Enum CmcPhases
     S_MoveNX_40G = 10
     S_MoveNY_40G = 11
     S_Solve_Matrix = 12
+    S_Matrix = 13
+    S_Scan = 14
     Prog_Restart = 19
+    CNCScannen = 20
+    GScannen = 21
+    ProbeChange = 22
+    TakePoint = 23
 End Enum
 
 ''' <summary>
@@ -113,6 +119,7 @@ Public Enum CmcMotors
     E = 10
     M11 = 11
     M12 = 12
+    PITABLE = 13
 End Enum
 
 ''' <summary>
@@ -123,6 +130,8 @@ Public Enum CmcAxisType
     PositionLoop = 1
     VelocityLoop = 2
     CurrentLoop = 4
+    IncrementalEncoder = 8
+    EXT = 16
 End Enum
 
 ''' <summary>
@@ -164,6 +173,15 @@ Public Enum CmcErrors
     FehlerMacrokommunikation = 36
     ErrorDAQ = 37
     ErrorProbeSwitch = 40
+    LimitsExceeded = 41
+End Enum
+
+''' <summary>
+''' Values of Cmc.UserType (P1021).
+''' </summary>
+Public Enum CmcUserTypes As Short
+    Standard = 0
+    Service = 1
 End Enum
 
 Public Enum ScanPlanes

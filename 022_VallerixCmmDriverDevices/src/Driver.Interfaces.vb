@@ -161,5 +161,5 @@ Public Interface ITBus
 
     ReadOnly Property ErrorNumber() As Double
 
-    ReadOnly Property Values() As Collections.Generic.Dictionary(Of Integer, TemperatureSensor).ValueCollection
+    ReadOnly Property Values() As System.Collections.Generic.Dictionary(Of Integer, TemperatureSensor).ValueCollection
 End Interface

@@ -341,9 +341,9 @@ Public Class Joystick
 	''' The direction from the start point to the end point becomes the plane normal.
 	''' </summary>
 	Public Sub SetCoordinatePlane(ByVal sx As Double, ByVal sy As Double, ByVal sz As Double, ByVal ex As Double, ByVal ey As Double, ByVal ez As Double)
-		Dim a As New Geometry.Point3d(sx, sy, sz)
-		Dim b As New Geometry.Point3d(ex, ey, ez)
-		Dim d As New Geometry.Vector3d(a, b)
+		Dim a As New Vallerix.Math.Geometry.Point3d(sx, sy, sz)
+		Dim b As New Vallerix.Math.Geometry.Point3d(ex, ey, ez)
+		Dim d As New Vallerix.Math.Geometry.Vector3d(a, b)
 		SetCoordinatePlane(d.X, d.Y, d.Z)
 	End Sub
 
@@ -390,7 +390,7 @@ Public Class Joystick
     Private Sub TransformEulerToNormalVector(ByVal ea As Vallerix.Math.Geometry.EulerAngle, ByRef vn As Vallerix.Math.Geometry.Vector3d)
         '' rotate the vector: original coordinate
         If ea.O1 <> 0 Or ea.O2 <> 0 Or ea.O3 <> 0 Then
-            Dim r As Geometry.Rotation = Geometry.Rotation.FromEulerAngles(ea.O1, ea.O2, ea.O3, ea.Order.ToString)
+            Dim r As Vallerix.Math.Geometry.Rotation = Vallerix.Math.Geometry.Rotation.FromEulerAngles(ea.O1, ea.O2, ea.O3, ea.Order.ToString)
             vn = vn.Rotate(r)
         End If
     End Sub

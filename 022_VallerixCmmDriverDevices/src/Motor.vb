@@ -95,7 +95,7 @@ Public Class Motor
         ' entries, and values(3) to values(5) are read only in the branches that asked for
         ' them. Dental, Lathe and Scopas are tested first. On those applications Ext, axis4,
         ' diff_PWM and PWM_Enable all stay 0, and no EXT, M11 or M12 handling applies.
-        If Controller.CpuType >= brileLin.Driver.PmacTypes.PowerPMACV1 Then
+        If Controller.CpuType >= brileLin.Driver.PmacTypes.PPMAC Then
             If TalkCmc.SoftwareApp = AppTypes.Dental Or TalkCmc.SoftwareApp = AppTypes.Lathe Or TalkCmc.SoftwareApp = AppTypes.Scopas Then
                 values = SendQuery("P360", "P1009", "P996")
                 axis4 = 0
@@ -685,7 +685,7 @@ Public Class Motor
             Dim PHS_Type As Double
             Dim values As Double()
 
-            If Controller.CpuType >= brileLin.Driver.PmacTypes.PowerPMACV1 Then
+            If Controller.CpuType >= brileLin.Driver.PmacTypes.PPMAC Then
                 values = SendQuery("P360", "P1009", "P250", "P252", "P254", "P1004", "P1006", "P1665", "P1645", "P2020")
             Else
                 ' Older CPUs skip the last three variables. ReDim Preserve pads values to ten
@@ -773,11 +773,11 @@ Public Class Motor
                 Case CmcMotors.V
                     v = "P2020"
                 Case CmcMotors.M11
-                    If (Controller.CpuType >= brileLin.Driver.PmacTypes.PowerPMACV1) Then
+                    If (Controller.CpuType >= brileLin.Driver.PmacTypes.PPMAC) Then
                         v = "P1665"
                     End If
                 Case CmcMotors.M12
-                    If (Controller.CpuType >= brileLin.Driver.PmacTypes.PowerPMACV1) Then
+                    If (Controller.CpuType >= brileLin.Driver.PmacTypes.PPMAC) Then
                         v = "P1645"
                     End If
                 Case Else
@@ -821,7 +821,7 @@ Public Class Motor
             ' Mirrors SoftwareLimitPositive on the odd-numbered variables P251, P253, P255,
             ' P1005, P1007, P1666, P1646 and P2021. This includes the ten-entry padding and R
             ' sharing X's or Y's limit.
-            If Controller.CpuType >= brileLin.Driver.PmacTypes.PowerPMACV1 Then
+            If Controller.CpuType >= brileLin.Driver.PmacTypes.PPMAC Then
                 values = SendQuery("P360", "P1009", "P251", "P253", "P255", "P1005", "P1007", "P1666", "P1646", "P2021")
             Else
                 values = SendQuery("P360", "P1009", "P251", "P253", "P255", "P1005", "P1007")
@@ -901,11 +901,11 @@ Public Class Motor
                 Case CmcMotors.V
                     v = "P2021"
                 Case CmcMotors.M11
-                    If (Controller.CpuType >= brileLin.Driver.PmacTypes.PowerPMACV1) Then
+                    If (Controller.CpuType >= brileLin.Driver.PmacTypes.PPMAC) Then
                         v = "P1666"
                     End If
                 Case CmcMotors.M12
-                    If (Controller.CpuType >= brileLin.Driver.PmacTypes.PowerPMACV1) Then
+                    If (Controller.CpuType >= brileLin.Driver.PmacTypes.PPMAC) Then
                         v = "P1646"
                     End If
                 Case Else
@@ -1235,14 +1235,14 @@ Public Class Motor
     Public Property PhasePositionOffset() As Double
         Get
             ' Older CPUs return -1 here, not 0, and the setter writes nothing.
-            If (_controller.CpuType >= brileLin.Driver.PmacTypes.PowerPMACV1) Then
+            If (_controller.CpuType >= brileLin.Driver.PmacTypes.PPMAC) Then
                 Return SendQuery(("P" + (30 + Number).ToString() + "75"))
             Else
                 Return -1
             End If
         End Get
         Set(ByVal Value As Double)
-            If (_controller.CpuType >= brileLin.Driver.PmacTypes.PowerPMACV1) Then
+            If (_controller.CpuType >= brileLin.Driver.PmacTypes.PPMAC) Then
                 Dim v As String = ("P" + (30 + Number).ToString() + "75")
                 SendAssignment(v, Value)
             End If
@@ -1253,14 +1253,14 @@ Public Class Motor
     'Start pair of functions to read/write actual phase position
     Public Property ActualPhasePosition() As Double
         Get
-            If (_controller.CpuType >= brileLin.Driver.PmacTypes.PowerPMACV1) Then
+            If (_controller.CpuType >= brileLin.Driver.PmacTypes.PPMAC) Then
                 Return SendQuery(("M" + (30 + Number).ToString() + "71"))
             Else
                 Return -1
             End If
         End Get
         Set(ByVal Value As Double)
-            If (_controller.CpuType >= brileLin.Driver.PmacTypes.PowerPMACV1) Then
+            If (_controller.CpuType >= brileLin.Driver.PmacTypes.PPMAC) Then
                 Dim v As String = ("M" + (30 + Number).ToString() + "71")
                 SendAssignment(v, Value)
             End If
@@ -1282,7 +1282,7 @@ Public Class Motor
 
             Next
 
-            If _controller.CpuType = brileLin.Driver.PmacTypes.PowerPMAC6 Then
+            If _controller.CpuType = brileLin.Driver.PmacTypes.PPMAC Then
                 Return ixx65 * ScaleRes
             Else
                 ' Other CPUs keep the deadband in sixteenths: an Ixx65 of 32 with a scale
@@ -1298,7 +1298,7 @@ Public Class Motor
             ' up to twice here, once for the test and once for the division.
             If ScaleRes = 0 Then
                 IxxValue = 0
-            ElseIf _controller.CpuType = brileLin.Driver.PmacTypes.PowerPMAC6 Then
+            ElseIf _controller.CpuType = brileLin.Driver.PmacTypes.PPMAC Then
                 IxxValue = value / ScaleRes
             Else
                 ' Inverse of the getter: 1 with a scale resolution of 0.5 gives 1 * 16 / 0.5 =
@@ -1326,7 +1326,7 @@ Public Class Motor
                 End If
             Next
 
-            If _controller.CpuType = brileLin.Driver.PmacTypes.PowerPMAC6 Then
+            If _controller.CpuType = brileLin.Driver.PmacTypes.PPMAC Then
                 Return ixx64
             Else
                 ' Other CPUs store the gain as an offset in sixteenths: an Ixx64 of 0 gives a
@@ -1337,7 +1337,7 @@ Public Class Motor
         Set(ByVal Value As Double)
             Dim IxxValue As Double
 
-            If _controller.CpuType = brileLin.Driver.PmacTypes.PowerPMAC6 Then
+            If _controller.CpuType = brileLin.Driver.PmacTypes.PPMAC Then
                 IxxValue = Value
             Else
                 ' Inverse of the getter: a factor of 2 stores 2 * 16 - 16 = 16.
@@ -1404,13 +1404,13 @@ Public Class Motor
             ' 2048 counts make a full turn: an Ixx72 of 1536 gives 270 degrees, which is
             ' folded to -90 below.
             v = v / 2048 * 360
-            v = Math.Round(v)
+            v = System.Math.Round(v)
 
             ' just to be sure
             If v > 180.0 Then v -= 360.0
             If v < -180.0 Then v += 360.0
 
-            Return Math.Round(v)
+            Return System.Math.Round(v)
         End Get
 
         Set(value As Integer)
@@ -1419,8 +1419,8 @@ Public Class Motor
             ' store 1536, while PowerPMAC6 keeps -512.
             Ixx72 = (value / 360) * 2048
 
-            Ixx72 = Math.Round(Ixx72)
-            If (_controller.CpuType <> brileLin.Driver.PmacTypes.PowerPMAC6) Then
+            Ixx72 = System.Math.Round(Ixx72)
+            If (_controller.CpuType <> brileLin.Driver.PmacTypes.PPMAC) Then
                 If (Ixx72 < 0) Then
                     Ixx72 += 2048
                 End If
@@ -1444,14 +1444,14 @@ Public Class Motor
             ' For motors 1 to 4 on PowerPMACV1 or later, ToString reads this same P3x15 to
             ' decide EXT. Writing it changes the name and the physical axis Type on the next
             ' ToString. Older CPUs read 0 and write nothing.
-            If _controller.CpuType >= brileLin.Driver.PmacTypes.PowerPMACV1 Then
+            If _controller.CpuType >= brileLin.Driver.PmacTypes.PPMAC Then
                 Return (SendQuery(("P" & (30 + n) & "15")))
             Else
                 Return 0
             End If
         End Get
         Set(ByVal Value As Integer)
-            If _controller.CpuType >= brileLin.Driver.PmacTypes.PowerPMACV1 Then
+            If _controller.CpuType >= brileLin.Driver.PmacTypes.PPMAC Then
                 SendAssignment(("P" & (30 + Number) & "15"), Value)
             End If
 
@@ -1563,7 +1563,7 @@ Public Class Motor
         Dim s As String = Nothing
         For Each a As Axis In _axes
             If a.Number = axis Then
-                If _controller.CpuType = brileLin.Driver.PmacTypes.PowerPMAC6 Then
+                If _controller.CpuType = brileLin.Driver.PmacTypes.PPMAC Then
                     If a.Enabled Then
                         If open_loop Then
                             ' open_loop takes precedence over the loop type.

@@ -80,7 +80,7 @@ Public Class OptCAA
             Reinit()
 
             'Check only for ethertcp connection, serial is not yet buffered.
-            If Me.TalkCmc.Controller.Communication.CommunicationSetting.Connection.Type = Vallerix.Brilelin.Driver.IConnection.ConnectionTypeEnum.SerialConnectionType Then
+            If Me.TalkCmc.Controller.Communication.CommunicationSetting.Connection.Type = Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Types.Rs232 Then
                 ' Serial links get no query at all. The buffer has already been cleared, so a
                 ' following ModeBuffered read stores NOT_ALLOWED.
                 Return CAAModes.NOT_ALLOWED
@@ -162,7 +162,7 @@ Public Class OptCAA
             Dim list As New List(Of CAARequirements)
 
             'Check only for ethertcp connection
-            If Me.TalkCmc.Controller.Communication.CommunicationSetting.Connection.Type = Vallerix.Brilelin.Driver.IConnection.ConnectionTypeEnum.SerialConnectionType Then
+            If Me.TalkCmc.Controller.Communication.CommunicationSetting.Connection.Type = Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Types.Rs232 Then
                 ' Serial links return the same empty list as a connection that meets every
                 ' requirement; Mode reports them as NOT_ALLOWED instead.
                 Return list
@@ -179,7 +179,7 @@ Public Class OptCAA
             End If
 
             'Ethernet check
-            If Me.TalkCmc.Controller.Communication.Device.Type <> Vallerix.Brilelin.Driver.Devices.IDevice.DeviceTypeEnum.Ethernet Then
+            If Me.TalkCmc.Controller.Communication.Device.Type <> BrileLin.Driver.Communication.DeviceTypes.Ethernet Then
                 list.Add(CAARequirements.REQUIRES_CONNECTION_TYPE_ETHERNET)
             End If
 
@@ -194,7 +194,7 @@ Public Class OptCAA
         Get
             ' Controllers below CPU32 always read False here, and the setter ignores writes on
             ' them.
-            If Me.Controller.CpuType < Helpers.CpuType.CPU32 Then
+            If Me.Controller.CpuType < Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
                 Return False
             ElseIf SendQueryInt("P1154") = 1 Then
                 Return True
@@ -205,7 +205,7 @@ Public Class OptCAA
         End Get
         Set(ByVal Value As Boolean)
 
-            If Me.Controller.CpuType < Helpers.CpuType.CPU32 Then
+            If Me.Controller.CpuType < Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
                 Return
             End If
 
@@ -310,7 +310,7 @@ Public Class OptCAA
         ' Both limits must be within 0.000001 of zero before the caller's limits replace them; one
         ' nonzero limit keeps the controller values.
         fTableLengthDefault = 0.000001
-        If Math.Abs(limit(0)) < fTableLengthDefault And Math.Abs(limit(1)) < fTableLengthDefault Then
+        If System.Math.Abs(limit(0)) < fTableLengthDefault And System.Math.Abs(limit(1)) < fTableLengthDefault Then
             limit(0) = limitNegative
             limit(1) = limitPositive
         End If
@@ -323,7 +323,7 @@ Public Class OptCAA
     ''' </summary>
     Default Public Property Comp1DTableRanges(ByVal motor As CmcMotors) As Double()
         Get
-            If Me.Controller.CpuType < Helpers.CpuType.CPU32 Then
+            If Me.Controller.CpuType < Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
                 Return New Double() {0.0, 0.0}
             End If
 
@@ -349,7 +349,7 @@ Public Class OptCAA
         Set(ByVal Value As Double())
             ' Writes go to the P20xx set only, and the getter returns them only while one of
             ' P1743, P1745 or P1747 is zero. Value needs at least two elements.
-            If Me.Controller.CpuType < Helpers.CpuType.CPU32 Then
+            If Me.Controller.CpuType < Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
                 Return
             End If
 
@@ -366,7 +366,7 @@ Public Class OptCAA
     ''' </summary>
     Public Property Comp1DTableStep(ByVal motor As CmcMotors) As Double
         Get
-            If Me.Controller.CpuType < Helpers.CpuType.CPU32 Then
+            If Me.Controller.CpuType < Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
                 Return 0.0
             Else
                 Return SendQuery("P20" & 80 + (motor - 1))
@@ -374,7 +374,7 @@ Public Class OptCAA
 
         End Get
         Set(ByVal Value As Double)
-            If Me.Controller.CpuType < Helpers.CpuType.CPU32 Then
+            If Me.Controller.CpuType < Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
                 Return
             Else
                 SendAssignment("P20" & 80 + (motor - 1), Value)
@@ -491,7 +491,7 @@ Public Class OptCAA
 
     Public ReadOnly Property WPCTempCompAxesEnabled() As Boolean
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return False
             End If
 
@@ -543,13 +543,13 @@ Public Class OptCAA
     ''' </summary>
     Public Property WPCThermalExpansionCoefficientX() As Double
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0.0
             End If
             Return SendQuery("P1150")
         End Get
         Set(ByVal Value As Double)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1150", Value)
@@ -558,13 +558,13 @@ Public Class OptCAA
 
     Public Property WPCThermalExpansionCoefficientY() As Double
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0.0
             End If
             Return SendQuery("P1151")
         End Get
         Set(ByVal Value As Double)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1151", Value)
@@ -573,13 +573,13 @@ Public Class OptCAA
 
     Public Property WPCThermalExpansionCoefficientZ() As Double
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0.0
             End If
             Return SendQuery("P1152")
         End Get
         Set(ByVal Value As Double)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1152", Value)
@@ -588,13 +588,13 @@ Public Class OptCAA
 
     Public Property WPCThermalExpansionCoefficientR() As Double
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0.0
             End If
             Return SendQuery("P1153")
         End Get
         Set(ByVal Value As Double)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1153", Value)
@@ -603,13 +603,13 @@ Public Class OptCAA
 
     Public Property WPCTemperatureX() As Double
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0.0
             End If
             Return SendQuery("P1155")
         End Get
         Set(ByVal Value As Double)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1155", Value)
@@ -618,13 +618,13 @@ Public Class OptCAA
 
     Public Property WPCTemperatureY() As Double
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0.0
             End If
             Return SendQuery("P1156")
         End Get
         Set(ByVal Value As Double)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1156", Value)
@@ -633,13 +633,13 @@ Public Class OptCAA
 
     Public Property WPCTemperatureZ() As Double
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0.0
             End If
             Return SendQuery("P1157")
         End Get
         Set(ByVal Value As Double)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1157", Value)
@@ -648,13 +648,13 @@ Public Class OptCAA
 
     Public Property WPCTemperatureR() As Double
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0.0
             End If
             Return SendQuery("P1158")
         End Get
         Set(ByVal Value As Double)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1158", Value)
@@ -663,7 +663,7 @@ Public Class OptCAA
     Public Property WPCTBusFixTemperature() As Boolean
         Get
             ' Below CPU32 this reads True, and any positive P1159 also counts as True.
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return True
             End If
 
@@ -673,7 +673,7 @@ Public Class OptCAA
             Return False
         End Get
         Set(ByVal bTemp As Boolean)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             If bTemp Then
@@ -685,7 +685,7 @@ Public Class OptCAA
     End Property
 
     Public Sub WPCTBusClearSensorMapping()
-        If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+        If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
             Return
         End If
 
@@ -698,13 +698,13 @@ Public Class OptCAA
     End Sub
     Public Property WPCTBusSensorMappingX1() As Integer
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0
             End If
             Return SendQueryInt("P1381")
         End Get
         Set(ByVal nChan As Integer)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1381", nChan)
@@ -712,13 +712,13 @@ Public Class OptCAA
     End Property
     Public Property WPCTBusSensorMappingY1() As Integer
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0
             End If
             Return SendQueryInt("P1382")
         End Get
         Set(ByVal nChan As Integer)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1382", nChan)
@@ -726,13 +726,13 @@ Public Class OptCAA
     End Property
     Public Property WPCTBusSensorMappingZ1() As Integer
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0
             End If
             Return SendQueryInt("P1383")
         End Get
         Set(ByVal nChan As Integer)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1383", nChan)
@@ -740,13 +740,13 @@ Public Class OptCAA
     End Property
     Public Property WPCTBusSensorMappingR1() As Integer
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0
             End If
             Return SendQueryInt("P1384")
         End Get
         Set(ByVal nChan As Integer)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1384", nChan)
@@ -754,13 +754,13 @@ Public Class OptCAA
     End Property
     Public Property WPCTBusSensorMappingX2() As Integer
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0
             End If
             Return SendQueryInt("P1385")
         End Get
         Set(ByVal nChan As Integer)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1385", nChan)
@@ -768,13 +768,13 @@ Public Class OptCAA
     End Property
     Public Property WPCTBusSensorMappingY2() As Integer
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0
             End If
             Return SendQueryInt("P1386")
         End Get
         Set(ByVal nChan As Integer)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1386", nChan)
@@ -782,13 +782,13 @@ Public Class OptCAA
     End Property
     Public Property WPCTBusSensorMappingZ2() As Integer
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0
             End If
             Return SendQueryInt("P1387")
         End Get
         Set(ByVal nChan As Integer)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1387", nChan)
@@ -796,13 +796,13 @@ Public Class OptCAA
     End Property
     Public Property WPCTBusSensorMappingR2() As Integer
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0
             End If
             Return SendQueryInt("P1388")
         End Get
         Set(ByVal nChan As Integer)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1388", nChan)
@@ -811,13 +811,13 @@ Public Class OptCAA
 
     Public Property WPCTBusSensorMappingPart() As Integer
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0
             End If
             Return SendQueryInt("P1389")
         End Get
         Set(ByVal nChan As Integer)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1389", nChan)
@@ -825,13 +825,13 @@ Public Class OptCAA
     End Property
     Public Property WPCTBusSensorMappingAir() As Integer
         Get
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return 0
             End If
             Return SendQueryInt("P1390")
         End Get
         Set(ByVal nChan As Integer)
-            If CInt(Me.Controller.CpuType) < CInt(Helpers.CpuType.CPU32) Then
+            If CInt(Me.Controller.CpuType) < CInt(Vallerix.BrileLin.Driver.PmacTypes.TURBO1) Then
                 Return
             End If
             SendAssignment("P1390", nChan)

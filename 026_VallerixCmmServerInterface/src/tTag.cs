@@ -266,7 +266,7 @@ namespace Vallerix.Cmm.Server.Interface
         }
         public double length()
         {
-            return (Math.Sqrt((value[0] * value[0]) + (value[1] * value[1]) + (value[2] * value[2])));
+            return (System.Math.Sqrt((value[0] * value[0]) + (value[1] * value[1]) + (value[2] * value[2])));
         }
         public bool hasData()
         {

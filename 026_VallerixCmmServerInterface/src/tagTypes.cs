@@ -253,7 +253,10 @@ namespace Vallerix.Cmm.Server.Interface
         JogMoveCsy = 5,
         SensorCsy = 6,
         EncoderCsy = 7,
-        RotaryTableFixCsy = 8
+        RotaryTableFixCsy = 8,
+        // Systems that the server names for its own transforms.
+        mcs = 9,
+        Mmm = 10
     }
     /// <summary>
     /// Unknown and BufferFull share 0, and OK and IllegalTag share 1. A numeric value therefore

@@ -1,23 +1,13 @@
-// Stand-in for Prism 5's Microsoft.Practices.Prism.Commands (DelegateCommand, DelegateCommand<T>) and IActiveAware.
+// Stand-in for Prism 5's Microsoft.Practices.Prism.Commands (DelegateCommand, DelegateCommand<T>).
 using System;
 using System.Windows.Input;
 
-namespace Microsoft.Practices.Prism
-{
-    public interface IActiveAware
-    {
-        bool IsActive { get; set; }
-        event EventHandler IsActiveChanged;
-    }
-}
-
 namespace Microsoft.Practices.Prism.Commands
 {
-    public abstract class DelegateCommandBase : ICommand, IActiveAware
+    public abstract class DelegateCommandBase : ICommand
     {
         private readonly Action<object> m_executeMethod;
         private readonly Func<object, bool> m_canExecuteMethod;
-        private bool m_isActive;
 
         protected DelegateCommandBase(Action<object> executeMethod, Func<object, bool> canExecuteMethod)
         {
@@ -29,21 +19,8 @@ namespace Microsoft.Practices.Prism.Commands
 
         public event EventHandler CanExecuteChanged;
 
-        public event EventHandler IsActiveChanged;
-
-        public bool IsActive
-        {
-            get { return m_isActive; }
-            set
-            {
-                if (m_isActive == value)
-                    return;
-                m_isActive = value;
-                var handler = IsActiveChanged;
-                if (handler != null)
-                    handler(this, EventArgs.Empty);
-            }
-        }
+        /// <summary>Whether the command's view is the active one; the command itself doesn't use it.</summary>
+        public bool IsActive { get; set; }
 
         public void RaiseCanExecuteChanged()
         {
@@ -55,10 +32,6 @@ namespace Microsoft.Practices.Prism.Commands
         bool ICommand.CanExecute(object parameter) { return m_canExecuteMethod(parameter); }
 
         void ICommand.Execute(object parameter) { m_executeMethod(parameter); }
-
-        protected bool CanExecute(object parameter) { return m_canExecuteMethod(parameter); }
-
-        protected void Execute(object parameter) { m_executeMethod(parameter); }
     }
 
     public class DelegateCommand : DelegateCommandBase
@@ -75,9 +48,7 @@ namespace Microsoft.Practices.Prism.Commands
                 throw new ArgumentNullException("executeMethod", "Neither the executeMethod nor the canExecuteMethod delegates can be null.");
         }
 
-        public void Execute() { Execute(null); }
-
-        public bool CanExecute() { return CanExecute(null); }
+        public void Execute() { ((ICommand)this).Execute(null); }
     }
 
     public class DelegateCommand<T> : DelegateCommandBase
@@ -93,9 +64,5 @@ namespace Microsoft.Practices.Prism.Commands
             if (executeMethod == null || canExecuteMethod == null)
                 throw new ArgumentNullException("executeMethod", "Neither the executeMethod nor the canExecuteMethod delegates can be null.");
         }
-
-        public void Execute(T parameter) { base.Execute(parameter); }
-
-        public bool CanExecute(T parameter) { return base.CanExecute(parameter); }
     }
 }

@@ -8,15 +8,13 @@ namespace Microsoft.Practices.Prism.Logging
     {
         Debug,
         Exception,
-        Info,
-        Warn
+        Info
     }
 
     public enum Priority
     {
         None,
         High,
-        Medium,
         Low
     }
 
@@ -25,7 +23,7 @@ namespace Microsoft.Practices.Prism.Logging
         void Log(string message, Category category, Priority priority);
     }
 
-    public class TextLogger : ILoggerFacade
+    internal class TextLogger : ILoggerFacade
     {
         public void Log(string message, Category category, Priority priority)
         {

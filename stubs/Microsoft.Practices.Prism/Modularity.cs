@@ -19,7 +19,6 @@ namespace Microsoft.Practices.Prism.Modularity
     public sealed class ModuleAttribute : Attribute
     {
         public string ModuleName { get; set; }
-        public bool OnDemand { get; set; }
     }
 
     public enum InitializationMode
@@ -28,7 +27,7 @@ namespace Microsoft.Practices.Prism.Modularity
         OnDemand
     }
 
-    public enum ModuleState
+    internal enum ModuleState
     {
         NotStarted,
         Initialized
@@ -36,16 +35,6 @@ namespace Microsoft.Practices.Prism.Modularity
 
     public class ModuleInfo
     {
-        public ModuleInfo()
-        {
-        }
-
-        public ModuleInfo(string name, string type)
-        {
-            ModuleName = name;
-            ModuleType = type;
-        }
-
         public string ModuleName { get; set; }
 
         /// <summary>Assembly-qualified name of the module class.</summary>
@@ -56,7 +45,7 @@ namespace Microsoft.Practices.Prism.Modularity
 
         public InitializationMode InitializationMode { get; set; }
 
-        public ModuleState State { get; set; }
+        internal ModuleState State { get; set; }
     }
 
     public interface IModuleCatalog

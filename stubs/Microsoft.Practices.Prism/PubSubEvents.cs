@@ -94,8 +94,8 @@ namespace Microsoft.Practices.Prism.PubSubEvents
 
 namespace Microsoft.Practices.Prism.Events
 {
-    /// <summary>Prism 4's name for an aggregated event; 073's views still import this namespace.</summary>
-    public class CompositePresentationEvent<TPayload> : PubSubEvents.PubSubEvent<TPayload>
+    /// <summary>Prism 4's events namespace, which 073's views still import; the project calls nothing in it.</summary>
+    internal static class NamespaceMarker
     {
     }
 }

@@ -17,23 +17,17 @@ namespace Microsoft.Practices.Prism.Regions
         void RequestNavigate(string regionName, string source);
     }
 
-    public interface IRegionCollection : IEnumerable<IRegion>
+    public interface IRegionCollection
     {
         IRegion this[string regionName] { get; }
         bool ContainsRegionWithName(string regionName);
     }
 
-    public interface IViewsCollection : IEnumerable<object>
-    {
-        bool Contains(object value);
-    }
-
     public interface IRegion
     {
         string Name { get; }
-        IViewsCollection Views { get; }
-        IViewsCollection ActiveViews { get; }
-        IRegionManager Add(object view);
+        IEnumerable<object> Views { get; }
+        IEnumerable<object> ActiveViews { get; }
         IRegionManager Add(object view, string viewName);
         void Remove(object view);
         object GetView(string viewName);
@@ -78,7 +72,7 @@ namespace Microsoft.Practices.Prism.Regions
                 m_registeredViews[regionName] = list = new List<Func<object>>();
             list.Add(getContentDelegate);
             if (m_regions.ContainsRegionWithName(regionName))
-                m_regions[regionName].Add(getContentDelegate());
+                m_regions.GetOrCreate(regionName).Add(getContentDelegate());
             return this;
         }
 
@@ -87,7 +81,7 @@ namespace Microsoft.Practices.Prism.Regions
         {
             if (source == null)
                 throw new ArgumentNullException("source");
-            IRegion region = Regions[regionName];
+            Region region = m_regions.GetOrCreate(regionName);
             object view = region.Views.FirstOrDefault(v => v.GetType().Name == source || v.GetType().FullName == source);
             if (view == null)
             {
@@ -150,13 +144,10 @@ namespace Microsoft.Practices.Prism.Regions
         {
             return m_regions.ContainsKey(regionName);
         }
-
-        public IEnumerator<IRegion> GetEnumerator() { return m_regions.Values.Cast<IRegion>().GetEnumerator(); }
-
-        IEnumerator IEnumerable.GetEnumerator() { return GetEnumerator(); }
     }
 
-    internal class ViewsCollection : IViewsCollection
+    /// <summary>A live view of a region's views, in sort order.</summary>
+    internal class ViewsCollection : IEnumerable<object>
     {
         private readonly Func<IEnumerable<object>> m_source;
 
@@ -165,14 +156,12 @@ namespace Microsoft.Practices.Prism.Regions
             m_source = source;
         }
 
-        public bool Contains(object value) { return m_source().Contains(value); }
-
         public IEnumerator<object> GetEnumerator() { return m_source().GetEnumerator(); }
 
         IEnumerator IEnumerable.GetEnumerator() { return GetEnumerator(); }
     }
 
-    public class Region : IRegion
+    internal class Region : IRegion
     {
         private readonly RegionManager m_regionManager;
         private readonly List<KeyValuePair<string, object>> m_views = new List<KeyValuePair<string, object>>();
@@ -194,13 +183,13 @@ namespace Microsoft.Practices.Prism.Regions
 
         public string Name { get; private set; }
 
-        public IViewsCollection Views { get; private set; }
+        public IEnumerable<object> Views { get; private set; }
 
-        public IViewsCollection ActiveViews { get; private set; }
+        public IEnumerable<object> ActiveViews { get; private set; }
 
-        public IRegionManager Add(object view)
+        internal void Add(object view)
         {
-            return Add(view, null);
+            Add(view, null);
         }
 
         public IRegionManager Add(object view, string viewName)

@@ -171,6 +171,9 @@ namespace Microsoft.Practices.Unity
         public static IUnityContainer RegisterInstance<T>(this IUnityContainer container, T instance, LifetimeManager lifetimeManager)
         { return container.RegisterInstance(typeof(T), null, instance, lifetimeManager); }
 
+        public static IUnityContainer RegisterInstance<T>(this IUnityContainer container, string name, T instance, LifetimeManager lifetimeManager)
+        { return container.RegisterInstance(typeof(T), name, instance, lifetimeManager); }
+
         public static IUnityContainer RegisterInstance(this IUnityContainer container, Type t, object instance)
         { return container.RegisterInstance(t, null, instance, new ContainerControlledLifetimeManager()); }
 

@@ -85,5 +85,19 @@ namespace MeltazoIO.Tests
                 threshold.Process(v);
             Assert.Equal(2, threshold.ThresholdCrossings);
         }
+
+        [Fact]
+        public void DifferentiatorDerivesOverItsWindow()
+        {
+            var velocity = new Differentiator(1, 10.0, DifferentiationKind.Velocity);
+            Assert.True(double.IsNaN(velocity.Process(0.0)));      // window of 3 not yet full
+            Assert.True(double.IsNaN(velocity.Process(1.0)));
+            Assert.Equal(10.0, velocity.Process(2.0));              // 1 per sample at 10 Hz
+            Assert.Equal(0.0, velocity.Acceleration);
+            Assert.False(velocity.IsResetPending);
+
+            Assert.Throws<ArgumentOutOfRangeException>(() => new Differentiator(0, 10.0));
+            Assert.Throws<ArgumentOutOfRangeException>(() => velocity.OutputKind = (DifferentiationKind)7);
+        }
     }
 }

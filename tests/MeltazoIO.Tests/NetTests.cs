@@ -3,6 +3,8 @@ using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using Meltazo.Net;
+using Meltazo.Net.Bluetooth;
+using Meltazo.Net.DeviceIO;
 using Xunit;
 
 namespace MeltazoIO.Tests
@@ -79,6 +81,33 @@ namespace MeltazoIO.Tests
             var wrapped = new MemoryStream();
             Assert.Throws<ArgumentOutOfRangeException>(() => new NoisyStream(wrapped, 1.5));
             Assert.False(wrapped.CanRead);   // a rejected NoisyStream disposes what it wraps
+        }
+
+        [Fact]
+        public void BluetoothAddressAndEndPointRoundTrip()
+        {
+            var address = BluetoothAddress.Parse("00:11:22:33:44:55");
+            Assert.Equal(0x001122334455L, address.ToInt64());
+            Assert.Equal(address, BluetoothAddress.Parse(address.ToString().Replace(":", "")));
+
+            var endPoint = new BluetoothEndPoint(address, BluetoothGuids.SerialPortServiceClassGuid, 5);
+            Assert.Equal(endPoint, endPoint.Create(endPoint.Serialize()));
+
+            BluetoothAddress parsed;
+            Assert.False(BluetoothAddress.TryParse("00:11:22:33:44", out parsed));
+            Assert.Throws<FormatException>(() => BluetoothAddress.Parse("00:11:22:33:44:5G"));
+            Assert.Throws<ArgumentException>(() => BluetoothAddress.Parse(""));
+        }
+
+        [Fact]
+        public void DeviceRegistrationReturnsWithoutTheWindowsDeviceApi()
+        {
+            // The notification window's thread must release Instance also where it can't be made.
+            using (var enumerator = new BaseDevicePathEnumerator())
+            {
+                var register = System.Threading.Tasks.Task.Run(() => Record.Exception(() => enumerator.RegisterDevice(Guid.NewGuid())));
+                Assert.True(register.Wait(10000));
+            }
         }
     }
 }

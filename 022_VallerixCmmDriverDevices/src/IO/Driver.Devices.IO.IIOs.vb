@@ -20,6 +20,7 @@ Namespace IO
         Property Name() As String
         Property Key() As String
         ReadOnly Property Pins() As IPins
+        Property PinsCollection() As Pins
     End Interface
 
     Public Interface IPins
@@ -38,6 +39,14 @@ Namespace IO
     ''' Software and hardware values are kept apart, each with its own variable name. Invert has one
     ''' value but separate software and hardware variables.
     ''' </summary>
+    Public Interface IInput
+        Inherits IItem
+    End Interface
+
+    Public Interface IOutput
+        Inherits IItem
+    End Interface
+
     Public Interface IItem
         Inherits IDisposable
 

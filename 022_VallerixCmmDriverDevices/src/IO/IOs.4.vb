@@ -3,7 +3,7 @@ Imports System.Xml.Serialization
 Namespace IO
 
     Partial Public Class IOs
-        Implements Vallerix.Cmm.Driver.Interface.IO.IIOs
+        Implements Vallerix.Cmm.Driver.Devices.IO.IIOs
 
         ''' <summary>
         ''' Builds the default connector layout. Each Plug holds Pins keyed by pin number, each Pin
@@ -24,7 +24,7 @@ Namespace IO
             result.PlugCollection = New Plugs
             ' Typed as the interface so that Input and Output entries go through one identical
             ' setup sequence.
-            Dim curItem As Vallerix.Cmm.Driver.Interface.IO.IItem
+            Dim curItem As Vallerix.Cmm.Driver.Devices.IO.IItem
             Dim curPin As Vallerix.Cmm.Driver.Devices.IO.Pin
             Dim curPlug As Vallerix.Cmm.Driver.Devices.IO.Plug
 

@@ -4,9 +4,13 @@ Imports System.ComponentModel
 Namespace IO
     <Serializable()> <XmlInclude(GetType(Plugs))> _
  Partial Public Class IOs
-        Implements Vallerix.Cmm.Driver.Interface.IO.IIOs
+        Implements Vallerix.Cmm.Driver.Devices.IO.IIOs
 
 #Region "Properties & backing fields"
+        ''' <summary>Values of ValueHwLowLevel: the level at which an item is off.</summary>
+        Private Const EwLow As Short = 0
+        Private Const EwHigh As Short = 1
+
         Public Shared Items As Vallerix.Cmm.Driver.Devices.IO.IOs
 
         ''' <summary>
@@ -25,9 +29,9 @@ Namespace IO
             End Get
         End Property
 
-        Private _plugs As Vallerix.Cmm.Driver.Interface.IO.IPlugs
+        Private _plugs As Vallerix.Cmm.Driver.Devices.IO.IPlugs
 
-        Public ReadOnly Property Plugs() As Vallerix.Cmm.Driver.Interface.IO.IPlugs Implements Vallerix.Cmm.Driver.Interface.IO.IIOs.Plugs
+        Public ReadOnly Property Plugs() As Vallerix.Cmm.Driver.Devices.IO.IPlugs Implements Vallerix.Cmm.Driver.Devices.IO.IIOs.Plugs
             Get
                 Return _plugs
             End Get

@@ -8,6 +8,7 @@ Namespace IO
 	''' </summary>
     Public Class Input
         Inherits ItemBase
+        Implements IInput
 
 		''' <exclude></exclude>
         Public Sub New(ByVal controller As BrileLin.Driver.Controller)

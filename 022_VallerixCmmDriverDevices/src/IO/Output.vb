@@ -5,6 +5,7 @@ Namespace IO
     ''' </summary>
     Public Class Output
         Inherits ItemBase
+        Implements IOutput
 
 		''' <exclude></exclude>
         Public Sub New(ByVal controller As BrileLin.Driver.Controller)

@@ -15,7 +15,7 @@ Namespace IO
         ''' Returns Nothing for an unknown key instead of throwing, so callers must check the
         ''' result.
         ''' </summary>
-        <XmlIgnore()> Public ReadOnly Property Plug(ByVal plug_key As String) As IPlug Implements IPlugs.Item
+        <XmlIgnore()> Public ReadOnly Property Plug(ByVal plug_key As String) As IPlug Implements IPlugs.Plug
             Get
                 If Me.ContainsKey(plug_key) Then
                     Return Me(plug_key)
@@ -115,7 +115,7 @@ Namespace IO
         ''' interface-typed and read-only. The getter converts IPins to Pins, so the field must hold
         ''' a Pins.
         ''' </summary>
-        Public Property PinsCollection() As Pins
+        Public Property PinsCollection() As Pins Implements IPlug.PinsCollection
             Get
                 Return _pins
             End Get
@@ -158,7 +158,7 @@ Namespace IO
         Implements IPins
 
         '<exclude></exclude>
-        Public ReadOnly Property Pin(ByVal pin_number As Integer) As IPin Implements IPins.Item
+        Public ReadOnly Property Pin(ByVal pin_number As Integer) As IPin Implements IPins.Pin
             Get
                 ' Returns Nothing for an unknown pin number instead of throwing.
                 If Me.ContainsKey(pin_number) Then

@@ -165,7 +165,7 @@ namespace Meltazo.Calibration.Devices.Infrastructure
 
             var parameters = new UsbIOClassOrVendorRequest
             {
-                Recipient = UsbIORequestRecipient.ForEndpoint,
+                Recipient = UsbIORequestRecipient.Endpoint,
                 Type = UsbIORequestType.Class,
                 Request = UsbTmcRequest.INITIATE_ABORT_BULK_IN,
                 Index = (ushort)m_endpointReader.EndpointAddress
@@ -190,7 +190,7 @@ namespace Meltazo.Calibration.Devices.Infrastructure
 
             var parameters = new UsbIOClassOrVendorRequest
             {
-                Recipient = UsbIORequestRecipient.ForEndpoint,
+                Recipient = UsbIORequestRecipient.Endpoint,
                 Type = UsbIORequestType.Class,
                 Request = UsbTmcRequest.CHECK_ABORT_BULK_IN_STATUS,
                 Index = (ushort)m_endpointReader.EndpointAddress
@@ -223,7 +223,7 @@ namespace Meltazo.Calibration.Devices.Infrastructure
             {
                 Type = UsbIORequestType.Vendor,
                 Request = UsbTmcMessageId.DEV_DEP_STREAM_IN,
-                Recipient = UsbIORequestRecipient.ForDevice,
+                Recipient = UsbIORequestRecipient.Device,
                 Index = (ushort)m_endpointReader.EndpointAddress,
                 Value = (ushort)value,
             };

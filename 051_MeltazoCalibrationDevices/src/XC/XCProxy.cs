@@ -5,6 +5,7 @@ using System.Diagnostics.CodeAnalysis;
 using System.IO;
 using System.Globalization;
 using Meltazo.IO;
+using IOException = Meltazo.IO.IOException;
 using System.Threading.Tasks;
 
 namespace Meltazo.Calibration.Devices.XC

@@ -8,6 +8,7 @@ namespace Meltazo.Calibration.Devices.XL
     using System.Threading.Tasks;
     using Meltazo.Calibration.Devices.Infrastructure;
     using Meltazo.IO;
+    using IOException = Meltazo.IO.IOException;
     using Meltazo.IO.Usb;
 
     /// <summary>

@@ -74,6 +74,17 @@ namespace Meltazo.Calibration.Devices.XM
         /// <summary>
         /// Indicates that some error or warning bit in the packet is set, but may not necessarily indicate an error state.
         /// </summary>
-        Error = DiodeTripped | BeamBreak | Overspeed | BadChecksum | BufferOverflow | LaserError
+        Error = DiodeTripped | BeamBreak | Overspeed | BadChecksum | BufferOverflow | LaserError,
+
+        // The names the capture program uses for the same flags.
+        LaunchPreheat = Preheat,
+        LaunchUnstable = Unstable,
+        LaunchBeamBreak = BeamBreak,
+        LaunchOverspeed = Overspeed,
+        LaunchDiodeTripped = DiodeTripped,
+        LaunchLaserError = LaserError,
+        LaunchBeamLow = BeamLow,
+        LaunchBadChecksum = BadChecksum,
+        LaunchBufferOverflow = BufferOverflow
     }
 }

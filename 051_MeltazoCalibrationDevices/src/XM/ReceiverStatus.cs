@@ -43,6 +43,21 @@ namespace Meltazo.Calibration.Devices.XM
         /// Error and Warning share no bits, so a status can be checked against each one separately.
         /// </summary>
         Error = BeamBreak | LockFailed | NotAvailable | Timeout | BufferOverflow | Failed,
-        Warning = IntensityUnstable | BeamLow | AmbientHigh | Saturation | BatteryLow
+        Warning = IntensityUnstable | BeamLow | AmbientHigh | Saturation | BatteryLow,
+
+        // The names the capture program uses for the same flags.
+        ReceiverBeamBreak = BeamBreak,
+        ReceiverBeamLow = BeamLow,
+        ReceiverAmbientHigh = AmbientHigh,
+        ReceiverSaturateAmbient = SaturationX1,
+        ReceiverSaturatePitch = SaturationX2,
+        ReceiverSaturateRollA = SaturationY1,
+        ReceiverSaturateRollB = SaturationY2,
+        ReceiverRollSaturation = SaturationR,
+        ReceiverLockFailed = LockFailed,
+        ReceiverNotAvailable = NotAvailable,
+        ReceiverBatteryLow = BatteryLow,
+        ReceiverBufferOverflow = BufferOverflow,
+        ReceiverError = Error
     }
 }

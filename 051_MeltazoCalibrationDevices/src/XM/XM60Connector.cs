@@ -4,6 +4,7 @@ using Meltazo.Net.DeviceIO;
 using System;
 using System.Diagnostics.CodeAnalysis;
 using System.IO;
+using IOException = System.IO.IOException;
 using System.Threading;
 using System.Threading.Tasks;
 

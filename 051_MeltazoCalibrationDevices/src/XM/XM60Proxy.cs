@@ -3,6 +3,7 @@ namespace Meltazo.Calibration.Devices.XM
     using Newtonsoft.Json;
     using Meltazo.Calibration.Devices.Infrastructure;
     using Meltazo.IO;
+    using IOException = Meltazo.IO.IOException;
     using Meltazo.IO.Usb;
     using System;
     using System.Collections.Generic;

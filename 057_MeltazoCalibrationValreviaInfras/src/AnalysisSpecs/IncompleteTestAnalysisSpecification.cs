@@ -34,9 +34,9 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
             // Only the first input is checked, so Inputs must hold at least one item; the tag
             // comparison is exact and case-sensitive.
             if (!string.IsNullOrEmpty(Inputs[0].Test.SystemTags.FirstOrDefault(c => c.Equals("Incomplete"))))
-                return SpecificationConformance.NotSatisfied;
+                return SpecificationConformance.Error;
             // A test without the "Incomplete" tag, or with no tags at all, passes.
-            return SpecificationConformance.Satisfiered;
+            return SpecificationConformance.Satisfied;
         }
     }
 }

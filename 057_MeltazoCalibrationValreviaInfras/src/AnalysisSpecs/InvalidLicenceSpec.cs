@@ -27,7 +27,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
             // The returned certificate is not looked at, so this method only fails the check if
             // GetCertificate throws.
             InfrastructureService.Instance.GetCertificate("LCPD_Lonsbrough_Analysis");
-            return SpecificationConformance.Satisfiered;
+            return SpecificationConformance.Satisfied;
         }
     }
 }

@@ -28,11 +28,11 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
             // Any sequence kind other than Indexable gives NoConformance.
             if (Inputs[0].Test.Method.TargetInfo.TargetSequenceKind == TargetSequenceKind.Indexable)
             {
-                return SpecificationConformance.FullConformance;
+                return SpecificationConformance.Satisfied;
             }
             else
             {
-                return SpecificationConformance.NoConformance;
+                return SpecificationConformance.Error;
             }
         }
     }

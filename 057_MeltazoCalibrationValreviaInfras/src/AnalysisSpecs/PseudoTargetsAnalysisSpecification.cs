@@ -25,7 +25,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
         {
             // Starts from FullConformance, so null, empty or multiple inputs always pass
             // unchecked.
-            SpecificationConformance conformance = SpecificationConformance.FullConformance;
+            SpecificationConformance conformance = SpecificationConformance.Satisfied;
             // specification not applied for > 1 inputs
             if (Inputs != null && Inputs.Count == 1)
             {
@@ -33,7 +33,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
                 // info.
                 if (Inputs[0].Test.Method.TargetInfo.ContainsPseudoTargets == false)
                 {
-                    conformance = SpecificationConformance.NoConformance;
+                    conformance = SpecificationConformance.Error;
                 }
             }
 

@@ -25,7 +25,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
         {
             // Null, empty or multiple inputs are left at FullConformance without inspecting any
             // channel.
-            SpecificationConformance conformance = SpecificationConformance.FullConformance;
+            SpecificationConformance conformance = SpecificationConformance.Satisfied;
             // specification not applied for > 1 inputs
             if (Inputs != null && Inputs.Count == 1)
             {
@@ -33,7 +33,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
                 // the test's channels.
                 if (Inputs[0].Test.Channels[Inputs[0].ChannelName].Name != "ATB" && Inputs[0].Test.Channels[Inputs[0].ChannelName].Name != "ATC")
                 {
-                    conformance = SpecificationConformance.NoConformance;
+                    conformance = SpecificationConformance.Error;
                 }
             }
             return conformance;

@@ -36,7 +36,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
         public SpecificationConformance IsStatisfied()
         {
             // Null, empty or multiple inputs always give FullConformance.
-            SpecificationConformance conformance = SpecificationConformance.FullConformance;
+            SpecificationConformance conformance = SpecificationConformance.Satisfied;
             // specification not applied for > 1 inputs
             if (Inputs != null && Inputs.Count == 1)
             {
@@ -44,7 +44,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
                 // other channels.
                 if (Inputs[0].Test.Channels[Inputs[0].ChannelName].Name == "ATB" || Inputs[0].Test.Channels[Inputs[0].ChannelName].Name == "ATC")
                 {
-                    conformance = SpecificationConformance.NoConformance;
+                    conformance = SpecificationConformance.Error;
                 }
             }
             return conformance;

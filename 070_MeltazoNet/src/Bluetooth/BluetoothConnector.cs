@@ -202,5 +202,27 @@ namespace Meltazo.Net.Bluetooth
 			result.EnsureInitialized(internalResult);
 			return result;
 		}
+
+		/// <summary>Finalizes an asynchronous connection and returns the stream over the socket.</summary>
+		/// <exception cref="ArgumentException">The <paramref name="result" /> parameter was not returned by a call to the <see cref="BeginConnect" /> method.</exception>
+		public override Stream EndConnect(IAsyncResult result)
+		{
+			if (result == null)
+			{
+				throw new ArgumentNullException("result");
+			}
+			WrappedAsyncResult wrappedResult = result as WrappedAsyncResult;
+			if (wrappedResult == null)
+			{
+				throw new ArgumentException("Unable to cast argument to expected type.", "result");
+			}
+			Socket socket = wrappedResult.LocalState as Socket;
+			if (socket == null)
+			{
+				throw new InvalidOperationException();
+			}
+			socket.EndConnect(wrappedResult.InternalAsyncResult);
+			return new NetworkStream(socket, true);
+		}
 	}
 }

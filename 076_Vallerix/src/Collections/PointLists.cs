@@ -9,6 +9,16 @@ namespace Vallerix.Collections
 	/// </summary>
 	public class TMeasuredPointList : List<TMeasuredPoint>
 	{
+		public void Add(TLocation location, TDirection direction, double timeStamp = 0)
+		{
+			Add(new TMeasuredPoint { Location = location, Direction = direction, TimeStamp = timeStamp });
+		}
+
+		public void Add(TMeasuredPoint[] points)
+		{
+			AddRange(points);
+		}
+
 		public new TMeasuredPointArray ToArray()
 		{
 			TMeasuredPointArray rv = new TMeasuredPointArray();

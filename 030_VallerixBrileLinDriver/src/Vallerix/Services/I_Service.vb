@@ -58,6 +58,27 @@ Namespace Global.Vallerix.Services
         ' Must be set in configs block of user settings.
         EXPERIMENTAL = 99
 
+        'Application types of the controller software (Cmc.SoftwareApp) and its variants
+        Undefined
+        Smc
+        Cmc
+        Sfc
+        Spice
+        Tbd
+        Main
+        MasterOP
+        MGI
+        Laserwork
+        Lathe
+        Dental
+        Scopas
+        FiveAxis
+        CmmXW32
+        Circles
+        LinesAndCircles
+        rowaprolite_main
+        prota_main
+
     End Enum
 
     ''' <summary>

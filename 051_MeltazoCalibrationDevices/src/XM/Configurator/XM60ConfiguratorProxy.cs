@@ -1,4 +1,5 @@
 using Newtonsoft.Json;
+using Meltazo.IO;
 using Meltazo.IO.Usb;
 using System;
 using System.Diagnostics.CodeAnalysis;

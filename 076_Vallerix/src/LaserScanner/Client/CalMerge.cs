@@ -107,3 +107,19 @@ namespace Vallerix.LaserScanner.Client
         }
     }
 }
+
+namespace Vallerix.LaserScanner.Client
+{
+    /// <summary>
+    /// Error codes of the laser merge library (LaserScannerWRP.dll) that the calibration server maps
+    /// to its own codes; 0 is success.
+    /// </summary>
+    public enum Calibration_error
+    {
+        CALIB_ERROR_NODATA = 1,
+        CALIB_ERROR_ONPLANE,
+        CALIB_ERROR_ONLINE,
+        CALIB_ERROR_PARAMCMMFRAME,
+        CALIB_ERROR_PARAMLINEPOINT
+    }
+}

@@ -3,17 +3,6 @@ using Vallerix.Cmm.Driver.Interface.v400;
 namespace Vallerix.LaserScanner.Client
 {
     /// <summary>
-    /// Sequential with Pack = 1, so the three doubles sit back to back in 24 bytes. Keep field
-    /// order and types for any code that reads this memory layout.
-    /// </summary>
-    [System.Runtime.InteropServices.StructLayout(System.Runtime.InteropServices.LayoutKind.Sequential, Pack = 1)]
-    public struct Cmm3dPointWRP
-    {
-        public double x;
-        public double y;
-        public double z;
-    }
-    /// <summary>
     /// Values are 0 and 1 by declaration order. Reordering changes what DoIndexMerge receives.
     /// </summary>
     public enum FileFormat

@@ -92,13 +92,14 @@ namespace Vallerix.Math.Geometry
 		}
 
 		/// <summary>
-		/// The linear rows (first three) of the coefficients are the rows X, Y, Z of the matrix.
+		/// The linear rows 1 to 3 of the coefficients (row 0 is the constant term) are the rows X, Y, Z
+		/// of the matrix, as ConvertToTMatrix reads them.
 		/// </summary>
 		public static TRotation ConverMachineCoefficientsToRotation(tPolynomialCoefficients c)
 		{
 			TDirection[] r = new TDirection[3];
 			for (int i = 0; i < 3; i++)
-				r[i] = new TDirection { i = c[i, 0], j = c[i, 1], k = c[i, 2] };
+				r[i] = new TDirection { i = c[i + 1, 0], j = c[i + 1, 1], k = c[i + 1, 2] };
 			return new TRotation(r[0], r[1], r[2]);
 		}
 
@@ -108,9 +109,9 @@ namespace Vallerix.Math.Geometry
 			TDirection[] r = { rot.X, rot.Y, rot.Z };
 			for (int i = 0; i < 3; i++)
 			{
-				c[i, 0] = r[i].i;
-				c[i, 1] = r[i].j;
-				c[i, 2] = r[i].k;
+				c[i + 1, 0] = r[i].i;
+				c[i + 1, 1] = r[i].j;
+				c[i + 1, 2] = r[i].k;
 			}
 			return c;
 		}

@@ -10,6 +10,14 @@ namespace Vallerix.Math.Geometry
 		public TRotation Rotation;
 		public TLocation Translation;
 
+		/// <summary>
+		/// An absolute direction in this frame.
+		/// </summary>
+		public TDirection Apply(TDirection d)
+		{
+			return Rotation.Rotate(d);
+		}
+
 		public static TLocation Convert(TLocation l, TRotoTranslation from, TRotoTranslation to)
 		{
 			TLocation abs = from.Rotation.Transpose().Rotate(new TLocation(l.x + from.Translation.x, l.y + from.Translation.y, l.z + from.Translation.z));

@@ -48,7 +48,7 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead
                     IKbase tmp = Kbase.Base.Find(joint, parent);
                     if (tmp != null)
                     {
-                        Kjoint.IKjoint j = tmp as Kjoint.IKjoint;
+                        IKjoint j = tmp as IKjoint;
                         if (j != null)
                         {
                             j.Parameters.Theta = base.Act;

@@ -5,12 +5,10 @@ using System.Diagnostics;
 using Vallerix.Cmm.Server.Devices.Interface;
 using System.Globalization;
 using Vallerix.Cmm.Driver.Interface.v400;
-using Vallerix.Cmm.DataTypes.Interface;
 using System.Linq;
 using System.Threading;
 using System.Threading.Tasks;
 using Vallerix.LaserScanner.Client;
-using Validation;
 using Vallerix.Math.Geometry;
 using Vallerix.Diagnostics;
 
@@ -666,7 +664,7 @@ namespace Vallerix.Cmm.Server.Calibration
                             trace(true, "CalibrationServer.CmmGetMatrix", "problem in event setup (o_GetMatrix)!");
                             return CALIB_RETURN_CODE.EVENT_SETUP_PROBLEM;
                         }
-                        o_CalMerge_GetMatrix(out matrix);
+                        o_CalMerge_GetMatrix(ref matrix);
                     }
                     break;
 
@@ -1302,7 +1300,7 @@ namespace Vallerix.Cmm.Server.Calibration
                         o_EnableUser, 
                         ref tCalibQ, 
                         ref m_ScanCompensator,
-                        out geomResult, 
+                        ref geomResult, 
                         ct);
 
                     tCalibrationResult calib_result = new tCalibrationResult();
@@ -1385,7 +1383,7 @@ namespace Vallerix.Cmm.Server.Calibration
                     rLaserPoints[i].InvalidationInfo = md.laserPoints[i].InvalidationInfo;
                 }
 
-                const int maxPointCount = CalMerge.MaxNumLines * CalMerge.MaxNumPoints;
+                int maxPointCount = CalMerge.MaxNumLines * CalMerge.MaxNumPoints;
 
                 lock (calimero_lock)
                 {
@@ -1461,7 +1459,7 @@ namespace Vallerix.Cmm.Server.Calibration
 
                     // CalMerge takes a radius, for example 12.5 for a 25 mm sphere.
                     double radius = 0.5*config.Item1.Sphere.Diameter;
-                    retval = o_CalMerge_DoIndexCalibration(kompensierteM, nominal_sphere_center, radius, CalMerge.NUM_ITERATIONS, out err);
+                    retval = o_CalMerge_DoIndexCalibration(kompensierteM, nominal_sphere_center, radius, CalMerge.NUM_ITERATIONS, ref err);
                     if (retval < 0)
                     {
                         string ret_string = "";
@@ -1474,7 +1472,7 @@ namespace Vallerix.Cmm.Server.Calibration
 
                 lock (calimero_lock)
                 {
-                    o_CalMerge_GetMatrix(out calib_matrix);
+                    o_CalMerge_GetMatrix(ref calib_matrix);
                 }
 
                 if (!config.Item1.Sphere.IsSphereCenterDefined)

@@ -3,11 +3,8 @@ namespace Vallerix.Cmm.Server.Calibration
     using System;
     using System.Runtime.InteropServices;
     using Vallerix.Math.Geometry;
-    using Vallerix.Cmm.Driver.Interface.v200;
-    using Vallerix.Cmm.Driver.Interface.v300;
     using Vallerix.Cmm.Driver.Interface.v400;
     using Vallerix.Diagnostics;
-    using Vallerix.Cmm.ServerComponent;
     using Vallerix.Cmm.Server.Calibration;
     using Vallerix.Cmm.Server;
     using COSCANNING_PROBE_CALIBRATIONLib;
@@ -48,9 +45,9 @@ namespace Vallerix.Cmm.Server.Calibration
 
                 //Set the Initial Sphere Value (Radius and x,y,z center)
                 scanningParameters.InitialRadius = initialSphereRadius;
-                scanningParameters.set_Initial(0, initialSphereCenter.x);
-                scanningParameters.set_Initial(1, initialSphereCenter.y);
-                scanningParameters.set_Initial(2, initialSphereCenter.z);
+                scanningParameters[0] = initialSphereCenter.x;
+                scanningParameters[1] = initialSphereCenter.y;
+                scanningParameters[2] = initialSphereCenter.z;
 
                 scanningParameters.set_InitialDirection(0, toolDirection.i);
                 scanningParameters.set_InitialDirection(1, toolDirection.j);

@@ -1,11 +1,8 @@
 using System;
 using System.Runtime.InteropServices;
 using Vallerix.Math.Geometry;
-using Vallerix.Cmm.Driver.Interface.v200;
-using Vallerix.Cmm.Driver.Interface.v300;
 using Vallerix.Cmm.Driver.Interface.v400;
 using Vallerix.Diagnostics;
-using Vallerix.Cmm.ServerComponent;
 using Vallerix.Cmm.Server.Calibration;
 using Vallerix.Cmm.Server;
 

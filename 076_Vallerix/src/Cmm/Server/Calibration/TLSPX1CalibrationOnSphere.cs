@@ -72,7 +72,7 @@ namespace Vallerix.Cmm.Server.Calibration
 				(o_Probe_SetZeroDeflectionProbePointsEnabled == null) ||
 				(o_Probe_SetCalibrationMatrix == null))
 			{
-				trace(true, "TScanningCalibrationOnSphere.CalibrateComplete", "problem in event setup!");
+				Calibration.trace(true, "TScanningCalibrationOnSphere.CalibrateComplete", "problem in event setup!");
 				return CALIB_RETURN_CODE.CAL_FAILED_INIT;
 			}
 			CalibrationResult Result = new CalibrationResult();
@@ -80,7 +80,7 @@ namespace Vallerix.Cmm.Server.Calibration
 			TCalibrationOnSphereDeflectionResult DeflectResult = new TCalibrationOnSphereDeflectionResult();
 			try
 			{
-				o_HomeProbe(out tDeflect);
+				o_HomeProbe(ref tDeflect);
 				CalibrateDeflection(tool, currentPosition, o_GetProp, o_SetProp, o_GoTo, o_GoToOnCircle, o_ScanOnPoint, o_Probe_GetDesiredDeflection, o_Probe_GetActualDeflection, o_Probe_SetDesiredDeflection, o_Probe_SetMinimumDeflectionForMeas, o_Q1_Init, o_Q1_CalculateMatrix, o_Q1_GetMatrix, ref dataQ, out DeflectResult, ct);
 				// The caller receives a fresh, empty result here, not the one passed in. Only the
 				// calibre and tool fields set below are filled.
@@ -164,14 +164,14 @@ namespace Vallerix.Cmm.Server.Calibration
 			if ((o_GetProp == null) || (o_SetProp == null) || (o_Probe_GetDesiredDeflection == null) ||
 				(o_Probe_GetActualDeflection == null) || (o_Probe_SetDesiredDeflection == null) || (o_Probe_SetMinimumDeflectionForMeas == null))
 			{
-				trace(true, "TLSPX1CalibrationOnSphere.CalibrateDeflection", "Problem in event setup!");
+				Calibration.trace(true, "TLSPX1CalibrationOnSphere.CalibrateDeflection", "Problem in event setup!");
 				return RETURN_CODE.RET_NOT_INITIALIZED;
 			}
 
 			try
 			{
-				o_Probe_GetDesiredDeflection(out OrigionalDeflection);
-				o_Probe_GetActualDeflection(out CurrentDeflection);
+				o_Probe_GetDesiredDeflection(ref OrigionalDeflection);
+				o_Probe_GetActualDeflection(ref CurrentDeflection);
 				HomeDeflection = SpaceUtils.ProbeDeflectionToOffset(CurrentDeflection);
 
 				TLocation Center = TLocation.Empty();
@@ -186,8 +186,8 @@ namespace Vallerix.Cmm.Server.Calibration
 				TLocation Position = new TLocation(currentPosition.X, currentPosition.Y, currentPosition.Z);
 
 				double SecurityDistance = Calibre.Sphere.Radius + tool.TipRadius + ApproachDistance;
-				o_GetProp("Tool.ScanPar.Speed.Act", out OriginalLocalSensorVelocityMilliMetersPerSecond);
-				o_GetProp("Tool.ScanPar.ProbePointsPerSecond.Act", out OriginalSensorDataFrequency);
+				o_GetProp("Tool.ScanPar.Speed.Act", ref OriginalLocalSensorVelocityMilliMetersPerSecond);
+				o_GetProp("Tool.ScanPar.ProbePointsPerSecond.Act", ref OriginalSensorDataFrequency);
 				double SS = Convert.ToDouble(OriginalLocalSensorVelocityMilliMetersPerSecond);
 				double FS = Convert.ToDouble(OriginalSensorDataFrequency);
 				// Example: 1000 points/s at 3 mm/s over a 0.05 mm band (0.30 - 0.25) gives (1000 /
@@ -203,8 +203,8 @@ namespace Vallerix.Cmm.Server.Calibration
 
 				o_SetProp("Tool.ScanPar.ProbeResponseScan.ProbePointsOnOutMove", "0");
 				o_SetProp("Tool.ScanPar.ProbeResponseScan.MoveOuterLimitInward", DEFAULT_OUTER_LIMIT.ToString());
-				o_GetProp("Tool.ScanPar.ProbeResponseScan.MoveInnerLimit", out OriginalInnerLimit);
-				o_GetProp("Tool.ScanPar.ProbeResponseScan.MoveStopLimit", out OriginalStopLimit);
+				o_GetProp("Tool.ScanPar.ProbeResponseScan.MoveInnerLimit", ref OriginalInnerLimit);
+				o_GetProp("Tool.ScanPar.ProbeResponseScan.MoveStopLimit", ref OriginalStopLimit);
 				double ipService = Convert.ToDouble(OriginalInnerLimit);
 				double stopService = Convert.ToDouble(OriginalStopLimit);
 				//If inner limit is smaller than the stop limit, then replace with defaults.
@@ -228,7 +228,7 @@ namespace Vallerix.Cmm.Server.Calibration
 
 				foreach (var point in points)
 				{
-					TLocation DummyLocation = SphericalCoordinatePointFactory.RotatePoint(ref Center,
+					TDirection DummyLocation = SphericalCoordinatePointFactory.RotatePoint(ref Center,
 						Calibre.Sphere.Center, tool, point.theta, point.phi, Binormal, Normal, SecurityDistance);
 
 					//Only points outside the avoidance zone are scanned.
@@ -255,7 +255,7 @@ namespace Vallerix.Cmm.Server.Calibration
 						if (ct.IsCancellationRequested)
 							return RETURN_CODE.RET_CLIENT_ABORTS;
 
-						ret = Executor.ScanOnPoint(Pole, o_ScanOnPoint, ref dataQ, out PickedPoints);
+						ret = Executor.ScanOnPoint(Pole, o_ScanOnPoint, ref dataQ, ref PickedPoints);
 						if (ret != RETURN_CODE.RET_NONE)
 							return ret;
 
@@ -279,7 +279,7 @@ namespace Vallerix.Cmm.Server.Calibration
 				// Center is overwritten by RotatePoint through ref. The previous value is kept so
 				// the return arc can start from it.
 				TLocation CurrentCenter = Center;
-				TLocation CurrentPosition = SphericalCoordinatePointFactory.RotatePoint(ref Center, Calibre.Sphere.Center, tool, 0, 0, Binormal, Normal, SecurityDistance);
+				TDirection CurrentPosition = SphericalCoordinatePointFactory.RotatePoint(ref Center, Calibre.Sphere.Center, tool, 0, 0, Binormal, Normal, SecurityDistance);
 
 				TDirection Temp5 = new TDirection((TTern)Pole, (TTern)CurrentCenter);
 				TDirection Temp6 = new TDirection((TTern)Pole, (TTern)Center);
@@ -357,7 +357,7 @@ namespace Vallerix.Cmm.Server.Calibration
 					// Any array with no usable deflection range aborts the whole calibration by
 					// throwing, and the finally block then restores the settings.
 					if (!ScanProbeResponseAnalyzer.ExtractDeflectionRange(CheckedMeasuredPointArray, DefaultMatrix, MinDeflection,
-						 MaxDeflection, MeasureInward, out FinalMeasuredPointArray))
+						 MaxDeflection, MeasureInward, ref FinalMeasuredPointArray))
 						throw new InvalidOperationException();
 
 					ProcessedPoints.AddRange(FinalMeasuredPointArray);
@@ -408,7 +408,7 @@ namespace Vallerix.Cmm.Server.Calibration
 
 			result = new TScanningTipCalibrationResult();
 
-			int errorcode = TipCalibration.Execute(out result);
+			int errorcode = TipCalibration.Execute(ref result);
 			TipCalibration = null;
 			return errorcode;
 		}

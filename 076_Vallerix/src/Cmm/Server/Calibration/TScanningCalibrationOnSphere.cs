@@ -6,7 +6,6 @@ using Vallerix.Diagnostics;
 using Vallerix.Math;
 using Vallerix.Math.Geometry;
 using Vallerix.Math.Geometry.PathPlanning;
-using Vallerix.Math.Utils;
 using System;
 using System.Collections.Generic;
 using System.Threading;

@@ -107,7 +107,7 @@ namespace Vallerix.Cmm.Server.Calibration
                         {
                             // A sphere has four unknowns (centre x, y, z and radius), so fewer
                             // than four points cannot be fitted.
-                            trace(true, "Validator.Execute", "not enough points to calculate sphere!");
+                            Calibration.trace(true, "Validator.Execute", "not enough points to calculate sphere!");
                             return CALIB_RETURN_CODE.CALIB_LACK_ORDER_WITH_SPHERE;
                         }
                         try

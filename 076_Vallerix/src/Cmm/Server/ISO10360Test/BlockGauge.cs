@@ -214,7 +214,7 @@ namespace Vallerix.Cmm.Server.ISO10360Test
             MoveToSafePosition(safeDir, SafeDistance, ref targetLocation, ref path);
             // The final move backs away against measDir by the magnitude of lastZ plus two
             // approach distances.
-            MoveAlongBlocks(-measDir, Math.Abs(lastZ) + 2 * moveDistance, ref targetLocation, ref path);
+            MoveAlongBlocks(-measDir, System.Math.Abs(lastZ) + 2 * moveDistance, ref targetLocation, ref path);
             foreach (TTheoreticalPoint p in path)
             {
                 repeatPath.Add(p);

@@ -2,7 +2,6 @@ using System;
 using Vallerix.Cmm.Server.Devices.Interface;
 using System.Collections.Generic;
 using Vallerix.Math.Geometry;
-using Vallerix.Math.Matrix;
 
 namespace Vallerix.Cmm.Server.ISO10360Test
 {

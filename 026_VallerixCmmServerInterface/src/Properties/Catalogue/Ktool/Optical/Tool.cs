@@ -77,7 +77,7 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.Optical
 		public override void Calculate() {
 			
 			base.Calculate();
-			Kinematics.Model model = Compute();
+			Math.Kinematics.Model model = Compute();
 			Matrix4x4 matrix = model.Transform;
       // Fixed axis permutation applied after the kinematic transform to express it in the scanner
       // reference frame.

@@ -9,10 +9,10 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.HandTer
         {
             port = "COM3";
             baudrate = 4800;
-            parity = Base.Rs232.Parity.None;
+            parity = (int)Base.Rs232.Parity.None;
             databits = 8;
             stopbits = 1;
-            handshake = Base.Rs232.Handshake.None;
+            handshake = (int)Base.Rs232.Handshake.None;
             dtrenable = true;
             rtsenable = true;
             readtimeout = 2000;

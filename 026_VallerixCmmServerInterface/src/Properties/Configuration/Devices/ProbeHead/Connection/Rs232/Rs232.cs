@@ -9,12 +9,12 @@ namespace Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.ProbeHe
         {
             port = "COM2";
             baudrate = 19200;
-            parity = Base.Rs232.Parity.None;
+            parity = (int)Base.Rs232.Parity.None;
             databits = 8;
             stopbits = 1;
             // The probe head link uses XON/XOFF flow control, unlike the hand terminal, which has
             // none.
-            handshake = Base.Rs232.Handshake.Xon_Xoff;
+            handshake = (int)Base.Rs232.Handshake.XOnXOff;
             dtrenable = true;
             rtsenable = true;
             readtimeout = 2000;

@@ -1,0 +1,100 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Xml.Serialization;
+using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
+using Meltazo.Calibration.Valrevia.Infrastructure.Services;
+
+namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
+{
+    /// <summary>
+    /// Holds the test repository (database) configurations and the current one, kept in
+    /// DatabaseConfiguration.xml in the settings folder.
+    /// </summary>
+    public class DatabaseConfigurationService : IDatabaseConfigurationService, ISupportSaveLoad
+    {
+        /// <summary>The file name of the stored configurations.</summary>
+        public static string ConfigurationPath = "DatabaseConfiguration.xml";
+
+        private bool m_isUsingLocalFile;
+
+        public DatabaseConfigurationService()
+        {
+            AvailableConfigs = new List<TestRepositoryConfig>();
+        }
+
+        public event EventHandler CurrentChanged;
+
+        public List<TestRepositoryConfig> AvailableConfigs { get; set; }
+
+        public TestRepositoryConfig Current { get; set; }
+
+        public void AddConfig(TestRepositoryConfig newConfig)
+        {
+            AvailableConfigs.Add(newConfig);
+        }
+
+        public void Remove(Guid id)
+        {
+            AvailableConfigs.RemoveAll(c => c.Id == id);
+        }
+
+        public void Update(Guid id, TestRepositoryConfig newConfig)
+        {
+            int index = AvailableConfigs.FindIndex(c => c.Id == id);
+            if (index >= 0)
+            {
+                AvailableConfigs[index] = newConfig;
+            }
+        }
+
+        public void RemoveAll()
+        {
+            AvailableConfigs.Clear();
+        }
+
+        public void Load(bool isUsingLocalFile)
+        {
+            m_isUsingLocalFile = isUsingLocalFile;
+            DatabaseConfigurationService stored = Load();
+            AvailableConfigs = stored.AvailableConfigs ?? new List<TestRepositoryConfig>();
+            Current = stored.Current ?? AvailableConfigs.FirstOrDefault() ?? new TestRepositoryConfig { ShortName = "Local", NetworkAddress = string.Empty };
+        }
+
+        public DatabaseConfigurationService Load()
+        {
+            string path = XmlSerializationService.GetSettingsFile(m_isUsingLocalFile, ConfigurationPath);
+            if (!File.Exists(path))
+            {
+                return new DatabaseConfigurationService();
+            }
+
+            using (var stream = File.OpenRead(path))
+            {
+                return (DatabaseConfigurationService)new XmlSerializer(typeof(DatabaseConfigurationService)).Deserialize(stream);
+            }
+        }
+
+        public void Save()
+        {
+            string path = XmlSerializationService.GetSettingsFile(m_isUsingLocalFile, ConfigurationPath);
+            using (var stream = File.Create(path))
+            {
+                new XmlSerializer(typeof(DatabaseConfigurationService)).Serialize(stream, this);
+            }
+        }
+
+        /// <summary>
+        /// Saves the configurations; a changed repository is announced by <see cref="CurrentChanged"/>.
+        /// </summary>
+        public void Save(bool isDataBaseRepoChanged = false)
+        {
+            Save();
+            if (isDataBaseRepoChanged && CurrentChanged != null)
+            {
+                CurrentChanged(this, EventArgs.Empty);
+            }
+        }
+    }
+}
