@@ -12,11 +12,13 @@ namespace Vallerix.Cmm.Server.Interface
             {
                 if (enumType.IsEnum)
                 {
-                    foreach (var enumValue in enumType.GetEnumValues())
+                    // By name, so that a value with two names gives both keywords.
+                    foreach (string name in enumType.GetEnumNames())
                     {
+                        var enumValue = Enum.Parse(enumType, name);
                         try
                         {
-                            keyWords.Add(enumValue.ToString(), Tuple.Create((int)enumValue, enumType));
+                            keyWords.Add(name, Tuple.Create((int)enumValue, enumType));
                         }
                         catch (Exception e)
                         {

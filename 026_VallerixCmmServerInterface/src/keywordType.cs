@@ -17,8 +17,9 @@ namespace Vallerix.Cmm.Server.Interface
         ER = otherKeyType.ER,
         Q = otherKeyType.Q,
         TOOL = otherKeyType.Tool,
-        Qualify = commandNameType.Qualify,
-        // No keyword enum holds this name, so it stays apart from every parsed value.
-        Properties = -2,
+        // Qualify reads "Sphere.Diameter(...)", so its keyword is the sphere feature.
+        Qualify = featureType.Sphere,
+        // Property names, as SetProp marks them.
+        Properties = otherKeyType.KeywordAt,
     }
 }

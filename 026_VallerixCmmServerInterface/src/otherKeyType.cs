@@ -90,8 +90,10 @@ namespace Vallerix.Cmm.Server.Interface
 		sk,
 		Data,
 		// Keywords that the commands check for by these names.
-		KeywordAt, noneType, FeatureType, GeometryElementTypeSphereDiameter, GeometryElementTypeSphereRadius,
-		Sphere_Diameter, Bore_Diameter, Sphere_Center, FEATURE_EXTRACT, FEATURE, ROI, TYPE_OF_REPORT,
-		CALC_TOOL_ANGLES, CALC_TOOL_ALIGNMENT, CALC_STYLUS_ALIGNMENT
+		KeywordAt, noneType, Bore_Diameter, FEATURE_EXTRACT, FEATURE, ROI, TYPE_OF_REPORT,
+		CALC_TOOL_ANGLES, CALC_TOOL_ALIGNMENT, CALC_STYLUS_ALIGNMENT,
+		// Calibrate and Qualify read "Sphere.Diameter(...)": the feature keyword, then these.
+		FeatureType = featureType.Sphere, GeometryElementTypeSphereDiameter = Diameter, GeometryElementTypeSphereRadius = Radius,
+		Sphere_Diameter = Diameter, Sphere_Center = Center
 	};
 }

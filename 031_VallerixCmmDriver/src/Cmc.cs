@@ -97,7 +97,7 @@ namespace Vallerix.Cmm.Driver
                 if (!ret)
                 {
                     Trace.TraceEvent(this.GetType().FullName, Cmc.version, TraceEventType.Error, baseId + 1, "Controller connection failed");
-                    response.Code = RETURN_CODES.RET_ERROR;
+                    response.Code = RETURN_CODES.RC_ERROR;
                     return response;
                 }
 
@@ -117,7 +117,7 @@ namespace Vallerix.Cmm.Driver
                     // The controller is already connected at this point and is disconnected again
                     // before the error is returned.
                     this.cmc.Disconnect();
-                    response.Code = RETURN_CODES.RET_ERROR;
+                    response.Code = RETURN_CODES.RC_ERROR;
                     return response;
                 }
 
@@ -135,7 +135,7 @@ namespace Vallerix.Cmm.Driver
                     // Only the controller is disconnected here, even when the hand terminal
                     // connected earlier in this call.
                     this.cmc.Disconnect();
-                    response.Code = RETURN_CODES.RET_ERROR;
+                    response.Code = RETURN_CODES.RC_ERROR;
                     return response;
                 }
 
@@ -190,11 +190,11 @@ namespace Vallerix.Cmm.Driver
             {
                 // Initial session flag
                 this.properties.Configuration._inSession = true;
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -261,11 +261,11 @@ namespace Vallerix.Cmm.Driver
             {
                 // Initial session flag
                 this.properties.Configuration._inSession = false;
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -295,11 +295,11 @@ namespace Vallerix.Cmm.Driver
 
             if (ret == true)
             {
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -326,11 +326,11 @@ namespace Vallerix.Cmm.Driver
 
             if (ret == true)
             {
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -357,11 +357,11 @@ namespace Vallerix.Cmm.Driver
 
             if (ret == true)
             {
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -422,11 +422,11 @@ namespace Vallerix.Cmm.Driver
 
             if (ret == true)
             {
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -495,11 +495,11 @@ namespace Vallerix.Cmm.Driver
             }
             if (ret == true)
             {
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -600,11 +600,11 @@ namespace Vallerix.Cmm.Driver
             }
             if (ret == true)
             {
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -645,11 +645,11 @@ namespace Vallerix.Cmm.Driver
             }
             if (ret == true)
             {
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -674,11 +674,11 @@ namespace Vallerix.Cmm.Driver
             }
             if (ret == true)
             {
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -701,11 +701,11 @@ namespace Vallerix.Cmm.Driver
             }
             if (ret == true)
             {
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -728,11 +728,11 @@ namespace Vallerix.Cmm.Driver
             }
             if (ret == true)
             {
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -757,11 +757,11 @@ namespace Vallerix.Cmm.Driver
             }
             if (ret == true)
             {
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -784,11 +784,11 @@ namespace Vallerix.Cmm.Driver
             }
             if (ret == true)
             {
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -813,11 +813,11 @@ namespace Vallerix.Cmm.Driver
             }
             if (ret == true)
             {
-                response.Code = RETURN_CODES.RET_OK;
+                response.Code = RETURN_CODES.RC_OK;
             }
             else
             {
-                response.Code = RETURN_CODES.RET_ERROR;
+                response.Code = RETURN_CODES.RC_ERROR;
             }
 
             return response;

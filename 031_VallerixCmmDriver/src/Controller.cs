@@ -33,7 +33,7 @@ namespace Vallerix.Cmm.Driver
         #endregion
 
         #region public ctors
-        public Controller(Cmc cmc)
+        public Controller(Vallerix.Cmm.Driver.Devices.Cmc cmc)
             :
             base(cmc)
         {
@@ -102,13 +102,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response_out.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response_out.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response_out;
@@ -158,13 +158,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -185,13 +185,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
                 response.ErrorResponse.Number
                     =
                     (int)ERROR_RESPONSE_NUMBERS.ERN_8100_METHODNOTIMPLEMENTED;
@@ -258,13 +258,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -286,13 +286,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
                 response.ErrorResponse.Number
                     =
                     (int)ERROR_RESPONSE_NUMBERS.ERN_8100_METHODNOTIMPLEMENTED;
@@ -360,13 +360,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response_out.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response_out.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response_out;
@@ -405,7 +405,7 @@ namespace Vallerix.Cmm.Driver
 
                     response.Code
                         =
-                        RETURN_CODES.RC_FAIL;
+                        RETURN_CODES.RC_ERROR;
 
                     // The early return skips the shared code below. The result is RC_FAIL on both
                     // failure paths.
@@ -427,13 +427,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;

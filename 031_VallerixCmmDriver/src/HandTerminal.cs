@@ -11,7 +11,7 @@ namespace Vallerix.Cmm.Driver
     /// </summary>
     internal class HandTerminal : CmcHelper, IHandTerminal
     {
-        public HandTerminal(Cmc cmc)
+        public HandTerminal(Vallerix.Cmm.Driver.Devices.Cmc cmc)
             : base(cmc)
         {
         }
@@ -40,9 +40,9 @@ namespace Vallerix.Cmm.Driver
 					Trace.TraceEvent(GetType().FullName, version, System.Diagnostics.TraceEventType.Error, baseId + 1, e.ToString());
 				}
             if (success)
-                ret.Code = RETURN_CODES.SUCCESS;
+                ret.Code = RETURN_CODES.RC_OK;
             else
-                ret.Code = RETURN_CODES.FAILURE;
+                ret.Code = RETURN_CODES.RC_ERROR;
 
             return ret;
         }

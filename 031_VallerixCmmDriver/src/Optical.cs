@@ -8,7 +8,7 @@ namespace Vallerix.Cmm.Driver
     /// </summary>
     internal class Optical : CmcHelper, IOptical
     {
-        public Optical(Cmc cmc)
+        public Optical(Vallerix.Cmm.Driver.Devices.Cmc cmc)
             : base(cmc)
         {}
 
@@ -29,7 +29,7 @@ namespace Vallerix.Cmm.Driver
             // A scanner in error state is reported as FAILURE without attempting a read.
             if (scanner.IsInErrorState())
             {
-                response.Code = RETURN_CODES.FAILURE;
+                response.Code = RETURN_CODES.RC_ERROR;
                 return response;
             }
 
@@ -46,7 +46,7 @@ namespace Vallerix.Cmm.Driver
         {
             var response = new tResponse();
             if (!SCANNER_CHECK_RETURN(scanner,"LS.ClearBuffer", scanner.ClearBuffer() ))
-                response.Code = RETURN_CODES.FAILURE;
+                response.Code = RETURN_CODES.RC_ERROR;
             return response;
         }
 
@@ -54,7 +54,7 @@ namespace Vallerix.Cmm.Driver
         {
             var response = new tResponse();
             if (!SCANNER_CHECK_RETURN(scanner,"LS.StartDataAcquisition", scanner.StartDataAcquisition() ))
-                response.Code = RETURN_CODES.FAILURE;
+                response.Code = RETURN_CODES.RC_ERROR;
             return response;
         }
 
@@ -62,7 +62,7 @@ namespace Vallerix.Cmm.Driver
         {
             var response = new tResponse();
             if (!SCANNER_CHECK_RETURN(scanner,"LS.StopDataAcquisition", scanner.StopDataAcquisition() ))
-                response.Code = RETURN_CODES.FAILURE;
+                response.Code = RETURN_CODES.RC_ERROR;
             return response;
         }
 
@@ -70,7 +70,7 @@ namespace Vallerix.Cmm.Driver
         {
             var response = new tResponse();
             if (!SCANNER_CHECK_RETURN(scanner,"LS.SetTriggersEnabled", scanner.SetTriggersEnabled(value) ))
-                response.Code = RETURN_CODES.FAILURE;
+                response.Code = RETURN_CODES.RC_ERROR;
             return response;
         }
     }

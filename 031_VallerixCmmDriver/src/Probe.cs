@@ -31,7 +31,7 @@ namespace Vallerix.Cmm.Driver
         #endregion
 
         #region public ctors
-        public Probe(Cmc cmc)
+        public Probe(Vallerix.Cmm.Driver.Devices.Cmc cmc)
             :
             base(cmc)
         {
@@ -134,13 +134,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -231,13 +231,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -299,13 +299,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -349,13 +349,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -401,13 +401,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -452,13 +452,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -522,13 +522,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -573,13 +573,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -624,13 +624,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -694,13 +694,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -752,13 +752,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -806,13 +806,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;
@@ -858,13 +858,13 @@ namespace Vallerix.Cmm.Driver
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_0_OK;
+                    RETURN_CODES.RC_OK;
             }
             else
             {
                 response.Code
                     =
-                    RETURN_CODES.RC_FAIL;
+                    RETURN_CODES.RC_ERROR;
             }
 
             return response;

@@ -248,6 +248,16 @@ namespace Meltazo.UI.Icons.LCPD
     }
 
     /// <summary>
+    /// One path built by its icon (Play) goes in as one entry of the four lists, so it takes the
+    /// same fill, Tag and canvas. Its name picks the canvas by "Compact" in any case.
+    /// </summary>
+    internal void AddPathToCanvas(Path path)
+    {
+      string name = path.Name.IndexOf("Compact", StringComparison.OrdinalIgnoreCase) >= 0 ? "Compact" : "Default";
+      AddPathsToCanvas(new List<string> { name }, new List<string> { path.Data.ToString(System.Globalization.CultureInfo.InvariantCulture) }, new List<string> { path.Tag.ToString() }, new List<double> { path.Opacity });
+    }
+
+    /// <summary>
     /// This matching is exact and case-sensitive. Two different hex values map to each named brush.
     /// Any value not listed falls back to UI.BrushesDefault.
     /// </summary>

@@ -34,6 +34,14 @@ namespace Vallerix.Cmm.Server.Devices.Interface
 		{
 			return new tPolynomialCoefficients { Array = new double[Rows * Columns] };
 		}
+
+		/// <summary>
+		/// True when any coefficient is set; a matrix that was never filled counts as not defined.
+		/// </summary>
+		public bool IsNonZero
+		{
+			get { return Array != null && System.Array.Exists(Array, v => v != 0); }
+		}
 	}
 
 	[ComVisible(true)]

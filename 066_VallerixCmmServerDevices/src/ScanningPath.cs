@@ -12,7 +12,7 @@ namespace Vallerix.Cmm.Server.Devices
 	/// </summary>
 	class ScanningPath
 	{
-		private const double DegToRad = Math.PI / 180.0;
+		private const double DegToRad = System.Math.PI / 180.0;
 		private tCmcPosition m_CenterPoint;
 		private tCmcPosition m_StartPoint;
 		private tCmcPosition m_NormalVector;

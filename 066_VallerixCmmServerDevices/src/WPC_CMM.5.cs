@@ -2,7 +2,7 @@ using System;
 
 namespace Vallerix.Cmm.Server.Devices
 {
-    public partial class WPC_CMM : Vallerix.Cmm.Server.Devices.Interface.IWPC_CMM
+    public partial class WPC_CMM : IWPC_CMM
     {
         /// <summary>
         /// These events return values, so invoking one with several subscribers yields only the

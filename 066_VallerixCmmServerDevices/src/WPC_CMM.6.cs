@@ -4,12 +4,7 @@ using System.Runtime.CompilerServices;
 using System.Runtime.Versioning;
 using System.Threading;
 using Vallerix.Cmm.Driver;
-using Vallerix.Cmm.Driver.Components;
 using Vallerix.Cmm.Driver.Interface.v400;
-using Vallerix.Cmm.Driver.v400;
-using Vallerix.Cmm.Server.Calibration.Interface;
-using Vallerix.Cmm.Server.Devices.Components;
-using Vallerix.Cmm.Server.Devices.Components.MCC;
 using Vallerix.Cmm.Server.Devices.Interface;
 using Vallerix.Diagnostics;
 

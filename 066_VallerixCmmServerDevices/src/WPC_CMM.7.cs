@@ -7,7 +7,7 @@ using Microsoft.VisualBasic;
 
 namespace Vallerix.Cmm.Server.Devices
 {
-    public partial class WPC_CMM : Interface.IWPC_CMM
+    public partial class WPC_CMM : IWPC_CMM
     {
         /// <summary>
         /// Handles a point probed by hand with the jogbox. It needs both the measure callback g and

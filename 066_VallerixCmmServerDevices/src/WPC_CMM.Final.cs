@@ -9,7 +9,6 @@ using System.Diagnostics;
 using System.Linq;
 using System.Threading;
 using System.Threading.Tasks;
-using static Vallerix.Cmm.Driver.Interface.CmcEvents;
 
 using Vallerix.Cmm.Driver.Interface;
 
@@ -25,10 +24,8 @@ using INTERFACE = Vallerix.Cmm.Driver.Interface.v400;
 #else
 using INTERFACE = Vallerix.Cmm.Driver.Interface.v400;
 using CMC_STATUS = Vallerix.Cmm.Driver.Interface.v400.tCmcStatus;
-using PROBE_INFO = Vallerix.Cmm.Driver.Interface.v400.tProbeInfo;
 using PROPERTY = Vallerix.Cmm.Driver.Interface.v400.tProperty;
-using POSITION = Vallerix.Cmm.Driver.Interface.v400.tCmcPosition;
-using PROBE_MESSAGE = Vallerix.Cmm.Driver.Interface.v400.tProbeMessage;
+using POSITION = Vallerix.Cmm.Server.Devices.Interface.tCmcPosition;
 using DEFLECTION = Vallerix.Cmm.Driver.Interface.v400.tDeflection;
 using PROBE_POINT = Vallerix.Cmm.Driver.Interface.v400.tProbePoint;
 #endif

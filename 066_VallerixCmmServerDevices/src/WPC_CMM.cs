@@ -6,7 +6,6 @@ using System.Threading;
 using System.Threading.Tasks;
 using Microsoft.VisualBasic;
 using Vallerix.Cmm.Driver.Interface.v400;
-using Vallerix.Cmm.Server.Calibration.Interface;
 using Vallerix.Cmm.Server.Devices.Interface;
 
 namespace Vallerix.Cmm.Server.Devices

@@ -1,5 +1,5 @@
 // Stand-in for a MongoDB server: the database commands that MongoDB.Driver sends on the repositories' calls
-// (handshake, CRUD, cursors, aggregate, count, collections and indexes, as GridFS uses them).
+// (handshake, CRUD, cursors, aggregate (also CountDocuments), collections and indexes, as GridFS uses them).
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -135,13 +135,6 @@ namespace MongoServer
                     }
                     m_store.Save(ns);
                     return new BsonDocument("n", n);
-                }
-                case "count":
-                {
-                    IEnumerable<BsonDocument> found = documents.Where(d => Query.Matches(d, cmd.GetValue("query", new BsonDocument()).AsBsonDocument));
-                    found = found.Skip(cmd.GetValue("skip", 0).ToInt32());
-                    var limit = cmd.GetValue("limit", 0).ToInt32();
-                    return new BsonDocument("n", (limit != 0 ? found.Take(Math.Abs(limit)) : found).Count());
                 }
                 case "drop":
                     if (collection == null) throw NamespaceNotFound(ns);

@@ -1,6 +1,6 @@
 // Stand-in for a MongoDB server: the query, update and aggregation operators that the repositories' driver calls
-// produce (filters: equality, $eq $ne $gt $gte $lt $lte $in $nin $exists $not $and $or $nor; updates: $set $unset
-// $addToSet $pull and replacement; stages: $match $project $group $sort $skip $limit $count).
+// produce (filters: equality, $eq $ne $gt $gte $lt $lte $exists $not $and $or; updates: $set $addToSet $pull and
+// replacement; stages: $match $project $group ($sum) $sort $skip $limit).
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -68,12 +68,6 @@ namespace MongoServer
             return Bracket(a) == Bracket(b) && a.CompareTo(b) == 0;
         }
 
-        /// <summary>MongoDB's order across types, used by sort and $min/$max.</summary>
-        public static int Compare(BsonValue a, BsonValue b)
-        {
-            return a.CompareTo(b);
-        }
-
         #endregion
 
         #region Filters
@@ -89,9 +83,6 @@ namespace MongoServer
                         break;
                     case "$or":
                         if (!e.Value.AsBsonArray.Any(f => Matches(doc, f.AsBsonDocument))) return false;
-                        break;
-                    case "$nor":
-                        if (e.Value.AsBsonArray.Any(f => Matches(doc, f.AsBsonDocument))) return false;
                         break;
                     default:
                         if (e.Name.StartsWith("$")) throw Bad("unknown top level operator: " + e.Name);
@@ -122,8 +113,6 @@ namespace MongoServer
                     case "$gte": ok = Ordered(values, op.Value, c => c >= 0); break;
                     case "$lt": ok = Ordered(values, op.Value, c => c < 0); break;
                     case "$lte": ok = Ordered(values, op.Value, c => c <= 0); break;
-                    case "$in": ok = op.Value.AsBsonArray.Any(v => Equal(values, v)); break;
-                    case "$nin": ok = !op.Value.AsBsonArray.Any(v => Equal(values, v)); break;
                     case "$exists": ok = values.Count > 0 == op.Value.ToBoolean(); break;
                     case "$not": ok = !MatchesCondition(values, op.Value); break;
                     default: throw Bad("unknown operator: " + op.Name);
@@ -186,14 +175,9 @@ namespace MongoServer
                         case "$set":
                             Parent(doc, field.Name, true, (parent, name) => Set(parent, name, field.Value));
                             break;
-                        case "$unset":
-                            Parent(doc, field.Name, false, (parent, name) => (parent as BsonDocument)?.Remove(name));
-                            break;
                         case "$addToSet":
                             var array = ArrayAt(doc, field.Name);
-                            var items = field.Value is BsonDocument each && each.Contains("$each") ? each["$each"].AsBsonArray : new BsonArray { field.Value };
-                            foreach (var item in items)
-                                if (!array.Any(a => Same(a, item))) array.Add(item);
+                            if (!array.Any(a => Same(a, field.Value))) array.Add(field.Value);
                             break;
                         case "$pull":
                             var list = ArrayAt(doc, field.Name);
@@ -284,7 +268,6 @@ namespace MongoServer
                 }
                 return result;
             }
-            if (expression is BsonDocument lit && lit.GetElement(0).Name == "$literal") return lit[0];
             if (IsOperatorDocument(expression)) throw Bad("unsupported expression: " + expression);
             return expression;
         }
@@ -339,7 +322,7 @@ namespace MongoServer
                 var name = e.Name.Split('.');
                 var descending = e.Value.ToInt32() < 0;
                 Func<BsonDocument, BsonValue> key = d => Path(d, name, 0) ?? BsonNull.Value;
-                var comparer = Comparer<BsonValue>.Create(Compare);
+                var comparer = Comparer<BsonValue>.Create((a, b) => a.CompareTo(b));
                 sorted = sorted == null
                     ? (descending ? docs.OrderByDescending(key, comparer) : docs.OrderBy(key, comparer))
                     : (descending ? sorted.ThenByDescending(key, comparer) : sorted.ThenBy(key, comparer));
@@ -360,10 +343,6 @@ namespace MongoServer
                     case "$sort": docs = Sort(docs, arg.AsBsonDocument).ToList(); break;
                     case "$skip": docs = docs.Skip(arg.ToInt32()).ToList(); break;
                     case "$limit": docs = docs.Take(arg.ToInt32()).ToList(); break;
-                    case "$count":
-                        var n = docs.Count();
-                        docs = n == 0 ? new List<BsonDocument>() : new List<BsonDocument> { new BsonDocument(arg.AsString, n) };
-                        break;
                     case "$group": docs = Group(docs, arg.AsBsonDocument); break;
                     default: throw new CommandException(40324, "Location40324", "Unrecognized pipeline stage name: '" + stage.Name + "'");
                 }
@@ -388,19 +367,8 @@ namespace MongoServer
                 foreach (var field in spec.Where(e => e.Name != "_id"))
                 {
                     var acc = field.Value.AsBsonDocument.GetElement(0);
-                    var values = g.Value.Select(d => Evaluate(d, acc.Value)).ToList();
-                    var present = values.Where(v => v != null && !v.IsBsonNull).ToList();
-                    var numbers = present.Where(v => v.IsNumeric).ToList();
-                    switch (acc.Name)
-                    {
-                        case "$sum": doc.Add(field.Name, Sum(numbers)); break;
-                        case "$avg": doc.Add(field.Name, numbers.Count == 0 ? (BsonValue)BsonNull.Value : numbers.Average(v => v.ToDouble())); break;
-                        case "$min": doc.Add(field.Name, present.Count == 0 ? BsonNull.Value : present.OrderBy(v => v, Comparer<BsonValue>.Create(Compare)).First()); break;
-                        case "$max": doc.Add(field.Name, present.Count == 0 ? BsonNull.Value : present.OrderBy(v => v, Comparer<BsonValue>.Create(Compare)).Last()); break;
-                        case "$first": doc.Add(field.Name, values.FirstOrDefault() ?? BsonNull.Value); break;
-                        case "$push": doc.Add(field.Name, new BsonArray(values.Where(v => v != null))); break;
-                        default: throw Bad("unknown group operator '" + acc.Name + "'");
-                    }
+                    if (acc.Name != "$sum") throw Bad("unknown group operator '" + acc.Name + "'");
+                    doc.Add(field.Name, Sum(g.Value.Select(d => Evaluate(d, acc.Value)).Where(v => v != null && v.IsNumeric).ToList()));
                 }
                 result.Add(doc);
             }

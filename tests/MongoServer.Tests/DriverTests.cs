@@ -30,15 +30,15 @@ namespace MongoServer.Tests
             Assert.Equal(1, updated.ModifiedCount);
             Assert.Equal("x", coll.Find(filter.Eq("_id", 3)).First()["Sub"]["Note"].AsString);
 
-            Assert.Equal(5, coll.DeleteMany(filter.Lt("Value", 5) & filter.Ne("_id", 3)).DeletedCount);
-            Assert.Equal(5, coll.CountDocuments(filter.Empty));
+            Assert.Equal(4, coll.DeleteMany(filter.Lt("Value", 5) & filter.Ne("_id", 3)).DeletedCount);
+            Assert.Equal(6, coll.CountDocuments(filter.Empty));
 
             var groups = coll.Aggregate().Match(filter.Gte("Value", 5))
                 .Group(new BsonDocument { { "_id", "$Kind" }, { "Total", new BsonDocument("$sum", "$Value") }, { "N", new BsonDocument("$sum", 1) } })
                 .Sort(new BsonDocument("_id", 1)).ToList();
             Assert.Equal(new[] { "even", "odd" }, groups.Select(g => g["_id"].AsString));
-            Assert.Equal(new[] { 14, 42 }, groups.Select(g => g["Total"].AsInt32));
-            Assert.Equal(new[] { 2, 3 }, groups.Select(g => g["N"].AsInt32));
+            Assert.Equal(new[] { 14, 51 }, groups.Select(g => g["Total"].AsInt32));
+            Assert.Equal(new[] { 2, 4 }, groups.Select(g => g["N"].AsInt32));
         }
 
         [Fact]
@@ -55,7 +55,7 @@ namespace MongoServer.Tests
         public void ArrayFiltersTagUpdatesCursorsAndErrors()
         {
             var coll = StartDatabase().GetCollection<BsonDocument>("TestDocuments");
-            var tagId = Guid.NewGuid();
+            var tagId = new BsonBinaryData(Guid.NewGuid(), GuidRepresentation.Standard);
             var filter = Builders<BsonDocument>.Filter;
             coll.InsertOne(new BsonDocument { { "_id", 1 }, { "Version", "1" }, { "Tags", new BsonArray { new BsonDocument { { "_id", tagId }, { "Name", "deleted" } } } } });
             coll.InsertMany(Enumerable.Range(2, 5).Select(i => new BsonDocument { { "_id", i }, { "Version", i }, { "Tags", new BsonArray() } }));

@@ -9,9 +9,9 @@ namespace Vallerix.Cmm.Driver.v400
     /// </summary>
     public abstract class ParamNumber: Vallerix.Cmm.Server.Interface.ParamNumber
     {
-        private Cmc _cmc;
+        private Vallerix.Cmm.Driver.Devices.Cmc _cmc;
 
-        public ParamNumber(Cmc cmc)
+        public ParamNumber(Vallerix.Cmm.Driver.Devices.Cmc cmc)
         {
             _cmc = cmc;
         }
@@ -19,7 +19,7 @@ namespace Vallerix.Cmm.Driver.v400
         /// <summary>
         /// Derived classes lock on this object around every access.
         /// </summary>
-        protected Cmc cmc
+        protected Vallerix.Cmm.Driver.Devices.Cmc cmc
         {
             get
             {

@@ -14,13 +14,13 @@ namespace Vallerix.Cmm.Driver.v400
         /// Held for the life of the property and used as the lock object by every derived getter
         /// and setter, so all device calls through one controller are serialized.
         /// </summary>
-        private Cmc _cmc;
+        private Vallerix.Cmm.Driver.Devices.Cmc _cmc;
         private Scanner _scanner;
-        public Property(Cmc cmc)
+        public Property(Vallerix.Cmm.Driver.Devices.Cmc cmc)
         {
             _cmc = cmc;
         }
-        protected Cmc cmc
+        protected Vallerix.Cmm.Driver.Devices.Cmc cmc
         {
             get
             {

@@ -2,6 +2,7 @@ using System.Windows.Media;
 using OxyPlot;
 using OxyPlot.Annotations;
 using OxyPlot.Axes;
+using OxyPlot.Legends;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 
@@ -49,15 +50,16 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph
         /// <returns>PlotModel</returns>
         public static PlotModel CreatePlot(string title)
         {
-            return new PlotModel
+            var plot = new PlotModel
             {
                 TitleFontWeight = 700,
                 TitleFontSize = 12.0,
                 Title = title,
                 PlotAreaBorderColor = AxisCol,
-                TextColor = TextCol,
-                LegendPlacement = LegendPlacement.Outside
+                TextColor = TextCol
             };
+            plot.Legend().LegendPlacement = LegendPlacement.Outside;
+            return plot;
         }
 
         /// <summary>
@@ -69,8 +71,10 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph
         /// <returns>LinearAxis</returns>
         public static LinearAxis CreateLinearAxis(AxisPosition pos, string name, string unit)
         {
-            return new LinearAxis(pos, name)
+            return new LinearAxis
             {
+                Position = pos,
+                Title = name,
                 MajorGridlineStyle = LineStyle.Solid,
                 TicklineColor = AxisCol,
                 MajorGridlineColor = MajGridCol,
@@ -141,22 +145,10 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph
         {
             return new LonsbroughLineSeries(title, unitSpecs)
             {
-                Color = new OxyColor
-                {
-                    A = BrushPalette.ColourList[runIndex].A,
-                    R = BrushPalette.ColourList[runIndex].R,
-                    G = BrushPalette.ColourList[runIndex].G,
-                    B = BrushPalette.ColourList[runIndex].B
-                },
+                Color = OxyColor.FromArgb(BrushPalette.ColourList[runIndex].A, BrushPalette.ColourList[runIndex].R, BrushPalette.ColourList[runIndex].G, BrushPalette.ColourList[runIndex].B),
                 MarkerType = MarkerType.Circle,
                 MarkerStrokeThickness = 1,
-                MarkerFill = new OxyColor
-                {
-                    A = BrushPalette.ColourList[runIndex].A,
-                    R = BrushPalette.ColourList[runIndex].R,
-                    G = BrushPalette.ColourList[runIndex].G,
-                    B = BrushPalette.ColourList[runIndex].B
-                },
+                MarkerFill = OxyColor.FromArgb(BrushPalette.ColourList[runIndex].A, BrushPalette.ColourList[runIndex].R, BrushPalette.ColourList[runIndex].G, BrushPalette.ColourList[runIndex].B),
                 MarkerSize = 1,
                 XAxisKey = "X",
                 YAxisKey = "Y"
@@ -196,8 +188,10 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph
         /// <returns></returns>
         public static Axis CreateLinearAxisPadded(AxisPosition pos, string name, string unit)
         {
-            return new LinearAxis(pos, name)
+            return new LinearAxis
             {
+                Position = pos,
+                Title = name,
                 MajorGridlineStyle = LineStyle.Solid,
                 TicklineColor = AxisCol,
                 MinimumPadding = 0.2,
@@ -235,13 +229,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph
         /// </summary>
         private static OxyColor Convert(Color color)
         {
-            return new OxyColor
-            {
-                A = color.A,
-                R = color.R,
-                G = color.G,
-                B = color.B
-            };
+            return OxyColor.FromArgb(color.A, color.R, color.G, color.B);
         }
     }
 }

@@ -35,7 +35,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph
             PrecisionY = unitSpecs.YPrecision;
             // Only this constructor sets the direction; the title-only constructor keeps the
             // default value.
-            Direction = GraphDirectionSense.Bidirectional;
+            Direction = GraphDirectionSense.Directionless;
         }
 
         /// <summary>
@@ -184,11 +184,11 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph
             // again because the Fill setter has just overwritten m_areaColor with null.
             var tmpColour = base.Color;
             var tmpFillColour = Fill;
-            Fill = null;
-            base.Color = null;
+            Fill = OxyColors.Undefined;
+            base.Color = OxyColors.Undefined;
             m_lineColor = tmpColour;
             m_areaColor = tmpFillColour;
-            LineStyle = LineStyle.Undefined;
+            LineStyle = LineStyle.Automatic;
         }
 
         /// <summary>

@@ -175,10 +175,10 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph
             // the backing fields with null.
             var tmpLineColour = Color;
             var tmpFillColour = MarkerFill;
-            Color = null;
+            Color = OxyColors.Undefined;
             // Markers get a black outline while colour is removed.
             MarkerStroke = OxyColors.Black;
-            MarkerFill = null;
+            MarkerFill = OxyColors.Undefined;
             m_lineColor = tmpLineColour;
             m_markerColor = tmpFillColour;
         }

@@ -33,7 +33,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph
             YUnit = unitSpecs.YUnit;
             PrecisionX = unitSpecs.XPrecision;
             PrecisionY = unitSpecs.YPrecision;
-            Direction = GraphDirectionSense.Bidirectional;
+            Direction = GraphDirectionSense.Directionless;
         }
 
         /// <summary>
@@ -206,7 +206,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph
             var tmpMarkerColour = MarkerFill;
 
             MarkerStroke = OxyColors.Black;
-            MarkerFill = null;
+            MarkerFill = OxyColors.Undefined;
             m_markerColor = tmpMarkerStrokeColour;
             m_markerFillColor = tmpMarkerColour;
         }

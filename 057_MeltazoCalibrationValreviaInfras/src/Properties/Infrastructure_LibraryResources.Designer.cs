@@ -31,7 +31,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Properties {
         public static global::System.Resources.ResourceManager ResourceManager {
             get {
                 if (object.ReferenceEquals(resourceMan, null)) {
-                    global::System.Resources.ResourceManager temp = new global::System.Resources.ResourceManager("Meltazo.Calibration.Lonsbrough.Infrastructure.Library.Properties.Infrastructure.LibraryResources", typeof(Infrastructure_LibraryResources).Assembly);
+                    global::System.Resources.ResourceManager temp = new global::System.Resources.ResourceManager("Meltazo.Calibration.Valrevia.Infrastructure.Library.Properties.Infrastructure.LibraryResources", typeof(Infrastructure_LibraryResources).Assembly);
                     resourceMan = temp;
                 }
                 return resourceMan;

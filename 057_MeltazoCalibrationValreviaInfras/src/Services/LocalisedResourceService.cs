@@ -19,7 +19,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
         #region Constructors
         public LocalisedResourceService()
         {
-            m_resourceMgr = new ResourceManager("Meltazo.Calibration.Lonsbrough.Infrastructure.Library.Properties.Infrastructure.LibraryResources", Assembly.GetExecutingAssembly());
+            m_resourceMgr = new ResourceManager("Meltazo.Calibration.Valrevia.Infrastructure.Library.Properties.Infrastructure.LibraryResources", Assembly.GetExecutingAssembly());
         }
 
         /// <summary>

@@ -104,7 +104,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
                 }
                 else
                 {
-                    this.Current = m_container.Resolve<ITestRepository>("Meltazo.Calibration.Lonsbrough.Persistence.Repositories.Mongo_1_0.MongoRepository");
+                    this.Current = m_container.Resolve<ITestRepository>("Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0.MongoRepository");
                 }
             }
             else

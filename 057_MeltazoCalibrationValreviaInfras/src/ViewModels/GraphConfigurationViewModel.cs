@@ -10,7 +10,6 @@ using Microsoft.Practices.Prism.PubSubEvents;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
-using Meltazo.Calibration.Valrevia.Infrastructure.Resources;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 using OxyPlot;
 using System.Linq;
@@ -66,7 +65,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
         /// Composite format for a pack URI; {0} is replaced by the MarkerType name, e.g. "Circle"
         /// gives ".../MarkerStyles/Circle.png".
         /// </summary>
-        private string m_markerStyleImagesPath = @"/Lonsbrough.Presentation.UI;component/Images/MarkerStyles/{0}.png";
+        private string m_markerStyleImagesPath = @"/Meltazo.Calibration.Valrevia.Presentation.UI;component/Images/MarkerStyles/{0}.png";
 
         #endregion
 

@@ -14,6 +14,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
     using OxyPlot;
     using OxyPlot.Annotations;
     using OxyPlot.Axes;
+    using OxyPlot.Legends;
     using OxyPlot.Series;
 
     using Meltazo.Calibration.Valrevia.Infrastructure.Constants;
@@ -266,13 +267,13 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             FindDataMaxMinValues(series);
 
             //override the graph bounds for limits
-            if (GraphConfigurationService.GetInstance().XAxisScaleMode != ScaleMode.Automatic && XAxes.Count > 0)
+            if (GraphConfigurationService.GetInstance().XAxisScaleMode != AxisScaleMode.Automatic && XAxes.Count > 0)
             {
                 XAxes[0].Maximum = GraphConfigurationService.GetInstance().XAxisScale.MaxValue;
                 XAxes[0].Minimum = GraphConfigurationService.GetInstance().XAxisScale.MinValue;
             }
 
-            if (GraphConfigurationService.GetInstance().YAxisScaleMode != ScaleMode.Automatic && YAxes.Count > 0)
+            if (GraphConfigurationService.GetInstance().YAxisScaleMode != AxisScaleMode.Automatic && YAxes.Count > 0)
             {
                 for (int axis = 0; axis < YAxes.Count; axis++)
                 {
@@ -469,8 +470,8 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             {
                 this.GraphData.DefaultColors = new List<OxyColor>(BrushPalette.OxyBlackAndWhitePalette);
                 this.GraphData.PlotAreaBorderColor = OxyColors.Black;
-                this.GraphData.LegendTextColor = OxyColors.Black;
-                this.GraphData.LegendPlacement = LegendPlacement.Outside;
+                this.GraphData.Legend().LegendTextColor = OxyColors.Black;
+                this.GraphData.Legend().LegendPlacement = LegendPlacement.Outside;
                 this.GraphData.TextColor = OxyColors.Black;
 
                 for (int i = 0; i < GraphData.Axes.Count; ++i)
@@ -509,10 +510,10 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
                 plot.PlotAreaBorderColor =
                     ConvertToDefault(
                         GraphStyle.GetInstance().StyleItems.DefaultColour);
-                plot.LegendTextColor =
+                plot.Legend().LegendTextColor =
                     ConvertToDefault(
                         GraphStyle.GetInstance().StyleItems.DefaultColour);
-                plot.LegendPlacement = LegendPlacement.Outside;
+                plot.Legend().LegendPlacement = LegendPlacement.Outside;
                 plot.TextColor =
                     ConvertToDefault(
                         GraphStyle.GetInstance().StyleItems.DefaultColour);
@@ -530,10 +531,10 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
                 plot.PlotAreaBorderColor =
                     Convert(
                         GraphStyle.GetInstance().StyleItems.DefaultColour);
-                plot.LegendTextColor =
+                plot.Legend().LegendTextColor =
                     Convert(
                         GraphStyle.GetInstance().StyleItems.DefaultColour);
-                plot.LegendPlacement = LegendPlacement.Outside;
+                plot.Legend().LegendPlacement = LegendPlacement.Outside;
                 plot.TextColor =
                     Convert(
                         GraphStyle.GetInstance().StyleItems.DefaultColour);
@@ -598,12 +599,12 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             if (styleName == Styles.White)
             {
                 this.GraphData.DefaultColors = new List<OxyColor>(BrushPalette.OxyColourPalette);
-                this.GraphData.PlotAreaBackground = null;
-                this.GraphData.Background = null;
-                this.GraphData.LegendBackground = null;
-                this.GraphData.LegendPlacement = LegendPlacement.Outside;
+                this.GraphData.PlotAreaBackground = OxyColors.Undefined;
+                this.GraphData.Background = OxyColors.Undefined;
+                this.GraphData.Legend().LegendBackground = OxyColors.Undefined;
+                this.GraphData.Legend().LegendPlacement = LegendPlacement.Outside;
                 this.GraphData.TextColor = OxyColors.Black;
-                this.GraphData.LegendTextColor = OxyColors.Black;
+                this.GraphData.Legend().LegendTextColor = OxyColors.Black;
                 this.GraphData.PlotAreaBorderColor = OxyColors.Black;
 
                 for (int i = 0; i < GraphData.Axes.Count; ++i)
@@ -617,10 +618,10 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
                 this.GraphData.PlotAreaBorderColor =
                     this.ConvertToDefault(
                         GraphStyle.GetInstance().StyleItems.DefaultColour);
-                this.GraphData.LegendTextColor =
+                this.GraphData.Legend().LegendTextColor =
                     this.ConvertToDefault(
                         GraphStyle.GetInstance().StyleItems.DefaultColour);
-                this.GraphData.LegendPlacement = LegendPlacement.Outside;
+                this.GraphData.Legend().LegendPlacement = LegendPlacement.Outside;
                 this.GraphData.TextColor =
                     this.ConvertToDefault(
                         GraphStyle.GetInstance().StyleItems.DefaultColour);
@@ -694,13 +695,13 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
 
         private OxyColor Convert(System.Windows.Media.Color color)
         {
-            OxyColor oxyColor = new OxyColor() { A = color.A, R = color.R, G = color.G, B = color.B };
+            OxyColor oxyColor = OxyColor.FromArgb(color.A, color.R, color.G, color.B);
             return oxyColor;
         }
 
         private OxyColor ConvertToDefault(System.Windows.Media.Color color)
         {
-            OxyColor oxyColor = new OxyColor() { A = color.A, R = color.R, G = color.G, B = color.B };
+            OxyColor oxyColor = OxyColor.FromArgb(color.A, color.R, color.G, color.B);
             return oxyColor;
         }
 
@@ -747,7 +748,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             plot.Title = m_title;
             plot.TitleFontSize = 12.0;
             plot.TextColor = TxtColour;
-            plot.LegendPlacement = LegendPlacement.Outside;
+            plot.Legend().LegendPlacement = LegendPlacement.Outside;
             plot.PlotAreaBorderColor = AxisColour;
 
             ApplyAxisStyle(plot, XAxes);
@@ -942,7 +943,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             var lonSeries = graphSeries as LonsbroughAreaSeries;
             var dataPointSeries = lonSeries;
 
-            foreach (IDataPoint dataPoint in dataPointSeries.Points)
+            foreach (DataPoint dataPoint in dataPointSeries.Points)
             {
                 m_xDataMax = Math.Max(m_xDataMax, dataPoint.X);
                 m_xDataMin = Math.Min(m_xDataMin, dataPoint.X);
@@ -951,7 +952,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             }
 
             // The area series has a second point set, so the range covers both its edges.
-            foreach (IDataPoint point2 in (graphSeries as LonsbroughAreaSeries).Points2)
+            foreach (DataPoint point2 in (graphSeries as LonsbroughAreaSeries).Points2)
             {
                 m_xDataMax = Math.Max(m_xDataMax, point2.X);
                 m_xDataMin = Math.Min(m_xDataMin, point2.X);
@@ -965,7 +966,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             var lonSeries = graphSeries as LonsbroughLineSeries;
             var dataPointSeries = lonSeries;
 
-            foreach (IDataPoint dataPoint in dataPointSeries.Points)
+            foreach (DataPoint dataPoint in dataPointSeries.Points)
             {
                 m_xDataMax = Math.Max(m_xDataMax, dataPoint.X);
                 m_xDataMin = Math.Min(m_xDataMin, dataPoint.X);
@@ -979,7 +980,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             var lonSeries = graphSeries as LonsbroughScatterSeries;
             var dataPointSeries = lonSeries;
 
-            foreach (IDataPoint dataPoint in dataPointSeries.Points)
+            foreach (ScatterPoint dataPoint in dataPointSeries.Points)
             {
                 m_xDataMax = Math.Max(m_xDataMax, dataPoint.X);
                 m_xDataMin = Math.Min(m_xDataMin, dataPoint.X);
@@ -1038,7 +1039,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
 
         private AxisScale SetXAxisGraphBounds(GraphConfigurationModel graphModel, AxisScale currentXAxis)
         {
-            if (graphModel.XAxisScaleMode == ScaleMode.Automatic)
+            if (graphModel.XAxisScaleMode == AxisScaleMode.Automatic)
             {
                 XAxes[0].Maximum = m_actualXmax;
                 XAxes[0].Minimum = m_actualXmin;
@@ -1054,7 +1055,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
 
         private AxisScale SetYAxisGraphBounds(GraphConfigurationModel graphModel, AxisScale currentYAxis)
         {
-            if (graphModel.YAxisScaleMode == ScaleMode.Automatic)
+            if (graphModel.YAxisScaleMode == AxisScaleMode.Automatic)
             {
                 for (int i = 0; i < YAxes.Count; ++i)
                 {

@@ -215,7 +215,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             m_actualSeries = series;
             m_visible = true;
             this.Type = GraphTypes.Line;
-            this.Direction = GraphDirectionSense.UniDirectional;
+            this.Direction = GraphDirectionSense.Forward;
         }
 
         /// <summary>

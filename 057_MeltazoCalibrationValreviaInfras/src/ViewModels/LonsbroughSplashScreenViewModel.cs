@@ -8,7 +8,6 @@ using System.Text;
 using Microsoft.Practices.Prism.Mvvm;
 using Microsoft.Practices.Unity;
 using Microsoft.Practices.Unity.Utility;
-using Meltazo.Calibration.Valrevia.Infrastructure.Resources;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 
 

@@ -18,7 +18,6 @@ using Meltazo.Calibration.Valrevia.Model.Constants;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Model.Library;
 using Meltazo.Calibration.Valrevia.Model.Test;
-using Meltazo.Calibration.Valrevia.Model.Utilities;
 using Meltazo.Calibration.UnitService.Interface;
 
 namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
@@ -299,7 +298,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
                     // max. If every reading of a key is rejected, the seeds remain and format as
                     // empty.
                     ChannelValidationCode code = ChannelValidator.GetValue(qty, out localisedString);
-                    if (code == ChannelValidationCode.OK) //if its a good reading
+                    if (code == ChannelValidationCode.Okay) //if its a good reading
                     {
                         if (minValues[key] > qty)
                         {
@@ -355,7 +354,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             string formattedValue = "";
             string localisedString;
             ChannelValidationCode code = ChannelValidator.GetValue(val, out localisedString);
-            if (code == ChannelValidationCode.OK)
+            if (code == ChannelValidationCode.Okay)
             {
                 // The min and max seeds mean no valid reading was found, so they show as blank
                 // rather than as an enormous number.
@@ -412,7 +411,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             // EnvironmentFactor values are returned raw, with no conversion or rounding. This if
             // has no braces, so it guards only the validity check below it.
             if (!key.Equals("EnvironmentFactor")) 
-            if (ChannelValidator.GetValue(qty, out localisedString) == ChannelValidationCode.OK) //if its a good reading
+            if (ChannelValidator.GetValue(qty, out localisedString) == ChannelValidationCode.Okay) //if its a good reading
             {
                 reading = channelReading.Value.ValueOf;
 

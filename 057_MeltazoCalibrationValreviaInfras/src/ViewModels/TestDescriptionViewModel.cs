@@ -10,7 +10,6 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Model.Session;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
-using Meltazo.Calibration.Valrevia.Model.Utilities;
 
 namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
 {

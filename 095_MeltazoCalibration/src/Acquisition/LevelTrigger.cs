@@ -44,14 +44,14 @@ namespace Meltazo.Calibration.Acquisition
       {
         switch (this.TriggerLevelKind)
         {
-          case TriggerLevelKind.High:
+          case TriggerLevelKind.HigherThan:
             // Strict comparison, so a value equal to the level never triggers in either direction.
             this.Triggered = (value > triggerLevel);
             break;
 
           // Any unrecognised kind is treated as Low.
           default:
-          case TriggerLevelKind.Low:
+          case TriggerLevelKind.LowerThan:
             this.Triggered = (value < triggerLevel);
             break;
         }

@@ -5,6 +5,8 @@ using Meltazo.Calibration;
 
 namespace Meltazo.Calibration.Compensation
 {
+    // The readings of this older generation carry a sensor status: 061's SensorReading.
+    using Reading = Meltazo.Calibration.Sensors.SensorReading;
     /// <summary>
     /// Defines a common base for weather station implementations.
     /// </summary>

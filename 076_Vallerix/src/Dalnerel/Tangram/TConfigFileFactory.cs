@@ -36,7 +36,7 @@ namespace Dalnerel.Tangram
             // SIMULACIÓN
             // 0 -> La máquina está conectada al controlador
             // 1 -> La máquina no está conectada al controlador -> Las CMM funcionan en modo simulación
-            int connection_type_number = communication.Connection.Type == Connection.eConnectionType.Rs232 ? 1 : 0;
+            int connection_type_number = communication.Connection.Type == (int)Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Types.Rs232 ? 1 : 0;
             // Se coge del interface de comunicación la dirección IP
             string ip_controller = ((Ethernet)communication.Connection.Ethernet).IP;
             // Se coge del interface de comunicación el puerto de comunicación 

@@ -4,6 +4,8 @@ using Meltazo.Calibration.XLLaserSystem.Properties;
 
 namespace Meltazo.Calibration.XLLaserSystem.Compensation
 {
+    // The readings of this older generation carry a sensor status: 061's SensorReading.
+    using Reading = Meltazo.Calibration.Sensors.SensorReading;
     /// <summary>
     /// Reports partial pressure of water vapour as its latest reading and also derives relative
     /// humidity against the separate air temperature sensor.

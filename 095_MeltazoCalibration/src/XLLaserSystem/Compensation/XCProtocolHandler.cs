@@ -401,7 +401,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Compensation
                 case XCNotificationCodes.NM_SENSOR_UPDATE:
                 {
                     // Only the first byte of Notify2 is used here, as the port id.
-                    XCSensorPort id = (XCSensorPort) e.get_Notify2(0);
+                    XCSensorPort id = (XCSensorPort) e[0];
                     
                     OnXCSensorUpdated(new XCSensorUpdatedEventArgs(id));
                     
@@ -409,7 +409,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Compensation
                 }
                 case XCNotificationCodes.NM_INTERNAL_ERROR:
                 {
-                    XCErrorCode errorCode = (XCErrorCode) e.get_Notify2(0);
+                    XCErrorCode errorCode = (XCErrorCode) e[0];
                     
                     OnXCFailed(new XCFailedEventArgs(errorCode));
                     

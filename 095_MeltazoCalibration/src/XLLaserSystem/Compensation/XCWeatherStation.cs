@@ -4,10 +4,13 @@ using System.Collections.ObjectModel;
 using System.Globalization;
 using System.Text;
 using Meltazo.Calibration.Compensation;
+using Meltazo.Calibration.Sensors;
 using Meltazo.IO.Usb;
 
 namespace Meltazo.Calibration.XLLaserSystem.Compensation
 {
+    // The readings of this older generation carry a sensor status: 061's SensorReading.
+    using Reading = Meltazo.Calibration.Sensors.SensorReading;
     /// <summary>
     /// Weather station reached over USB TMC. Before Connect it exposes a default sensor set (AT,
     /// AP, MT1, RH) so the properties can be read while disconnected; Connect rebuilds the set from
@@ -23,7 +26,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Compensation
             m_status = ConnectionStatus.Disconnected;
             // Starts at 20.0 and not valid, so the average reads as unavailable until a material
             // temperature arrives.
-            m_averageMaterialTemperature = new Reading(20.0);
+            m_averageMaterialTemperature = new Reading(20.0, SensorStatus.NotAvailable);
 
             var airTemperatureSensor = new RcuAirTemperatureSensor(XCSensorPort.AT.ToString());
             m_xcSensors.Add(XCSensorPort.AT.ToString(), airTemperatureSensor);
@@ -292,7 +295,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Compensation
 
             // Connect still returns true when the device reports an error; callers must check
             // ConnectionStatus to see it is unconfigured.
-            if (GetLastErrorCode() != XCErrorCode.NoError)
+            if (GetLastErrorCode() != XCErrorCode.None)
             {
                 m_status = ConnectionStatus.DetectedButUnconfigured;
             }
@@ -325,7 +328,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Compensation
 
             UpdateAverageMaterialTemperature();
 
-            if (GetLastErrorCode() != XCErrorCode.NoError)
+            if (GetLastErrorCode() != XCErrorCode.None)
             {
                 m_status = ConnectionStatus.DetectedButUnconfigured;
             }
@@ -478,12 +481,12 @@ namespace Meltazo.Calibration.XLLaserSystem.Compensation
             if (numberOfTemperatureReadings != 0)
             {
                 Double averageTemperature = totalTemperature / (double)numberOfTemperatureReadings;
-                m_averageMaterialTemperature = new Reading(averageTemperature, true);
+                m_averageMaterialTemperature = new Reading(averageTemperature);
             }
             else
             {
                 /* No temperatures were available. Clear out the last reading value, the sensor status will indicate if its valid */
-                m_averageMaterialTemperature = new Reading(m_averageMaterialTemperature.ValueOf);
+                m_averageMaterialTemperature = new Reading(m_averageMaterialTemperature.ValueOf, SensorStatus.NotAvailable);
             }
         }
 

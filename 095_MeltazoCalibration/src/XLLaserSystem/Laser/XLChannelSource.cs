@@ -323,7 +323,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
         protected virtual void ProcessPacket()
         {
             m_statistics.PacketsReceived++;
-            if (m_decoder.DecodeErrors != XLDecodeErrors.NoErrors)
+            if (m_decoder.DecodeErrors != XLDecodeErrors.None)
             {
                 if ((m_decoder.DecodeErrors & XLDecodeErrors.TagMatchingError) != 0)
                 {

@@ -330,7 +330,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
         public override bool IsMeasurementKindSupported(MeasurementKind kind)
         {
             return kind == MeasurementKind.Angular
-                || kind == MeasurementKind.Displacement
+                || kind == MeasurementKind.Linear
                 || kind == MeasurementKind.Straightness;
         }
 

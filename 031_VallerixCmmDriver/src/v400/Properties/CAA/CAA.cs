@@ -11,7 +11,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CAA
         private ToolOffset.ToolOffset _tooloffset;
         private Temperature.Temperature _temperature;
         private Configuration.Configuration _configuration;
-        public CAA(Cmc cmc)
+        public CAA(Vallerix.Cmm.Driver.Devices.Cmc cmc)
             : base(cmc)
         {
             _tooloffset = new ToolOffset.ToolOffset(cmc);

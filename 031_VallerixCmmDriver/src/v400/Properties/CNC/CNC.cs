@@ -20,7 +20,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CNC
         /// <summary>
         /// Sub-objects are built once here, so the getters below always return the same instances.
         /// </summary>
-        public CNC(Cmc cmc) :base(cmc)
+        public CNC(Vallerix.Cmm.Driver.Devices.Cmc cmc) :base(cmc)
         {
 			_softwarelimits = new SoftwareLimits.SoftwareLimits(cmc);
 			_buffer = new Vallerix.Cmm.Driver.v400.Properties.CNC.Buffer.Buffer(cmc);

@@ -21,7 +21,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration
 
         private R.R _rotaryAxis;
 
-        public Configuration(Cmc cmc) : base(cmc) {
+        public Configuration(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base(cmc) {
             _version = new Version.Version(cmc);
             devices = new Devices.Devices(cmc);
             _rotaryAxis = new R.R(cmc);

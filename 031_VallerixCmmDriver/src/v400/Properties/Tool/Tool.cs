@@ -1,4 +1,4 @@
-using Vallerix.Cmm.Server.Interface.Properties.Tool;
+using Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.Base;
 
 namespace Vallerix.Cmm.Driver.v400.Properties.Tool
 {

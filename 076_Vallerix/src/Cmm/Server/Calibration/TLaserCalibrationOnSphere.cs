@@ -26,6 +26,28 @@ namespace Vallerix.Cmm.Server.Calibration
 			return SpaceUtils.ConvertRotationToMachineCoefficients(TRotation.Empty());
 		}
 
+		/// <summary>
+		/// Turns the laser matrix by the mount alignment, A about the axis normal to the mount
+		/// directions, then -B about the primary direction, as for the scanning probes. The laser
+		/// matrix is 3x4 in coefficient rows 0 to 3 (three axes and the translation); each row is turned.
+		/// </summary>
+		public static tPolynomialCoefficients RotateMatrix(tPolynomialCoefficients inMatrix, tProbeMount mount, tAlignment alignment)
+		{
+			TDirection dirA = new TDirection(mount.PrimaryDirection.I, mount.PrimaryDirection.J, mount.PrimaryDirection.K);
+			TDirection dirB = new TDirection(mount.SecondaryDirection.I, mount.SecondaryDirection.J, mount.SecondaryDirection.K);
+			TRotation rot = new TRotation(dirA, -alignment.B).Product(new TRotation(TDirection.External(dirA, dirB), alignment.A));
+			tPolynomialCoefficients result = tPolynomialCoefficients.Empty();
+			System.Array.Copy(inMatrix.Array, result.Array, result.Array.Length);
+			for (int row = 0; row < 4; row++)
+			{
+				TDirection v = rot.Rotate(new TDirection { i = inMatrix[row, 0], j = inMatrix[row, 1], k = inMatrix[row, 2] });
+				result[row, 0] = v.i;
+				result[row, 1] = v.j;
+				result[row, 2] = v.k;
+			}
+			return result;
+		}
+
 		public CALIB_RETURN_CODE Calibrate(ref CalibrationResult result, TCalibrationTool tool, tCmcPosition currpos,
 			Func<int, tCmcPosition, RETURN_CODE> o_goto, Func<int, tCmcPosition, RETURN_CODE> o_ptmeas,
 			Func<bool, RETURN_CODE> o_SetMovesBufferLocked, Func<bool, bool, RETURN_CODE> o_EnableUser, CancellationToken ct)
@@ -47,7 +69,7 @@ namespace Vallerix.Cmm.Server.Calibration
 					if (ct.IsCancellationRequested)
 						return CALIB_RETURN_CODE.GENERAL_ABORT;
 					TDirection view = tilt.Transpose().Rotate(CalibrationData.Align.Z);
-					if (Process.Executor.Move(center.Move(-view, distance), o_goto) != RETURN_CODE.RET_NONE)
+					if (Process.Executor.Move(center.Move(-view, distance), o_goto) != RETURN_CODE.RET_SUCCESS)
 						return CALIB_RETURN_CODE.CALIB_MOVE_ERROR;
 				}
 			}

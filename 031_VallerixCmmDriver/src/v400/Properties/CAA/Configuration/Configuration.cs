@@ -9,7 +9,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CAA.Configuration
 	class Configuration : Property
 	{
         private Enable.Enable _enable;
-		public Configuration(Cmc cmc)
+		public Configuration(Vallerix.Cmm.Driver.Devices.Cmc cmc)
 			: base(cmc)
 		{
             _enable = new Enable.Enable(cmc);

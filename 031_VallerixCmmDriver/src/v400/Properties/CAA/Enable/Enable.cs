@@ -12,7 +12,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CAA.Enable
         /// The cmc instance is both the device handle and the lock object, so all access through
         /// any Property sharing it is serialised.
         /// </summary>
-        public Enable(Cmc cmc) :base(cmc){ }
+        public Enable(Vallerix.Cmm.Driver.Devices.Cmc cmc) :base(cmc){ }
 
         public bool GeometricErrorCompensation
         {

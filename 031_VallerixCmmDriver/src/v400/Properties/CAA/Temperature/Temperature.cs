@@ -10,7 +10,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CAA.Temperature
 	/// </summary>
 	class Temperature : Property
 	{
-		public Temperature(Cmc cmc)
+		public Temperature(Vallerix.Cmm.Driver.Devices.Cmc cmc)
 			: base(cmc)
 		{
 		}

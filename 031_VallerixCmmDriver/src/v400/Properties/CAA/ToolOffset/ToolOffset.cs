@@ -2,9 +2,6 @@ using System;
 
 using Vallerix.Cmm.Driver.Devices;
 
-using G5 = Vallerix.BrileLin.Driver.Devices.NCC.Point;
-using Vallerix.BrileLin.Driver.Devices.NCC;
-using Vallerix.BrileLin.Driver.Devices.NCI;
 
 namespace Vallerix.Cmm.Driver.v400.Properties.CAA.ToolOffset
 {
@@ -14,7 +11,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CAA.ToolOffset
 	/// </summary>
 	class ToolOffset : Property
 	{
-		public ToolOffset(Cmc cmc)
+		public ToolOffset(Vallerix.Cmm.Driver.Devices.Cmc cmc)
 			: base(cmc)
 		{
 		}

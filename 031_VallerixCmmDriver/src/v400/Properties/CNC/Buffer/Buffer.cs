@@ -12,7 +12,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CNC.Buffer
     {
 		private Move.Move _move;
 		private ProbePoint.ProbePoint _probepoint;
-		public Buffer(Cmc cmc) :base(cmc)
+		public Buffer(Vallerix.Cmm.Driver.Devices.Cmc cmc) :base(cmc)
 		{ 
 		   _move = new Move.Move(cmc); 
 		   _probepoint = new ProbePoint.ProbePoint(cmc); 

@@ -7,7 +7,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CNC.Retract
     /// </summary>
     class Retract : Property
     {
-        public Retract(Cmc cmc) : base(cmc) { 
+        public Retract(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base(cmc) { 
         
         }
 

@@ -12,7 +12,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CNC.SoftwareLimits
 
         private Negative.Negative _negative;
 
-        public SoftwareLimits(Cmc cmc) : base (cmc) {
+        public SoftwareLimits(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base (cmc) {
             _positive = new Positive.Positive(cmc);
             _negative = new Negative.Negative(cmc);
         }

@@ -7,7 +7,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CNC.StopDistance
     /// </summary>
     class StopDistance : Property
     {
-        public StopDistance(Cmc cmc)  : base (cmc) { 
+        public StopDistance(Vallerix.Cmm.Driver.Devices.Cmc cmc)  : base (cmc) { 
             
         }
 

@@ -19,7 +19,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices
         /// <summary>
         /// All four children take the same Cmc, so they read and write the same controller state.
         /// </summary>
-        public Devices(Cmc cmc) : base(cmc) { 
+        public Devices(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base(cmc) { 
             _controller = new Controller.Controller(cmc);
             _lineScanController = new LineScanController.LineScanController(cmc);
             _probeHead = new ProbeHead.ProbeHead(cmc);

@@ -7,7 +7,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.R
     /// </summary>
     internal class R : Property
     {
-        public R(Cmc cmc) : base(cmc) { 
+        public R(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base(cmc) { 
             
         }
 

@@ -9,7 +9,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Version
     /// </summary>
     class Version : Property
     {
-        public Version(Cmc cmc) : base(cmc) { 
+        public Version(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base(cmc) { 
             
         }
 

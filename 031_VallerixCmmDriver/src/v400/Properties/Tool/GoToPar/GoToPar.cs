@@ -1,4 +1,4 @@
-using Vallerix.Cmm.Server.Interface.Properties.Tool.GoToPar;
+using Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.GoToPar;
 
 namespace Vallerix.Cmm.Driver.v400.Properties.Tool.GoToPar
 {

@@ -17,7 +17,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Tool.OpticalPar
     /// Constructor
     /// </summary>
     /// <param name="cmc"></param>
-    public OpticalPar( Cmc cmc ) : base( cmc ) { }
+    public OpticalPar( Vallerix.Cmm.Driver.Devices.Cmc cmc ) : base( cmc ) { }
 
     public double ExposureTime
     {

@@ -1,4 +1,4 @@
-using Vallerix.Cmm.Server.Interface.Properties.Tool.ScanPar;
+using Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.ScanPar;
 
 namespace Vallerix.Cmm.Driver.v400.Properties.Tool.ScanPar
 {

@@ -3,7 +3,7 @@ using System.Windows.Controls;
 using System.Windows.Media;
 using System.Collections.Generic;
 
-namespace Meltazo.UI.Icons.GARRAZO
+namespace Meltazo.UI.Icons.LCPD
 {
 	/// <summary>
 	/// Icon drawn from a 32x32 full-size variant named Default0 to Default6 and a compact variant

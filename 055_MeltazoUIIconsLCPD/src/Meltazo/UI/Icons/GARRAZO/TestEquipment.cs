@@ -3,7 +3,7 @@ using System.Windows.Controls;
 using System.Windows.Media;
 using System.Collections.Generic;
 
-namespace Meltazo.UI.Icons.GARRAZO
+namespace Meltazo.UI.Icons.LCPD
 {
 	/// <summary>
 	/// Icon with a lighter lower shape at 0.7 opacity and a solid upper shape in the full size; the

@@ -3,7 +3,7 @@ using System.Windows.Controls;
 using System.Windows.Media;
 using System.Collections.Generic;
 
-namespace Meltazo.UI.Icons.GARRAZO
+namespace Meltazo.UI.Icons.LCPD
 {
 	/// <summary>
 	/// Green tick icon with one visible shape per variant.

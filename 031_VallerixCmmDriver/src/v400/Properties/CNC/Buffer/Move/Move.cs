@@ -8,7 +8,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CNC.Buffer.Move
 	/// </summary>
 	class Move :Property
     {
-		public Move(Cmc cmc) : base(cmc) {}
+		public Move(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base(cmc) {}
 
 		public int Size
 		{

@@ -8,7 +8,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CNC.Buffer.ProbePoint
 	/// </summary>
 	class ProbePoint :Property
     {
-		public ProbePoint(Cmc cmc) :base(cmc){}
+		public ProbePoint(Vallerix.Cmm.Driver.Devices.Cmc cmc) :base(cmc){}
 
 		public int Size
 		{

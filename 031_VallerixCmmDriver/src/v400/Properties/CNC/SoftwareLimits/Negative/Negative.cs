@@ -8,7 +8,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CNC.SoftwareLimits.Negative
     /// </summary>
     class Negative : Property
     {
-        public Negative(Cmc cmc)  : base(cmc) { 
+        public Negative(Vallerix.Cmm.Driver.Devices.Cmc cmc)  : base(cmc) { 
             
         }
 

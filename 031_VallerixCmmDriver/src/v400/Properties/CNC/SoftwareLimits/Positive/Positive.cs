@@ -8,7 +8,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.CNC.SoftwareLimits.Positive
     /// </summary>
     class Positive : Property
     {
-        public Positive(Cmc cmc) : base (cmc) {
+        public Positive(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base (cmc) {
 
         }
 

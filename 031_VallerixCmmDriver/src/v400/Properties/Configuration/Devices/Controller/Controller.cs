@@ -9,7 +9,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.Controller
     {
         private Connection.Connection connection;
 
-        public Controller(Cmc cmc) : base(cmc) {
+        public Controller(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base(cmc) {
             connection = new Connection.Connection(cmc); 
         }
 

@@ -9,7 +9,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.HandTerminal
     {
         private Connection.Connection connection;
 
-        public HandTerminal(Cmc cmc) : base(cmc) {
+        public HandTerminal(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base(cmc) {
             connection = new Connection.Connection(cmc);
         }
 

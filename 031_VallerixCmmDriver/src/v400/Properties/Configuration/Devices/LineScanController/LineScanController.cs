@@ -9,12 +9,29 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.LineScanCont
     {
         private Connection.Connection connection;
 
-        public LineScanController(Cmc cmc) : base (cmc) {
+        public LineScanController(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base (cmc) {
             connection = new Connection.Connection(cmc);
         }
 
         public Connection.Connection Connection {
             get { return connection; }
+        }
+
+        /// <summary>
+        /// False until a caller sets it.
+        /// </summary>
+        private bool isConfigured;
+
+        public bool IsConfigured
+        {
+            get
+            {
+                return isConfigured;
+            }
+            set
+            {
+                isConfigured = value;
+            }
         }
     }
 }

@@ -9,7 +9,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.ProbeHead
     {
         private Connection.Connection connection;
 
-        public ProbeHead(Cmc cmc) : base(cmc) {
+        public ProbeHead(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base(cmc) {
             connection = new Connection.Connection(cmc);
         }
 

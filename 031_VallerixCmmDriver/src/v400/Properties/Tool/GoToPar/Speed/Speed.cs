@@ -1,4 +1,4 @@
-using Vallerix.Cmm.Server.Interface.Properties.Tool.GoToPar.Speed;
+using Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.GoToPar.Speed;
 
 namespace Vallerix.Cmm.Driver.v400.Properties.Tool.GoToPar.Speed
 {

@@ -1,4 +1,4 @@
-using Vallerix.Cmm.Server.Interface.Properties.Tool.PtMeasPar.Accel;
+using Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.PtMeasPar.Accel;
 
 namespace Vallerix.Cmm.Driver.v400.Properties.Tool.PtMeasPar.Accel
 {

@@ -1,4 +1,4 @@
-using Vallerix.Cmm.Server.Interface.Properties.Tool.PtMeasPar.Retract;
+using Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.PtMeasPar.Retract;
 
 namespace Vallerix.Cmm.Driver.v400.Properties.Tool.PtMeasPar.Retract
 {

@@ -1,4 +1,4 @@
-using Vallerix.Cmm.Server.Interface.Properties.Tool.PtMeasPar.Speed;
+using Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.PtMeasPar.Speed;
 
 namespace Vallerix.Cmm.Driver.v400.Properties.Tool.PtMeasPar.Speed
 {

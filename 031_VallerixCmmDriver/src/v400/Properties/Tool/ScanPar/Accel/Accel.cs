@@ -1,4 +1,4 @@
-using Vallerix.Cmm.Server.Interface.Properties.Tool.ScanPar.Accel;
+using Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.ScanPar.Accel;
 
 namespace Vallerix.Cmm.Driver.v400.Properties.Tool.ScanPar.Accel
 {

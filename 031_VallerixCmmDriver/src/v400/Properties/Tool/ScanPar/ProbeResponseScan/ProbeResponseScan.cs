@@ -14,7 +14,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Tool.ScanPar.ProbeResponseScan
     /// Constructor
     /// </summary>
     /// <param name="cmc"></param>
-    public ProbeResponseScan( Cmc cmc ) : base( cmc ) { }
+    public ProbeResponseScan( Vallerix.Cmm.Driver.Devices.Cmc cmc ) : base( cmc ) { }
 
     public double ProbePointsOnOutMove
     {

@@ -1,4 +1,4 @@
-using Vallerix.Cmm.Server.Interface.Properties.Tool.ScanPar.Speed;
+using Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.ScanPar.Speed;
 
 namespace Vallerix.Cmm.Driver.v400.Properties.Tool.ScanPar.Speed
 {

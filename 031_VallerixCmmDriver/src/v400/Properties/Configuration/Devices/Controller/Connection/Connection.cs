@@ -18,7 +18,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.Controller.C
         /// </summary>
         private ConnectionTypes _type = ConnectionTypes.Ethernet;
 
-        public Connection(Cmc cmc) : base(cmc) {
+        public Connection(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base(cmc) {
             _rs232 = new Rs232.Rs232(cmc);
             _ethernet = new Ethernet.Ethernet(cmc);
         }

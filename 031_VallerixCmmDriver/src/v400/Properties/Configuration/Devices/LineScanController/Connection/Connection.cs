@@ -11,7 +11,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.LineScanCont
     {
         private Ethernet.Ethernet _ethernet;
 
-        public Connection(Cmc cmc) : base(cmc) {
+        public Connection(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base(cmc) {
             _ethernet = new Ethernet.Ethernet(cmc);
         }
 

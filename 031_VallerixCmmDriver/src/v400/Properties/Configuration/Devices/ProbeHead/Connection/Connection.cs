@@ -12,7 +12,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.ProbeHead.Co
 
         private Ethernet.Ethernet _ethernet;
 
-        public Connection(Cmc cmc) : base(cmc) {
+        public Connection(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base(cmc) {
             _rs232 = new Rs232.Rs232(cmc);
             _ethernet = new Ethernet.Ethernet(cmc);
         }

@@ -8,7 +8,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.Controller.C
     /// </summary>
     class Rs232 : Property
     {
-        public Rs232(Cmc cmc) :base(cmc) { 
+        public Rs232(Vallerix.Cmm.Driver.Devices.Cmc cmc) :base(cmc) { 
             
         }
 

@@ -8,7 +8,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.LineScanCont
     /// </summary>
     class Ethernet : Property
     {
-        public Ethernet(Cmc cmc) : base (cmc) {
+        public Ethernet(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base (cmc) {
            
         }
 

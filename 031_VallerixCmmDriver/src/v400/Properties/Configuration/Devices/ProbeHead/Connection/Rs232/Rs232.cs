@@ -9,7 +9,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.ProbeHead.Co
     /// </summary>
     class Rs232 : Property
     {
-        public Rs232(Cmc cmc) : base(cmc) { 
+        public Rs232(Vallerix.Cmm.Driver.Devices.Cmc cmc) : base(cmc) { 
             
         }
 

@@ -1,0 +1,53 @@
+using System;
+using System.IO;
+using Meltazo.Calibration.CheckForUpdatesService;
+using UpdateServer;
+using Xunit;
+
+namespace CaptureParts.Tests
+{
+    // Job 5: the capture program's software-update check against the update-server stand-in
+    // (App.config points the "ServiceSoap" endpoint at 127.0.0.1:18733).
+    public class UpdateCheckTests
+    {
+        private const string Capture = "6897DDB9-59AC-4C1F-807D-D0FF2816890A";
+
+        private static SoapServer Serve()
+        {
+            var server = new SoapServer(Releases.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "releases.xml")));
+            server.Start(18733);
+            return server;
+        }
+
+        [Fact]
+        public void OlderVersionGetsTheLatestRelease()
+        {
+            using (Serve())
+            {
+                var info = new CheckForSoftwareUpdatesService().GetLatestSoftwareVersionInfo(Capture, "client", new Version(3, 0, 2, 7)).Result;
+                Assert.True(info.UpdateIsAvailable);
+                Assert.Equal("3.1.0.0", info.ProductVersion);
+                Assert.Equal("http://127.0.0.1:8733/downloads/capture-3.1.0.0.msi", info.Url);
+                Assert.Equal(2, info.Highlights.Count);
+            }
+        }
+
+        [Fact]
+        public void CurrentVersionOrUnknownProductGetsNoUpdate()
+        {
+            using (Serve())
+            {
+                var service = new CheckForSoftwareUpdatesService();
+                Assert.False(service.GetLatestSoftwareVersionInfo(Capture, "client", new Version(3, 1, 0, 0)).Result.UpdateIsAvailable);
+                Assert.False(service.GetLatestSoftwareVersionInfo(Guid.NewGuid().ToString(), "client", new Version(1, 0, 0, 0)).Result.UpdateIsAvailable);
+            }
+        }
+
+        [Fact]
+        public void NoServerIsReportedAsCheckForUpdatesException()
+        {
+            var error = Assert.Throws<AggregateException>(() => new CheckForSoftwareUpdatesService().GetLatestSoftwareVersionInfo(Capture, "client", new Version(1, 0, 0, 0)).Wait());
+            Assert.IsType<CheckForUpdatesException>(error.InnerException);
+        }
+    }
+}
