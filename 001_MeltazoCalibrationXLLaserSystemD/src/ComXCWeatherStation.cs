@@ -10,6 +10,8 @@ using Meltazo.IO;
 
 namespace Meltazo.Calibration.XLLaserSystem.DX10Sdk
 {
+    // The readings of the older generation carry a sensor status: 061's SensorReading.
+    using Reading = Meltazo.Calibration.Sensors.SensorReading;
     // COM wrapper class to encapsulate the XCWeatherStation object
     public class ComXCWeatherStation: Connectable, IDisposable
     {
@@ -109,7 +111,7 @@ namespace Meltazo.Calibration.XLLaserSystem.DX10Sdk
 
                 // The average is refreshed only when a material sensor reported; air readings
                 // leave it unchanged.
-                if(e.Sensor.Kind == EnvironmentalSensorKind.MaterialTemperature)
+                if(e.Sensor.Kind == EnvironmentalSensorKind.MaterialTemperatureSensor)
                     m_averageMaterialTemperature = m_xcWeatherStation.AverageMaterialTemperature;
 
                 // Raised while the lock is held, so subscribers run inside it (the adaptor

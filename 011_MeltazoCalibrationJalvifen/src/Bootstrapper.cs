@@ -4,6 +4,7 @@ using System.Reflection;
 using System.Windows;
 using Microsoft.Practices.Prism.Modularity;
 using Microsoft.Practices.Prism.UnityExtensions;
+using Microsoft.Practices.Unity;
 
 namespace Meltazo.Calibration.Jalvifen
 {

@@ -103,13 +103,13 @@ namespace Vallerix.Cmm.Server.Interface
     public class CsyTransformCommand : Command
     {
         private int context;
-        private coordSysType coordSys;
+        private global::Vallerix.Cmm.Server.Interface.coordSysType coordSys;
         private bool hasX, hasY, hasZ;
         private double x, y, z;
 
         public CsyTransformCommand(int tgNum) : base(tgNum, tagIdType.CommandTag, commandNameType.CsyTransform) { }
 
-        public CsyTransformCommand(int tgNum, int inContext, coordSysType inCoordSys, bool inHasX, bool inHasY, bool inHasZ, double inX, double inY, double inZ)
+        public CsyTransformCommand(int tgNum, int inContext, global::Vallerix.Cmm.Server.Interface.coordSysType inCoordSys, bool inHasX, bool inHasY, bool inHasZ, double inX, double inY, double inZ)
             : this(tgNum)
         {
             context = inContext; coordSys = inCoordSys;
@@ -118,7 +118,7 @@ namespace Vallerix.Cmm.Server.Interface
         }
 
         public int getContext() { return context; }
-        public coordSysType getCoordSys() { return coordSys; }
+        public global::Vallerix.Cmm.Server.Interface.coordSysType getCoordSys() { return coordSys; }
         public void setHasX(bool inHasX) { hasX = inHasX; }
         public void setHasY(bool inHasY) { hasY = inHasY; }
         public void setHasZ(bool inHasZ) { hasZ = inHasZ; }

@@ -126,6 +126,15 @@ namespace Meltazo.Calibration.Valrevia.Persistence
             }
         }
 
+        /// <summary>
+        /// Adds the machine's folder under the data root, where its session catalogue is kept.
+        /// </summary>
+        public void Add(MachineInfo machine)
+        {
+            Directory.SetCurrentDirectory(m_path);
+            Directory.CreateDirectory(PersistenceModuleSettings.Instance.Settings.RootFolderPath + "\\Machines\\" + machine.Id);
+        }
+
         public MachineInfo GetFirstMachine()
         {
             return null;

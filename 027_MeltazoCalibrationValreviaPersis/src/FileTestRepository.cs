@@ -160,7 +160,86 @@ namespace Meltazo.Calibration.Valrevia.Persistence
             return true;
         }
 
+        /// <summary>
+        /// Copies the files of the given tests into the folder.
+        /// </summary>
+        public void Export(IDictionary<Guid, string> tests, string folderPath)
+        {
+            foreach (var test in tests)
+            {
+                string file = FindTestFile(test.Key);
+                File.Copy(file, Path.Combine(folderPath, Path.GetFileName(file)), true);
+            }
+        }
+
+        /// <summary>
+        /// Lists the test files of the supported formats under the data root folder.
+        /// </summary>
+        public Task<IEnumerable<TestHeader>> GetAllHeadersAsync()
+        {
+            return Task.Run(() => (IEnumerable<TestHeader>)TestFiles().Select(CreateHeader).ToList());
+        }
+
+        public Task<ITest> GetTestAsync(Guid testId)
+        {
+            return Task.Run(() => OpenTest(FindTestFile(testId), null));
+        }
+
+        /// <summary>
+        /// Finds the test files whose name holds the query's title.
+        /// </summary>
+        public Task<IEnumerable<TestHeader>> SearchAsync(SearchQuery query)
+        {
+            return QuickSearch(query.Title);
+        }
+
+        public Task<IEnumerable<TestHeader>> QuickSearch(string searchString)
+        {
+            return Task.Run(() => (IEnumerable<TestHeader>)TestFiles().Select(CreateHeader)
+                .Where(h => string.IsNullOrEmpty(searchString) || h.Name.IndexOf(searchString, StringComparison.OrdinalIgnoreCase) >= 0).ToList());
+        }
+
         #endregion
+
+        /// <summary>The file extensions of the test formats that OpenTest reads.</summary>
+        private static readonly string[] TestFileExtensions = { ".rtx", ".rtd", ".rtn", ".rta", ".rtl", ".sta" };
+
+        private IEnumerable<string> TestFiles()
+        {
+            if (!Directory.Exists(m_defaultPath))
+            {
+                return Enumerable.Empty<string>();
+            }
+
+            return Directory.EnumerateFiles(m_defaultPath, "*", SearchOption.AllDirectories)
+                .Where(f => TestFileExtensions.Contains(Path.GetExtension(f).ToLowerInvariant()));
+        }
+
+        /// <summary>A file's test id is made from its full path.</summary>
+        private static Guid FileId(string file)
+        {
+            using (var md5 = System.Security.Cryptography.MD5.Create())
+            {
+                return new Guid(md5.ComputeHash(Encoding.UTF8.GetBytes(Path.GetFullPath(file).ToLowerInvariant())));
+            }
+        }
+
+        private static TestHeader CreateHeader(string file)
+        {
+            return new TestHeader { Id = FileId(file), Name = Path.GetFileNameWithoutExtension(file), Date = File.GetLastWriteTime(file) };
+        }
+
+        private string FindTestFile(Guid testId)
+        {
+            string file = TestFiles().FirstOrDefault(f => FileId(f) == testId);
+            if (file == null)
+            {
+                throw new ArgumentException("Test not found: " + testId);
+            }
+
+            return file;
+        }
+
 
         /// <summary>
         /// Method will add any missing fields that are specific to particular test types so that other code can rely upon their existence.

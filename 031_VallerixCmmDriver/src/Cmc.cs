@@ -10,6 +10,7 @@ namespace Vallerix.Cmm.Driver
     using Vallerix.Diagnostics;
 
     using Trace = Vallerix.Diagnostics.Trace;
+    using Exception = System.Exception;
     using CmcModes = Vallerix.Cmm.Driver.Devices.CmcModes;
     using CMM_ERRORS = Vallerix.Cmm.Driver.Interface.v400.CMM_ERRORS;
     using CMM_MODES = Vallerix.Cmm.Driver.Interface.v400.CMM_MODES;
@@ -477,8 +478,8 @@ namespace Vallerix.Cmm.Driver
                     status.IsMovesBufferFull = bIsMovesBufferFull;
                     status.IsMoving = bIsMoving;
                     status.IsProbeDeflected = bIsProbeDeflected;
-                    status.ModeNumber = modeNumber;
-                    status.PhaseNumber = phaseNumber;
+                    status.ModeNumber = (CMM_MODES)modeNumber;
+                    status.PhaseNumber = (CMM_PHASES)phaseNumber;
                     status.R = r;
                     status.X = x;
                     status.Y = y;
@@ -569,8 +570,8 @@ namespace Vallerix.Cmm.Driver
                     status.IsMovesBufferFull = bIsMovesBufferFull;
                     status.IsMoving = bIsMoving;
                     status.IsProbeDeflected = bIsProbeDeflected;
-                    status.ModeNumber = modeNumber;
-                    status.PhaseNumber = phaseNumber;
+                    status.ModeNumber = (CMM_MODES)modeNumber;
+                    status.PhaseNumber = (CMM_PHASES)phaseNumber;
                     status.R = r;
                     status.X = x;
                     status.Y = y;
@@ -803,7 +804,7 @@ namespace Vallerix.Cmm.Driver
                 {
                     // AbortE is only a mode change. It goes through the same Mode setter that
                     // SetMode uses.
-                    this.cmc.Mode = CmcModes.AbortE;
+                    this.cmc.Mode = CmcModes.UserStop;
                     ret = true;
                 }
             }

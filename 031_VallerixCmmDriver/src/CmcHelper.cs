@@ -16,7 +16,7 @@ namespace Vallerix.Cmm.Driver
 		private static int baseId = 100000;
 
 		private Vallerix.Cmm.Driver.Devices.Cmc _cmc;
-		private Scanner _scanner;
+		private static Scanner _scanner;
 
 		public CmcHelper(Vallerix.Cmm.Driver.Devices.Cmc cmc)
 		{
@@ -28,7 +28,7 @@ namespace Vallerix.Cmm.Driver
 			get { return _cmc; }
 		}
 
-		public Scanner scanner
+		public static Scanner scanner
 		{
 
 			get
@@ -56,7 +56,7 @@ namespace Vallerix.Cmm.Driver
 		/// <summary>
 		/// Returns true only when val is zero; name is used in the log text.
 		/// </summary>
-		public bool SCANNER_CHECK_RETURN(Scanner m_scanner, string name, int val)
+		public static bool SCANNER_CHECK_RETURN(Scanner m_scanner, string name, int val)
 		{
 			bool ret;
 			int i = 0;
@@ -95,20 +95,20 @@ namespace Vallerix.Cmm.Driver
 		/// </summary>
 		public void SetDefaultScannerSettings()
 		{
-			SCANNER_CHECK_RETURN(scanner, "LS.SetSyncType", scanner.SetSyncType(Vallerix.Cmm.Driver.Interface.v400.EStdSyncType.ESync_Free));
+			SCANNER_CHECK_RETURN(scanner, "LS.SetSyncType", scanner.SetSyncType(Vallerix.Cmm.Driver.Interface.v400.EStdSyncType.eSyncTypeContinuousClock));
 			SCANNER_CHECK_RETURN(scanner, "LS.SetSyncClock", scanner.SetSyncClock(100));
 			SCANNER_CHECK_RETURN(scanner, "LS.SetTimeStampAtRising", scanner.SetTimeStampAtRising(true));
 			SCANNER_CHECK_RETURN(scanner, "LS.SetParameter EPar_ExposureTime", scanner.SetParameter(Vallerix.Cmm.Driver.Interface.v400.EParam.EPar_ExposureTime, 2.0));
 			SCANNER_CHECK_RETURN(scanner, "LS.SetParameter EPar_LinLogMode", scanner.SetParameter(Vallerix.Cmm.Driver.Interface.v400.EParam.EPar_LinLogMode, 3));
 			SCANNER_CHECK_RETURN(scanner, "LS.SetScannerROI", scanner.SetScannerROI(0, 0, 1024));
 			SCANNER_CHECK_RETURN(scanner, "LS.SetLaserIntensity", scanner.SetLaserIntensity(100));
-			SCANNER_CHECK_RETURN(scanner, "LS.SetClockInterface", scanner.SetClockInterface(Vallerix.Cmm.Driver.Interface.v400.ESyncInterfaces.ESync_LemoInterface));
-			SCANNER_CHECK_RETURN(scanner, "LS.SetTriggerInInterface", scanner.SetTriggerInInterface(Vallerix.Cmm.Driver.Interface.v400.ESyncInterfaces.ESync_MicroD27LInterface));
-			SCANNER_CHECK_RETURN(scanner, "LS.SetTriggerOutInterface", scanner.SetTriggerOutInterface(Vallerix.Cmm.Driver.Interface.v400.ESyncInterfaces.ESync_QDInterface));
+			SCANNER_CHECK_RETURN(scanner, "LS.SetClockInterface", scanner.SetClockInterface(Vallerix.Cmm.Driver.Interface.v400.ESyncInterfaces.eSyncLineDiff));
+			SCANNER_CHECK_RETURN(scanner, "LS.SetTriggerInInterface", scanner.SetTriggerInInterface(Vallerix.Cmm.Driver.Interface.v400.ESyncInterfaces.eSyncLineLogic));
+			SCANNER_CHECK_RETURN(scanner, "LS.SetTriggerOutInterface", scanner.SetTriggerOutInterface(Vallerix.Cmm.Driver.Interface.v400.ESyncInterfaces.eSyncLineOC));
 			// DelayTime is a property assignment with no return code, so it cannot go through the
 			// check.
 			scanner.DelayTime = 1.0;
-			SCANNER_CHECK_RETURN(scanner, "LS.SetQualityFilterType", scanner.SetQualityFilterType(Vallerix.Cmm.Driver.Interface.v400.EQualityFilterType.EQFT_NoFilter));
+			SCANNER_CHECK_RETURN(scanner, "LS.SetQualityFilterType", scanner.SetQualityFilterType(Vallerix.Cmm.Driver.Interface.v400.EQualityFilterType.EQualityFilterWeak));
 		}
 	}
 }

@@ -2,6 +2,7 @@ using System;
 using Vallerix.Cmm.Driver.Interface.v400;
 using Vallerix.Cmm.Driver.Devices;
 using Vallerix.Diagnostics;
+using Exception = System.Exception;
 
 namespace Vallerix.Cmm.Driver
 {
@@ -30,7 +31,7 @@ namespace Vallerix.Cmm.Driver
 					// Sends are serialized on the shared controller object.
 					lock (cmc)
 					{
-						int s = cmc.HandTerminal.Send(command,out response);
+						int s = cmc.HandTerminal.Send(command,ref response);
 						// Any non-negative status counts as success.
 						success = s >= 0;
 					}

@@ -31,7 +31,7 @@ namespace Vallerix.Cmm.Driver
                         success = s >= 0;
                     }
                 }
-                catch (Exception e)
+                catch (System.Exception e)
                 {
                     Trace.TraceEvent(GetType().FullName, version, System.Diagnostics.TraceEventType.Error, baseId + 1, e.ToString());
                 }

@@ -9,6 +9,14 @@ namespace Vallerix.Cmm.Driver
     /// </summary>
     public class Scanner
     {
+        /// <summary>
+        /// Scanner channels; the number is what Connect is given.
+        /// </summary>
+        public enum Channel
+        {
+            Axis1 = 1
+        }
+
         private IntPtr pInstance;
 		private double _delayTime = 0.0;
 

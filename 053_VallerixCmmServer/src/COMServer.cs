@@ -29,7 +29,7 @@ namespace Vallerix.Cmm.Server
 	[Guid(ClassId)]
 	[ComSourceInterfaces(typeof(IServerEvents), typeof(ICmcServerEvents), typeof(IProbeHeadEvents), typeof(IHandTerminalEvents))]
 	public class COMServer : ReferenceCountedObject, 
-							 IServer,
+							 Vallerix.Cmm.Server.Interface.IServer,
 							 ICmcServer,
 			                 ICmc
 		{

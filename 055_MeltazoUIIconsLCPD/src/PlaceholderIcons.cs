@@ -54,6 +54,28 @@ namespace Meltazo.UI.Icons.LCPD
     public Yaw() : base(PlaceholderShapes.Names, PlaceholderShapes.Turn, PlaceholderShapes.Fills("UI.BrushesDefault"), PlaceholderShapes.Opacities) { }
   }
 
+  public class Messages : IconPresenter
+  {
+    public Messages() : this(PlaceholderShapes.Bubble, "UI.BrushesDefault") { }
+
+    protected Messages(List<string> shape, string fill) : base(PlaceholderShapes.Names, shape, PlaceholderShapes.Fills(fill), PlaceholderShapes.Opacities) { }
+  }
+
+  public class MessageError : Messages
+  {
+    public MessageError() : base(PlaceholderShapes.Dot, "UI.BrushesRed") { }
+  }
+
+  public class MessageQuestion : Messages
+  {
+    public MessageQuestion() : base(PlaceholderShapes.Dot, "UI.BrushesBlue") { }
+  }
+
+  public class MessageWarning : Messages
+  {
+    public MessageWarning() : base(PlaceholderShapes.Warning, "UI.BrushesOrange") { }
+  }
+
   internal static class PlaceholderShapes
   {
     internal static List<string> Names => new List<string> { "Default0", "Default1", "Compact0", "Compact1" };
@@ -67,6 +89,10 @@ namespace Meltazo.UI.Icons.LCPD
     internal static List<string> Mast => Shape("M15,4L17,4 17,28 15,28z M8,8L24,8 24,10 8,10z M10,14L22,14 22,16 10,16z", "M55,10L57,10 57,22 55,22z M51,12L61,12 61,13 51,13z M52,15L60,15 60,16 52,16z");
 
     internal static List<string> Turn => Shape("M6,16A10,10 0 1 1 16,26L16,23A7,7 0 1 0 9,16L12,16 7.5,21 3,16z", "M51,16A5,5 0 1 1 56,21L56,19.5A3.5,3.5 0 1 0 52.5,16L54,16 51.7,18.5 49.5,16z");
+
+    internal static List<string> Bubble => Shape("M5,6L27,6 27,22 14,22 8,27 8,22 5,22z", "M50,10L62,10 62,19 55,19 52,22 52,19 50,19z");
+
+    internal static List<string> Warning => Shape("M16,4L29,27 3,27z", "M56,9L63,22 49,22z");
 
     internal static List<string> Fills(string fill) => new List<string> { "UI.BrushesDefault", fill, "UI.BrushesDefault", fill };
 

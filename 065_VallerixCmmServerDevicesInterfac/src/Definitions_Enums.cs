@@ -19,7 +19,7 @@ namespace Vallerix.Cmm.Server.Devices.Interface
         hwindividual = FAILED, rcUnspecified = FAILED, SERVER_ERROR = FAILED,
 
         CMM_BUSY = 2,
-        CMC_BUSY = CMM_BUSY, devicebusy = CMM_BUSY, RET_BUSY = CMM_BUSY, misalignedSeries = CMM_BUSY,
+        CMC_BUSY = CMM_BUSY, devicebusy = CMM_BUSY, RET_BUSY = CMM_BUSY,
 
         CMM_NOT_INITIALIZED = 3,
         CMC_NOT_INITIALIZED = CMM_NOT_INITIALIZED, RET_NOT_INITIALIZED = CMM_NOT_INITIALIZED,
@@ -32,7 +32,7 @@ namespace Vallerix.Cmm.Server.Devices.Interface
         ERROR_COMMUNICATION = CMM_COMMUNICATION_ERROR, workpiececollision = CMM_COMMUNICATION_ERROR,
 
         RC_CMM_DRIVER_ERROR = 6,
-        RETURN_CODE_WPC_MOTION_ERROR = RC_CMM_DRIVER_ERROR,
+        RETURN_CODE_WPC_MOTION_ERROR = RC_CMM_DRIVER_ERROR, misalignedSeries = RC_CMM_DRIVER_ERROR,
 
         CMM_TIMEOUT = 7,
         RET_TIMEOUT = CMM_TIMEOUT,
@@ -335,13 +335,13 @@ namespace Vallerix.Cmm.Server.Devices.Interface
     public enum SERVER_CMM_MODE
     {
         CMM_MODE_UNKNOWN = 0,
-        Idle = CMM_MODE_UNKNOWN,
         CMM_MODE_AUTO = 1,
         MODE_AUTO = CMM_MODE_AUTO, CMM_AUTO_MODE = CMM_MODE_AUTO, Auto = CMM_MODE_AUTO, NORMAL = CMM_MODE_AUTO,
+        // The device server asks for these with the joystick and user-stop modes of the
+        // controller, which it reads back as the manual mode.
         CMM_MODE_MANUAL = 2,
-        CMM_MODE_JOYSTICK = CMM_MODE_MANUAL,
+        CMM_MODE_JOYSTICK = CMM_MODE_MANUAL, PASSIVE = CMM_MODE_MANUAL, Idle = CMM_MODE_MANUAL,
         CMM_MODE_PASSIVE = 3,
-        PASSIVE = CMM_MODE_PASSIVE,
         CMM_MODE_TEACH = 4,
         CMM_MODE_OTHER = 5,
     }

@@ -256,8 +256,13 @@ namespace Vallerix.Cmm.Server.Devices
     {
         WPC_POSITION = 0,
         WPC_MEASURE,
+        WPC_NO_MEASURE,
+        WPC_PAUSE,
+        WPC_MOTION_END,
 
         WPC_CIRCULAR_POSITION = 5,
+        WPC_SCAN_PLANE_START_POINT,
+        WPC_SCAN_PLANE_END_POINT,
         WPC_DWELL_MOVE = 8,
 
         /// <summary>

@@ -419,7 +419,7 @@ namespace Vallerix.Cmm.Server.Devices
                 {                 
                    // The status values are written under the lock, but the response code is
                    // checked after the lock is released.
-                   resp = o_GetXtdStatus(out status, out statusxtd);
+                   resp = o_GetXtdStatus(ref status, ref statusxtd);
                 }
                 if ((int)resp.Code < 0)
                 {
@@ -443,7 +443,7 @@ namespace Vallerix.Cmm.Server.Devices
                 tResponse resp;
                 lock (m_CommLock)
                 {                 
-                   resp = o_GetStatus(out status);
+                   resp = o_GetStatus(ref status);
                 }
                 if ((int)resp.Code < 0)
                 {
@@ -497,7 +497,7 @@ namespace Vallerix.Cmm.Server.Devices
                 tResponse resp;
                 lock (m_CommLock)
                 {                 
-                   resp = o_GetProp(name, out value);
+                   resp = o_GetProp(name, ref value);
                 }
                 if ((int)resp.Code < 0)
                 {
@@ -545,7 +545,7 @@ namespace Vallerix.Cmm.Server.Devices
                 tResponse resp;
                 lock (m_CommLock)
                 {                 
-                   resp = o_EnumProp(name, out props);
+                   resp = o_EnumProp(name, ref props);
                 }
                 if ((int)resp.Code < 0)
                 {
@@ -569,7 +569,7 @@ namespace Vallerix.Cmm.Server.Devices
                 tResponse resp;
                 lock (m_CommLock)
                 {                 
-                   resp = o_EnumAllProp(name, out props);
+                   resp = o_EnumAllProp(name, ref props);
                 }
                 if ((int)resp.Code < 0)
                 {
@@ -593,7 +593,7 @@ namespace Vallerix.Cmm.Server.Devices
                 tResponse resp;
                 lock (m_CommLock)
                 {                 
-                   resp = o_Controller_Send(name, out value);
+                   resp = o_Controller_Send(name, ref value);
                 }
                 if ((int)resp.Code < 0)
                 {
@@ -622,7 +622,7 @@ namespace Vallerix.Cmm.Server.Devices
                     trace(true, "WPCInterface.wpcSetMoves", "Attempt sending moves ... Count=" + mps.Length);     
                     // The driver receives mps by ref and may replace the array; count reports how
                     // many moves it accepted.
-                    resp = o_SetMoves(ref mps, out count);
+                    resp = o_SetMoves(ref mps, ref count);
                 }
                 if ((int)resp.Code < 0)
                 {
@@ -694,7 +694,7 @@ namespace Vallerix.Cmm.Server.Devices
                 tResponse resp;
                 lock (m_CommLock)
                 {                 
-                   resp = o_GetProbePoints(out pps, out count);
+                   resp = o_GetProbePoints(ref pps, ref count);
                 }
                 if ((int)resp.Code < 0)
                 {

@@ -15,53 +15,53 @@ namespace Vallerix.Cmm.Server.Devices
 		/// </summary>
 		public event Action<CMM_MODES> o_ModeChanged
 		{
-			add { b += value; }
-			remove { b -= value; }
+			add { onCmmModeChanged += value; }
+			remove { onCmmModeChanged -= value; }
 		}
 		public event Action<CMM_ERROR> o_Error
 		{
-			add { c += value; }
-			remove { c -= value; }
+			add { onCmmError += value; }
+			remove { onCmmError -= value; }
 		}
 		public event Action<tCmcPosition> o_ActualPosition
 		{
-			add { d += value; }
-			remove { d -= value; }
+			add { onPositionChanged += value; }
+			remove { onPositionChanged -= value; }
 		}
 		public event Action<CMM_HOME_STATUS> o_HomeStatus
 		{
-			add { e += value; }
-			remove { e -= value; }
+			add { onHomeStatus += value; }
+			remove { onHomeStatus -= value; }
 		}
 		public event Action<int, EOM_STATUS, tCmcPosition> o_GoTo
 		{
-			add { f += value; }
-			remove { f -= value; }
+			add { onRoutedPoint += value; }
+			remove { onRoutedPoint -= value; }
 		}
 		public event Action<int, MEAS_STATUS, tProbePoint[]> o_PtMeas
 		{
-			add { g += value; }
-			remove { g -= value; }
+			add { onProbedPoint += value; }
+			remove { onProbedPoint -= value; }
 		}
 		public event Action<CMM_CALIB_STATUS> o_CalibStatus
 		{
-			add { h += value; }
-			remove { h -= value; }
+			add { onCalibStatus += value; }
+			remove { onCalibStatus -= value; }
 		}
 		public event Action<CALIB_RETURN_CODE, tCalibrationResult> o_Calibrated
 		{
-			add { i += value; }
-			remove { i -= value; }
+			add { onCalibResult1 += value; }
+			remove { onCalibResult1 -= value; }
 		}
 		public event Action<CALIB_RETURN_CODE, tCalibrationResult> o_Qualified
 		{
-			add { j += value; }
-			remove { j -= value; }
+			add { onCalibResult2 += value; }
+			remove { onCalibResult2 -= value; }
 		}
 		public event Action<CALIB_RETURN_CODE, tCalibrationResult> o_Validated
 		{
-			add { k += value; }
-			remove { k -= value; }
+			add { onCalibResult3 += value; }
+			remove { onCalibResult3 -= value; }
 		}
 		#endregion
 		#region WPC Command Methods
@@ -70,14 +70,14 @@ namespace Vallerix.Cmm.Server.Devices
 			// Each command below follows one pattern: a handler that is not attached gives
 			// RC_SERVER_EVENTS_ERROR, and any driver code other than CMM_NO_ERROR is traced and
 			// reported as RC_CMM_DRIVER_ERROR.
-			if (aj == null)
+			if (cmcProbeSetDeflection == null)
 			{
 				trace(true, "WPC_CMM.i_SetMaximumDeflection", "problem in event setup!");
 				return RETURN_CODE.RC_SERVER_EVENTS_ERROR;
 			}
-			tResponse result = aj(deflection);
+			tResponse result = cmcProbeSetDeflection(deflection);
 
-			if (result.Code != RETURN_CODES.CMM_NO_ERROR)
+			if (result.Code != RETURN_CODES.RC_OK)
 			{
 				trace(true, "WPC_CMM.i_SetMaximumDeflection", "o_Probe_SetMaximumDeflection Error=" + result.Code + "!");
 				return RETURN_CODE.RC_CMM_DRIVER_ERROR;
@@ -87,14 +87,14 @@ namespace Vallerix.Cmm.Server.Devices
 
 		public RETURN_CODE i_SetMinimumDeflectionForMeas(double deflection)
 		{
-			if (ak == null)
+			if (cmcProbeDoubleHandler2 == null)
 			{
 				trace(true, "WPC_CMM.i_SetMinimumDeflectionForMeas", "problem in event setup!");
 				return RETURN_CODE.RC_SERVER_EVENTS_ERROR;
 			}
-			tResponse result = ak(deflection);
+			tResponse result = cmcProbeDoubleHandler2(deflection);
 
-			if (result.Code != RETURN_CODES.CMM_NO_ERROR)
+			if (result.Code != RETURN_CODES.RC_OK)
 			{
 				trace(true, "WPC_CMM.i_SetMinimumDeflectionForMeas", "o_Probe_SetMinimumDeflectionForMeas Error=" + result.Code + "!");
 				return RETURN_CODE.RC_CMM_DRIVER_ERROR;
@@ -104,16 +104,16 @@ namespace Vallerix.Cmm.Server.Devices
 
 		public RETURN_CODE i_GetActualDeflection(ref tDeflection deflection)
 		{
-			if (ag == null)
+			if (cmcProbeGetActualDeflection == null)
 			{
 				trace(true, "WPC_CMM.i_GetActualDeflection", "problem in event setup!");
 				return RETURN_CODE.RC_SERVER_EVENTS_ERROR;
 			}
 			// The driver fills the deflection through the ref argument; the caller's value is only
 			// meaningful when RC_SUCCESS is returned.
-			tResponse result = ag(ref deflection);
+			tResponse result = cmcProbeGetActualDeflection(ref deflection);
 
-			if (result.Code != RETURN_CODES.CMM_NO_ERROR)
+			if (result.Code != RETURN_CODES.RC_OK)
 			{
 				trace(true, "WPC_CMM.i_GetActualDeflection", "o_Probe_GetActualDeflection Error=" + result.Code + "!");
 				return RETURN_CODE.RC_CMM_DRIVER_ERROR;
@@ -123,14 +123,14 @@ namespace Vallerix.Cmm.Server.Devices
 
 		public RETURN_CODE i_GetCalibrationMatrix(ref tMatrix matrix)
 		{
-			if (am == null)
+			if (cmcProbeGetCalibrationMatrix == null)
 			{
 				trace(true, "WPC_CMM.i_GetCalibrationMatrix", "problem in event setup!");
 				return RETURN_CODE.RC_SERVER_EVENTS_ERROR;
 			}
-			tResponse result = am(ref matrix);
+			tResponse result = cmcProbeGetCalibrationMatrix(ref matrix);
 
-			if (result.Code != RETURN_CODES.CMM_NO_ERROR)
+			if (result.Code != RETURN_CODES.RC_OK)
 			{
 				trace(true, "WPC_CMM.i_GetCalibrationMatrix", "o_Probe_GetCalibrationMatrix Error=" + result.Code + "!");
 				return RETURN_CODE.RC_CMM_DRIVER_ERROR;
@@ -142,14 +142,14 @@ namespace Vallerix.Cmm.Server.Devices
 		{
 			// Both handlers are checked up front so a missing mode handler cannot leave a matrix
 			// written with the mode never updated.
-			if (al == null || ad == null)
+			if (cmcProbeSetCalibrationMatrix == null || cmcSetMode == null)
 			{
 				trace(true, "WPC_CMM.i_SetCalibrationMatrix", "problem in event setup!");
 				return RETURN_CODE.RC_SERVER_EVENTS_ERROR;
 			}
-			tResponse result = al(matrix);
+			tResponse result = cmcProbeSetCalibrationMatrix(matrix);
 
-			if (result.Code != RETURN_CODES.CMM_NO_ERROR)
+			if (result.Code != RETURN_CODES.RC_OK)
 			{
 				trace(true, "WPC_CMM.i_SetCalibrationMatrix", "o_Probe_SetCalibrationMatrix Error=" + result.Code + "!");
 				return RETURN_CODE.RC_CMM_DRIVER_ERROR;
@@ -160,10 +160,10 @@ namespace Vallerix.Cmm.Server.Devices
             // It will inform the client apps when it changes so that they know
             // that they are not accepting using uncompensated kinematics anymore
             // and that all environment and error maps are in operation now.
-            result = ad(CMM_MODES.CENV);
+            result = cmcSetMode(CMM_MODES.CM_059_LOAD_PROBE_CALIBRATION);
 			// The mode switch to CENV runs only after the driver has accepted the matrix, so a
 			// rejected matrix never changes the mode.
-			if (result.Code != RETURN_CODES.CMM_NO_ERROR)
+			if (result.Code != RETURN_CODES.RC_OK)
 			{
 				trace(true, "WPC_CMM.i_SetCalibrationMatrix", "o_SetMode Error=" + result.Code + "!");
 				return RETURN_CODE.RC_CMM_DRIVER_ERROR;
@@ -172,14 +172,14 @@ namespace Vallerix.Cmm.Server.Devices
 		}
 		public RETURN_CODE i_SetZeroDeflectionProbePointsEnabled(bool value)
 		{
-			if (an == null)
+			if (cmcBoolHandler2 == null)
 			{
 				trace(true, "WPC_CMM.i_SetSetZeroDeflectionProbePointsEnabled", "problem in event setup!");
 				return RETURN_CODE.RC_SERVER_EVENTS_ERROR;
 			}
-			tResponse result = an(value);
+			tResponse result = cmcBoolHandler2(value);
 
-			if (result.Code != RETURN_CODES.CMM_NO_ERROR)
+			if (result.Code != RETURN_CODES.RC_OK)
 			{
 				trace(true, "WPC_CMM.i_SetSetZeroDeflectionProbePointsEnabled", "o_Probe_SetSetZeroDeflectionProbePointsEnabled Error=" + result.Code + "!");
 				return RETURN_CODE.RC_CMM_DRIVER_ERROR;
@@ -191,7 +191,7 @@ namespace Vallerix.Cmm.Server.Devices
 		{
 			// Both the mode handler and the offset handler must be wired, since homing uses both
 			// in turn.
-			if (ad == null || ao == null)
+			if (cmcSetMode == null || cmcProbeGetZeroDeflectionOffset == null)
 			{
 				trace(true, "WPC_CMM.i_HomeProbe", "problem in event setup!");
 				return RETURN_CODE.RC_SERVER_EVENTS_ERROR;
@@ -199,15 +199,15 @@ namespace Vallerix.Cmm.Server.Devices
 			// Homing first needs the driver in CHTP mode; if the mode change fails, the offsets
 			// are never requested and the caller sees RC_REQUEST_DENIED rather than a driver
 			// error.
-			if (CmmSetMode(CMM_MODES.CHTP) != RETURN_CODE.RC_SUCCESS)
+			if (CmmSetMode(CMM_MODES.CM_018_HOME_PROBE) != RETURN_CODE.RC_SUCCESS)
 			{
 				return RETURN_CODE.RC_REQUEST_DENIED;
 			}
 			// The offsets come back through the ref argument; on a driver error the method returns
 			// without any reset of the caller's struct.
-			tResponse result = ao(ref offsets);
+			tResponse result = cmcProbeGetZeroDeflectionOffset(ref offsets);
 
-			if (result.Code != RETURN_CODES.CMM_NO_ERROR)
+			if (result.Code != RETURN_CODES.RC_OK)
 			{
 				trace(true, "WPC_CMM.i_HomeProbe", "o_Probe_GetZeroDeflectionOffset Error=" + result.Code + "!");
 				return RETURN_CODE.RC_CMM_DRIVER_ERROR;
@@ -217,14 +217,14 @@ namespace Vallerix.Cmm.Server.Devices
 		#endregion `HOME_PROBE methods
 		public RETURN_CODE i_SetMovesBufferLocked(bool value)
 		{
-			if (ar == null)
+			if (cmcBoolHandler3 == null)
 			{
 				trace(true, "WPC_CMM.i_SetMovesBufferLocked", "problem in event setup!");
 				return RETURN_CODE.RC_SERVER_EVENTS_ERROR;
 			}
-			tResponse result = ar(value);
+			tResponse result = cmcBoolHandler3(value);
 
-			if (result.Code != RETURN_CODES.CMM_NO_ERROR)
+			if (result.Code != RETURN_CODES.RC_OK)
 			{
 				trace(true, "WPC_CMM.i_SetMovesBufferLocked", "o_SetMovesBufferLocked Error=" + result.Code + "!");
 				return RETURN_CODE.RC_CMM_DRIVER_ERROR;

@@ -26,7 +26,7 @@ namespace Vallerix.Cmm.Server.Devices
                 Action<CMM_ALIGN_STATUS, PH_ERROR> x;
                 // The field is read once before the loop. Later passes reuse the value
                 // CompareExchange returned, so no extra read can race with the swap.
-                Action<CMM_ALIGN_STATUS, PH_ERROR> y = this.l;
+                Action<CMM_ALIGN_STATUS, PH_ERROR> y = this.onAlignStatus;
 
                 do
                 {
@@ -39,7 +39,7 @@ namespace Vallerix.Cmm.Server.Devices
                     // snapshot x. If another thread changed it in between, CompareExchange returns
                     // that newer value, the loop retries with it, and neither thread's handler is
                     // lost.
-                    y = Interlocked.CompareExchange<Action<CMM_ALIGN_STATUS, PH_ERROR>>(ref this.l, z, x);
+                    y = Interlocked.CompareExchange<Action<CMM_ALIGN_STATUS, PH_ERROR>>(ref this.onAlignStatus, z, x);
                 }
                 while (y != x);
             }
@@ -47,7 +47,7 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Action<CMM_ALIGN_STATUS, PH_ERROR> x;
-                Action<CMM_ALIGN_STATUS, PH_ERROR> y = this.l;
+                Action<CMM_ALIGN_STATUS, PH_ERROR> y = this.onAlignStatus;
 
                 do
                 {
@@ -59,7 +59,7 @@ namespace Vallerix.Cmm.Server.Devices
                     // When nothing was removed, z equals x and the swap just writes back the same
                     // list. The loop still exits on the first pass unless another thread
                     // intervened.
-                    y = Interlocked.CompareExchange<Action<CMM_ALIGN_STATUS, PH_ERROR>>(ref this.l, z, x);
+                    y = Interlocked.CompareExchange<Action<CMM_ALIGN_STATUS, PH_ERROR>>(ref this.onAlignStatus, z, x);
                 }
                 while (y != x);
             }
@@ -73,13 +73,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Action<tAlignment> x;
-                Action<tAlignment> y = this.m;
+                Action<tAlignment> y = this.onAlignment;
 
                 do
                 {
                     x = y;
                     Action<tAlignment> z = (Action<tAlignment>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Action<tAlignment>>(ref this.m, z, x);
+                    y = Interlocked.CompareExchange<Action<tAlignment>>(ref this.onAlignment, z, x);
                 }
                 while (y != x);
             }
@@ -87,13 +87,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Action<tAlignment> x;
-                Action<tAlignment> y = this.m;
+                Action<tAlignment> y = this.onAlignment;
 
                 do
                 {
                     x = y;
                     Action<tAlignment> z = (Action<tAlignment>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Action<tAlignment>>(ref this.m, z, x);
+                    y = Interlocked.CompareExchange<Action<tAlignment>>(ref this.onAlignment, z, x);
                 }
                 while (y != x);
             }
@@ -108,13 +108,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Action<CMM_ABORT_STATUS> x;
-                Action<CMM_ABORT_STATUS> y = this.n;
+                Action<CMM_ABORT_STATUS> y = this.onAbortStatus;
 
                 do
                 {
                     x = y;
                     Action<CMM_ABORT_STATUS> z = (Action<CMM_ABORT_STATUS>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Action<CMM_ABORT_STATUS>>(ref this.n, z, x);
+                    y = Interlocked.CompareExchange<Action<CMM_ABORT_STATUS>>(ref this.onAbortStatus, z, x);
                 }
                 while (y != x);
             }
@@ -122,13 +122,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Action<CMM_ABORT_STATUS> x;
-                Action<CMM_ABORT_STATUS> y = this.n;
+                Action<CMM_ABORT_STATUS> y = this.onAbortStatus;
 
                 do
                 {
                     x = y;
                     Action<CMM_ABORT_STATUS> z = (Action<CMM_ABORT_STATUS>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Action<CMM_ABORT_STATUS>>(ref this.n, z, x);
+                    y = Interlocked.CompareExchange<Action<CMM_ABORT_STATUS>>(ref this.onAbortStatus, z, x);
                 }
                 while (y != x);
             }
@@ -143,13 +143,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Action<ISO10360_RETURN_CODE, tISO10360Result> x;
-                Action<ISO10360_RETURN_CODE, tISO10360Result> y = this.o;
+                Action<ISO10360_RETURN_CODE, tISO10360Result> y = this.onIso10360Result;
 
                 do
                 {
                     x = y;
                     Action<ISO10360_RETURN_CODE, tISO10360Result> z = (Action<ISO10360_RETURN_CODE, tISO10360Result>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Action<ISO10360_RETURN_CODE, tISO10360Result>>(ref this.o, z, x);
+                    y = Interlocked.CompareExchange<Action<ISO10360_RETURN_CODE, tISO10360Result>>(ref this.onIso10360Result, z, x);
                 }
                 while (y != x);
             }
@@ -157,13 +157,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Action<ISO10360_RETURN_CODE, tISO10360Result> x;
-                Action<ISO10360_RETURN_CODE, tISO10360Result> y = this.o;
+                Action<ISO10360_RETURN_CODE, tISO10360Result> y = this.onIso10360Result;
 
                 do
                 {
                     x = y;
                     Action<ISO10360_RETURN_CODE, tISO10360Result> z = (Action<ISO10360_RETURN_CODE, tISO10360Result>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Action<ISO10360_RETURN_CODE, tISO10360Result>>(ref this.o, z, x);
+                    y = Interlocked.CompareExchange<Action<ISO10360_RETURN_CODE, tISO10360Result>>(ref this.onIso10360Result, z, x);
                 }
                 while (y != x);
             }
@@ -177,13 +177,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Action<ISO10360_STATUS> x;
-                Action<ISO10360_STATUS> y = this.p;
+                Action<ISO10360_STATUS> y = this.onIso10360Status;
 
                 do
                 {
                     x = y;
                     Action<ISO10360_STATUS> z = (Action<ISO10360_STATUS>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Action<ISO10360_STATUS>>(ref this.p, z, x);
+                    y = Interlocked.CompareExchange<Action<ISO10360_STATUS>>(ref this.onIso10360Status, z, x);
                 }
 
                 while (y != x);
@@ -192,13 +192,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Action<ISO10360_STATUS> x;
-                Action<ISO10360_STATUS> y = this.p;
+                Action<ISO10360_STATUS> y = this.onIso10360Status;
 
                 do
                 {
                     x = y;
                     Action<ISO10360_STATUS> z = (Action<ISO10360_STATUS>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Action<ISO10360_STATUS>>(ref this.p, z, x);
+                    y = Interlocked.CompareExchange<Action<ISO10360_STATUS>>(ref this.onIso10360Status, z, x);
                 }
 
                 while (y != x);
@@ -213,13 +213,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Action<ZRZ_RETURN_CODE, tZRZResult> x;
-                Action<ZRZ_RETURN_CODE, tZRZResult> y = this.q;
+                Action<ZRZ_RETURN_CODE, tZRZResult> y = this.onZrzResult;
 
                 do
                 {
                     x = y;
                     Action<ZRZ_RETURN_CODE, tZRZResult> z = (Action<ZRZ_RETURN_CODE, tZRZResult>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Action<ZRZ_RETURN_CODE, tZRZResult>>(ref this.q, z, x);
+                    y = Interlocked.CompareExchange<Action<ZRZ_RETURN_CODE, tZRZResult>>(ref this.onZrzResult, z, x);
                 }
                 while (y != x);
             }
@@ -227,13 +227,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Action<ZRZ_RETURN_CODE, tZRZResult> x;
-                Action<ZRZ_RETURN_CODE, tZRZResult> y = this.q;
+                Action<ZRZ_RETURN_CODE, tZRZResult> y = this.onZrzResult;
 
                 do
                 {
                     x = y;
                     Action<ZRZ_RETURN_CODE, tZRZResult> z = (Action<ZRZ_RETURN_CODE, tZRZResult>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Action<ZRZ_RETURN_CODE, tZRZResult>>(ref this.q, z, x);
+                    y = Interlocked.CompareExchange<Action<ZRZ_RETURN_CODE, tZRZResult>>(ref this.onZrzResult, z, x);
                 }
                 while (y != x);
             }
@@ -247,13 +247,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Action<ZRZ_STATUS> x;
-                Action<ZRZ_STATUS> y = this.r;
+                Action<ZRZ_STATUS> y = this.onZrzStatus;
 
                 do
                 {
                     x = y;
                     Action<ZRZ_STATUS> z = (Action<ZRZ_STATUS>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Action<ZRZ_STATUS>>(ref this.r, z, x);
+                    y = Interlocked.CompareExchange<Action<ZRZ_STATUS>>(ref this.onZrzStatus, z, x);
                 }
                 while (y != x);
             }
@@ -261,13 +261,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Action<ZRZ_STATUS> x;
-                Action<ZRZ_STATUS> y = this.r;
+                Action<ZRZ_STATUS> y = this.onZrzStatus;
 
                 do
                 {
                     x = y;
                     Action<ZRZ_STATUS> z = (Action<ZRZ_STATUS>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Action<ZRZ_STATUS>>(ref this.r, z, x);
+                    y = Interlocked.CompareExchange<Action<ZRZ_STATUS>>(ref this.onZrzStatus, z, x);
                 }
                 while (y != x);
             }
@@ -282,13 +282,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Func<string, int> x;
-                Func<string, int> y = this.u;
+                Func<string, int> y = this.cmcCommandHandler;
 
                 do
                 {
                     x = y;
                     Func<string, int> z = (Func<string, int>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Func<string, int>>(ref this.u, z, x);
+                    y = Interlocked.CompareExchange<Func<string, int>>(ref this.cmcCommandHandler, z, x);
                 }
                 while (y != x);
             }
@@ -296,13 +296,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Func<string, int> x;
-                Func<string, int> y = this.u;
+                Func<string, int> y = this.cmcCommandHandler;
 
                 do
                 {
                     x = y;
                     Func<string, int> z = (Func<string, int>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Func<string, int>>(ref this.u, z, x);
+                    y = Interlocked.CompareExchange<Func<string, int>>(ref this.cmcCommandHandler, z, x);
                 }
                 while (y != x);
             }
@@ -318,13 +318,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Func<tResponse> x;
-                Func<tResponse> y = this.v;
+                Func<tResponse> y = this.cmcResponseHandler1;
 
                 do
                 {
                     x = y;
                     Func<tResponse> z = (Func<tResponse>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.v, z, x);
+                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.cmcResponseHandler1, z, x);
                 }
                 while (y != x);
             }
@@ -332,13 +332,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Func<tResponse> x;
-                Func<tResponse> y = this.v;
+                Func<tResponse> y = this.cmcResponseHandler1;
 
                 do
                 {
                     x = y;
                     Func<tResponse> z = (Func<tResponse>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.v, z, x);
+                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.cmcResponseHandler1, z, x);
                 }
                 while (y != x);
             }
@@ -352,13 +352,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Func<tResponse> x;
-                Func<tResponse> y = this.w;
+                Func<tResponse> y = this.cmcResponseHandler2;
 
                 do
                 {
                     x = y;
                     Func<tResponse> z = (Func<tResponse>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.w, z, x);
+                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.cmcResponseHandler2, z, x);
                 }
                 while (y != x);
             }
@@ -366,13 +366,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Func<tResponse> x;
-                Func<tResponse> y = this.w;
+                Func<tResponse> y = this.cmcResponseHandler2;
 
                 do
                 {
                     x = y;
                     Func<tResponse> z = (Func<tResponse>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.w, z, x);
+                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.cmcResponseHandler2, z, x);
                 }
                 while (y != x);
             }
@@ -391,13 +391,13 @@ namespace Vallerix.Cmm.Server.Devices
                 // the "this." prefix is what selects the field here and in the other property
                 // accessors below; dropping it would compare and swap a local instead of the
                 // stored handler list.
-                Func<string, string, tResponse> y = this.x;
+                Func<string, string, tResponse> y = this.cmcTwoStringHandler;
 
                 do
                 {
                     x = y;
                     Func<string, string, tResponse> z = (Func<string, string, tResponse>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Func<string, string, tResponse>>(ref this.x, z, x);
+                    y = Interlocked.CompareExchange<Func<string, string, tResponse>>(ref this.cmcTwoStringHandler, z, x);
                 }
                 while (y != x);
             }
@@ -405,13 +405,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Func<string, string, tResponse> x;
-                Func<string, string, tResponse> y = this.x;
+                Func<string, string, tResponse> y = this.cmcTwoStringHandler;
 
                 do
                 {
                     x = y;
                     Func<string, string, tResponse> z = (Func<string, string, tResponse>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Func<string, string, tResponse>>(ref this.x, z, x);
+                    y = Interlocked.CompareExchange<Func<string, string, tResponse>>(ref this.cmcTwoStringHandler, z, x);
                 }
                 while (y != x);
             }
@@ -426,13 +426,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 d_Cmc_GetProp x;
-                d_Cmc_GetProp y = this.y;
+                d_Cmc_GetProp y = this.cmcGetProp;
 
                 do
                 {
                     x = y;
                     d_Cmc_GetProp z = (d_Cmc_GetProp)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<d_Cmc_GetProp>(ref this.y, z, x);
+                    y = Interlocked.CompareExchange<d_Cmc_GetProp>(ref this.cmcGetProp, z, x);
                 }
                 while (y != x);
             }
@@ -440,13 +440,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 d_Cmc_GetProp x;
-                d_Cmc_GetProp y = this.y;
+                d_Cmc_GetProp y = this.cmcGetProp;
 
                 do
                 {
                     x = y;
                     d_Cmc_GetProp z = (d_Cmc_GetProp)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<d_Cmc_GetProp>(ref this.y, z, x);
+                    y = Interlocked.CompareExchange<d_Cmc_GetProp>(ref this.cmcGetProp, z, x);
                 }
                 while (y != x);
             }
@@ -460,13 +460,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 d_Cmc_EnumProp x;
-                d_Cmc_EnumProp y = this.z;
+                d_Cmc_EnumProp y = this.cmcEnumProp;
 
                 do
                 {
                     x = y;
                     d_Cmc_EnumProp z = (d_Cmc_EnumProp)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<d_Cmc_EnumProp>(ref this.z, z, x);
+                    y = Interlocked.CompareExchange<d_Cmc_EnumProp>(ref this.cmcEnumProp, z, x);
                 }
                 while (y != x);
             }
@@ -474,13 +474,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 d_Cmc_EnumProp x;
-                d_Cmc_EnumProp y = this.z;
+                d_Cmc_EnumProp y = this.cmcEnumProp;
 
                 do
                 {
                     x = y;
                     d_Cmc_EnumProp z = (d_Cmc_EnumProp)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<d_Cmc_EnumProp>(ref this.z, z, x);
+                    y = Interlocked.CompareExchange<d_Cmc_EnumProp>(ref this.cmcEnumProp, z, x);
                 }
                 while (y != x);
             }
@@ -494,26 +494,26 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 d_Cmc_EnumAllProp x;
-                d_Cmc_EnumAllProp y = this.aa;
+                d_Cmc_EnumAllProp y = this.cmcEnumAllProp;
 
                 do
                 {
                     x = y;
                     d_Cmc_EnumAllProp z = (d_Cmc_EnumAllProp)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<d_Cmc_EnumAllProp>(ref this.aa, z, x);
+                    y = Interlocked.CompareExchange<d_Cmc_EnumAllProp>(ref this.cmcEnumAllProp, z, x);
                 }
                 while (y != x);
             }
             remove
             {
                 d_Cmc_EnumAllProp x;
-                d_Cmc_EnumAllProp y = this.aa;
+                d_Cmc_EnumAllProp y = this.cmcEnumAllProp;
 
                 do
                 {
                     x = y;
                     d_Cmc_EnumAllProp z = (d_Cmc_EnumAllProp)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<d_Cmc_EnumAllProp>(ref this.aa, z, x);
+                    y = Interlocked.CompareExchange<d_Cmc_EnumAllProp>(ref this.cmcEnumAllProp, z, x);
                 }
                 while (y != x);
             }
@@ -527,13 +527,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 d_Cmc_GetXtdStatus x;
-                d_Cmc_GetXtdStatus y = this.ab;
+                d_Cmc_GetXtdStatus y = this.cmcGetXtdStatus;
 
                 do
                 {
                     x = y;
                     d_Cmc_GetXtdStatus z = (d_Cmc_GetXtdStatus)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<d_Cmc_GetXtdStatus>(ref this.ab, z, x);
+                    y = Interlocked.CompareExchange<d_Cmc_GetXtdStatus>(ref this.cmcGetXtdStatus, z, x);
                 }
                 while (y != x);
             }
@@ -541,13 +541,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 d_Cmc_GetXtdStatus x;
-                d_Cmc_GetXtdStatus y = this.ab;
+                d_Cmc_GetXtdStatus y = this.cmcGetXtdStatus;
 
                 do
                 {
                     x = y;
                     d_Cmc_GetXtdStatus z = (d_Cmc_GetXtdStatus)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<d_Cmc_GetXtdStatus>(ref this.ab, z, x);
+                    y = Interlocked.CompareExchange<d_Cmc_GetXtdStatus>(ref this.cmcGetXtdStatus, z, x);
                 }
                 while (y != x);
             }
@@ -561,13 +561,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 d_Cmc_GetStatus x;
-                d_Cmc_GetStatus y = this.ac;
+                d_Cmc_GetStatus y = this.cmcGetStatus;
 
                 do
                 {
                     x = y;
                     d_Cmc_GetStatus z = (d_Cmc_GetStatus)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<d_Cmc_GetStatus>(ref this.ac, z, x);
+                    y = Interlocked.CompareExchange<d_Cmc_GetStatus>(ref this.cmcGetStatus, z, x);
                 }
                 while (y != x);
             }
@@ -575,13 +575,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 d_Cmc_GetStatus x;
-                d_Cmc_GetStatus y = this.ac;
+                d_Cmc_GetStatus y = this.cmcGetStatus;
 
                 do
                 {
                     x = y;
                     d_Cmc_GetStatus z = (d_Cmc_GetStatus)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<d_Cmc_GetStatus>(ref this.ac, z, x);
+                    y = Interlocked.CompareExchange<d_Cmc_GetStatus>(ref this.cmcGetStatus, z, x);
                 }
                 while (y != x);
             }
@@ -596,13 +596,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Func<CMM_MODES, tResponse> x;
-                Func<CMM_MODES, tResponse> y = this.ad;
+                Func<CMM_MODES, tResponse> y = this.cmcSetMode;
 
                 do
                 {
                     x = y;
                     Func<CMM_MODES, tResponse> z = (Func<CMM_MODES, tResponse>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Func<CMM_MODES, tResponse>>(ref this.ad, z, x);
+                    y = Interlocked.CompareExchange<Func<CMM_MODES, tResponse>>(ref this.cmcSetMode, z, x);
                 }
                 while (y != x);
             }
@@ -610,13 +610,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Func<CMM_MODES, tResponse> x;
-                Func<CMM_MODES, tResponse> y = this.ad;
+                Func<CMM_MODES, tResponse> y = this.cmcSetMode;
 
                 do
                 {
                     x = y;
                     Func<CMM_MODES, tResponse> z = (Func<CMM_MODES, tResponse>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Func<CMM_MODES, tResponse>>(ref this.ad, z, x);
+                    y = Interlocked.CompareExchange<Func<CMM_MODES, tResponse>>(ref this.cmcSetMode, z, x);
                 }
                 while (y != x);
             }
@@ -630,13 +630,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Func<bool, tResponse> x;
-                Func<bool, tResponse> y = this.ae;
+                Func<bool, tResponse> y = this.cmcBoolHandler1;
 
                 do
                 {
                     x = y;
                     Func<bool, tResponse> z = (Func<bool, tResponse>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Func<bool, tResponse>>(ref this.ae, z, x);
+                    y = Interlocked.CompareExchange<Func<bool, tResponse>>(ref this.cmcBoolHandler1, z, x);
                 }
                 while (y != x);
             }
@@ -644,13 +644,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Func<bool, tResponse> x;
-                Func<bool, tResponse> y = this.ae;
+                Func<bool, tResponse> y = this.cmcBoolHandler1;
 
                 do
                 {
                     x = y;
                     Func<bool, tResponse> z = (Func<bool, tResponse>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Func<bool, tResponse>>(ref this.ae, z, x);
+                    y = Interlocked.CompareExchange<Func<bool, tResponse>>(ref this.cmcBoolHandler1, z, x);
                 }
                 while (y != x);
             }

@@ -15,33 +15,33 @@ namespace Vallerix.Cmm.Server.Devices
         /// types are part of the IWPC_CMM contract, so changing either breaks implementers of that
         /// interface.
         /// </summary>
-        public event d_Cmc_Probe_GetDesiredDeflection o_Probe_GetDesiredDeflection;
-        public event d_Cmc_Probe_GetActualDeflection o_Probe_GetActualDeflection;
-        public event d_Cmc_Probe_GetMaximumDeflection o_Probe_GetMaximumDeflection;
+        public event d_Cmc_Probe_GetDesiredDeflection o_Probe_GetDesiredDeflection { add { cmcProbeGetDesiredDeflection += value; } remove { cmcProbeGetDesiredDeflection -= value; } }
+        public event d_Cmc_Probe_GetActualDeflection o_Probe_GetActualDeflection { add { cmcProbeGetActualDeflection += value; } remove { cmcProbeGetActualDeflection -= value; } }
+        public event d_Cmc_Probe_GetMaximumDeflection o_Probe_GetMaximumDeflection { add { cmcProbeGetMaximumDeflection += value; } remove { cmcProbeGetMaximumDeflection -= value; } }
         /// <summary>
         /// For Func-typed events with several subscribers, invoking the event returns only the last
         /// handler's tResponse. The results from earlier handlers are discarded.
         /// </summary>
-        public event Func<double, tResponse> o_Probe_SetDesiredDeflection;
-        public event Func<tDeflection, tResponse> o_Probe_SetMaximumDeflection;
-        public event Func<double, tResponse> o_Probe_SetMinimumDeflectionForMeas;
-        public event Func<tMatrix, tResponse> o_Probe_SetCalibrationMatrix;
-        public event d_Cmc_Probe_GetCalibrationMatrix o_Probe_GetCalibrationMatrix;
-        public event Func<bool, tResponse> o_Probe_SetZeroDeflectionProbePointsEnabled;
-        public event d_Cmc_Probe_GetZeroDeflectionOffset o_Probe_GetZeroDeflectionOffset;
-        public event d_Cmc_Controller_Send o_Controller_Send;
-        public event d_Cmc_SetMoves o_SetMoves;
-        public event Func<bool, tResponse> o_SetMovesBufferLocked;
-        public event Func<bool, tResponse> o_SetEndOfSequence;
-        public event d_Cmc_GetProbePoints o_GetProbePoints;
-        public event d_Cmc_OpticalGetProbePoints o_OpticalGetProbePoints;
-        public event d_Cmc_OpticalGetStatus o_OpticalGetStatus;
+        public event Func<double, tResponse> o_Probe_SetDesiredDeflection { add { cmcProbeDoubleHandler1 += value; } remove { cmcProbeDoubleHandler1 -= value; } }
+        public event Func<tDeflection, tResponse> o_Probe_SetMaximumDeflection { add { cmcProbeSetDeflection += value; } remove { cmcProbeSetDeflection -= value; } }
+        public event Func<double, tResponse> o_Probe_SetMinimumDeflectionForMeas { add { cmcProbeDoubleHandler2 += value; } remove { cmcProbeDoubleHandler2 -= value; } }
+        public event Func<tMatrix, tResponse> o_Probe_SetCalibrationMatrix { add { cmcProbeSetCalibrationMatrix += value; } remove { cmcProbeSetCalibrationMatrix -= value; } }
+        public event d_Cmc_Probe_GetCalibrationMatrix o_Probe_GetCalibrationMatrix { add { cmcProbeGetCalibrationMatrix += value; } remove { cmcProbeGetCalibrationMatrix -= value; } }
+        public event Func<bool, tResponse> o_Probe_SetZeroDeflectionProbePointsEnabled { add { cmcBoolHandler2 += value; } remove { cmcBoolHandler2 -= value; } }
+        public event d_Cmc_Probe_GetZeroDeflectionOffset o_Probe_GetZeroDeflectionOffset { add { cmcProbeGetZeroDeflectionOffset += value; } remove { cmcProbeGetZeroDeflectionOffset -= value; } }
+        public event d_Cmc_Controller_Send o_Controller_Send { add { cmcControllerSend += value; } remove { cmcControllerSend -= value; } }
+        public event d_Cmc_SetMoves o_SetMoves { add { cmcSetMoves += value; } remove { cmcSetMoves -= value; } }
+        public event Func<bool, tResponse> o_SetMovesBufferLocked { add { cmcBoolHandler3 += value; } remove { cmcBoolHandler3 -= value; } }
+        public event Func<bool, tResponse> o_SetEndOfSequence { add { cmcBoolHandler4 += value; } remove { cmcBoolHandler4 -= value; } }
+        public event d_Cmc_GetProbePoints o_GetProbePoints { add { cmcGetProbePoints += value; } remove { cmcGetProbePoints -= value; } }
+        public event d_Cmc_OpticalGetProbePoints o_OpticalGetProbePoints { add { cmcOpticalGetProbePoints += value; } remove { cmcOpticalGetProbePoints -= value; } }
+        public event d_Cmc_OpticalGetStatus o_OpticalGetStatus { add { cmcOpticalGetStatus += value; } remove { cmcOpticalGetStatus -= value; } }
         /// <summary>
         /// These take no arguments, so a handler can only report its outcome through the returned
         /// tResponse.
         /// </summary>
-        public event Func<tResponse> o_OpticalClearBuffer;
-        public event Func<tResponse> o_OpticalStartDataAcquisition;
+        public event Func<tResponse> o_OpticalClearBuffer { add { cmcResponseHandler3 += value; } remove { cmcResponseHandler3 -= value; } }
+        public event Func<tResponse> o_OpticalStartDataAcquisition { add { cmcResponseHandler4 += value; } remove { cmcResponseHandler4 -= value; } }
     }
 
 }

@@ -28,7 +28,7 @@ namespace Vallerix.Cmm.Server.Devices
             {
                 trace(true, "WPC_CMM.PerformPHRotation", "PH not initialized!");
                 m_IsToolAligned = CMM_ALIGN_STATUS.CMM_ALIGN_INVALID;
-                OnCmmAlign(m_IsToolAligned, PH_ERROR.PH_ERROR_UNKNOWN);
+                onAlignStatus(m_IsToolAligned, PH_ERROR.PH_ERROR_UNKNOWN);
                 return;
             }
 
@@ -47,9 +47,9 @@ namespace Vallerix.Cmm.Server.Devices
                 // PH_ERROR_UNKNOWN instead of whatever value err last held.
                 err = PH_ERROR.PH_ERROR_UNKNOWN;
                 if (m_PH.i_GetError(ref err) == RETURN_CODE.RET_OK)
-                    OnCmmAlign(m_IsToolAligned, err);
+                    onAlignStatus(m_IsToolAligned, err);
                 else
-                    OnCmmAlign(m_IsToolAligned, PH_ERROR.PH_ERROR_UNKNOWN);
+                    onAlignStatus(m_IsToolAligned, PH_ERROR.PH_ERROR_UNKNOWN);
                 return;
             }
 
@@ -68,9 +68,9 @@ namespace Vallerix.Cmm.Server.Devices
 
                     err = PH_ERROR.PH_ERROR_UNKNOWN;
                     if (m_PH.i_GetError(ref err) == RETURN_CODE.RET_OK)
-                        OnCmmAlign(m_IsToolAligned, err);
+                        onAlignStatus(m_IsToolAligned, err);
                     else
-                        OnCmmAlign(m_IsToolAligned, PH_ERROR.PH_ERROR_UNKNOWN);
+                        onAlignStatus(m_IsToolAligned, PH_ERROR.PH_ERROR_UNKNOWN);
                     return;
                 }
             }
@@ -79,16 +79,16 @@ namespace Vallerix.Cmm.Server.Devices
             // ones, and is raised only if that read succeeds.
             position = new PH_POSITION();
             if (m_PH.i_GetActualPosition(ref position) == RETURN_CODE.RET_OK)
-                OnCmmToolAlign(new tAlignment { A = position.A, B = position.B, C = m_ActiveTool.ProbeHead.C });
+                onAlignment(new tAlignment { A = position.A, B = position.B, C = m_ActiveTool.ProbeHead.C });
 
             // Alignment counts as valid once the wait ends, even if the actual position could not
             // be read.
             m_IsToolAligned = CMM_ALIGN_STATUS.CMM_ALIGN_VALID;
             err = PH_ERROR.PH_ERROR_UNKNOWN;
             if (m_PH.i_GetError(ref err) == RETURN_CODE.RET_OK)
-                OnCmmAlign(m_IsToolAligned, err);
+                onAlignStatus(m_IsToolAligned, err);
             else
-                OnCmmAlign(m_IsToolAligned, PH_ERROR.PH_ERROR_UNKNOWN);
+                onAlignStatus(m_IsToolAligned, PH_ERROR.PH_ERROR_UNKNOWN);
             return;
         }
 
@@ -207,15 +207,15 @@ namespace Vallerix.Cmm.Server.Devices
 
             // Every event this loop raises must be subscribed, because they are called without
             // further null checks.
-            if ((OnCmmConnected == null) || (OnCmmPosChanged == null) || (OnCmmStatus == null) || (OnCmmError == null) || (OnCmmMode == null) ||
-                (OnReq_wpcGetXtdStatus == null) || (OnCmmHome == null))
+            if ((cmcResponseHandler1 == null) || (onPositionChanged == null) || (onCalibStatus == null) || (onCmmError == null) || (onCmmModeChanged == null) ||
+                (cmcGetXtdStatus == null) || (onHomeStatus == null))
             {
                 trace(true, "WPC_CMM Polling Timer", " problem in event setup!");
                 return;
             }
             while (m_StopFlag == false)
             {
-                if (OnReq_wpcGetXtdStatus == null)
+                if (cmcGetXtdStatus == null)
                 {
                     Thread.Sleep(interval);
                     continue;
@@ -223,7 +223,7 @@ namespace Vallerix.Cmm.Server.Devices
 
                 // If the read fails, status and statusxtd keep their freshly constructed values
                 // for the rest of this pass. The stored status words are left unchanged.
-                if (!wpcInterface.wpcGetXtdStatus(ref status, ref statusxtd, OnReq_wpcGetXtdStatus))
+                if (!wpcInterface.wpcGetXtdStatus(ref status, ref statusxtd, cmcGetXtdStatus))
                 {
                     m_currCMMERR = CMM_ERROR.CMM_ERROR_LINE_DOWN;
                     // The line-down message is traced only once per outage, because m_prevCMMERR
@@ -240,7 +240,7 @@ namespace Vallerix.Cmm.Server.Devices
                     interval = INTERVAL_POLLING_TIMER * m_TimeFactor;
                     wpcStatusWord = status;
                     wpcXtdStatusWord = statusxtd;
-                    m_currWPCERR = statusxtd.ErrorNumber;
+                    m_currWPCERR = (WPC_ERROR)statusxtd.ErrorNumber;
                 }
 
                 // Only one activity is serviced per pass, in priority order: scanning, then
@@ -273,7 +273,7 @@ namespace Vallerix.Cmm.Server.Devices
                 if (m_currWPCMode != m_prevWPCMode)
                 {
                     m_prevWPCMode = m_currWPCMode;
-                    OnCmmMode(m_currWPCMode);
+                    onCmmModeChanged(m_currWPCMode);
                 }
 
                 m_currCMMMode = wpcGetCmmMode(m_currWPCMode);
@@ -296,7 +296,7 @@ namespace Vallerix.Cmm.Server.Devices
                 if (m_prevSTS != m_currSTS)
                 {
                     m_prevSTS = m_currSTS;
-                    OnCmmHome(m_currSTS);
+                    onHomeStatus(m_currSTS);
                 }
 
                 if (m_prevCalibSTS != m_currCalibSTS)
@@ -315,7 +315,7 @@ namespace Vallerix.Cmm.Server.Devices
                 if (m_currCMMERR != m_prevCMMERR)
                 {
                     m_prevCMMERR = m_currCMMERR;
-                    OnCmmError(m_currCMMERR);
+                    onCmmError(m_currCMMERR);
                 }
 
                 if (mod == 0)
@@ -328,7 +328,7 @@ namespace Vallerix.Cmm.Server.Devices
                     if (m_currPOS.Equals(m_prevPOS) == false)
                     {
                         m_prevPOS = m_currPOS;
-                        OnCmmPosChanged(m_currPOS);
+                        onPositionChanged(m_currPOS);
                     }
 
                     mod = 3;
@@ -359,13 +359,13 @@ namespace Vallerix.Cmm.Server.Devices
         {
             if (m_currWPCERR != WPC_ERROR.EB_NO_ERROR)
             {
-                wpcSetCmmMode(SERVER_CMM_MODE.CMM_MODE_MANUAL, CMM_MODES.MODE_STOP);
+                wpcSetCmmMode(SERVER_CMM_MODE.CMM_MODE_MANUAL, CMM_MODES.CM_010_USER_STOP);
                 m_currSTS = CMM_HOME_STATUS.CMM_HOME_UNKNOWN;
                 m_HomeInProcess = false;
             }
             else if (status.IsHomed == true)
             {
-                wpcSetCmmMode(SERVER_CMM_MODE.CMM_MODE_MANUAL, (m_OpticalEnabled == true) ? CMM_MODES.MODE_NULL : CMM_MODES.MODE_STOP);
+                wpcSetCmmMode(SERVER_CMM_MODE.CMM_MODE_MANUAL, (m_OpticalEnabled == true) ? CMM_MODES.CM_042_JOYSTICK_OPTICAL : CMM_MODES.CM_010_USER_STOP);
                 m_currSTS = CMM_HOME_STATUS.CMM_HOME_VALID;
                 m_HomeInProcess = false;
             }
@@ -379,20 +379,18 @@ namespace Vallerix.Cmm.Server.Devices
         {
             switch (mode)
             {
-                case CMM_MODES.MODE_TOUCHING:
-                case CMM_MODES.MODE_PROCESSING:
-                case CMM_MODES.MODE_PROGRAM_START:
-                case CMM_MODES.MODE_HOMING:
+                case CMM_MODES.CM_002_CNC:
+                case CMM_MODES.CM_003_HOME:
                     return SERVER_CMM_MODE.CMM_MODE_AUTO;
 
-                case CMM_MODES.MODE_STOP:
-                case CMM_MODES.MODE_NULL:
+                case CMM_MODES.CM_010_USER_STOP:
+                case CMM_MODES.CM_042_JOYSTICK_OPTICAL:
                     return SERVER_CMM_MODE.CMM_MODE_MANUAL;
 
-                case CMM_MODES.MODE_JOYSTICK:
+                case CMM_MODES.CM_001_JOYSTICK:
                     return SERVER_CMM_MODE.CMM_MODE_JOYSTICK;
 
-                case CMM_MODES.MODE_UNKNOWN:
+                case CMM_MODES.CM_XXX_UNKNOWN:
                     return SERVER_CMM_MODE.CMM_MODE_UNKNOWN;
 
                 default:
@@ -408,7 +406,7 @@ namespace Vallerix.Cmm.Server.Devices
         public RETURN_CODE wpcSetCmmMode(SERVER_CMM_MODE Mode, CMM_MODES wpcMode)
         {
             tCmcStatus status = new tCmcStatus();
-            if ((OnReq_wpcGetStatus == null) || (OnReq_wpcActivateJoystick == null))
+            if ((cmcGetStatus == null) || (cmcBoolHandler1 == null))
             {
                 trace(true, "WPC_CMM wpcSetCmmMode", "problem in event setup!");
                 return RETURN_CODE.RET_PARAMETER_INVALID;
@@ -426,7 +424,7 @@ namespace Vallerix.Cmm.Server.Devices
                         return RETURN_CODE.RET_OK;
                     }
 
-                    if (!wpcInterface.wpcGetStatus(ref status, OnReq_wpcGetStatus))
+                    if (!wpcInterface.wpcGetStatus(ref status, cmcGetStatus))
                         return RETURN_CODE.RET_VALUE_NOT_AVAIL;
 
                     // Automatic mode is refused while the machine moves, so a motion in progress
@@ -440,7 +438,7 @@ namespace Vallerix.Cmm.Server.Devices
                     if (this.CmmSetMode(wpcMode) != RETURN_CODE.RET_OK)
                     {
                         trace(true, "WPC_CMM wpcSetCmmMode", "WPC timeout in M_AUTO!");
-                        m_currWPCMode = CMM_MODES.MODE_INVALID;
+                        m_currWPCMode = CMM_MODES.CM_XXX_UNKNOWN;
                         m_currCMMMode = SERVER_CMM_MODE.CMM_MODE_OTHER;
                         return RETURN_CODE.RET_VALUE_NOT_AVAIL;
                     }
@@ -461,7 +459,7 @@ namespace Vallerix.Cmm.Server.Devices
                 case SERVER_CMM_MODE.CMM_MODE_MANUAL:
                     #region case CMM_MODE_MANUAL:
                     // changing from passive to joystick threw some errors
-                    while (wpcInterface.wpcGetStatus(ref status, OnReq_wpcGetStatus) && status.IsMoving == true)
+                    while (wpcInterface.wpcGetStatus(ref status, cmcGetStatus) && status.IsMoving == true)
                     {
                         Thread.Sleep(PASSIVE_MODE_TIME_FACTOR);
                     }
@@ -469,7 +467,7 @@ namespace Vallerix.Cmm.Server.Devices
                     if (this.CmmSetMode(wpcMode) != RETURN_CODE.RET_OK)
                     {
                         trace(true, "WPC_CMM wpcSetCmmMode", "WPC timeout in M_JOYSTICK!");
-                        m_currWPCMode = CMM_MODES.MODE_INVALID;
+                        m_currWPCMode = CMM_MODES.CM_XXX_UNKNOWN;
                         return RETURN_CODE.RET_VALUE_NOT_AVAIL;
                     }
 
@@ -477,7 +475,7 @@ namespace Vallerix.Cmm.Server.Devices
                     // it alone.
                     if (m_Tools.IsOpticalTool(m_ActiveTool.Tool) == false)
                     {
-                        OnReq_wpcActivateJoystick(true);
+                        cmcBoolHandler1(true);
                         trace(true, "WPC_CMM wpcSetCmmMode", "Probe enabled!");
                     }
                     m_AutoEnabled = false;
@@ -493,7 +491,7 @@ namespace Vallerix.Cmm.Server.Devices
                     m_ActiveProbe = getActiveProbe();
                     if (m_Tools.IsOpticalTool(m_ActiveTool.Tool) == false)
                     {
-                        OnReq_wpcActivateJoystick(true);
+                        cmcBoolHandler1(true);
                         trace(true, "WPC_CMM wpcSetCmmMode", "Probe enabled!");
                     }
                     m_JoystickEnabled = true;
@@ -528,7 +526,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// </summary>
         private bool checkDesiredCmmMode(SERVER_CMM_MODE Mode, CMM_MODES wpcMode)
         {
-            CMM_MODES mod = CMM_MODES.MODE_UNKNOWN;
+            CMM_MODES mod = CMM_MODES.CM_XXX_UNKNOWN;
 
             mod = wpcMode;
             Stopwatch sw = new Stopwatch();
@@ -537,7 +535,7 @@ namespace Vallerix.Cmm.Server.Devices
             tCmcStatus status = new tCmcStatus();
             while ((sw.ElapsedMilliseconds < 3000) && (!suc))
             {
-                OnReq_wpcGetStatus(ref status);
+                cmcGetStatus(ref status);
                 if (status.ModeNumber == mod)
                 {
                     suc = true;
@@ -657,14 +655,14 @@ namespace Vallerix.Cmm.Server.Devices
         /// </summary>
         public bool wpcGetCurrentPoint(ref tCmcPosition pnt)
         {
-            if (OnReq_wpcGetStatus == null)
+            if (cmcGetStatus == null)
             {
                 trace(true, "WPC_CMM.wpcGetCurrentPoint", "problem in event setup!");
                 return false;
             }
 
             tCmcStatus status = new tCmcStatus();
-            if (!wpcInterface.wpcGetStatus(ref status, OnReq_wpcGetStatus))
+            if (!wpcInterface.wpcGetStatus(ref status, cmcGetStatus))
             {
                 trace(true, "WPC_CMM.wpcGetCurrentPoint", "problem getting controller status!");
                 return false;
@@ -689,13 +687,13 @@ namespace Vallerix.Cmm.Server.Devices
                 trace(true, "WPC_CMM.wpcSendCmd", "communication problem!");
                 return false;
             }
-            if (OnReq_wpcSend == null)
+            if (cmcControllerSend == null)
             {
                 trace(true, "WPC_CMM.wpcSendCmd", "problem in event setup!");
                 return false;
             }
 
-            if (!wpcInterface.wpcSend(cmd, ref tv, OnReq_wpcSend))
+            if (!wpcInterface.wpcSend(cmd, ref tv, cmcControllerSend))
             {
                 trace(true, "WPC_CMM.wpcSendCmd", "problem communicating!");
                 return false;
@@ -713,13 +711,13 @@ namespace Vallerix.Cmm.Server.Devices
             if (m_currCMMERR == CMM_ERROR.CMM_ERROR_LINE_DOWN)
                 return false;
 
-            if (OnReq_wpcSetMoves == null)
+            if (cmcSetMoves == null)
             {
                 trace(true, "WPC_CMM.CmmSendMoves", "problem in event setup!");
                 return false;
             }
 
-            if (!wpcInterface.wpcSetMoves(ref mps, ref count, OnReq_wpcSetMoves))
+            if (!wpcInterface.wpcSetMoves(ref mps, ref count, cmcSetMoves))
             {
                 trace(true, "WPC_CMM.CmmSendMoves", "problem communicating!");
                 return false;
@@ -733,13 +731,13 @@ namespace Vallerix.Cmm.Server.Devices
             if (m_currCMMERR == CMM_ERROR.CMM_ERROR_LINE_DOWN)
                 return false;
 
-            if (OnReq_wpcSetMovesBufferLocked == null)
+            if (cmcBoolHandler3 == null)
             {
                 trace(true, "WPC_CMM.CmmSetMovesBufferLocked", "problem in event setup!");
                 return false;
             }
 
-            if (!wpcInterface.wpcSetMovesBufferLocked(value, OnReq_wpcSetMovesBufferLocked))
+            if (!wpcInterface.wpcSetMovesBufferLocked(value, cmcBoolHandler3))
             {
                 trace(true, "WPC_CMM.CmmSendMovesBufferLocked", "problem communicating!");
                 return false;
@@ -753,13 +751,13 @@ namespace Vallerix.Cmm.Server.Devices
             if (m_currCMMERR == CMM_ERROR.CMM_ERROR_LINE_DOWN)
                 return false;
 
-            if (OnReq_wpcSetEndOfSequence == null)
+            if (cmcBoolHandler4 == null)
             {
                 trace(true, "WPC_CMM.CmmSetEndOfSequence", "problem in event setup!");
                 return false;
             }
 
-            if (!wpcInterface.wpcSetEndOfSequence(value, OnReq_wpcSetEndOfSequence))
+            if (!wpcInterface.wpcSetEndOfSequence(value, cmcBoolHandler4))
             {
                 trace(true, "WPC_CMM.CmmSetEndOfSequence", "problem communicating!");
                 return false;
@@ -773,13 +771,13 @@ namespace Vallerix.Cmm.Server.Devices
             if (m_currCMMERR == CMM_ERROR.CMM_ERROR_LINE_DOWN)
                 return false;
 
-            if (OnReq_wpcGetProbePoints == null)
+            if (cmcGetProbePoints == null)
             {
                 trace(true, "WPC_CMM.CmmGetProbePoints", "problem in event setup!");
                 return false;
             }
 
-            if (!wpcInterface.wpcGetProbePoints(ref pps, ref count, OnReq_wpcGetProbePoints))
+            if (!wpcInterface.wpcGetProbePoints(ref pps, ref count, cmcGetProbePoints))
             {
                 trace(true, "WPC_CMM.CmmGetProbePoints", "problem communicating!");
                 return false;

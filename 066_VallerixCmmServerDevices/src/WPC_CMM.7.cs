@@ -15,7 +15,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// </summary>
         public void wpcJoystickProbedPoint()
         {
-            if (g == null || bh == null)
+            if (onProbedPoint == null || calibPointsHandler == null)
             {
                 trace(true, "WPC_CMM.wpcJoystickProbedPoint", "problem in event setup!");
                 return;
@@ -41,14 +41,14 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPC_CMM.wpcJoystickProbedPoint", "CallBack ProbedPoint POINT: " + m_LastProbedPoint.X + " " + m_LastProbedPoint.Y + " " + m_LastProbedPoint.Z + " " + m_LastProbedPoint.I + " " + m_LastProbedPoint.J + " " + m_LastProbedPoint.K);
 
             // Calling 'wpcCompensatePoints' so that all required status flags etc. are generated correctly:
-            Interface.CALIB_RETURN_CODE nret1 = bh(-1, pointsArray, true);
+            Interface.CALIB_RETURN_CODE nret1 = calibPointsHandler(-1, pointsArray, true);
 
             // Tag 0 is used because a jogbox probe has no queued command; only CALIB_ERROR
             // triggers the hardware-fail callback, any other return code is taken as accepted.
             if (nret1 == Interface.CALIB_RETURN_CODE.CALIB_ERROR)
             {
                 trace(true, "WPC_CMM.wpcJoystickProbedPoint", "CallBack CompensatePoints failed! Data points could not be put into the processing queue.");
-                g(0, Interface.MEAS_STATUS.MEAS_HW_FAIL, pointsArray);
+                onProbedPoint(0, Interface.MEAS_STATUS.MEAS_ERROR, pointsArray);
             }
         }
 
@@ -58,7 +58,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// </summary>
         public void wpcJogboxRoutedPoint()
         {
-            if (f == null)
+            if (onRoutedPoint == null)
             {
                 trace(true, "WPC_CMM.wpcJogboxRoutedPoint", "problem in event setup!");
                 return;
@@ -77,9 +77,9 @@ namespace Vallerix.Cmm.Server.Devices
 
             trace(true, "WPC_CMM.wpcJogboxRoutedPoint", "RECORD BY REC PUSHBUTTON X=" + m_LastRoutedPoint.X + " Y=" + m_LastRoutedPoint.Y + " Z=" + m_LastRoutedPoint.Z);
             // This line logs m_LastProbedPoint, not the routed point that is reported below.
-            trace(true, "WPC_CMM.wpcJogboxRoutedPoint", "CallBack ProbedPoint TAG=" + 0 + " EOM_STATUS:" + Interface.EOM_STATUS.MOVE_STANDBY_SYNC + " POINT: " + this.m_LastProbedPoint.X + ' ' + this.m_LastProbedPoint.Y + ' ' + this.m_LastProbedPoint.Z + ' ' + this.m_LastProbedPoint.I + ' ' + this.m_LastProbedPoint.J + ' ' + this.m_LastProbedPoint.K);
+            trace(true, "WPC_CMM.wpcJogboxRoutedPoint", "CallBack ProbedPoint TAG=" + 0 + " EOM_STATUS:" + Interface.EOM_STATUS.EOM_OK + " POINT: " + this.m_LastProbedPoint.X + ' ' + this.m_LastProbedPoint.Y + ' ' + this.m_LastProbedPoint.Z + ' ' + this.m_LastProbedPoint.I + ' ' + this.m_LastProbedPoint.J + ' ' + this.m_LastProbedPoint.K);
 
-            f(0, Interface.EOM_STATUS.MOVE_STANDBY_SYNC, m_LastRoutedPoint);
+            onRoutedPoint(0, Interface.EOM_STATUS.EOM_OK, m_LastRoutedPoint);
         }
 
         /// <summary>
@@ -91,7 +91,7 @@ namespace Vallerix.Cmm.Server.Devices
         {
             trace(true, "WPC_CMM.wpcCncProbedPoint", "End-of-Measure in CNC");
 
-            if (g == null || bh == null)
+            if (onProbedPoint == null || calibPointsHandler == null)
             {
                 trace(true, "WPC_CMM.wpcCncProbedPoint", "problem in event setup (PtMeas,CompensatePoints)!");
                 return;
@@ -99,7 +99,7 @@ namespace Vallerix.Cmm.Server.Devices
 
             // The merge callback bg is required even for non-optical tools, so a missing bg stops
             // all CNC probe reporting.
-            if (bg == null)
+            if (scanCalibPointsHandler == null)
             {
                 trace(true, "WPC_CMM.wpcCncProbedPoint", "problem in event setup (o_Merge)!");
                 return;
@@ -131,7 +131,7 @@ namespace Vallerix.Cmm.Server.Devices
                     if (!wpcGetProbedPoints(ref pointsArray, true))
                     {
                         trace(true, "WPC_CMM.wpcCncProbedPoint", "problem communicating!");
-                        g(objCMD.tag, Interface.MEAS_STATUS.MEAS_HW_FAIL, pointsArray);
+                        onProbedPoint(objCMD.tag, Interface.MEAS_STATUS.MEAS_ERROR, pointsArray);
                         return;
                     }
                 }
@@ -162,7 +162,7 @@ namespace Vallerix.Cmm.Server.Devices
 
                     // Passing true as the last argument marks this as the final merge for the tag,
                     // unlike the partial merges in OpticalDataManagement, which pass false.
-                    Interface.CALIB_RETURN_CODE nret2 = bg(objCMD.tag, pointsArray, m_LaserData.laserData.ToArray(), true);
+                    Interface.CALIB_RETURN_CODE nret2 = scanCalibPointsHandler(objCMD.tag, pointsArray, m_LaserData.laserData.ToArray(), true);
 
                     if (nret2 == Interface.CALIB_RETURN_CODE.CALIB_ERROR)
                     {
@@ -171,7 +171,7 @@ namespace Vallerix.Cmm.Server.Devices
                         // not reported as a hardware failure.
                         if (!m_CalibInProgress)
                         {
-                            g(objCMD.tag, Interface.MEAS_STATUS.MEAS_HW_FAIL, pointsArray);
+                            onProbedPoint(objCMD.tag, Interface.MEAS_STATUS.MEAS_ERROR, pointsArray);
                         }
                     }
                     // Laser data is always dropped after the final merge, but machine data is kept
@@ -187,14 +187,14 @@ namespace Vallerix.Cmm.Server.Devices
                 {
                     trace(true, "WPC_CMM.wpcCncProbedPoint", "CallBack ProbedPoint TAG=" + objCMD.tag + " STATUS:" + measSTS + " POINT: " + this.m_LastProbedPoint.X + ' ' + this.m_LastProbedPoint.Y + ' ' + this.m_LastProbedPoint.Z + ' ' + this.m_LastProbedPoint.I + ' ' + this.m_LastProbedPoint.J + ' ' + this.m_LastProbedPoint.K);
 
-                    Interface.CALIB_RETURN_CODE nret = bh(objCMD.tag, pointsArray, true);
+                    Interface.CALIB_RETURN_CODE nret = calibPointsHandler(objCMD.tag, pointsArray, true);
 
                     if (nret == Interface.CALIB_RETURN_CODE.CALIB_ERROR)
                     {
                         trace(true, "WPC_CMM.wpcCncProbedPoint", "CallBack CompensatePoints TAG=" + objCMD.tag + " failed! Data points could not be put into the processing queue.");
                         if (!m_CalibInProgress)
                         {
-                            g(objCMD.tag, Interface.MEAS_STATUS.MEAS_HW_FAIL, pointsArray);
+                            onProbedPoint(objCMD.tag, Interface.MEAS_STATUS.MEAS_ERROR, pointsArray);
                         }
                     }
                 }
@@ -214,13 +214,13 @@ namespace Vallerix.Cmm.Server.Devices
                 return;
             }
 
-            if (f == null)
+            if (onRoutedPoint == null)
             {
                 trace(true, "WPC_CMM.wpcCncRoutedPoint", "problem in event setup!");
                 return;
             }
             trace(true, "WPC_CMM.wpcCncRoutedPoint", "CallBack RoutedPoint TAG=" + objCMD.tag);
-            f(objCMD.tag, moveSTS, new Interface.tCmcPosition() { X = 0, Y = 0, Z = 0, R = 0, X2=0, Y2=0 });
+            onRoutedPoint(objCMD.tag, moveSTS, new Interface.tCmcPosition() { X = 0, Y = 0, Z = 0, R = 0, X2=0, Y2=0 });
 
         }
 
@@ -280,7 +280,7 @@ namespace Vallerix.Cmm.Server.Devices
         {
             trace(true, "WPC_CMM.CNC.CNC_Abort", "Sending Abort!");
 
-            CmmSetMode(Driver.Interface.v400.CMM_MODES.CMM_PASSIVE_MODE);
+            CmmSetMode(Driver.Interface.v400.CMM_MODES.CM_001_JOYSTICK);
 
             if (m_ScanInProgress)
             {
@@ -296,7 +296,7 @@ namespace Vallerix.Cmm.Server.Devices
                 {
                     case QueuedCMD.CMD_TYPE.CMD_MOVE:
                     case QueuedCMD.CMD_TYPE.CMD_CIRCULAR_MOVE:
-                        wpcCncRoutedPoint(objCMD, Interface.EOM_STATUS.MOVE_ABORT);
+                        wpcCncRoutedPoint(objCMD, Interface.EOM_STATUS.EOM_ERROR);
                         break;
                     case QueuedCMD.CMD_TYPE.CMD_PROBE:
                         wpcCncProbedPoint(objCMD, Interface.MEAS_STATUS.MEAS_ABORT);
@@ -321,22 +321,22 @@ namespace Vallerix.Cmm.Server.Devices
         {
             trace(true, "WPC_CMM.CNC.CNC_Move", "TAG=" + tag + " X=" + targetPos.X + " Y=" + targetPos.Y + " Z=" + targetPos.Z);
 
-            if (m_currCMMMode != Interface.SERVER_CMM_MODE.SVR_AM)
+            if (m_currCMMMode != Interface.SERVER_CMM_MODE.CMM_MODE_AUTO)
             {
                 trace(true, "WPC_CMM.CNC.CNC_Move", "NOT IN AUTO MODE");
-                return Interface.RETURN_CODE.RET_NOT_IN_AUTOMODE;
+                return Interface.RETURN_CODE.RETURN_CODE_WRONG_CMM_MODE;
             }
 
-            if (m_currCMMERR != Interface.CMM_ERROR.CMM_ERR_OK)
+            if (m_currCMMERR != Interface.CMM_ERROR.CMM_ERROR_OK)
             {
                 trace(true, "WPC_CMM.CNC.CNC_Move", "CMM IN ERROR: " + m_currCMMERR);
-                return Interface.RETURN_CODE.RET_CMM_IN_ERROR;
+                return Interface.RETURN_CODE.CMM_ERROR;
             }
 
             if (tag < 1)
             {
                 trace(true, "WPC_CMM.CNC.CNC_Move", "ILLEGAL TAG");
-                return Interface.RETURN_CODE.RET_ILL_CMD;
+                return Interface.RETURN_CODE.RETURN_INVALID_REQUEST;
             }
 
             QueuedCMD objCMD = new QueuedCMD();
@@ -362,10 +362,10 @@ namespace Vallerix.Cmm.Server.Devices
                 // Collection.Add throws on a duplicate key; that is the only duplicate-tag check.
                 m_CMDqueue.Add(objCMD, strItem, null, null);
             }
-            catch (Exception e)
+            catch (System.Exception e)
             {
                 trace(true, "WPC_CMM.CNC.CNC_CircularMove", "TAG=" + tag + " already in queue!");
-                return Interface.RETURN_CODE.RET_QUEUED_CMD;
+                return Interface.RETURN_CODE.NO_ERROR;
             }
 
             execQueuedCMD();
@@ -382,22 +382,22 @@ namespace Vallerix.Cmm.Server.Devices
         {
             trace(true, "WPC_CMM.CNC.CNC_CircularMove", "TAG=" + tag + "X=" + targetPos.X + "Y=" + targetPos.Y + "Z=" + targetPos.Z);
 
-            if (m_currCMMMode != Interface.SERVER_CMM_MODE.SVR_AM)
+            if (m_currCMMMode != Interface.SERVER_CMM_MODE.CMM_MODE_AUTO)
             {
                 trace(true, "WPC_CMM.CNC.CNC_CircularMove", "NOT IN AUTO MODE");
-                return Interface.RETURN_CODE.RET_NOT_IN_AUTOMODE;
+                return Interface.RETURN_CODE.RETURN_CODE_WRONG_CMM_MODE;
             }
 
-            if (m_currCMMERR != Interface.CMM_ERROR.CMM_ERR_OK)
+            if (m_currCMMERR != Interface.CMM_ERROR.CMM_ERROR_OK)
             {
                 trace(true, "WPC_CMM.CNC.CNC_CircularMove", "CMM IN ERROR: " + m_currCMMERR);
-                return Interface.RETURN_CODE.RET_CMM_IN_ERROR;
+                return Interface.RETURN_CODE.CMM_ERROR;
             }
 
             if (tag < 1)
             {
                 trace(true, "WPC_CMM.CNC.CNC_CircularMove", "ILLEGAL TAG");
-                return Interface.RETURN_CODE.RET_ILL_CMD;
+                return Interface.RETURN_CODE.RETURN_INVALID_REQUEST;
             }
 
             // Creating queued command:
@@ -426,10 +426,10 @@ namespace Vallerix.Cmm.Server.Devices
             {
                 m_CMDqueue.Add(objCMD, key, null, null);
             }
-            catch (Exception e)
+            catch (System.Exception e)
             {
                 trace(true, "WPC_CMM.CNC.CNC_CircularMove", "TAG=" + tag + " already in queue!");
-                return Interface.RETURN_CODE.RET_QUEUED_CMD;
+                return Interface.RETURN_CODE.NO_ERROR;
             }
 
             execQueuedCMD();
@@ -441,22 +441,22 @@ namespace Vallerix.Cmm.Server.Devices
         {
             trace(true, "WPC_CMM.CNC.CNC_Probe", "TAG=" + tag + " X=" + measPNT.X + " Y=" + measPNT.Y + " Z=" + measPNT.Z);
 
-            if (m_currCMMMode != Interface.SERVER_CMM_MODE.SVR_AM)
+            if (m_currCMMMode != Interface.SERVER_CMM_MODE.CMM_MODE_AUTO)
             {
                 trace(true, "WPC_CMM.CNC.CNC_Probe", "NOT IN AUTO MODE");
-                return Interface.RETURN_CODE.RET_NOT_IN_AUTOMODE;
+                return Interface.RETURN_CODE.RETURN_CODE_WRONG_CMM_MODE;
             }
 
-            if (this.m_currCMMERR != Interface.CMM_ERROR.CMM_ERR_OK)
+            if (this.m_currCMMERR != Interface.CMM_ERROR.CMM_ERROR_OK)
             {
                 trace(true, "WPC_CMM.CNC.CNC_Probe", "CMM IN ERROR:" + this.m_currCMMERR);
-                return Interface.RETURN_CODE.RET_CMM_IN_ERROR;
+                return Interface.RETURN_CODE.CMM_ERROR;
             }
 
             if (tag < 1)
             {
                 trace(true, "WPC_CMM.CNC.CNC_Probe", "ILLEGAL TAG");
-                return Interface.RETURN_CODE.RET_ILL_CMD;
+                return Interface.RETURN_CODE.RETURN_INVALID_REQUEST;
             }
 
             QueuedCMD objCMD = new QueuedCMD();
@@ -481,11 +481,11 @@ namespace Vallerix.Cmm.Server.Devices
             {
                 this.m_CMDqueue.Add(objCMD, strItem, null, null);
             }
-            catch (Exception e)
+            catch (System.Exception e)
             {
                 trace(true, "WPC_CMM.CNC.CNC_Probe", "TAG=" + tag + " already in queue!");
 
-                return Interface.RETURN_CODE.RET_QUEUED_CMD;
+                return Interface.RETURN_CODE.NO_ERROR;
             }
 
             execQueuedCMD();
@@ -520,7 +520,7 @@ namespace Vallerix.Cmm.Server.Devices
             Driver.Interface.v400.tResponse nret;
             string msg;
 
-            if (av == null || bg == null)
+            if (cmcOpticalGetProbePoints == null || scanCalibPointsHandler == null)
             {
                 msg = "WPC_CMM opticalDataManagement: problem in event setup!";
                 Trace.TraceEvent(source, version, System.Diagnostics.TraceEventType.Verbose, baseId, msg);
@@ -556,7 +556,7 @@ namespace Vallerix.Cmm.Server.Devices
 
             // The loop below copies dataPointsAcquired entries, not pointsReceivedInBuf, and the
             // buffer holds 1024*1024 entries, so that count must stay within this size.
-            nret = av(ref buffer, 512, ref pointsReceivedInBuf, 2048, ref dataPointsAcquired, ref dataPointsLost);
+            nret = cmcOpticalGetProbePoints(ref buffer, 512, ref pointsReceivedInBuf, 2048, ref dataPointsAcquired, ref dataPointsLost);
 
             if (nret.Code < 0)
             {
@@ -606,7 +606,7 @@ namespace Vallerix.Cmm.Server.Devices
                 }
                 if (mergeIndex > 0)
                 {
-                    Interface.CALIB_RETURN_CODE nret2 = bg(tag, m_LaserData.cmmData.ToArray(), m_LaserData.laserData.GetRange(0, mergeIndex).ToArray(), false);
+                    Interface.CALIB_RETURN_CODE nret2 = scanCalibPointsHandler(tag, m_LaserData.cmmData.ToArray(), m_LaserData.laserData.GetRange(0, mergeIndex).ToArray(), false);
 
                     if (nret2 == Interface.CALIB_RETURN_CODE.CALIB_ERROR)
                     {
@@ -632,7 +632,7 @@ namespace Vallerix.Cmm.Server.Devices
         private bool EnableOpticalMeasurement(bool value)
         {
             Driver.Interface.v400.tResponse nret;
-            if (ax == null || ay == null || az == null || aw == null)
+            if (cmcResponseHandler3 == null || cmcResponseHandler4 == null || cmcResponseHandler5 == null || cmcOpticalGetStatus == null)
             {
                 string strMsg = "WPC_CMM EnableOpticalMeasurement: problem in event setup!";
                 Trace.TraceEvent(source, version, System.Diagnostics.TraceEventType.Verbose, baseId, strMsg);
@@ -642,8 +642,8 @@ namespace Vallerix.Cmm.Server.Devices
             if (value)
             {
                 // The result of ax is overwritten by ay, so only a failure of ay is detected.
-                nret = ax();
-                nret = ay();
+                nret = cmcResponseHandler3();
+                nret = cmcResponseHandler4();
 
                 if (nret.Code < 0)
                 {
@@ -664,7 +664,7 @@ namespace Vallerix.Cmm.Server.Devices
                         Trace.TraceEvent(source, version, System.Diagnostics.TraceEventType.Verbose, baseId, "WPC_CMM EnableOpticalMeasurement: Error! Data acquisition did not start!");
                         return false;
                     }
-                    nret = aw(ref status);
+                    nret = cmcOpticalGetStatus(ref status);
                     if (nret.Code < 0)
                     {
                         Trace.TraceEvent(source, version, System.Diagnostics.TraceEventType.Verbose, baseId, "WPC_CMM EnableOpticalMeasurement: Error! Cannot retrieve status!");
@@ -677,7 +677,7 @@ namespace Vallerix.Cmm.Server.Devices
             }
             else
             {
-                nret = az();
+                nret = cmcResponseHandler5();
 
                 if (nret.Code < 0)
                 {
@@ -704,7 +704,7 @@ namespace Vallerix.Cmm.Server.Devices
         public bool SetOpticalProbeEnabled(bool value)
         {
             Driver.Interface.v400.tResponse nret;
-            if (aw == null || ba == null)
+            if (cmcOpticalGetStatus == null || cmcBoolHandler5 == null)
             {
                 string strMsg = "WPC_CMM EnableOpticalMeasurement: problem in event setup!";
                 Trace.TraceEvent(source, version, System.Diagnostics.TraceEventType.Verbose, baseId, strMsg);
@@ -719,7 +719,7 @@ namespace Vallerix.Cmm.Server.Devices
                     return false;
                 }
                 var status = new Driver.Interface.v400.tLineScanStatus();
-                nret = aw(ref status);
+                nret = cmcOpticalGetStatus(ref status);
                 if (nret.Code < 0)
                 {
                     Trace.TraceEvent(source, version, System.Diagnostics.TraceEventType.Verbose, baseId, "WPC_CMM SetOpticalProbeEnabled: Error! Cannot retrieve status!");
@@ -732,7 +732,7 @@ namespace Vallerix.Cmm.Server.Devices
                 }
             }
 
-            nret = ba(value);
+            nret = cmcBoolHandler5(value);
 
             if (nret.Code < 0)
             {

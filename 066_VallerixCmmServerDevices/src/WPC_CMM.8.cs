@@ -119,7 +119,7 @@ namespace Vallerix.Cmm.Server.Devices
                         // The mode is set back to auto before the retract is queued. The
                         // known-path branch does not do this and relies on the retract step to do
                         // it.
-                        CmmSetMode(CMM_MODES.WPC_MODE_AUTO);
+                        CmmSetMode(CMM_MODES.CM_002_CNC);
                         execScanRetract(m_wpcTAG);
 
                         m_ScanningStep = SCANNING_STEP.SCAN_MOVE_TO_RETRACT_POINT;
@@ -166,7 +166,7 @@ namespace Vallerix.Cmm.Server.Devices
                         m_ScanningStep = SCANNING_STEP.SCAN_NULL;
                         m_ScanInProgress = false;
 
-                        CmmSetMode(CMM_MODES.WPC_MODE_AUTO);
+                        CmmSetMode(CMM_MODES.CM_002_CNC);
                         sendEndScanEvent(m_wpcTAG, SCAN_ERROR.SCAN_ERROR_NONE);
                     }
                     break;
@@ -210,7 +210,7 @@ namespace Vallerix.Cmm.Server.Devices
 
             // This path checks the controller mode and tries to switch into scan mode, instead of
             // requiring the server auto mode that checkIfLegalState demands.
-            if (wpcStatusWord.ModeNumber != CMM_MODES.WPC_MODE_SCAN_KNOWN_PATH)
+            if (wpcStatusWord.ModeNumber != CMM_MODES.CM_016_SCAN)
             {
                 trace(true, "WPC_SCAN.CNC_ProbeCalib", "NOT IN SCAN MODE!");
                 if (!setScanMode())
@@ -529,7 +529,7 @@ namespace Vallerix.Cmm.Server.Devices
         {
             // Without a registered callback the sensed points are not delivered at all; the event
             // is only traced.
-            if (bh == null)
+            if (calibPointsHandler == null)
             {
                 trace(true, "sendEndScanEvent", "Problem in event setup!");
                 return;
@@ -538,7 +538,7 @@ namespace Vallerix.Cmm.Server.Devices
             // The callback always receives m_wpcTAG and completion flag true; the wpcTag and
             // scanERR arguments are not passed on.
             CALIB_RETURN_CODE cbReturnVal =
-                bh(m_wpcTAG, m_scanData.scanData.ToArray(), true);
+                calibPointsHandler(m_wpcTAG, m_scanData.scanData.ToArray(), true);
 
             // process result as needed
             if (cbReturnVal == CALIB_RETURN_CODE.TAG_QUEUE_FAILURE)
@@ -591,7 +591,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// </summary>
         public bool setScanMode()
         {
-            if (CmmSetMode(CMM_MODES.WPC_MODE_JOYSTICK) != RETURN_CODE.RETURN_CODE_NOERROR)
+            if (CmmSetMode(CMM_MODES.CM_001_JOYSTICK) != RETURN_CODE.RETURN_CODE_NOERROR)
             {
                 trace(true, "setScanMode", "WPC_MODE_JOYSTICK FAILED");
                 return false;
@@ -630,9 +630,9 @@ namespace Vallerix.Cmm.Server.Devices
             sw.Start();
             // This waits for WPC_MODE_SCAN_KNOWN_PATH even for plane scans, which request the
             // unknown-profile buffer.
-            while (wpcStatus.ModeNumber != CMM_MODES.WPC_MODE_SCAN_KNOWN_PATH)
+            while (wpcStatus.ModeNumber != CMM_MODES.CM_016_SCAN)
             {
-                ac(ref wpcStatus);
+                cmcGetStatus(ref wpcStatus);
                 Thread.Sleep(PASSIVE_MODE_TIME_FACTOR);
                 if (sw.ElapsedMilliseconds > 3000)
                 {

@@ -46,9 +46,9 @@ namespace Vallerix.Cmm.Server.Devices
             string title = "WPC_CMM.CmmValidate: ";
 
             // check all interfaces are setup
-            if( wpcGetStatus == null || 
-                wpcBeginSetting == null ||
-                CmmSetToolProperty == null)
+            if( cmcGetStatus == null || 
+                validateHandler == null ||
+                cmcTwoStringHandler == null)
             {
                 trace(true, title, "problem in event setup!");
                 return RETURN_CODE.FAILED;
@@ -66,7 +66,7 @@ namespace Vallerix.Cmm.Server.Devices
             }
 
             CMC_STATUS sts = new CMC_STATUS();
-            if (!wpcInterface.wpcGetStatus(ref sts, wpcGetStatus))
+            if (!wpcInterface.wpcGetStatus(ref sts, cmcGetStatus))
             {
                 trace(true, title, "could not retrieve controller status!");
                 return RETURN_CODE.CMM_BUSY;
@@ -102,7 +102,7 @@ namespace Vallerix.Cmm.Server.Devices
                 return RETURN_CODE.CMM_BUSY;
             }
 
-            wpcBeginSetting(config,
+            validateHandler(config,
                             new tTool()
                             {
                                 MachineMatrix = m_ActiveTool.Tool.MachineMatrix,
@@ -140,8 +140,8 @@ namespace Vallerix.Cmm.Server.Devices
             string title = "WPC_CMM.CmmExecuteISO10360Test: ";
 
             // check all interfaces are setup
-            if (wpcGetStatus == null ||
-                ISO10360_Test == null)
+            if (cmcGetStatus == null ||
+                iso10360Handler == null)
             {
                 trace(true, title, "problem in event setup!");
                 return RETURN_CODE.FAILED;
@@ -159,7 +159,7 @@ namespace Vallerix.Cmm.Server.Devices
             }
 
             CMC_STATUS sts = new CMC_STATUS();
-            if (!wpcInterface.wpcGetStatus(ref sts, wpcGetStatus))
+            if (!wpcInterface.wpcGetStatus(ref sts, cmcGetStatus))
             {
                 trace(true, title, "could not retrieve controller status!");
                 return RETURN_CODE.CMM_BUSY;
@@ -195,7 +195,7 @@ namespace Vallerix.Cmm.Server.Devices
                 return RETURN_CODE.CMM_BUSY;
             }
 
-            ISO10360_Test(config,
+            iso10360Handler(config,
                             new tTool()
                             {
                                 MachineMatrix = m_ActiveTool.Tool.MachineMatrix,
@@ -233,8 +233,8 @@ namespace Vallerix.Cmm.Server.Devices
             string title = "WPC_CMM.CmmExecuteZRZTest: ";
 
             // check all interfaces are setup
-            if (wpcGetStatus == null ||
-                g_ExecuteZRZ_Test == null)
+            if (cmcGetStatus == null ||
+                zrzHandler == null)
             {
                 trace(true, title, "problem in event setup!");
                 return RETURN_CODE.FAILED;
@@ -252,7 +252,7 @@ namespace Vallerix.Cmm.Server.Devices
             }
 
             CMC_STATUS sts = new CMC_STATUS();
-            if (!wpcInterface.wpcGetStatus(ref sts, wpcGetStatus))
+            if (!wpcInterface.wpcGetStatus(ref sts, cmcGetStatus))
             {
                 trace(true, title, "could not retrieve controller status!");
                 return RETURN_CODE.CMM_BUSY;
@@ -288,7 +288,7 @@ namespace Vallerix.Cmm.Server.Devices
                 return RETURN_CODE.CMM_BUSY;
             }
 
-            g_ExecuteZRZ_Test(config,
+            zrzHandler(config,
                             new tTool()
                             {
                                 MachineMatrix = m_ActiveTool.Tool.MachineMatrix,
@@ -330,13 +330,13 @@ namespace Vallerix.Cmm.Server.Devices
         /// <returns></returns>
         private RETURN_CODE CmmTransformPoints(PROBE_POINT[] uncompensatedPoints, ref PROBE_POINT[] compensatedPoints)
         {
-            if (CmmVolTransform == null)
+            if (transformPoints == null)
             {
                 trace(true, "WPC_CMM.CmmTransformPoints", "problem in event setup!");
                 return RETURN_CODE.FAILED;
             }
 
-            CALIB_RETURN_CODE result = CmmVolTransform(uncompensatedPoints, ref compensatedPoints);
+            CALIB_RETURN_CODE result = transformPoints(uncompensatedPoints, ref compensatedPoints);
             if (result != CALIB_RETURN_CODE.SUCCESS)
             {
                 trace(true, "WPC_CMM.CmmTransformPoints", "Error=" + result);
@@ -355,13 +355,13 @@ namespace Vallerix.Cmm.Server.Devices
         /// <returns></returns>
         private RETURN_CODE CmmTransformDeflection(DEFLECTION deflection, ref tCmcPosition correction)
         {
-            if (CmmDeforming == null)
+            if (transformDeflection == null)
             {
                 trace(true, "WPC_CMM.CmmTransformDeflection", "problem in event setup!");
                 return RETURN_CODE.FAILED;
             }
 
-            CALIB_RETURN_CODE result = CmmDeforming(deflection, ref correction);
+            CALIB_RETURN_CODE result = transformDeflection(deflection, ref correction);
             if (result != CALIB_RETURN_CODE.SUCCESS)
             {
                 trace(true, "WPC_CMM.CmmTransformDeflection", "Error=" + result);
@@ -377,7 +377,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// <returns></returns>
         public RETURN_CODE CmmSetMode(INTERFACE.CMM_MODES mode)
         {
-            if (changeMode == null)
+            if (cmcSetMode == null)
             {
                 trace(true, "WPC_CMM.CmmSetMode", "problem in event setup!");
                 return RETURN_CODE.FAILED;
@@ -395,45 +395,25 @@ namespace Vallerix.Cmm.Server.Devices
                 return RETURN_CODE.CMM_NOT_INITIALIZED;
             }
 
-            if (!wpcInterface.wpcSetMode(mode, changeMode))
+            if (!wpcInterface.wpcSetMode(mode, cmcSetMode))
             {
                 return RETURN_CODE.CMM_ERR;
             }
 
             switch (mode)
             {
-                case INTERFACE.CMM_MODES.CMC_MODE_SPEED_BOOST:
-                case INTERFACE.CMM_MODES.CMC_MODE_FREERUN:
-                case INTERFACE.CMM_MODES.CMC_MODE_USER:
-                case INTERFACE.CMM_MODES.CMC_MODE_MEASURE:
-                case INTERFACE.CMM_MODES.CMC_MODE_SEARCH:
-                case INTERFACE.CMM_MODES.CMC_MODE_MAP_TO_IMAGE:
-                case INTERFACE.CMM_MODES.CMC_MODE_MAP_TO_IMAGE_FREERUN:
-                case INTERFACE.CMM_MODES.CMC_MODE_MAP_TO_IMAGE_CONTINUOUSLY:
-                case INTERFACE.CMM_MODES.CMC_MODE_KEEP_IMAGE_MAPPED_IN_FREERUN:
-                case INTERFACE.CMM_MODES.CMC_MODE_SKIN_SCAN_SPEED_BOOST:
-                case INTERFACE.CMM_MODES.CMC_MODE_MONITOR_EXTERNAL_EVENT:
-                case INTERFACE.CMM_MODES.CMC_MODE_KEEP_IMAGE_MAPPED_AT_FRAME_RATE:
-                case INTERFACE.CMM_MODES.CMC_MODE_WRITE_CURRENT_IMAGE_TO_USB:
-                case INTERFACE.CMM_MODES.CMC_MODE_RTCUSER:
-                case INTERFACE.CMM_MODES.CMC_MODE_MEASUREOPTICAL:
-                case INTERFACE.CMM_MODES.CMC_MODE_OPTICAL_SEARCH:
-                case INTERFACE.CMM_MODES.CMC_MODE_PATH_SKIN_SCANNING:
-                case INTERFACE.CMM_MODES.CMC_MODE_PATH_SKIN_SCANNING_FREERUN:
-                case INTERFACE.CMM_MODES.CMC_MODE_SELECT_ACTIVE_CAMERAS:
-                case INTERFACE.CMM_MODES.CMC_MODE_TRIGGERED_PATH_SKIN_SCANNING:
-                case INTERFACE.CMM_MODES.CMC_MODE_IDHB_SCANNING:
-                case INTERFACE.CMM_MODES.CMC_MODE_COMBINED_SCANNING:
-                case INTERFACE.CMM_MODES.CMC_MODE_FREERUN_AND_SEARCH_COMBINED:
-                case INTERFACE.CMM_MODES.CMC_MODE_TOUCH_ERROR_DETECTOR:
-                case INTERFACE.CMM_MODES.CMC_MODE_CRASHABLE_WHILE_SEARCH:
+                case INTERFACE.CMM_MODES.CM_002_CNC:
+                case INTERFACE.CMM_MODES.CM_001_JOYSTICK:
+                case INTERFACE.CMM_MODES.CM_041_CNC_IMAGE:
+                case INTERFACE.CMM_MODES.CM_040_CNC_OPTICAL:
+                case INTERFACE.CMM_MODES.CM_042_JOYSTICK_OPTICAL:
                     CMC_STATUS sts = new CMC_STATUS();
                     sts.ModeNumber = (INTERFACE.CMM_MODES)(-1);
                     Stopwatch sw = new Stopwatch();
                     sw.Start();
                     while (sts.ModeNumber != mode)
                     {
-                        this.wpcGetStatus(ref sts);
+                        this.cmcGetStatus(ref sts);
                         System.Threading.Thread.Sleep(PASSIVE_MODE_TIME_FACTOR);
                         if (sw.ElapsedMilliseconds > 3000)
                         {
@@ -441,10 +421,6 @@ namespace Vallerix.Cmm.Server.Devices
                             return RETURN_CODE.CMM_TIMEOUT;
                         }
                     }
-                    break;
-                case INTERFACE.CMM_MODES.CMC_MODE_PLUNGE:
-                    // Wait 
-                    System.Threading.Thread.Sleep(300);
                     break;
             }
             return RETURN_CODE.SUCCESS;
@@ -470,11 +446,11 @@ namespace Vallerix.Cmm.Server.Devices
                 // Optical tool is connected
                 if (value)
                 {
-                    res = wpcSetCmmMode(SERVER_CMM_MODE.NORMAL, INTERFACE.CMM_MODES.CMC_MODE_MEASUREOPTICAL);
+                    res = wpcSetCmmMode(SERVER_CMM_MODE.NORMAL, INTERFACE.CMM_MODES.CM_040_CNC_OPTICAL);
                 }
                 else
                 {
-                    res = wpcSetCmmMode(SERVER_CMM_MODE.PASSIVE, INTERFACE.CMM_MODES.CMC_MODE_OPTICAL_SEARCH);
+                    res = wpcSetCmmMode(SERVER_CMM_MODE.PASSIVE, INTERFACE.CMM_MODES.CM_042_JOYSTICK_OPTICAL);
                 }
             }
             else
@@ -482,11 +458,11 @@ namespace Vallerix.Cmm.Server.Devices
                 // no camera
                 if (value)
                 {
-                    res = wpcSetCmmMode(SERVER_CMM_MODE.NORMAL, INTERFACE.CMM_MODES.CMC_MODE_USER);
+                    res = wpcSetCmmMode(SERVER_CMM_MODE.NORMAL, INTERFACE.CMM_MODES.CM_002_CNC);
                 }
                 else
                 {
-                    res = wpcSetCmmMode(SERVER_CMM_MODE.PASSIVE, INTERFACE.CMM_MODES.CMC_MODE_SEARCH);
+                    res = wpcSetCmmMode(SERVER_CMM_MODE.PASSIVE, INTERFACE.CMM_MODES.CM_001_JOYSTICK);
                 }
             }
 
@@ -526,7 +502,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// <returns></returns>
         private RETURN_CODE CmmSetProp(string name, string value)
         {
-            if (CmmSetToolProperty == null)
+            if (cmcTwoStringHandler == null)
             {
                 trace(true, "WPC_CMM.CmmSetProp", "problem in event setup!");
                 return RETURN_CODE.FAILED;
@@ -538,7 +514,7 @@ namespace Vallerix.Cmm.Server.Devices
                 return RETURN_CODE.CMM_NOT_INITIALIZED;
             }
 
-            if (!wpcInterface.wpcSetProp(name, value, CmmSetToolProperty))
+            if (!wpcInterface.wpcSetProp(name, value, cmcTwoStringHandler))
             {
                 return RETURN_CODE.CMM_ERR;
             }
@@ -555,7 +531,7 @@ namespace Vallerix.Cmm.Server.Devices
         private RETURN_CODE CmmGetProp(string name, ref string value)
         {
 
-            if (CmmGetPropertyValue == null)
+            if (cmcGetProp == null)
             {
                 trace(true, "WPC_CMM.CmmGetProp", "problem in event setup!");
                 return RETURN_CODE.FAILED;
@@ -567,7 +543,7 @@ namespace Vallerix.Cmm.Server.Devices
                 return RETURN_CODE.CMM_NOT_INITIALIZED;
             }
 
-            if (!wpcInterface.wpcGetProp(name, ref value, CmmGetPropertyValue))
+            if (!wpcInterface.wpcGetProp(name, ref value, cmcGetProp))
             {
                 return RETURN_CODE.CMM_ERR;
             }
@@ -584,7 +560,7 @@ namespace Vallerix.Cmm.Server.Devices
         private RETURN_CODE CmmEnumProp(string name, ref PROPERTY[] props)
         {
 
-            if (CmmEnumToolProperty == null)
+            if (cmcEnumProp == null)
             {
                 trace(true, "WPC_CMM.CmmEnumProp", "problem in event setup!");
                 return RETURN_CODE.FAILED;
@@ -596,7 +572,7 @@ namespace Vallerix.Cmm.Server.Devices
                 return RETURN_CODE.CMM_NOT_INITIALIZED;
             }
 
-            if (!wpcInterface.wpcEnumProp(name, ref props, CmmEnumToolProperty))
+            if (!wpcInterface.wpcEnumProp(name, ref props, cmcEnumProp))
             {
                 return RETURN_CODE.CMM_ERR;
             }
@@ -612,7 +588,7 @@ namespace Vallerix.Cmm.Server.Devices
         private RETURN_CODE CmmEnumAllProp(string name, ref PROPERTY[] props)
         {
 
-            if (CmmEnumAllToolProperty == null)
+            if (cmcEnumAllProp == null)
             {
                 trace(true, "WPC_CMM.CmmEnumAllProp", "problem in event setup!");
                 return RETURN_CODE.FAILED;
@@ -624,7 +600,7 @@ namespace Vallerix.Cmm.Server.Devices
                 return RETURN_CODE.CMM_NOT_INITIALIZED;
             }
 
-            if (!wpcInterface.wpcEnumAllProp(name, ref props, CmmEnumAllToolProperty))
+            if (!wpcInterface.wpcEnumAllProp(name, ref props, cmcEnumAllProp))
             {
                 return RETURN_CODE.CMM_ERR;
             }
@@ -639,7 +615,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// <returns></returns>
         private RETURN_CODE CmmSetTool(tTool tool)
         {
-            if (changeTool == null || CmmGetPropertyValue == null)
+            if (toolCalibHandler == null || cmcGetProp == null)
             {
                 trace(true, "WPC_CMM.CmmSetTool", "problem in event setup!");
                 return RETURN_CODE.FAILED;
@@ -670,7 +646,7 @@ namespace Vallerix.Cmm.Server.Devices
             }
 
             if (!wpcInterface.wpcSetting(ref m_cmmConf,
-                                        CmmGetPropertyValue))
+                                        cmcGetProp))
             {
 
                 trace(true, "WPC_CMM.CmmSetTool", "cannot read tool parameters!");
@@ -678,7 +654,7 @@ namespace Vallerix.Cmm.Server.Devices
             }
 
             // Setup new tool and use it in the following calibrations.
-            changeTool(tool);
+            toolCalibHandler(tool);
 
             m_ActiveTool.Tool = tool;
 
@@ -738,7 +714,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// <returns></returns>
         private RETURN_CODE CmmAlignTool(tAlignment alignment)
         {
-            if (CmmAlignTiltingHead == null)
+            if (onAlignStatus == null)
             {
                 trace(true, "WPC_CMM.CmmAlignTool", "problem in event setup!");
                 return RETURN_CODE.FAILED;
@@ -765,11 +741,11 @@ namespace Vallerix.Cmm.Server.Devices
                 if (m_PH.i_GetActualPosition(ref phPos) == RETURN_CODE.SUCCESS)
                 {
                     bool needRotation = false;
-                    if (Math.Abs(phPos.A - alignment.A) > 0.01)
+                    if (System.Math.Abs(phPos.A - alignment.A) > 0.01)
                     {
                         needRotation = true;
                     }
-                    if (Math.Abs(phPos.B - alignment.B) > 0.01)
+                    if (System.Math.Abs(phPos.B - alignment.B) > 0.01)
                     {
                         needRotation = true;
                     }
@@ -781,11 +757,11 @@ namespace Vallerix.Cmm.Server.Devices
                         PH_ERROR lastError = PH_ERROR.PH_ERR;
                         if (m_PH.i_GetError(ref lastError) == RETURN_CODE.SUCCESS)
                         {
-                            CmmAlignTiltingHead(m_IsToolAligned, lastError);
+                            onAlignStatus(m_IsToolAligned, lastError);
                         }
                         else
                         {
-                            CmmAlignTiltingHead(m_IsToolAligned, PH_ERROR.PH_ERR);
+                            onAlignStatus(m_IsToolAligned, PH_ERROR.PH_ERR);
                         }
                         return RETURN_CODE.SUCCESS;
                     }
@@ -798,17 +774,17 @@ namespace Vallerix.Cmm.Server.Devices
                 PH_ERROR lErr = PH_ERROR.PH_ERR;
                 if (m_PH.i_GetError(ref lErr) == RETURN_CODE.SUCCESS)
                 {
-                    CmmAlignTiltingHead(m_IsToolAligned, lErr);
+                    onAlignStatus(m_IsToolAligned, lErr);
                 }
                 else
                 {
-                    CmmAlignTiltingHead(m_IsToolAligned, PH_ERROR.PH_ERR);
+                    onAlignStatus(m_IsToolAligned, PH_ERROR.PH_ERR);
                 }
                 PHRotate();
             }
             else
             {
-                CmmAlignTiltingHead(CMM_ALIGN_STATUS.NOT_REQUIRED, PH_ERROR.PH_ERR);
+                onAlignStatus(CMM_ALIGN_STATUS.NOT_REQUIRED, PH_ERROR.PH_ERR);
             }
             return RETURN_CODE.SUCCESS;
         }

@@ -111,7 +111,7 @@ namespace Vallerix.Cmm.Server.Devices
         {
             int i = 0;
 
-            wpcSetCmmMode(SERVER_CMM_MODE.Idle, Vallerix.Cmm.Driver.Interface.v400.CMM_MODES.CMM_MEASURING);
+            wpcSetCmmMode(SERVER_CMM_MODE.Idle, Vallerix.Cmm.Driver.Interface.v400.CMM_MODES.CM_010_USER_STOP);
 
             nElemInDMEqueue = 0;
 
@@ -127,7 +127,7 @@ namespace Vallerix.Cmm.Server.Devices
 
             m_AutoEnabled = false;
 
-            wpcSetCmmMode(SERVER_CMM_MODE.Auto, CMM_MODES.CMM_AUTO);
+            wpcSetCmmMode(SERVER_CMM_MODE.Auto, CMM_MODES.CM_002_CNC);
         }
 
         /// <summary>
@@ -217,9 +217,9 @@ namespace Vallerix.Cmm.Server.Devices
 
         public void i_Start()
         {
-            if (v_Start != null)
+            if (actionHandler1 != null)
             {
-                v_Start();
+                actionHandler1();
             }
         }
 
@@ -227,9 +227,9 @@ namespace Vallerix.Cmm.Server.Devices
         {
             CmmClose();
 
-            if (v_Stop != null)
+            if (actionHandler2 != null)
             {
-                v_Stop();
+                actionHandler2();
             }
         }
 
@@ -265,7 +265,7 @@ namespace Vallerix.Cmm.Server.Devices
             res = CNC_Abort();
             if (res != RETURN_CODE.SUCCESS)
             {
-                o_Server_Aborted(CMM_ABORT_STATUS.ERROR);
+                onAbortStatus(CMM_ABORT_STATUS.ERROR);
                 return res;
             }
             // The queue is cleared only after the CNC abort succeeds, so the wait below counts
@@ -297,7 +297,7 @@ namespace Vallerix.Cmm.Server.Devices
             }
             else
             {
-                o_Server_Aborted(CMM_ABORT_STATUS.SUCCEEDED);
+                onAbortStatus(CMM_ABORT_STATUS.SUCCEEDED);
             }
 
             return res;
@@ -325,7 +325,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// </summary>
         private void PerformWaitAbort(int count)
         {
-            if (o_Server_Aborted == null)
+            if (onAbortStatus == null)
             {
                 trace(true, "WPC_CMM.PerformWaitAbort", "Error in event setup");
                 return;
@@ -339,7 +339,7 @@ namespace Vallerix.Cmm.Server.Devices
                 if (sw.ElapsedMilliseconds > 5000)
                 {       // 5s of timeout
                     trace(true, "WPC_CMM.PerformWaitAbort", "Error (Timeout)");
-                    o_Server_Aborted(CMM_ABORT_STATUS.FAILED);
+                    onAbortStatus(CMM_ABORT_STATUS.FAILED);
                     return;
                 }
             }
@@ -358,11 +358,11 @@ namespace Vallerix.Cmm.Server.Devices
 
                 if (!error)
                 {
-                    o_Server_Aborted(CMM_ABORT_STATUS.SUCCEEDED);
+                    onAbortStatus(CMM_ABORT_STATUS.SUCCEEDED);
                 }
                 else
                 {
-                    o_Server_Aborted(CMM_ABORT_STATUS.FAILED);
+                    onAbortStatus(CMM_ABORT_STATUS.FAILED);
                 }
             }
         }
@@ -465,13 +465,13 @@ namespace Vallerix.Cmm.Server.Devices
         {
             // A missing handler gives CALIBRATION_ERROR. A failure reported by the calibration
             // service gives SERVER_ERROR.
-            if (o_CmmCalib_TransformVector == null)
+            if (transformVector == null)
             {
                 trace(true, "WPC_CMM.i_TransformVector", "problem in event setup!");
                 return RETURN_CODE.CALIBRATION_ERROR;
             }
 
-            CALIB_RETURN_CODE x = o_CmmCalib_TransformVector(inDirection, mount, alignment, ref outDirection);
+            CALIB_RETURN_CODE x = transformVector(inDirection, mount, alignment, ref outDirection);
 
             if (x != CALIB_RETURN_CODE.SUCCESS)
             {
@@ -484,13 +484,13 @@ namespace Vallerix.Cmm.Server.Devices
 
         public RETURN_CODE i_TransformMatrix(CMM_PROBE_TYPE type, tPolynomialCoefficients inMatrix, tProbeMount mount, tAlignment alignment, ref tPolynomialCoefficients outMatrix)
         {
-            if (o_CmmCalib_TransformMatrix == null)
+            if (transformMatrix == null)
             {
                 trace(true, "WPC_CMM.i_TransformMatrix", "problem in event setup!");
                 return RETURN_CODE.CALIBRATION_ERROR;
             }
 
-            CALIB_RETURN_CODE x = o_CmmCalib_TransformMatrix(type, inMatrix, mount, alignment, ref outMatrix);
+            CALIB_RETURN_CODE x = transformMatrix(type, inMatrix, mount, alignment, ref outMatrix);
 
             if (x != CALIB_RETURN_CODE.SUCCESS)
             {
@@ -512,13 +512,13 @@ namespace Vallerix.Cmm.Server.Devices
 
         public RETURN_CODE i_GetDefaultMatrix(CMM_PROBE_TYPE moduleType, ref tPolynomialCoefficients defaultMatrix)
         {
-            if (o_CmmCalib_GetDefaultMatrix == null)
+            if (getDefaultMatrix == null)
             {
                 trace(true, "WPC_CMM.i_GetDefaultMatrix", "problem in event setup!");
                 return RETURN_CODE.CALIBRATION_ERROR;
             }
 
-            CALIB_RETURN_CODE x = o_CmmCalib_GetDefaultMatrix(moduleType, ref defaultMatrix);
+            CALIB_RETURN_CODE x = getDefaultMatrix(moduleType, ref defaultMatrix);
 
             if (x != CALIB_RETURN_CODE.SUCCESS)
             {
@@ -531,7 +531,7 @@ namespace Vallerix.Cmm.Server.Devices
 
         public void i_Calibrated(CALIB_RETURN_CODE status, tCalibrationResult result)
         {
-            if (e_Calibrated == null)
+            if (onCalibResult1 == null)
             {
                 trace(true, "WPC_CMM.i_Calibrated", "problem in event setup!");
                 return;
@@ -543,12 +543,12 @@ namespace Vallerix.Cmm.Server.Devices
             m_CMDqueue.Clear();
             nElemInDMEqueue = 0;
 
-            e_Calibrated(status, result);
+            onCalibResult1(status, result);
         }
 
         public void i_Qualified(CALIB_RETURN_CODE status, tCalibrationResult result)
         {
-            if (e_Qualified == null)
+            if (onCalibResult2 == null)
             {
                 trace(true, "WPC_CMM.i_Qualified", "problem in event setup!");
                 return;
@@ -557,12 +557,12 @@ namespace Vallerix.Cmm.Server.Devices
             m_CMDqueue.Clear();
             nElemInDMEqueue = 0;
 
-            e_Qualified(status, result);
+            onCalibResult2(status, result);
         }
 
         public void i_Validated(CALIB_RETURN_CODE status, tCalibrationResult result)
         {
-            if (e_Validated == null)
+            if (onCalibResult3 == null)
             {
                 trace(true, "WPC_CMM.i_Validated", "problem in event setup!");
                 return;
@@ -571,12 +571,12 @@ namespace Vallerix.Cmm.Server.Devices
             m_CMDqueue.Clear();
             nElemInDMEqueue = 0;
 
-            e_Validated(status, result);
+            onCalibResult3(status, result);
         }
 
         public void i_ExecutedISO10360Test(ISO10360_RETURN_CODE status, tISO10360Result result)
         {
-            if (e_ExecutedISO10360Test == null)
+            if (onIso10360Result == null)
             {
                 trace(true, "WPC_CMM.i_ExecutedISO10360Test", "problem in event setup!");
                 return;
@@ -585,7 +585,7 @@ namespace Vallerix.Cmm.Server.Devices
             m_CMDqueue.Clear();
             nElemInDMEqueue = 0;
 
-            e_ExecutedISO10360Test(status, result);
+            onIso10360Result(status, result);
         }
 
         public void i_ISO10360TestStatus(ISO10360_STATUS status)
@@ -603,18 +603,18 @@ namespace Vallerix.Cmm.Server.Devices
                     break;
             }
 
-            if (e_ISO10360TestStatus == null)
+            if (onIso10360Status == null)
             {
                 trace(true, "WPC_CMM.o_ISO10360TestStatus", "problem in event setup!");
                 return;
             }
 
-            e_ISO10360TestStatus(status);
+            onIso10360Status(status);
         }
 
         public void i_ExecutedZRZTest(ZRZ_RETURN_CODE status, tZRZResult result)
         {
-            if (e_ExecutedZRZTest == null)
+            if (onZrzResult == null)
             {
                 trace(true, "WPC_CMM.i_ExecutedZRZTest", "problem in event setup!");
                 return;
@@ -623,7 +623,7 @@ namespace Vallerix.Cmm.Server.Devices
             m_CMDqueue.Clear();
             nElemInDMEqueue = 0;
 
-            e_ExecutedZRZTest(status, result);
+            onZrzResult(status, result);
         }
 
         public void i_ZRZTestStatus(ZRZ_STATUS status)
@@ -639,30 +639,30 @@ namespace Vallerix.Cmm.Server.Devices
                     break;
             }
 
-            if (e_ZRZTestStatus == null)
+            if (onZrzStatus == null)
             {
                 trace(true, "WPC_CMM.o_ZRZTestStatus", "problem in event setup!");
                 return;
             }
 
-            e_ZRZTestStatus(status);
+            onZrzStatus(status);
         }
 
         public int i_RequestUserInput(string msg)
         {
-            if (e_RequestUserInput == null)
+            if (cmcCommandHandler == null)
             {
                 trace(true, "WPC_CMM.i_RequestUserInput", "problem in event setup!");
                 // -1 is returned as the user's answer when no handler is set.
                 return -1;
             }
 
-            return e_RequestUserInput(msg);
+            return cmcCommandHandler(msg);
         }
 
         public void i_Merged(int tag, CALIB_RETURN_CODE status, tProbePoint[] pts)
         {
-            if (e_ProbedPoint == null)
+            if (onProbedPoint == null)
             {
                 trace(true, "WPC_CMM.i_Merged", "problem in event setup (PtMeas)!");
                 return;
@@ -676,7 +676,7 @@ namespace Vallerix.Cmm.Server.Devices
             // delivered.
             if (status == CALIB_RETURN_CODE.SUPENDED)
             {
-                e_ProbedPoint(tag, MEAS_STATUS.MEAS_PARTIAL_OK, pts);
+                onProbedPoint(tag, MEAS_STATUS.MEAS_PARTIAL_OK, pts);
                 // In case of multiple merged points, save the order of partial tags sent back in the callback
                 // (until all the points are done),
                 // in order to report a complete result to the client.
@@ -707,18 +707,18 @@ namespace Vallerix.Cmm.Server.Devices
                 // that produced no points at all is reported as a tolerance error.
                 if (count > 0)
                 {
-                    e_ProbedPoint(tag, MEAS_STATUS.MEAS_OK, pts);
+                    onProbedPoint(tag, MEAS_STATUS.MEAS_OK, pts);
                 }
                 else
                 {
-                    e_ProbedPoint(tag, MEAS_STATUS.MEAS_TOLERANCE_ERROR, pts);
+                    onProbedPoint(tag, MEAS_STATUS.MEAS_TOLERANCE_ERROR, pts);
                 }
             }
         }
 
         public void i_CompensatedPoints(int tag, CALIB_RETURN_CODE status, tProbePoint[] pts)
         {
-            if (e_ProbedPoint == null)
+            if (onProbedPoint == null)
             {
                 trace(true, "WPC_CMM.i_CompensatedPoints", "problem in event setup (PtMeas)!");
                 return;
@@ -729,11 +729,11 @@ namespace Vallerix.Cmm.Server.Devices
             // MEAS_PARTIAL_OK_AND_PLANE. Every other tag is reported as MEAS_OK.
             if (tag == -1)
             {
-                e_ProbedPoint(tag, MEAS_STATUS.MEAS_PARTIAL_OK_AND_PLANE, pts);
+                onProbedPoint(tag, MEAS_STATUS.MEAS_PARTIAL_OK_AND_PLANE, pts);
             }
             else
             {
-                e_ProbedPoint(tag, MEAS_STATUS.MEAS_OK, pts);
+                onProbedPoint(tag, MEAS_STATUS.MEAS_OK, pts);
             }
         }
 
@@ -756,16 +756,16 @@ namespace Vallerix.Cmm.Server.Devices
 
         public RETURN_CODE i_GetDesiredDeflection(ref double deflection)
         {
-            if (o_Probe_GetDesiredDeflection == null)
+            if (cmcProbeGetDesiredDeflection == null)
             {
                 trace(true, "WPC_CMM.i_GetDesiredDeflection", "problem in event setup!");
                 return RETURN_CODE.CALIBRATION_ERROR;
             }
 
-            tResponse rep = o_Probe_GetDesiredDeflection(ref deflection);
-            if (rep.Code != RETURN_CODES.SUCCESS)
+            tResponse rep = cmcProbeGetDesiredDeflection(ref deflection);
+            if (rep.Code != RETURN_CODES.RC_OK)
             {
-                trace(true, "WPC_CMM.i_GetDesiredDeflection", "o_Probe_GetDesiredDeflection Error=" + rep.Code + "!");
+                trace(true, "WPC_CMM.i_GetDesiredDeflection", "cmcProbeGetDesiredDeflection Error=" + rep.Code + "!");
                 return RETURN_CODE.SERVER_ERROR;
             }
 
@@ -774,16 +774,16 @@ namespace Vallerix.Cmm.Server.Devices
 
         public RETURN_CODE i_SetDesiredDeflection(double deflection)
         {
-            if (o_Probe_SetDesiredDeflection == null)
+            if (cmcProbeDoubleHandler1 == null)
             {
                 trace(true, "WPC_CMM.i_SetDesiredDeflection", "problem in event setup!");
                 return RETURN_CODE.CALIBRATION_ERROR;
             }
 
-            tResponse rep = o_Probe_SetDesiredDeflection(deflection);
-            if (rep.Code != RETURN_CODES.SUCCESS)
+            tResponse rep = cmcProbeDoubleHandler1(deflection);
+            if (rep.Code != RETURN_CODES.RC_OK)
             {
-                trace(true, "WPC_CMM.i_SetDesiredDeflection", "o_Probe_SetDesiredDeflection Error=" + rep.Code + "!");
+                trace(true, "WPC_CMM.i_SetDesiredDeflection", "cmcProbeDoubleHandler1 Error=" + rep.Code + "!");
                 return RETURN_CODE.SERVER_ERROR;
             }
             // The local scanning deflection is updated only after the probe accepts the value, so
@@ -794,14 +794,14 @@ namespace Vallerix.Cmm.Server.Devices
 
         public RETURN_CODE i_GetMaximumDeflection(ref tDeflection deflection)
         {
-            if (o_Probe_GetMaximumDeflection == null)
+            if (cmcProbeGetMaximumDeflection == null)
             {
                 trace(true, "WPC_CMM.i_GetMaximumDeflection", "problem in event setup!");
                 return RETURN_CODE.CALIBRATION_ERROR;
             }
 
-            tResponse rep = o_Probe_GetMaximumDeflection(ref deflection);
-            if (rep.Code != RETURN_CODES.SUCCESS)
+            tResponse rep = cmcProbeGetMaximumDeflection(ref deflection);
+            if (rep.Code != RETURN_CODES.RC_OK)
             {
                 trace(true, "WPC_CMM.i_GetMaximumDeflection", "o_Probe_GetMaximumDeflection Error=" + rep.Code + "!");
                 return RETURN_CODE.SERVER_ERROR;

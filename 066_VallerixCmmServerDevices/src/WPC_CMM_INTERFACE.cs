@@ -549,7 +549,7 @@ namespace Vallerix.Cmm.Server.Devices
             dy = objCMD.targetPNT.Y - this.m_StartPoint.Y;
             dz = objCMD.targetPNT.Z - this.m_StartPoint.Z;
 
-            length = Math.Sqrt(dx * dx + dy * dy + dz * dz);
+            length = System.Math.Sqrt(dx * dx + dy * dy + dz * dz);
             // If the target equals the start point there is no direction, so the target is
             // returned unchanged instead of dividing by zero.
             if (length == 0) {

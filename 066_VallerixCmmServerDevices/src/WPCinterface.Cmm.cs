@@ -12,12 +12,12 @@ namespace Vallerix.Cmm.Server.Devices
 	{
         #region Events
 
-        public event d_GetDefaultMatrix o_GetDefaultMatrix;
-        public event Func<tISO10360Config, tTool, tCmcPosition, ISO10360_RETURN_CODE> o_ExecuteISO10360Test;
-		public event Func<tZRZConfig, tTool, tCmcPosition, ZRZ_RETURN_CODE> o_ExecuteZRZTest;
+        public event d_GetDefaultMatrix o_GetDefaultMatrix { add { getDefaultMatrix += value; } remove { getDefaultMatrix -= value; } }
+        public event Func<tISO10360Config, tTool, tCmcPosition, ISO10360_RETURN_CODE> o_ExecuteISO10360Test { add { iso10360Handler += value; } remove { iso10360Handler -= value; } }
+		public event Func<tZRZConfig, tTool, tCmcPosition, ZRZ_RETURN_CODE> o_ExecuteZRZTest { add { zrzHandler += value; } remove { zrzHandler -= value; } }
 
-        public event Action o_Start;
-        public event Action o_Stop;
+        public event Action o_Start { add { actionHandler1 += value; } remove { actionHandler1 -= value; } }
+        public event Action o_Stop { add { actionHandler2 += value; } remove { actionHandler2 -= value; } }
 
 		/// <summary>
 		/// Initialises the controller session, probe head, tools and status polling. Returns false
@@ -30,14 +30,14 @@ namespace Vallerix.Cmm.Server.Devices
             // this is the first event handle that needs to be registered in the order of
             // initialization as mandated by the Controller - check!
 
-            if ((o_Cmc_Open == null)||
-                (o_Cmc_EndSession == null)||
-                (o_Cmc_Execute == null)||
-                (o_Cmc_Query == null)||
-                (o_Cmc_GetStatus == null)||
-                (o_HomeStatus == null)||
-                (o_CalibStatus == null)||
-                (o_Alignment == null)
+            if ((cmcResponseHandler1 == null)||
+                (cmcResponseHandler2 == null)||
+                (cmcTwoStringHandler == null)||
+                (cmcGetProp == null)||
+                (cmcGetStatus == null)||
+                (onHomeStatus == null)||
+                (onCalibStatus == null)||
+                (onAlignment == null)
                 )
             {
                 trace(true, "WPC_CMM.CmmInit", "problem in event setup!");
@@ -60,7 +60,7 @@ namespace Vallerix.Cmm.Server.Devices
             // Only the four session events are passed to the connection setup. m_CmmInit is set
             // straight from its result, so a failure here leaves the object uninitialised and
             // CmmInit can be called again.
-            m_CmmInit = wpcInterface.wpcInit(ref m_cmmConf, o_Cmc_Open, o_Cmc_EndSession, o_Cmc_Execute, o_Cmc_Query);
+            m_CmmInit = wpcInterface.wpcInit(ref m_cmmConf, cmcResponseHandler1, cmcResponseHandler2, cmcTwoStringHandler, cmcGetProp);
 
             if (!m_CmmInit)
             {
@@ -79,7 +79,7 @@ namespace Vallerix.Cmm.Server.Devices
                 m_TimeFactor = 1;
             }
 
-            m_prevWPCMode = CMM_MODES.CMM_NO_INIT;
+            m_prevWPCMode = CMM_MODES.CM_XXX_UNKNOWN;
             m_prevWPCERR = WPC_ERROR.WPC_ERROR_NULL;
 
             m_prevSTS = CMM_HOME_STATUS.CMM_HOME_STS_PASSIVE;
@@ -102,7 +102,7 @@ namespace Vallerix.Cmm.Server.Devices
 			// If the status read fails, m_currSTS keeps whatever value it already had, and that
 			// value is still reported to o_HomeStatus below. currentStatus then stays
 			// default-constructed, and its ModeNumber later decides m_AutoEnabled.
-			if (wpcInterface.wpcGetStatus(ref currentStatus, o_Cmc_GetStatus))
+			if (wpcInterface.wpcGetStatus(ref currentStatus, cmcGetStatus))
 			{
                 if (currentStatus.IsHomed)
 				{
@@ -116,7 +116,7 @@ namespace Vallerix.Cmm.Server.Devices
                 }
             }
 
-            o_HomeStatus(m_currSTS);
+            onHomeStatus(m_currSTS);
 
 			CNC_Init();
 
@@ -141,7 +141,7 @@ namespace Vallerix.Cmm.Server.Devices
                     {
 						trace(true, "WPC_CMM.CmmInit", "Read PH alignment A=" + posPH.A + ", B=" + posPH.B);
 
-                        o_Alignment(
+                        onAlignment(
 						    new tAlignment
 							{
                                 A = posPH.A,
@@ -151,7 +151,7 @@ namespace Vallerix.Cmm.Server.Devices
 						    );
 
                         m_IsToolAligned = CMM_ALIGN_STATUS.CMM_ALIGN_STS_SUCCESS;
-                        o_AlignStatus(m_IsToolAligned, PH_ERROR.PH_ERROR_SUCCESS);
+                        onAlignStatus(m_IsToolAligned, PH_ERROR.PH_ERROR_SUCCESS);
 					}
 					else
                     {
@@ -164,12 +164,12 @@ namespace Vallerix.Cmm.Server.Devices
                         if (m_PH.i_GetError(ref errPH) == RETURN_CODE.SUCCESS)
 						{
                             m_IsToolAligned = CMM_ALIGN_STATUS.CMM_ALIGN_STS_SUCCESS;
-                            o_AlignStatus(m_IsToolAligned, errPH);
+                            onAlignStatus(m_IsToolAligned, errPH);
                         }
 						else
 						{
                             m_IsToolAligned = CMM_ALIGN_STATUS.CMM_ALIGN_STS_FAILED;
-                            o_AlignStatus(m_IsToolAligned, errPH);
+                            onAlignStatus(m_IsToolAligned, errPH);
                         }
                     }
                 }
@@ -193,7 +193,7 @@ namespace Vallerix.Cmm.Server.Devices
             m_IsToolAligned = CMM_ALIGN_STATUS.CMM_ALIGN_STS_FAILED;
             CmmSetToolConfig(m_ActiveTool, false);
 
-            m_currWPCMode = CMM_MODES.CMM_NO_INIT;
+            m_currWPCMode = CMM_MODES.CM_XXX_UNKNOWN;
 			
 			m_HomeInProcess = false;
             m_CalibInProgress = false;
@@ -237,7 +237,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// </summary>
         private tResponse m_PH_o_Send(string command, ref string response)
         {
-            return o_Cmc_ProbeHead_Send(command, ref response);
+            return cmcProbeHeadSend(command, ref response);
         }
 
 		/// <summary>
@@ -250,7 +250,7 @@ namespace Vallerix.Cmm.Server.Devices
             // most events are not used so we need to check just a few and any of them can cause the linkage 
             // problem but none of them is more critical than others ...
 
-            if (o_Cmc_EndSession == null)
+            if (cmcResponseHandler2 == null)
             {
                 trace(true, "WPC_CMM.CmmClose", "problem in event setup!");
                 return RETURN_CODE.SERVER_ERROR;
@@ -304,7 +304,7 @@ namespace Vallerix.Cmm.Server.Devices
             // Final events call - end test session
             // this is the first event handle that needs to be called in the order of
             // initialization as mandated by the Controller - if this one fails, others fail as well
-            if (o_Cmc_EndSession().Code < 0)
+            if (cmcResponseHandler2().Code < 0)
             {
                 trace(true, "WPC_CMM.CmmClose", "problem in event setup!");
             }
@@ -321,7 +321,7 @@ namespace Vallerix.Cmm.Server.Devices
 		private RETURN_CODE CmmHome()
 		{
             #region Check setup
-            if ((o_Cmc_GetStatus == null)||(o_Cmc_SetMode == null))
+            if ((cmcGetStatus == null)||(cmcSetMode == null))
             {
                 trace(true, "WPC_CMM.CmmHome", "problem in event setup!");
                 return RETURN_CODE.SERVER_ERROR;
@@ -346,7 +346,7 @@ namespace Vallerix.Cmm.Server.Devices
 
 			tCmcStatus currentStatus;
 			currentStatus = new tCmcStatus();
-			if (!wpcInterface.wpcGetStatus(ref currentStatus, o_Cmc_GetStatus))
+			if (!wpcInterface.wpcGetStatus(ref currentStatus, cmcGetStatus))
 			{
 				trace(true, "WPC_CMM.CmmHome", "could not retrieve controller status!");
 				return RETURN_CODE.CMC_BUSY;
@@ -366,7 +366,7 @@ namespace Vallerix.Cmm.Server.Devices
 				return RETURN_CODE.CMC_BUSY;
 			}
 
-			wpcInterface.wpcSetMode(CMM_MODES.COMMAND_HOME, o_Cmc_SetMode);
+			wpcInterface.wpcSetMode(CMM_MODES.CM_003_HOME, cmcSetMode);
 
             m_currSTS = CMM_HOME_STATUS.CMM_HOME_STS_PENDING;
 			m_HomeInProcess = true;
@@ -401,7 +401,7 @@ namespace Vallerix.Cmm.Server.Devices
         private RETURN_CODE CmmAbortCalib()
         {
             #region Check setup
-            if (o_AbortCalibration == null)
+            if (returnCodeHandler == null)
             {
                 trace(true, "WPC_CMM.CmmAbortCalib", "problem in event setup!");
                 return RETURN_CODE.SERVER_ERROR;
@@ -422,13 +422,13 @@ namespace Vallerix.Cmm.Server.Devices
 
             // The machine is put into user-stop mode before the calibration routine is told to
             // abort. If that mode change fails, calibration stays marked as in progress.
-            if (i_SetMode(CMM_MODES.COMMAND_USER_STOP) != RETURN_CODE.SUCCESS)
+            if (i_SetMode(CMM_MODES.CM_010_USER_STOP) != RETURN_CODE.SUCCESS)
             {
                 trace(true, "WPC_CMM.CmmAbortCalib", "could not command user stop mode!");
                 return RETURN_CODE.CMC_NOT_INITIALIZED;
             }
 
-            o_AbortCalibration();
+            returnCodeHandler();
 
             m_CalibInProgress = false;
             m_currCalibSTS = CMM_CALIB_STATUS.CMM_CALIB_STS_ABORTED;
@@ -450,7 +450,7 @@ namespace Vallerix.Cmm.Server.Devices
 
             #region Check setup
             // o_Cmc_Send is used below but is not part of this check.
-            if ((o_Cmc_GetStatus == null)||(o_ExecuteCalibration == null)||(o_ExecuteQualification == null)||(o_Cmc_Execute == null))
+            if ((cmcGetStatus == null)||(calibrateHandler1 == null)||(calibrateHandler2 == null)||(cmcTwoStringHandler == null))
 			{
                 trace(true, source, "problem in event setup!");
 				return RETURN_CODE.SERVER_ERROR;
@@ -470,7 +470,7 @@ namespace Vallerix.Cmm.Server.Devices
 
 			tCmcStatus cmmStatus;
 			cmmStatus = new tCmcStatus();
-            if (!wpcInterface.wpcGetStatus(ref cmmStatus, o_Cmc_GetStatus))
+            if (!wpcInterface.wpcGetStatus(ref cmmStatus, cmcGetStatus))
             {
                 trace(true, source, "could not retrieve controller status!");
                 return RETURN_CODE.CMC_BUSY;
@@ -503,7 +503,7 @@ namespace Vallerix.Cmm.Server.Devices
 			string response = "";
 			// This command is sent before the alignment check, so it goes out even when the method
 			// then returns busy.
-			wpcInterface.wpcSend("M617=0", ref response, o_Cmc_Send);
+			wpcInterface.wpcSend("M617=0", ref response, cmcControllerSend);
 
 			// The tool has to be aligned
             if (m_cmmConf.IsPHAttached)
@@ -517,7 +517,7 @@ namespace Vallerix.Cmm.Server.Devices
             
             if (!qualify)
 			{
-				o_ExecuteCalibration(
+				calibrateHandler1(
                     config,
 					new tTool
 					{
@@ -548,7 +548,7 @@ namespace Vallerix.Cmm.Server.Devices
                     return RETURN_CODE.CMC_BUSY;
                 }
 
-				o_ExecuteQualification(
+				calibrateHandler2(
                     config,
 					new tTool
 					{

@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Threading.Tasks;
 using Meltazo.Calibration.CheckForUpdatesService;
 using UpdateServer;
 using Xunit;
@@ -20,11 +21,11 @@ namespace CaptureParts.Tests
         }
 
         [Fact]
-        public void OlderVersionGetsTheLatestRelease()
+        public async Task OlderVersionGetsTheLatestRelease()
         {
             using (Serve())
             {
-                var info = new CheckForSoftwareUpdatesService().GetLatestSoftwareVersionInfo(Capture, "client", new Version(3, 0, 2, 7)).Result;
+                var info = await new CheckForSoftwareUpdatesService().GetLatestSoftwareVersionInfo(Capture, "client", new Version(3, 0, 2, 7));
                 Assert.True(info.UpdateIsAvailable);
                 Assert.Equal("3.1.0.0", info.ProductVersion);
                 Assert.Equal("http://127.0.0.1:8733/downloads/capture-3.1.0.0.msi", info.Url);
@@ -33,21 +34,20 @@ namespace CaptureParts.Tests
         }
 
         [Fact]
-        public void CurrentVersionOrUnknownProductGetsNoUpdate()
+        public async Task CurrentVersionOrUnknownProductGetsNoUpdate()
         {
             using (Serve())
             {
                 var service = new CheckForSoftwareUpdatesService();
-                Assert.False(service.GetLatestSoftwareVersionInfo(Capture, "client", new Version(3, 1, 0, 0)).Result.UpdateIsAvailable);
-                Assert.False(service.GetLatestSoftwareVersionInfo(Guid.NewGuid().ToString(), "client", new Version(1, 0, 0, 0)).Result.UpdateIsAvailable);
+                Assert.False((await service.GetLatestSoftwareVersionInfo(Capture, "client", new Version(3, 1, 0, 0))).UpdateIsAvailable);
+                Assert.False((await service.GetLatestSoftwareVersionInfo(Guid.NewGuid().ToString(), "client", new Version(1, 0, 0, 0))).UpdateIsAvailable);
             }
         }
 
         [Fact]
-        public void NoServerIsReportedAsCheckForUpdatesException()
+        public Task NoServerIsReportedAsCheckForUpdatesException()
         {
-            var error = Assert.Throws<AggregateException>(() => new CheckForSoftwareUpdatesService().GetLatestSoftwareVersionInfo(Capture, "client", new Version(1, 0, 0, 0)).Wait());
-            Assert.IsType<CheckForUpdatesException>(error.InnerException);
+            return Assert.ThrowsAsync<CheckForUpdatesException>(() => new CheckForSoftwareUpdatesService().GetLatestSoftwareVersionInfo(Capture, "client", new Version(1, 0, 0, 0)));
         }
     }
 }

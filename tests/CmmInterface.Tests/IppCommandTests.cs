@@ -21,6 +21,7 @@ namespace CmmInterface.Tests
                 else if (c == '.') t = argItemType.ARGDOT;
                 else if (c == '(') t = argItemType.ARGPARENOPN;
                 else if (c == ')') t = argItemType.ARGPARENCLS;
+                else if (c == '$') t = argItemType.ARGDOLLAR;
                 else if (c == '"') { int e = args.IndexOf('"', i + 1); s = args.Substring(i + 1, e - i - 1); i = e; t = argItemType.ARGSTRING; }
                 else
                 {
@@ -50,8 +51,6 @@ namespace CmmInterface.Tests
         [InlineData("00006 GetProp(Tool.GoToPar.Speed(), Tool.PtMeasPar.Accel())", "00006 GetProp(Tool.GoToPar.Speed(), Tool.PtMeasPar.Accel())")]
         [InlineData("00007 ChangeTool(\"Probe1\")", "00007 ChangeTool(\"Probe1\")")]
         [InlineData("00008 GetErrorInfo(1003)", "00008 GetErrorInfo(1003)")]
-        [InlineData("00009 Qualify(Sphere.Diameter(25))", "00009 Qualify(Sphere.Diameter(25.000000))")]
-        [InlineData("00010 Calibrate(Sphere.Diameter(25))", "00010 Calibrate(Sphere.Diameter(25.000000))")]
         public void LineParsesIntoItsCommandAndFormatsBack(string line, string expected)
         {
             int open = line.IndexOf('(');
@@ -88,6 +87,21 @@ namespace CmmInterface.Tests
         public void BadArgumentsGiveTheParserErrorNumber(string name, string args, parserCmdErrorId expected)
         {
             Assert.Equal((int)expected, Check(Create(name, 9), args));
+        }
+
+        [Fact]
+        public void QualifyAndCalibrateReadTheSphereKeywordsTheyWrite()
+        {
+            var q = new QualifyCommand(9);
+            Assert.Equal(0, Check(q, "Sphere.Diameter(25)"));
+            Assert.Equal("00009 Qualify(Sphere.Diameter(25.000000))", q.getCommandStringT("00009"));
+            q = new QualifyCommand(9);
+            Assert.Equal(0, Check(q, "Sphere.Radius(12.5)"));
+            Assert.Equal("00009 Qualify(Sphere.Diameter(25.000000))", q.getCommandStringT("00009"));
+            var c = new CalibrateCommand(10);
+            Assert.Equal(0, Check(c, "Sphere.Radius(12.5)"));
+            Assert.Equal("00010 Calibrate(Sphere.Diameter(25.000000))", c.getCommandStringT("00010"));
+            Assert.Equal(Error.ERROR_CALIBRATE_MULTIPLE_SETTINGS, Check(new CalibrateCommand(11), "Sphere.Diameter(25) $ Sphere.Radius(12.5)"));
         }
 
         [Fact]

@@ -40,8 +40,11 @@ Public Class ControllerTests
     End Sub
 
     <Fact>
-    Public Sub UnknownVariableAndClosedLinkFail()
+    Public Sub ErrorReplyUnknownVariableAndClosedLinkFail()
         Dim c = OpenOffLine(103)
+        ' The emulator refuses an unknown command: the link raises its error code.
+        Dim ex = Assert.Throws(Of Communication.Exception)(Function() c.Send("FOO"))
+        Assert.Equal(-1, ex.Code)
         Assert.ThrowsAny(Of System.Exception)(Function() c.SendQuery("P9999"))
         c.Communication.Device.Close()
         Assert.ThrowsAny(Of System.Exception)(Function() c.Send("P1"))

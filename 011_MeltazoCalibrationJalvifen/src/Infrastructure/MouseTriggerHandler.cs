@@ -83,7 +83,7 @@ namespace Meltazo.Calibration.Jalvifen.Infrastructure
 
             // For information on Mouse Events see http://msdn.microsoft.com/en-us/library/windows/desktop/ms644970.aspx
             if (Enum.IsDefined(typeof(MouseTriggerEventKind), (int)wParam) &&
-                ((MouseTriggerEventKind)wParam == MouseTriggerEventKind.WM_MBUTTONDOWN))
+                ((MouseTriggerEventKind)wParam == MouseTriggerEventKind.MouseMiddleButton))
             {
                 // Middle mouse button pressed.
 

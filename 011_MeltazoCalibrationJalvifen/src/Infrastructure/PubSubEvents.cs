@@ -2,7 +2,6 @@ using System;
 using MongoDB.Bson.Serialization.Attributes;
 using Microsoft.Practices.Prism.PubSubEvents;
 using Meltazo.Calibration.Jalvifen.Models;
-using Meltazo.Calibration.Jalvifen.Models.Targets;
 using Meltazo.Calibration.Jalvifen.Properties;
 using Meltazo.Calibration.UnitService.Interface;
 

@@ -1,4 +1,3 @@
-using Meltazo.Calibration.Models;
 using System.Diagnostics.CodeAnalysis;
 
 namespace Meltazo.Calibration.Jalvifen.Models

@@ -1,5 +1,4 @@
 using System;
-using Meltazo.Calibration.Models;
 using System.Diagnostics.CodeAnalysis;
 
 namespace Meltazo.Calibration.Jalvifen.Models

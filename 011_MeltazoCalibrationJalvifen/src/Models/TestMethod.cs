@@ -3,7 +3,6 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics.CodeAnalysis;
 using System.Linq;
-using Meltazo.Calibration.Models;
 using Meltazo.Calibration.Jalvifen.Models.XC;
 #endregion
 

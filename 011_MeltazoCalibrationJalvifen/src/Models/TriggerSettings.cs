@@ -1,5 +1,4 @@
 using Meltazo.Calibration.Jalvifen.Properties;
-using Meltazo.Calibration.Models;
 using System.Diagnostics.CodeAnalysis;
 
 namespace Meltazo.Calibration.Jalvifen.Models

@@ -4,7 +4,6 @@ namespace Meltazo.Calibration.Jalvifen.Services
     using System.Collections.Generic;
     using System.Net.NetworkInformation;
     using Meltazo.Tamhini.Client.PartProgramService;
-    using Meltazo.Tamhini.Client.PartProgramService.ExcelSettings;
 
     /// <summary>
     /// Description of IPartProgramGenerator.

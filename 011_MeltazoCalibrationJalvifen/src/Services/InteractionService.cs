@@ -10,7 +10,7 @@ using Meltazo.Calibration.CheckForUpdatesService;
 using WPF_Styles.CustomControls;
 using Meltazo.Calibration.Jalvifen.ViewModels;
 using System.Threading;
-using Meltazo.UI.Icons.WPFControls;
+using Meltazo.UI.Icons.LCPD;
 using System.Threading.Tasks;
 using System.Diagnostics.CodeAnalysis;
 

@@ -124,7 +124,7 @@ namespace Meltazo.Calibration.Jalvifen.Services
         {
             if (disposing)
             {
-                this.m_timer.Dispose();
+                ((IDisposable)this.m_timer).Dispose();
             }
         }
     }

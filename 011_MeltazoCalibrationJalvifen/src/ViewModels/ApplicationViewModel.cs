@@ -8,7 +8,6 @@ using System.Threading.Tasks;
 using System.Windows.Input;
 using Meltazo.Calibration.CheckForUpdatesService;
 using Meltazo.Calibration.Jalvifen.Infrastructure;
-using Meltazo.Calibration.Jalvifen.Infrastructure.Presentation;
 using Meltazo.Calibration.Jalvifen.Models;
 using Meltazo.Calibration.Jalvifen.Properties;
 using Meltazo.Calibration.Jalvifen.Services;

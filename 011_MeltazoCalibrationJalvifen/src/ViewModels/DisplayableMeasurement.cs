@@ -27,7 +27,7 @@ namespace Meltazo.Calibration.Jalvifen.ViewModels
         {
             Guard.ArgumentNotNull(measurement, "measurement");
 
-            Value = new Measurement(measurement.Value);
+            Value = measurement.Value;
         }
 
         public DisplayableMeasurement()

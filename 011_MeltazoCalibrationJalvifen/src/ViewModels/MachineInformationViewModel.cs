@@ -112,7 +112,7 @@ namespace Meltazo.Calibration.Jalvifen.ViewModels
                 AutoDetectAxis = Settings.Default.AutoDetectAxis;
                 IsMaterialTemperatureFixed = Settings.Default.IsMaterialTemperatureFixed;
             }
-            else if (mode == MeasurementMode.SingleAxis)
+            else if (mode == MeasurementMode.Linear)
             {
                 IsMaterialTemperatureFixed = Settings.Default.IsMaterialTemperatureFixed;
             }
@@ -496,7 +496,7 @@ namespace Meltazo.Calibration.Jalvifen.ViewModels
             // flag is kept.
             get
             {
-                if (MeasurementMode == MeasurementMode.SingleAxis || MeasurementMode == MeasurementMode.MultiAxis)
+                if (MeasurementMode == MeasurementMode.Linear || MeasurementMode == MeasurementMode.MultiAxis)
                 {
                     return m_isMaterialTemperatureFixed;
                 }

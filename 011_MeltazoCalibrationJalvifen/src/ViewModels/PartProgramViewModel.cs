@@ -690,7 +690,7 @@ namespace Meltazo.Calibration.Jalvifen.ViewModels
                     targetSequenceKind = WcfTargetSequenceKind.Pendulum;
                     break;
                 case "ISO-10360":
-                    targetSequenceKind = WcfTargetSequenceKind.ISO10360;
+                    targetSequenceKind = WcfTargetSequenceKind.Iso10360;
                     break;
                 default:
                     break;

@@ -156,6 +156,10 @@ namespace MixedLib
 
         eFlxActCommonLicSpcProductDeleteErr              =    113,
 
+        // The name the capture program's registration uses for an entitlement that already has a
+        // fulfillment: the same reason as eFlxActTranRspActErrFRExists.
+        EM_RES_ALREADY_CLAIMED = eFlxActTranRspActErrFRExists,
+
     };
 
     public class CMMixedException:System.Exception
@@ -163,6 +167,12 @@ namespace MixedLib
         private EMExceptionReason m_Reason;
         private int m_nErrorCode;
         private unsafe Logger.ILoggerWrapper* m_logger;
+
+        internal CMMixedException(EMExceptionReason reason, int errorCode, string message) : base(message)
+        {
+            m_Reason = reason;
+            m_nErrorCode = errorCode;
+        }
 
         /// <summary>
         /// Returns the reason stored in this exception. GetErrorCode carries a separate numeric
@@ -222,7 +232,7 @@ namespace MixedLib
     /// server. The manual path is split: PreManualAction prepares with a file path and reports
     /// success as a bool, and ProcessManualAction takes a file path later.
     /// </summary>
-    public abstract class CMActionbase : IDisposable
+    public abstract partial class CMActionbase : IDisposable
     {
         #region Delegates
         /// <summary>

@@ -5,6 +5,7 @@ using Vallerix.Cmm.Driver.Devices;
 using Vallerix.Cmm.Driver.Interface.v400;
 using Vallerix.Diagnostics;
 using Trace = Vallerix.Diagnostics.Trace;
+using Exception = System.Exception;
 
 namespace Vallerix.Cmm.Driver.v400
 {
@@ -85,18 +86,18 @@ namespace Vallerix.Cmm.Driver.v400
         /// </summary>
         public void SetDefaultScannerSettings()
         {
-            SCANNER_CHECK_RETURN(scanner, "LS.SetSyncType", scanner.SetSyncType(EStdSyncType.STD_INT_50));
+            SCANNER_CHECK_RETURN(scanner, "LS.SetSyncType", scanner.SetSyncType(EStdSyncType.eSyncTypeContinuousClock));
             SCANNER_CHECK_RETURN(scanner, "LS.SetSyncClock", scanner.SetSyncClock(100));
             SCANNER_CHECK_RETURN(scanner, "LS.SetTimeStampAtRising", scanner.SetTimeStampAtRising(true));
             SCANNER_CHECK_RETURN(scanner, "LS.SetParameter EPar_ExposureTime", scanner.SetParameter(EParam.EPar_ExposureTime, 2.000000e+000));
             SCANNER_CHECK_RETURN(scanner, "LS.SetParameter EPar_LinLogMode", scanner.SetParameter(EParam.EPar_LinLogMode, 3));
             SCANNER_CHECK_RETURN(scanner, "LS.SetScannerROI", scanner.SetScannerROI(0, 0, 1024));
             SCANNER_CHECK_RETURN(scanner, "LS.SetLaserIntensity", scanner.SetLaserIntensity(100));
-            SCANNER_CHECK_RETURN(scanner, "LS.SetClockInterface", scanner.SetClockInterface(ESyncInterfaces.SYNC_INTERFACE_IN_IN));
-            SCANNER_CHECK_RETURN(scanner, "LS.SetTriggerInInterface", scanner.SetTriggerInInterface(ESyncInterfaces.SYNC_INTERFACE_OUT_IN));
-            SCANNER_CHECK_RETURN(scanner, "LS.SetTriggerOutInterface", scanner.SetTriggerOutInterface(ESyncInterfaces.SYNC_INTERFACE_IN_OUT));
+            SCANNER_CHECK_RETURN(scanner, "LS.SetClockInterface", scanner.SetClockInterface(ESyncInterfaces.eSyncLineDiff));
+            SCANNER_CHECK_RETURN(scanner, "LS.SetTriggerInInterface", scanner.SetTriggerInInterface(ESyncInterfaces.eSyncLineLogic));
+            SCANNER_CHECK_RETURN(scanner, "LS.SetTriggerOutInterface", scanner.SetTriggerOutInterface(ESyncInterfaces.eSyncLineOC));
             scanner.DelayTime = 1.000000e+000;
-            SCANNER_CHECK_RETURN(scanner, "LS.SetQualityFilterType", scanner.SetQualityFilterType(EQualityFilterType.QFT_NO_FILTERING));
+            SCANNER_CHECK_RETURN(scanner, "LS.SetQualityFilterType", scanner.SetQualityFilterType(EQualityFilterType.EQualityFilterWeak));
         }
     }
 }

@@ -112,3 +112,43 @@ namespace Meltazo.Calibration.Valrevia.LorveVik.Models
     }
     #endregion
 }
+
+namespace Meltazo.Calibration.Valrevia.LorveVik.Models
+{
+    using System;
+    using Interface;
+
+    /// <summary>A reading of a named sensor with its status and unit.</summary>
+    [Serializable]
+    public class SensorReading<T> : Reading<T>
+    {
+        public SensorReading(T value, int status)
+            : this(null, value, status)
+        {
+        }
+
+        public SensorReading(string sensorName, T value, int status)
+            : this(sensorName, value, status, null)
+        {
+        }
+
+        public SensorReading(string sensorName, T value, int status, string unit)
+            : base(value, status == 0)
+        {
+            SensorName = sensorName;
+            Status = status;
+            Unit = unit;
+        }
+
+        public string SensorName { get; private set; }
+
+        public int Status { get; private set; }
+
+        public string Unit { get; private set; }
+
+        public override IReading<T> Clone()
+        {
+            return new SensorReading<T>(SensorName, ValueOf, Status, Unit);
+        }
+    }
+}

@@ -9,7 +9,7 @@ namespace Vallerix.Cmm.Server.Ipp
     /// <summary>
     /// This manager handles the coordinate system commands.
     /// </summary>
-    public class CoordSystemManager : Vallerix.Cmm.Server.Interface.ICoordSystemManager
+    public class CoordSystemManager : ICoordSystemManager
     {
         #region Props
 

@@ -9,7 +9,7 @@ namespace Vallerix.Cmm.Server.Ipp
     /// <summary>
     /// This manager handles the daemon commands.
     /// </summary>
-    public class DaemonManager : Vallerix.Cmm.Server.Interface.IDaemonManger
+    public class DaemonManager : IDaemonManger
     {
         #region Vars - Methods and members
 

@@ -5,11 +5,6 @@ using Vallerix.Cmm.Server.Devices.Interface;
 using Vallerix.Cmm;
 using Vallerix.Diagnostics;
 using Vallerix.Cmm.Driver.Interface.v400;
-using Vallerix.Cmm.Server.Devices.Core;
-using Vallerix.Cmm.Server.Devices.Runtime.Basic;
-using Vallerix.Cmm.Server.Devices.Runtime.MechProbe;
-using Vallerix.Cmm.Server.Devices.Runtime.OpticProbe;
-using Vallerix.Cmm.Server.Devices.Runtime.McrProbe;
 
 namespace Vallerix.Cmm.Server.Ipp
 {    

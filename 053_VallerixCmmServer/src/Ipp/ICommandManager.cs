@@ -4,7 +4,6 @@ using Vallerix.Diagnostics;
 
 using Vallerix.Cmm.Server.Interface;
 using Vallerix.Cmm.Server.Devices.Interface;
-using Vallerix.Cmm.Server.Devices.Core;
 
 namespace Vallerix.Cmm.Server.Ipp
 {

@@ -475,6 +475,31 @@ namespace Vallerix.Cmm.Server.Ipp
             sfe.i_Unloaded(name, context);
         }
 
+        public void i_Unload(string name, string context)
+        {
+            sfe.i_Unloaded(name, context);
+        }
+
+        public void i_Message(string msg)
+        {
+            sfe.i_Message(msg);
+        }
+
+        public void i_ActualPosition(double x, double y, double z)
+        {
+            sfe.i_ActualPosition(x, y, z);
+        }
+
+        public void i_Started()
+        {
+            sfe_o_Started();
+        }
+
+        public void i_Stopped()
+        {
+            sfe_o_Stopped();
+        }
+
 
 
     }

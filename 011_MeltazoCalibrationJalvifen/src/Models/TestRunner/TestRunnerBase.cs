@@ -191,7 +191,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.TestRunner
         protected abstract Task PerformTrigger(int targetIndex, TriggerSettings settings, CancellationToken token);
 
         protected bool MeasurementModeSupportsPreset =>
-            TestDocument.TestMethod.MeasurementMode == MeasurementMode.Distance ||
+            TestDocument.TestMethod.MeasurementMode == MeasurementMode.Linear ||
             TestDocument.TestMethod.MeasurementMode == MeasurementMode.MultiAxis;
 
         [SuppressMessage("Microsoft.Design", "CA1062:Validate arguments of public methods", MessageId = "0")]
@@ -300,7 +300,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.TestRunner
             if (currentTarget.TargetIndex != previousTarget.TargetIndex)
             {
                 // target has been set to a different value
-                if (currentTarget.ApproachDirection == ApproachDirection.Increasing)
+                if (currentTarget.ApproachDirection == ApproachDirectionKind.Forward)
                 {
                     if (currentTarget.Value > previousTarget.Value)
                     {

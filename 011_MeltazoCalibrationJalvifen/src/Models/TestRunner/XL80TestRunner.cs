@@ -50,7 +50,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.TestRunner
             var target = TestDocument.TestMethod.TargetSequence.First();
             // Only the first target's approach direction decides the expected sign; Negative maps
             // to -1, anything else to +1.
-            var expectedSign = (target.ApproachDirection == Direction.Negative) ? -1 : 1;
+            var expectedSign = (target.ApproachDirection == ApproachDirectionKind.Reverse) ? -1 : 1;
             // The detection window is half the overrun, e.g. overrun 2.0 gives width 1.0, so it
             // stays inside the overrun travel.
             var detectionTriggerWidth = 0.5 * TestDocument.TestMethod.Overrun;
@@ -84,7 +84,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.TestRunner
             OnFirstTargetCaptured(target, result.Status.ToString());
             // With no overrun, position-based displacement tests detect sign on the move away from
             // the first target, after it has been captured.
-            if (m_laser.MeasurementMode == MeasurementMode.Displacement && TestDocument.TestMethod.TriggerSettings.TriggerMode == "PositionBased" && TestDocument.TestMethod.Overrun == 0)
+            if (m_laser.MeasurementMode == MeasurementMode.Linear && TestDocument.TestMethod.TriggerSettings.TriggerMode == "PositionBased" && TestDocument.TestMethod.Overrun == 0)
             {
                 await PerformSignDetectionFromFirstMove(target, settings, token);
             }
@@ -101,7 +101,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.TestRunner
 
                 // Time-based displacement tests fix the sign on the second target, comparing the
                 // reading with the first target's nominal position.
-                if ((m_laser.MeasurementMode == MeasurementMode.Displacement) && (settings.TriggerMode != "PositionBased") && (targetIndex == 1))
+                if ((m_laser.MeasurementMode == MeasurementMode.Linear) && (settings.TriggerMode != "PositionBased") && (targetIndex == 1))
                 {
                     var firstPosition = TestDocument.TestMethod.TargetSequence.First().Value;
                     double deltaLength = valueOf - firstPosition;

@@ -72,7 +72,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.TestRunner
             double presetValue;
             // Unlike the base class, only distance mode presets to the target value. The
             // triggering flag and state are left unchanged.
-            presetValue = TestDocument.TestMethod.MeasurementMode == MeasurementMode.Distance ?
+            presetValue = TestDocument.TestMethod.MeasurementMode == MeasurementMode.Linear ?
                 target.Value :
                 0d;
             LaserSystem.ApplyPreset(presetValue);
@@ -93,7 +93,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.TestRunner
                 var value = reading.ValueOf;
                 // Sign is checked once, at the second target, and only when the sequence has more
                 // than one distinct target value.
-                if (m_laser.MeasurementMode == MeasurementMode.Distance &&
+                if (m_laser.MeasurementMode == MeasurementMode.Linear &&
                     targetIndex == 1 &&
                     !IsSingleTargetSequence())
                 {

@@ -237,17 +237,17 @@ namespace Meltazo.Calibration.Jalvifen.Models.TestRunner
 
             // Reverse machine moves are negated so each vector points along the axis's positive
             // direction before cross products fill skipped axes.
-            if (xMove.MachineDirection == DirectionSense.Reverse)
+            if (xMove.MachineDirection == DirectionSense.Negative)
             {
                 xVector.Negate();
             }
 
-            if (yMove.MachineDirection == DirectionSense.Reverse)
+            if (yMove.MachineDirection == DirectionSense.Negative)
             {
                 yVector.Negate();
             }
 
-            if (zMove.MachineDirection == DirectionSense.Reverse)
+            if (zMove.MachineDirection == DirectionSense.Negative)
             {
                 zVector.Negate();
             }

@@ -55,7 +55,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.XL
 		/// <param name="direction">The direction.</param>
 		public OverrunDetectionTrigger( double target, double overrun, ApproachDirectionKind direction )
 		{
-			if (direction == ApproachDirectionKind.Negative)
+			if (direction == ApproachDirectionKind.Reverse)
 			{
 				// Moving in the negative direction, the reading must first pass 0.7 of the overrun
 				// beyond the target and then return within 0.4 of it. For target 100 and overrun
@@ -113,7 +113,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.XL
 			}
 
 			// Negative direction
-			if ( m_direction == ApproachDirectionKind.Negative )
+			if ( m_direction == ApproachDirectionKind.Reverse )
 			{
 				if ( !m_firstThresholdReached )
 				{

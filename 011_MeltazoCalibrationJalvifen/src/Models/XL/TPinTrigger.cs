@@ -50,7 +50,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.XL
 		{
 			Guard.ArgumentNotNull( frame, nameof(frame) );
 			// Depends only on the flag in the current frame, not on earlier frames.
-			return frame.TriggerKind == XLTriggerKind.TPinMissed;
+			return frame.TriggerKind == XLTriggerKind.Double;
 		}
 	}
 }

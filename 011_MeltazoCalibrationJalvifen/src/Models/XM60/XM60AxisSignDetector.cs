@@ -32,14 +32,14 @@ namespace Meltazo.Calibration.Jalvifen.Models.XM60
         internal async Task<XM60AxisSignResult> DetectSignForAnAxis(string axis, Point3D home, double threshold, CancellationToken token)
         {
             // Starts forwards; the flip handler may invert this while the outward move is running.
-            m_result = new XM60AxisSignResult { MachineDirection = DirectionSense.Forwards };
+            m_result = new XM60AxisSignResult { MachineDirection = DirectionSense.Positive };
             m_cts = new CancellationTokenSource();
             // The linked token lets a skip cancel movement detection without cancelling the
             // caller's token.
             var linkedToken = CancellationTokenSource.CreateLinkedTokenSource(m_cts.Token, token);
             m_eventAggregator.GetEvent<SkipXM60SignDetectionStep>().Subscribe(HandleSkipSignDetectionStep);
             m_eventAggregator.GetEvent<FlipXM60SignDetectionStep>().Subscribe(HandleFlipSignDetectionStep);
-            m_progress.RequestAxisMove(axis, DirectionSense.Forwards);
+            m_progress.RequestAxisMove(axis, DirectionSense.Positive);
 
             var nominalDirection = new Vector3D();
             try
@@ -118,7 +118,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.XM60
 
         private static DirectionSense OppositeDirection(DirectionSense direction)
         {
-            return direction == DirectionSense.Forwards ? DirectionSense.Backwards : DirectionSense.Forwards;
+            return direction == DirectionSense.Positive ? DirectionSense.Negative : DirectionSense.Positive;
         }
 
         /// <summary>

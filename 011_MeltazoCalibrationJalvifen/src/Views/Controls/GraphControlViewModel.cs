@@ -84,11 +84,10 @@ namespace Meltazo.Calibration.Jalvifen.Views.Controls
             PlotModel = new PlotModel
             {
                 PlotAreaBackground = OxyColors.Transparent,
-                LegendBackground = OxyColors.Transparent,
                 PlotAreaBorderColor = OxyColors.Transparent,
-                LegendPlacement = LegendPlacement.Outside,
                 PlotMargins = new OxyThickness(50, double.NaN, double.NaN, double.NaN)  //Make sure there is room for left axes
             };
+            PlotModel.Legends.Add(new OxyPlot.Legends.Legend { LegendBackground = OxyColors.Transparent, LegendPlacement = OxyPlot.Legends.LegendPlacement.Outside });
 
             m_foregroundColor = OxyColors.White;
             m_primaryLineColor = OxyColors.White;
@@ -272,17 +271,17 @@ namespace Meltazo.Calibration.Jalvifen.Views.Controls
                     var oldPoint = series.Points[index - preSeriesCount];
 
                     //2. Upadate the equivalent plot point
-                    DataPoint newPoint = new DataPoint();
-                    newPoint.X = m_points[err.TargetIndex].Target.Value.ToLocale().Quantity;
+                    DataPoint newPoint;
+                    var newX = m_points[err.TargetIndex].Target.Value.ToLocale().Quantity;
                     // Only an error on the channel being shown moves the plotted value; other
                     // channels keep the old Y while X is still refreshed.
                     if( m_points.SelectedChannel == err.ChannelName)
                     {
-                        newPoint.Y = err.Value.ToLocale().Quantity;
+                        newPoint = new DataPoint(newX, err.Value.ToLocale().Quantity);
                     }
                     else
                     {
-                        newPoint.Y = oldPoint.Y;
+                        newPoint = new DataPoint(newX, oldPoint.Y);
                     }
                     // DataPoint is a struct, so the point is replaced by removal and insertion at
                     // the same position rather than edited in place.
@@ -547,11 +546,7 @@ namespace Meltazo.Calibration.Jalvifen.Views.Controls
                         // ISO 10360 Specific Changes - No plotting points unless they are target's or the first base point
                         if (!m_points.IsIso10360 || IsIso10360FirstBasePoint(invalidPoint.Target.TargetIndex) || IsIso10360TargetPoint(invalidPoint.Target.TargetIndex))
                         {
-                            points.Add(new DataPoint
-                            {
-                                X = invalidPoint.Target.Value.ToLocale().Quantity,
-                                Y = data.Value.ToLocale().Quantity
-                            });
+                            points.Add(new DataPoint(invalidPoint.Target.Value.ToLocale().Quantity, data.Value.ToLocale().Quantity));
                         }
                     }
                 }
@@ -584,11 +579,7 @@ namespace Meltazo.Calibration.Jalvifen.Views.Controls
                 {
                     if(!m_points.IsIso10360 || IsIso10360FirstBasePoint(invalidPoint.Target.TargetIndex)  || IsIso10360TargetPoint(invalidPoint.Target.TargetIndex))
                     {
-                        points.Add(new DataPoint
-                        {
-                            X = invalidPoint.Target.Value.ToLocale().Quantity,
-                            Y = data.Value.ToLocale().Quantity
-                        });
+                        points.Add(new DataPoint(invalidPoint.Target.Value.ToLocale().Quantity, data.Value.ToLocale().Quantity));
                     }
                 }
             }

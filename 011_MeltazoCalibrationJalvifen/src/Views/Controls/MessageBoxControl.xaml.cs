@@ -1,5 +1,5 @@
 using System.Windows;
-using Meltazo.UI.Icons.WPFControls;
+using Meltazo.UI.Icons.LCPD;
 
 namespace Meltazo.Calibration.Jalvifen.Views.Controls
 {

@@ -48,7 +48,7 @@ namespace Meltazo.Calibration.Jalvifen.Views.Converters
 			}
 			else
 			{
-				formattedReading = reading.ToString ("U", CultureInfo.CurrentCulture, resolution);
+				formattedReading = new Measurement(reading.Quantity, reading.Unit, resolution).ToString("U", CultureInfo.CurrentCulture);
 			}
 
             return formattedReading;

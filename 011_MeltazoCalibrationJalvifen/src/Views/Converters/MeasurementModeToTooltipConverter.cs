@@ -4,7 +4,6 @@ using System.Windows.Data;
 
 using Meltazo.Calibration.Jalvifen.Models;
 using Meltazo.Calibration.Jalvifen.Properties;
-using Meltazo.Calibration.Jalvifen.ViewModel;
 
 namespace Meltazo.Calibration.Jalvifen.Views.Converters
 {

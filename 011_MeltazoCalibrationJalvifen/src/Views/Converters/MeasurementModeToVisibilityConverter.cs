@@ -37,19 +37,19 @@ namespace Meltazo.Calibration.Jalvifen.Views.Converters
       // be one of the names tested below.
       if (para.Equals("ChannelSelection"))
       {
-        return (mode == MeasurementMode.None || mode == MeasurementMode.MultiAxis) ? Visibility.Collapsed : Visibility.Visible;
+        return (mode == MeasurementMode.Linear || mode == MeasurementMode.MultiAxis) ? Visibility.Collapsed : Visibility.Visible;
       }
 
       if (para.Equals("MaterialCoe") || para.Equals("FixedMaterialTemperature"))
       {
         // These two keys, and PositionBased below, are the exact inverse of ChannelSelection:
         // shown only for None or MultiAxis.
-        return (mode == MeasurementMode.None || mode == MeasurementMode.MultiAxis) ? Visibility.Visible : Visibility.Collapsed;
+        return (mode == MeasurementMode.Linear || mode == MeasurementMode.MultiAxis) ? Visibility.Visible : Visibility.Collapsed;
       }
 
       if (para.Equals("PositionBased"))
       {
-        return (mode == MeasurementMode.None || mode == MeasurementMode.MultiAxis) ? Visibility.Visible : Visibility.Collapsed;
+        return (mode == MeasurementMode.Linear || mode == MeasurementMode.MultiAxis) ? Visibility.Visible : Visibility.Collapsed;
       }
 
       if (para.Equals("GraphChannelSelection"))

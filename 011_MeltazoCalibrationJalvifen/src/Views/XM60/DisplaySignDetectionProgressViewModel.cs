@@ -412,7 +412,7 @@ namespace Meltazo.Calibration.Jalvifen.Views.XM60
         {
             m_context.Post(x =>
                 {                    
-                    Instructions.Add(new Instruction(direction == DirectionSense.Forward, isOutwardMove) { Text = text, Complete = SignDetectionState.NotRun } ); 
+                    Instructions.Add(new Instruction(direction == DirectionSense.Positive, isOutwardMove) { Text = text, Complete = SignDetectionState.NotRun } ); 
                 }, null);
         }
 

@@ -36,6 +36,8 @@ using Newtonsoft.Json;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.UnitService.Interface;
 using IDatabaseConfigurationService = Meltazo.Calibration.Valrevia.Infrastructure.Library.Services.IDatabaseConfigurationService;
+using Tag = Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0.Models.Tag;
+using Target = Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0.Models.Target;
 namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
 {
     /// <summary>

@@ -66,5 +66,15 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
         /// The mask for an error.
         /// </summary>
         Error = ~(BeamLow | Saturation),
+
+        // The names the DX10 adaptor's reading uses for the same conditions.
+        BeamBright = Saturation,
+        LowLaserSignal = BeamLow,
+        HighSpeedError = Overspeed,
+        FringeFrequency = Unstable,
+        NoLaserLight = BeamLoss,
+        NotRespondingError = NotAvailable,
+        Alarm = CommunicationsError,
+        InvalidValue = Overflow,
     }
 }

@@ -7,7 +7,6 @@ using Meltazo.Calibration.UnitService.Interface;
 using System.Diagnostics.CodeAnalysis;
 using Meltazo.Calibration.Jalvifen.Properties;
 using Meltazo.UI.Icons.LCPD;
-using Meltazo.Calibration.Entities.Devices.Controllers;
 
 namespace Meltazo.Calibration.Jalvifen.Views.Converters.XM60
 {

@@ -3,7 +3,6 @@ using System.Windows.Data;
 using System.Globalization;
 using System.Diagnostics.CodeAnalysis;
 using Meltazo.Calibration.Jalvifen.Properties;
-using Meltazo.Calibration.Jalvifen.Services.LCPD;
 using Meltazo.Calibration.Devices.XM;
 
 namespace Meltazo.Calibration.Jalvifen.Views.Converters.XM60

@@ -4,6 +4,7 @@ using Vallerix.Diagnostics;
 using Vallerix.Cmm.Server.Interface;
 using Vallerix.Cmm.Driver.Devices;
 using Vallerix.Cmm.Driver.Interface.v400;
+using Exception = System.Exception;
 
 namespace Vallerix.Cmm.Driver.v400.Properties.Tool.OpticalPar
 {
@@ -140,7 +141,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Tool.OpticalPar
       get
       {
         // If the call fails, the default Wide filter is returned as its integer value.
-        EQualityFilterType quality = EQualityFilterType.EQFT_Wide;
+        EQualityFilterType quality = EQualityFilterType.EQualityFilterStandard;
 
         lock ( scanner )
           SCANNER_CHECK_RETURN( scanner, "LS.GetQualityFilterType", scanner.GetQualityFilterType( ref quality ) );

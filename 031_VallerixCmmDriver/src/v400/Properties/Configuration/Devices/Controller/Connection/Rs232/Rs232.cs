@@ -29,7 +29,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.Controller.C
                 {
                     comSetting = cmc.Controller.Communication.CommunicationSetting;
                     // Setting the port also switches the controller connection type to RS-232.
-                    comSetting.Connection.Type = (int)ConnectionTypes.RS_232;
+                    comSetting.Connection.Type = (int)ConnectionTypes.Rs232;
                     ((global::Vallerix.Cmm.Server.Interface.Properties.Base.Rs232.Rs232)comSetting.Connection.Rs232).Port = value;
                     // The modified copy must be assigned back; a change made only to the copy is
                     // not stored.

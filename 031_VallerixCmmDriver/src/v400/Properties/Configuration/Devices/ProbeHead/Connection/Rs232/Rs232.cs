@@ -29,7 +29,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.ProbeHead.Co
                     comSettings = cmc.ProbeHead.CommunicationSetting;
                     // Setting any RS-232 field also switches the probe head connection type to
                     // RS-232.
-                    comSettings.Connection.Type = (int)ConnectionTypes.RS_232;
+                    comSettings.Connection.Type = (int)ConnectionTypes.Rs232;
                     ((global::Vallerix.Cmm.Server.Interface.Properties.Base.Rs232.Rs232)comSettings.Connection.Rs232).Port = value;
                     // The changed copy must be written back to be stored.
                     cmc.ProbeHead.CommunicationSetting = comSettings;
@@ -53,7 +53,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.ProbeHead.Co
                 global::Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.ProbeHead.ProbeHead comSettings;
                 lock (cmc.ProbeHead) { 
                     comSettings = cmc.ProbeHead.CommunicationSetting;
-                    comSettings.Connection.Type = (int)ConnectionTypes.RS_232;
+                    comSettings.Connection.Type = (int)ConnectionTypes.Rs232;
                     // The try covers both the field change and the write back; a failure in either
                     // leaves no change and no error for the caller.
                     try {
@@ -80,7 +80,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.ProbeHead.Co
                 global::Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.ProbeHead.ProbeHead comSettings;
                 lock (cmc.ProbeHead) { 
                     comSettings = cmc.ProbeHead.CommunicationSetting;
-                    comSettings.Connection.Type = (int)ConnectionTypes.RS_232;
+                    comSettings.Connection.Type = (int)ConnectionTypes.Rs232;
                     try {
                         ((global::Vallerix.Cmm.Server.Interface.Properties.Base.Rs232.Rs232)comSettings.Connection.Rs232).Handshake = value;
                         cmc.ProbeHead.CommunicationSetting = comSettings;
@@ -107,7 +107,7 @@ namespace Vallerix.Cmm.Driver.v400.Properties.Configuration.Devices.ProbeHead.Co
                 global::Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.ProbeHead.ProbeHead comSettings;
                 lock (cmc.ProbeHead) { 
                     comSettings = cmc.ProbeHead.CommunicationSetting;
-                    comSettings.Connection.Type = (int)ConnectionTypes.RS_232;
+                    comSettings.Connection.Type = (int)ConnectionTypes.Rs232;
                     try {
                         comSettings.Connection.Rs232.Linefeed = value;
                         cmc.ProbeHead.CommunicationSetting = comSettings;

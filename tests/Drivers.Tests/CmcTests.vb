@@ -1,0 +1,81 @@
+Imports Vallerix.BrileLin.Driver
+Imports Vallerix.Cmm.Driver.Interface.v400
+Imports Devices = Vallerix.Cmm.Driver.Devices
+
+' Devices.Cmc (machine driver) and Driver.Cmc (v400 front end) on the OffLine controller.
+Public Class CmcTests
+
+    Friend Shared Function OpenCmc(ByVal parentID As Integer, Optional ByVal opt As Integer = 0) As Devices.Cmc
+        Dim c As New Controller(parentID)
+        Dim m As New Devices.Cmc(parentID)
+        m.Service_ServiceLoaded(c)
+        c.Service_ServiceLoaded(m)
+        Dim s = c.Communication.CommunicationSetting
+        s.Connection.Type = 2
+        s.Connection.OffLine.Controller_Opt = opt
+        c.Communication.CommunicationSetting = s
+        Assert.True(c.Communication.Device.Open())
+        Return m
+    End Function
+
+    <Fact>
+    Public Sub MachineDriverStatusBuffersAndModes()
+        Dim m = OpenCmc(501)
+        ' Opening the link builds the machine for this controller variant.
+        Assert.Equal(8, m.Motors.Count)
+        Assert.Equal(Devices.Cmc.HardwareLimitInputs.N_NoLimit, m.HardwareLimit(Devices.Cmc.HardwareLimits.HL_Xp))
+        Dim mode As Devices.CmcModes = Devices.CmcModes.CNC
+        Dim x As Double = -1
+        m.GetStatus(mode:=mode, x:=x)
+        Assert.Equal(Devices.CmcModes.Emergency, mode)
+        Assert.Equal(0.0, x)
+        Dim count As Integer = -1
+        m.GetXtdStatus(movesBufferCount:=count)
+        Assert.Equal(0, count)
+        Dim pps As New List(Of Devices.IProbePoint)
+        m.GetProbePoints(pps)
+        Assert.Empty(pps)
+        ' No controller program answers the mode request offline: the change times out.
+        m.ModeChangeTimeout = 300
+        Dim ex = Assert.ThrowsAny(Of System.Exception)(Sub() m.Mode = Devices.CmcModes.Joystick)
+        Assert.Contains("Timeout changing mode", ex.Message)
+        Assert.Equal(Devices.CmcModes.Emergency, m.Mode)
+    End Sub
+
+    <Fact>
+    Public Sub IoMapFollowsControllerVariant()
+        Dim basic = CType(OpenCmc(503).IOs.Plugs, Devices.IO.Plugs)
+        Assert.Equal(8, basic.Count)
+        Assert.False(basic.ContainsKey("Emergency"))
+        Dim pro = OpenCmc(504, 1)
+        Assert.True(pro.ProBoardDetected)
+        Assert.True(CType(pro.IOs.Plugs, Devices.IO.Plugs).ContainsKey("Emergency"))
+    End Sub
+
+    <Fact>
+    Public Sub FrontEndSessionPropertiesMovesAndPoints()
+        Dim d As New Vallerix.Cmm.Driver.Cmc(OpenCmc(502))
+        Assert.Equal(RETURN_CODES.RC_OK, d.StartSession().Code)
+        Dim v As String = Nothing
+        Assert.Equal(RETURN_CODES.RC_OK, d.GetProp("Configuration.Devices.Controller.Connection.Type", v).Code)
+        Assert.Equal("2", v)
+        Assert.Equal(RETURN_CODES.RC_OK, d.SetProp("CNC.StopDistance.MeasurementMove", "2.5").Code)
+        Assert.Equal(RETURN_CODES.RC_OK, d.GetProp("CNC.StopDistance.MeasurementMove", v).Code)
+        Assert.Equal(2.5, Double.Parse(v, Globalization.CultureInfo.InvariantCulture))
+        Assert.Equal(RETURN_CODES.RC_ERROR, d.GetProp("CNC.NoSuchProperty", v).Code)
+        Dim props() As tProperty = Nothing
+        Assert.Equal(RETURN_CODES.RC_OK, d.EnumProp("Configuration.Version", props).Code)
+        Assert.Contains(props, Function(p) p.Name = "Configuration.Version.Firmware")
+        Dim st As New tCmcStatus
+        Assert.Equal(RETURN_CODES.RC_OK, d.GetStatus(st).Code)
+        Assert.Equal(CMM_MODES.CM_000_EMERGENCY, st.ModeNumber)
+        Dim mps(1) As tMovePoint
+        Dim n As Integer = 2
+        Assert.Equal(RETURN_CODES.RC_OK, d.SetMoves(mps, n).Code)
+        Dim pps() As tProbePoint = Nothing
+        Assert.Equal(RETURN_CODES.RC_OK, d.GetProbePoints(pps, n).Code)
+        Assert.Equal(0, n)
+        Assert.Equal(RETURN_CODES.RC_OK, d.EndSession().Code)
+    End Sub
+
+End Class
