@@ -250,7 +250,7 @@ namespace Meltazo.Calibration.Jalvifen
         {
             // Entries go to the Windows Application event log, with the application title as the
             // event source.
-            var listener = new FormattedEventLogTraceListener(new EventLog("Application", ".", Properties.Resources.ApplicationTitle));
+            var listener = new FormattedEventLogTraceListener(new EventLog("Application", ".", Jalvifen.Properties.Resources.ApplicationTitle));
 
             var loggingConfig = new LoggingConfiguration();
             loggingConfig.AddLogSource("General", SourceLevels.All, true).AddTraceListener(listener);
@@ -291,7 +291,7 @@ namespace Meltazo.Calibration.Jalvifen
                 ExceptionPolicy.HandleException(ex, policy.PolicyName);
             }
 
-            MessageBox.Show(Properties.Resources.UnhandledExceptionText, Properties.Resources.UnhandledExceptionCaption);
+            MessageBox.Show(Jalvifen.Properties.Resources.UnhandledExceptionText, Jalvifen.Properties.Resources.UnhandledExceptionCaption);
             // The process always terminates after an unhandled exception, so e.Handled is never
             // needed and OnExit does not run.
             Environment.Exit(1);

@@ -13,6 +13,9 @@ Public Class ServiceTests
         Assert.True(running.ContainsKey(GetType(ProbeHead)))
         Assert.True(running.ContainsKey(GetType(HandTerminal)))
         Assert.True(running.Values.All(Function(s) s.Service_Loaded))
+        ' The machine driver was handed the controller service.
+        Dim cmc = CType(running(GetType(Vallerix.Cmm.Driver.Devices.Cmc)), Vallerix.Cmm.Driver.Devices.Cmc)
+        Assert.Same(running(GetType(Controller)), cmc.Controller)
     End Sub
 
 End Class

@@ -122,6 +122,7 @@ namespace LaserDevices.Tests
             xc.Responses[0x12] = Rcu(0, 0, 2);       // material 2: no response
             xc.Responses[0x13] = Rcu(2560);
             var rh = new byte[20];
+            rh[5] = (byte)Meltazo.Calibration.Sensors.SensorStatus.Override;
             BitConverter.GetBytes((short)5966).CopyTo(rh, 12); // Sensirion 20.0 C
             BitConverter.GetBytes((short)1500).CopyTo(rh, 18);
             xc.Responses[0x15] = rh;
@@ -144,8 +145,9 @@ namespace LaserDevices.Tests
             Assert.Equal(101325.0, device.AirPressure.ValueOf, 6);
             Assert.Equal(20.375, device.MaterialTemperature1.ValueOf, 6);
             Assert.False(device.MaterialTemperature2.Valid);
-            double expected = SensirionHumiditySensor.CalculateHumidity(1500, 20.0);
-            Assert.InRange(device.AirHumidity.ValueOf, expected - 1, expected + 1);
+            // The local humidity sensor's port reports Override; its raw values give the water vapour.
+            double expected = Meltazo.Calibration.Compensation.Edlen.GetPartialPressureOfWaterVapor(SensirionHumiditySensor.CalculateHumidity(1500, 20.0), 20.0);
+            Assert.Equal(expected, device.PartialPressureOfWaterVapor.ValueOf, 6);
 
             var updated = new TaskCompletionSource<double>();
             device.SensorUpdated += (s, e) => { if (e.SensorName == "MaterialTemperature1") updated.TrySetResult(e.Reading.ValueOf); };
@@ -182,8 +184,7 @@ namespace LaserDevices.Tests
             var proxy = await new XM60Connector(paths, xm, reactor).ConnectAsync();
             var le = LittleEndianMarshaler.CreateInstance();
             var cts = new CancellationTokenSource();
-            proxy.StartLaunchStreamAsync(cts.Token);
-            proxy.StartReceiverStreamAsync(cts.Token);
+            var streams = new[] { proxy.StartLaunchStreamAsync(cts.Token), proxy.StartReceiverStreamAsync(cts.Token) };
             await StreamRequested(xm, 0x82);
             await StreamRequested(xm, 0x86);
             proxy.Synchronize();
@@ -198,8 +199,10 @@ namespace LaserDevices.Tests
 
             var frames = new List<XM60Frame>();
             var synchronizer = new XM60FrameSynchronizer(frames.Add);
+            Func<ReceiverPacket, XM60ReceiverFrame> received = p => new XM60ReceiverFrame { Roll = p.Roll, SyncCount = p.SyncCount, Status = p.Status };
+            synchronizer.Process(received(receiver[0]));
             foreach (var p in launch) synchronizer.Process(new XM60LaunchFrame { Distance = p.CountA, SyncCount = p.SyncCount, Status = p.Status });
-            foreach (var p in receiver) synchronizer.Process(new XM60ReceiverFrame { Roll = p.Roll, SyncCount = p.SyncCount, Status = p.Status });
+            foreach (var p in receiver.Skip(1)) synchronizer.Process(received(p));
 
             // Launch 10 has no receiver partner; launches 11-13 pair with receivers 11-13.
             Assert.Equal(new[] { 0.0, 100, 200, 300 }, frames.Select(f => f.Distance));

@@ -14,6 +14,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
     Targets,
     Deviations,
     Environment,
+    DataPoints,
     Terminate
   }
 }

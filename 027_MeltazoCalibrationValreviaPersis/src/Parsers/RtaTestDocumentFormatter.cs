@@ -245,10 +245,10 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
             {
                 if (run % 2 == 1)
                 {
-                    testRun.ApproachDirection = ApproachDirectionKind.Reversed;
+                    testRun.ApproachDirection = ApproachDirectionKind.Reverse;
                     if (reversedSense)
                     {
-                        testRun.ApproachDirection = ApproachDirectionKind.Forwards;
+                        testRun.ApproachDirection = ApproachDirectionKind.Forward;
                     }
 
                     // The number advances only after the odd pass, so each forward and reversed
@@ -259,7 +259,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
                 {
                     if (reversedSense)
                     {
-                        testRun.ApproachDirection = ApproachDirectionKind.Reversed;
+                        testRun.ApproachDirection = ApproachDirectionKind.Reverse;
                     }
                 }
             }
@@ -267,7 +267,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
             {
                 if (reversedSense)
                 {
-                    testRun.ApproachDirection = ApproachDirectionKind.Reversed;
+                    testRun.ApproachDirection = ApproachDirectionKind.Reverse;
                 }
 
                 // In unidirectional tests every run gets its own number.
@@ -301,7 +301,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
                 // invalid. Other values are parsed with the "en" culture, so '.' is the decimal
                 // mark whatever the machine locale.
                 double nomTargVal = tokens.ElementAt(2).Contains(NullDeviation) ? double.NaN : double.Parse(tokens.ElementAt(2), NumberStyles.Float, CultureInfo.GetCultureInfo("en"));
-                var approachDirection = ApproachDirectionKind.Forwards;
+                var approachDirection = ApproachDirectionKind.Forward;
                 
                 approachDirection = GetApproachDirection(method, devList, counter, lastTargPos, targPos, targCount, approachDirection);
 
@@ -501,7 +501,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
 
             // The first measurement's direction sets the sense for the whole test. An empty
             // deviation list makes First throw InvalidOperationException.
-            bool reversedSense = (measurements.First().Target.ApproachDirection == ApproachDirectionKind.Reversed);
+            bool reversedSense = (measurements.First().Target.ApproachDirection == ApproachDirectionKind.Reverse);
 
             // Determine if padded run
             bool containsPaddedRuns = false;

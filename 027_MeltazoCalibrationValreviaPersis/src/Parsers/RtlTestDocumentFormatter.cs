@@ -140,19 +140,19 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
             {
                 if (run % 2 == 1)
                 {
-                    testrun.ApproachDirection = ApproachDirectionKind.AwayFromTransducer;
+                    testrun.ApproachDirection = ApproachDirectionKind.Reverse;
 
                     if (reversedSense)
                     {
                         // Yes from RTL file, inverted sense therefore towards transducer                          
-                        testrun.ApproachDirection = ApproachDirectionKind.TowardsTransducer;
+                        testrun.ApproachDirection = ApproachDirectionKind.Forward;
                     }
 
                     runCount++;
                 }
                 else if (reversedSense)
                 {                        
-                    testrun.ApproachDirection = ApproachDirectionKind.AwayFromTransducer;
+                    testrun.ApproachDirection = ApproachDirectionKind.Reverse;
                 }
             }
             else
@@ -161,7 +161,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
 
                 if (reversedSense)
                 {
-                    testrun.ApproachDirection = ApproachDirectionKind.AwayFromTransducer;                        
+                    testrun.ApproachDirection = ApproachDirectionKind.Reverse;                        
                 }
             }
             return runCount;
@@ -275,7 +275,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
             var numRuns = this.RunCount;
             // The first reading's direction decides the sense for every run. An empty list throws
             // here.
-            var reversedSense = measurements.First().Target.ApproachDirection == ApproachDirectionKind.AwayFromTransducer;            
+            var reversedSense = measurements.First().Target.ApproachDirection == ApproachDirectionKind.Reverse;            
 
             // When a unidirectional test holds more readings per target than its run count allows,
             // the extra runs are treated as padding. For example, 20 readings over 5 targets with
@@ -304,9 +304,9 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
                 // A token containing the null-deviation marker becomes NaN and is flagged as
                 // invalid. Other values are parsed with English number formatting, so a dot is
                 // always the decimal separator.
-                var val = tokens.ElementAt(2).Contains(this.NullDeviation) ? double.NaN : double.Parse(tokens.ElementAt(2), NumberStyles.Float, CultureInfo.GetCultureInfo("en"));
+                var val = tokens.ElementAt(2).Contains(NullDeviation) ? double.NaN : double.Parse(tokens.ElementAt(2), NumberStyles.Float, CultureInfo.GetCultureInfo("en"));
 
-                var appDir = ApproachDirectionKind.TowardsTransducer; 
+                var appDir = ApproachDirectionKind.Forward; 
                 appDir = GetApproachDirection(method, devList, tSet, ppos, tr, targCount, appDir);
 
                 var readings = new Dictionary<string, ChannelReading>();

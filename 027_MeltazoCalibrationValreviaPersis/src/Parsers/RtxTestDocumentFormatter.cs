@@ -6,7 +6,6 @@ using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Model.Library;
 using Meltazo.Calibration.Valrevia.Model.Machine;
 using Meltazo.Calibration.Valrevia.Model.Test;
-using Meltazo.Calibration.Valrevia.Persistence.DataMappers.Model;
 using Meltazo.Calibration.UnitService.Interface;
 using Meltazo.Calibration.Valrevia.Model;
 

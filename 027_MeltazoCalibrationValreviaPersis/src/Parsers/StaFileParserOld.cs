@@ -3,7 +3,6 @@ using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Model.Library;
 using Meltazo.Calibration.Valrevia.Model.Machine;
 using Meltazo.Calibration.Valrevia.Model.Test;
-using Meltazo.Calibration.Valrevia.Persistence.DataMappers.Model;
 using Meltazo.Calibration.Valrevia.Persistence.Properties;
 using Meltazo.Calibration.UnitService.Interface;
 using System;
@@ -293,10 +292,10 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
                 TestRun run = new TestRun(targetUnit);
                 run.NominalTargets = new MeasurementCollection(new List<double>(), m_nominalTargUnit);
 
-                run.ApproachDirection = ApproachDirectionKind.Positive;
+                run.ApproachDirection = ApproachDirectionKind.Forward;
                 if (i % 2 == 1)
                 {
-                    run.ApproachDirection = ApproachDirectionKind.Negative;
+                    run.ApproachDirection = ApproachDirectionKind.Reverse;
                 }
 
                 var channelMeasurements = new List<ChannelReading>();
@@ -334,7 +333,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
         {
             TestMethod method   = new TestMethod();
             TargetInfo ti       = new TargetInfo(m_targets, targUnit);
-            ti.TargetSequenceKind = TargetSequenceKind.Static;
+            ti.TargetSequenceKind = TargetSequenceKind.Linear;
             ti.ContainsPseudoTargets = m_pseudoTargetsAdded;
 
             // Flag 1 equal to zero marks bidirectional data; the file's run count then holds two
@@ -343,13 +342,13 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
             {
                 ti.NumberOfRuns     = m_numRuns / 2;
                 ti.IsBidirectional  = true;
-                ti.RunSequenceKind  = RunSequenceKind.Bi_Directional;
+                ti.RunSequenceKind  = RunSequenceKind.Alternate;
             }
             else
             {
                 ti.NumberOfRuns     = m_numRuns;
                 ti.IsBidirectional  = false;
-                ti.RunSequenceKind  = RunSequenceKind.Uni_Directional;
+                ti.RunSequenceKind  = RunSequenceKind.Sequential;
             }
 
             method.TargetInfo   = ti;

@@ -154,12 +154,12 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
             {                   
                 if (run % 2 == 1)
                 {
-                    testrun.ApproachDirection = ApproachDirectionKind.AwayFromTransducer;
+                    testrun.ApproachDirection = ApproachDirectionKind.Reverse;
 
                     if (reversedSense)
                     {
                         // yes from RTL file, inverted sense therefore towards transducer                        
-                        testrun.ApproachDirection = ApproachDirectionKind.TowardsTransducer;
+                        testrun.ApproachDirection = ApproachDirectionKind.Forward;
                     }
                     
                     runCount++;
@@ -167,14 +167,14 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
 
                 else if (reversedSense)
                 {
-                    testrun.ApproachDirection = ApproachDirectionKind.AwayFromTransducer;
+                    testrun.ApproachDirection = ApproachDirectionKind.Reverse;
                 }
             }
             else
             {
                 if (reversedSense)
                 {
-                    testrun.ApproachDirection = ApproachDirectionKind.AwayFromTransducer;
+                    testrun.ApproachDirection = ApproachDirectionKind.Reverse;
                 }
 
                 runCount++;
@@ -298,7 +298,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
 
             var numRuns = this.RunCount;
            
-            var reversedSense = measurements.First().Target.ApproachDirection == ApproachDirectionKind.AwayFromTransducer;
+            var reversedSense = measurements.First().Target.ApproachDirection == ApproachDirectionKind.Reverse;
 
             // When the reading count over the target count differs from NumberOfRuns in a
             // unidirectional test, the runs are treated as padded. numRuns then becomes that
@@ -340,13 +340,13 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
 
                 int trgt = int.Parse(tokenWithoutSpace.ElementAt(1));
 
-                var val = tokenWithoutSpace.ElementAt(2).Contains(this.NullDeviation) ? double.NaN : double.Parse(tokenWithoutSpace.ElementAt(2), NumberStyles.Float, CultureInfo.GetCultureInfo("en"));
+                var val = tokenWithoutSpace.ElementAt(2).Contains(NullDeviation) ? double.NaN : double.Parse(tokenWithoutSpace.ElementAt(2), NumberStyles.Float, CultureInfo.GetCultureInfo("en"));
 
                 // This counts every "value" element, including skipped rows, so targetCount can
                 // exceed the number of measurements.
                 var targetCount = devList.Count();
 
-                var appDir = ApproachDirectionKind.TowardsTransducer;
+                var appDir = ApproachDirectionKind.Forward;
 
                 appDir = GetApproachDirection(method, devList, targetSet, prevTarget, trgt, targetCount, appDir);
 

@@ -9,14 +9,11 @@ using Meltazo.Calibration.Valrevia.Model.Library;
 using Meltazo.Calibration.Valrevia.Model.Machine;
 using Meltazo.Calibration.Valrevia.Model.Test;
 using Meltazo.Calibration.UnitService.Interface;
-using Meltazo.Utility;
 using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
 using System.Xml.Linq;
-using Meltazo.Calibration.Valrevia.Persistence.Gateways;
-using Meltazo.Calibration.Valrevia.Model.Data;
 using Meltazo.Calibration.Valrevia.Persistence.Properties;
 using Meltazo.Calibration.Sensors;
 
@@ -243,13 +240,13 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
                     // above the target count throws.
                     if (method.TargetInfo.Targets[targetNum - 1].Quantity > prevTargetInPreviousSet)
                     {
-                        direction = ApproachDirectionKind.PositiveApproach;
+                        direction = ApproachDirectionKind.Forward;
                     }
                 }
             }
             else if (prevTarget > method.TargetInfo.Targets[targetNum - 1].Quantity)
             {
-                direction = ApproachDirectionKind.PositiveApproach;
+                direction = ApproachDirectionKind.Forward;
             }
 
             return direction;
@@ -902,8 +899,8 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
         {
             if (!Parser.ContainsField(Resources.SectionHeader_Runs, Resources.Field_RunSequenceKind))
             {
-                // An absent run sequence field defaults to upward then downward.
-                return RunSequenceKind.FixedUpwardThenDownward;
+                // An absent run sequence field defaults to Alternate (upward then downward).
+                return RunSequenceKind.Alternate;
             }
             return Parser.FindValue<RunSequenceKind>(Resources.SectionHeader_Runs, Resources.Field_RunSequenceKind);
         }
@@ -916,8 +913,8 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
         {
             if (!Parser.ContainsField(Resources.SectionHeader_TargetData, Resources.Field_TargetSequenceKind))
             {
-                // An absent target sequence field defaults to Clamped.
-                return TargetSequenceKind.Clamped;
+                // An absent target sequence field defaults to Linear.
+                return TargetSequenceKind.Linear;
             }
             return Parser.FindValue<TargetSequenceKind>(Resources.SectionHeader_TargetData, Resources.Field_TargetSequenceKind);
         }

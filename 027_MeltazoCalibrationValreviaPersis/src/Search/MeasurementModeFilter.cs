@@ -36,10 +36,10 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Search
 
             // "rapid" is treated as a group: it also matches the AutomaticRapid and StepRapid
             // modes as well as Rapid itself.
-            if (Text == MeasurementModes.Rapid.ToString().ToLower().Trim())
+            if (Text == "rapid")
             {
-                if (header.MeasurementMode == MeasurementModes.AutomaticRapid ||
-                    header.MeasurementMode == MeasurementModes.StepRapid)
+                if (header.MeasurementMode.ToString() == "AutomaticRapid" ||
+                    header.MeasurementMode.ToString() == "StepRapid")
                 {
                     return true;
                 }

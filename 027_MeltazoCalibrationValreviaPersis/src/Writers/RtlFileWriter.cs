@@ -8,10 +8,10 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Writers
 	using System.Text;
 	using Meltazo.Calibration;
     using Meltazo.Calibration.UnitService.Interface;
-    using Meltazo.Calibration.Valrevia.Bidirectional.Models;
     using Meltazo.Calibration.Valrevia.Model.Constants;
     using Meltazo.Calibration.Valrevia.Model.Interface;
     using Meltazo.Calibration.Valrevia.Model.Library;
+    using Guard = Meltazo.Calibration.Valrevia.Model.Library.Guard;
     using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 
     /// <summary>
@@ -90,12 +90,12 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Writers
 			}
 			else if (ChannelLibrary.IsStraightnessChannel(ChannelName))
 			{
-				m_measurementMode = MeasurementModes.Straightness;
+				m_measurementMode = MeasurementModes.StraightnessAny;
 			}
 
 			// Write the forward and backward runs
-			IList<ITestRun> fwdRuns = m_test.Result.GetRuns(ApproachDirectionKind.Positive);
-			IList<ITestRun> bwdRuns = m_test.Result.GetRuns(ApproachDirectionKind.Negative);
+			IList<ITestRun> fwdRuns = m_test.Result.GetRuns(ApproachDirectionKind.Forward);
+			IList<ITestRun> bwdRuns = m_test.Result.GetRuns(ApproachDirectionKind.Reverse);
 
             WriteDeviationsForAllRuns(tw, fwdRuns, bwdRuns);
 
@@ -277,7 +277,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Writers
                     {
                         tw.WriteLine((runNumber + "   ").Substring(0, 4) + (targetNumber + "      ").Substring(0, padValue) + value.ToString("0.000", CultureInfo.GetCultureInfo("en")));
                     }
-                    else if (m_measurementMode == MeasurementModes.Straightness || m_measurementMode == MeasurementModes.Pitch || m_measurementMode == MeasurementModes.Yaw)
+                    else if (m_measurementMode == MeasurementModes.StraightnessAny)
                     {
                         tw.WriteLine((runNumber + "   ").Substring(0, 4) + (targetNumber + "      ").Substring(0, padValue) + value.ToString("0.00", CultureInfo.GetCultureInfo("en")));
                     }

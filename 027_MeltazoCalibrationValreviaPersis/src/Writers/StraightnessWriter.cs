@@ -1,7 +1,6 @@
 namespace Meltazo.Calibration.Valrevia.Persistence.Writers
 {
 	using Meltazo.Calibration.UnitService.Interface;
-	using Meltazo.Calibration.Valrevia.Bidirectional.Models;
 	using System;
 	using System.Linq;
 	using System.IO;

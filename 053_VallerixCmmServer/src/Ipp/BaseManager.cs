@@ -89,7 +89,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         int rp = -1;
                         foreach (TransactionInternal ti in execQ.Values)
                         {
-                            if (ti.State != TransactionState.Complete)
+                            if (ti.State != TransactionState.COMPLETE)
                             {
                                 int ta = ti.Tag.getTagNumber();
                                 if (ti.Tags.Count == 0)// Exec this Transaction
@@ -126,16 +126,16 @@ namespace Vallerix.Cmm.Server.Ipp
                                             // A failing Execute is reported as an error followed
                                             // by Done, so the reply path completes the step as if
                                             // the driver had answered.
-                                            t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.errorInternal, "ServerIpp.Server." + this.GetType().Name + ": Exception occurred:" + e.Message));
-                                            t.Responses.Enqueue(new Response(t.Tag, responseNameType.responseDone));
+                                            t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server." + this.GetType().Name + ": Exception occurred:" + e.Message));
+                                            t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                         }
                                     }
                                     else
                                     {
-                                        if (ti.State != TransactionState.Complete)
+                                        if (ti.State != TransactionState.COMPLETE)
                                         {
-                                            ti.Responses.Enqueue(new Response(ti.Tag, responseNameType.responseDone));
-                                            ti.State = TransactionState.Complete;
+                                            ti.Responses.Enqueue(new Response(ti.Tag, responseNameType.Complete));
+                                            ti.State = TransactionState.COMPLETE;
                                         }
                                     }
                                 }
@@ -150,7 +150,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                             // A step's queue can still hold replies after the one
                                             // that brought its invocation count to zero; those
                                             // extra replies are drained but ignored here.
-                                            if (t.State != TransactionState.Complete) // YES it is possible
+                                            if (t.State != TransactionState.COMPLETE) // YES it is possible
                                             {
                                                 if (!ti.HasError)
                                                 {
@@ -169,14 +169,14 @@ namespace Vallerix.Cmm.Server.Ipp
                                                         // Replacing r with an error makes the switch below
                                                         // mark the transaction as failed, so a throwing
                                                         // driver stops the remaining steps.
-                                                        r = new ErrorResponse(t.Tag, errorNameType.errorInternal, "ServerIpp.Server." + this.GetType().Name + ": Exception occurred:" + e.Message);
+                                                        r = new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server." + this.GetType().Name + ": Exception occurred:" + e.Message);
                                                     }
                                                     if (re != null)
                                                     {
                                                         switch (re.getResponseName())
                                                         {
-                                                            case responseNameType.responseDone:
-                                                            case responseNameType.responseError:
+                                                            case responseNameType.Complete:
+                                                            case responseNameType.Error:
                                                                 break;
                                                             default:
                                                                 ti.Responses.Enqueue(re);
@@ -189,14 +189,14 @@ namespace Vallerix.Cmm.Server.Ipp
                                                 // two invocations need two Done replies.
                                                 switch (r.getResponseName())
                                                 {
-                                                    case responseNameType.responseDone:
+                                                    case responseNameType.Complete:
                                                         {
                                                             --t.Invks;
                                                             if (t.Invks == 0)
-                                                                t.State = TransactionState.Complete;
+                                                                t.State = TransactionState.COMPLETE;
                                                         }
                                                         break;
-                                                    case responseNameType.responseError:
+                                                    case responseNameType.Error:
                                                         {
                                                             // Only the first error is forwarded to the caller;
                                                             // later errors on the same transaction are
@@ -211,7 +211,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                                 }
                                             }
                                         }
-                                        if (t.State == TransactionState.Complete)
+                                        if (t.State == TransactionState.COMPLETE)
                                         {
                                             ti.Tags.Remove(ta);
                                             t.Dispose();

@@ -173,57 +173,57 @@ namespace Vallerix.Cmm.Server.Ipp
 
 			// abortExecution and clearSingleError have no catalogue state to change. They are
 			// acknowledged with routingDone only.
-			if ((eCmdName == commandNameType.abortExecution) ||
-				(eCmdName == commandNameType.clearSingleError))
+			if ((eCmdName == commandNameType.AbortE) ||
+				(eCmdName == commandNameType.ClearAllErrors))
 			{
 				if (rd != null)
-					rd(new Response(cmd.getTag(), responseNameType.routingDone));        
+					rd(new Response(cmd.getTag(), responseNameType.Complete));        
 				return;
 			}
-			else if ((eCmdName == commandNameType.enumJoint) ||
-				(eCmdName == commandNameType.enumModule) ||
-				(eCmdName == commandNameType.enumTool))
+			else if ((eCmdName == commandNameType.EnumJoints) ||
+				(eCmdName == commandNameType.EnumModules) ||
+				(eCmdName == commandNameType.EnumTools))
 			{
 				i_Enum(cmd, rd);
 				return;
 			}
-			else if ((eCmdName == commandNameType.enumAllProp) ||
-				(eCmdName == commandNameType.enumProp) ||
-				(eCmdName == commandNameType.getProp) ||
-				(eCmdName == commandNameType.setProp))
+			else if ((eCmdName == commandNameType.EnumAllProp) ||
+				(eCmdName == commandNameType.EnumProp) ||
+				(eCmdName == commandNameType.GetProp) ||
+				(eCmdName == commandNameType.SetProp))
 			{
 				i_Prop(cmd, rd);
 				return;
 			}
-			else if ((eCmdName == commandNameType.selectJoint) ||
-				(eCmdName == commandNameType.selectModule) ||
-				(eCmdName == commandNameType.selectTool))
+			else if ((eCmdName == commandNameType.SelectJoint) ||
+				(eCmdName == commandNameType.SelectModule) ||
+				(eCmdName == commandNameType.SelectTool))
 			{
 				i_Select(cmd, rd);
 				return;
 			}
-			else if ((eCmdName == commandNameType.createJoint) ||
-				(eCmdName == commandNameType.createModule) ||
-				(eCmdName == commandNameType.createTool))
+			else if ((eCmdName == commandNameType.CreateJoint) ||
+				(eCmdName == commandNameType.CreateModule) ||
+				(eCmdName == commandNameType.CreateTool))
 			{
 				i_Create(cmd, rd);
 				return;
 			}
-			else if ((eCmdName == commandNameType.deleteJoint) ||
-				(eCmdName == commandNameType.deleteModule) ||
-				(eCmdName == commandNameType.deleteTool))
+			else if ((eCmdName == commandNameType.DeleteJoint) ||
+				(eCmdName == commandNameType.DeleteModule) ||
+				(eCmdName == commandNameType.DeleteTool))
 			{
 				i_Delete(cmd, rd);
 				return;
 			}
-			else if ((eCmdName == commandNameType.calcJoint) ||
-				(eCmdName == commandNameType.calcModule) ||
-				(eCmdName == commandNameType.calcTool))
+			else if ((eCmdName == commandNameType.CalculateJoint) ||
+				(eCmdName == commandNameType.CalculateModule) ||
+				(eCmdName == commandNameType.CalculateTool))
 			{
 				i_Calculate(cmd, rd);
 				return;
 			}
-			else if ((eCmdName == commandNameType.getTool))
+			else if ((eCmdName == commandNameType.GetTool))
 			{
 				i_GetTool(cmd, rd);
 				return;
@@ -234,8 +234,8 @@ namespace Vallerix.Cmm.Server.Ipp
 				// ends with routingDone, so the client can close the tag.
 				if (rd != null)
 				{
-					rd(new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand,"ServerIpp.Server.Catalogue.Command"));
-					rd(new Response(cmd.getTag(), responseNameType.routingDone));
+					rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand,"ServerIpp.Server.Catalogue.Command"));
+					rd(new Response(cmd.getTag(), responseNameType.Complete));
 				}
 			}
 		}
@@ -256,8 +256,8 @@ namespace Vallerix.Cmm.Server.Ipp
 				{
 					if (rd != null)
 					{
-						rd(new ErrorResponse(cmd.getTag(), errorNameType.noSafetyRequestGiven, "ServerIpp.Server.Catalogue.Enum"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.Catalogue.Enum"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -268,8 +268,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			if (IsClearAllErrorsNeeded != null) {
 				if (IsClearAllErrorsNeeded()) {
 					if (rd != null) {
-						rd (new ErrorResponse (cmd.getTag (), errorNameType.CmmMustEvokeAllErrors, "ServerIpp.Server.Catalogue.Enum"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd (new ErrorResponse (cmd.getTag (), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Catalogue.Enum"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -285,7 +285,7 @@ namespace Vallerix.Cmm.Server.Ipp
 				this.canBeQueued = cmd.getCommandCanBeQueued();
 				switch (cmd.getCommandName())
 				{
-					case commandNameType.enumJoint:
+					case commandNameType.EnumJoints:
 						if (rd != null)
 						{
 							if (this.config != null)
@@ -298,10 +298,10 @@ namespace Vallerix.Cmm.Server.Ipp
 									}
 								}
 							}
-							rd(new Response(cmd.getTag(), responseNameType.routingDone));
+							rd(new Response(cmd.getTag(), responseNameType.Complete));
 						}
 						break;
-					case commandNameType.enumModule:
+					case commandNameType.EnumModules:
 						if (rd != null)
 						{
 							if (this.config != null)
@@ -314,10 +314,10 @@ namespace Vallerix.Cmm.Server.Ipp
 									}
 								}
 							}
-							rd(new Response(cmd.getTag(), responseNameType.routingDone));
+							rd(new Response(cmd.getTag(), responseNameType.Complete));
 						}
 						break;
-					case commandNameType.enumTool:
+					case commandNameType.EnumTools:
 						if (rd != null)
 						{
 							if (this.config != null)
@@ -344,14 +344,14 @@ namespace Vallerix.Cmm.Server.Ipp
 									}
 								}
 							}
-							rd(new Response(cmd.getTag(), responseNameType.routingDone));
+							rd(new Response(cmd.getTag(), responseNameType.Complete));
 						}
 						break;
 					default:
 						if (rd != null)
 						{
-							rd(new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand,"ServerIpp.Server.Catalogue.Enum"));
-							rd(new Response(cmd.getTag(), responseNameType.routingDone));
+							rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand,"ServerIpp.Server.Catalogue.Enum"));
+							rd(new Response(cmd.getTag(), responseNameType.Complete));
 						}
 						break;
 				}
@@ -360,8 +360,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			{
 				if (rd != null)
 				{
-					rd(new ErrorResponse(cmd.getTag(), errorNameType.alreadyBlocked, "ServerIpp.Server.Catalogue.Enum"));
-					rd(new Response(cmd.getTag(), responseNameType.routingDone));
+					rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.Catalogue.Enum"));
+					rd(new Response(cmd.getTag(), responseNameType.Complete));
 				}
 			}
 		}
@@ -380,8 +380,8 @@ namespace Vallerix.Cmm.Server.Ipp
 				{
 					if (rd != null)
 					{
-						rd(new ErrorResponse(cmd.getTag(), errorNameType.noSafetyRequestGiven, "ServerIpp.Server.Catalogue.Set"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.Catalogue.Set"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -390,8 +390,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			if (IsClearAllErrorsNeeded != null) {
 				if (IsClearAllErrorsNeeded()) {
 					if (rd != null) {
-						rd (new ErrorResponse (cmd.getTag (), errorNameType.CmmMustEvokeAllErrors, "ServerIpp.Server.Catalogue.Set"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd (new ErrorResponse (cmd.getTag (), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Catalogue.Set"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -403,14 +403,14 @@ namespace Vallerix.Cmm.Server.Ipp
 				int id = cmd.getTag().getTagNumber();
 				switch (cmd.getCommandName())
 				{
-					case commandNameType.selectJoint:
+					case commandNameType.SelectJoint:
 						// A command whose name is selectJoint but whose type is not
 						// SelectJointCommand is answered as unknownCommand.
 						SelectJointCommand sjCmd = cmd as SelectJointCommand;
 						if(sjCmd == null)
 						{
 							if (rd != null) 
-								rd(new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.SelectJoint"));
+								rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.SelectJoint"));
 						}
 						else
 						{
@@ -419,24 +419,24 @@ namespace Vallerix.Cmm.Server.Ipp
 							this.activeJoint = sjCmd.getName();
 						}
 						break;
-					case commandNameType.selectModule:
+					case commandNameType.SelectModule:
 						SelectModuleCommand smCmd = cmd as SelectModuleCommand;
 						if (smCmd == null)
 						{
 							if (rd != null)
-								rd(new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.SelectModule"));
+								rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.SelectModule"));
 						}
 						else
 						{
 							this.activeModule = smCmd.getName();
 						}
 						break;
-					case commandNameType.selectTool:
+					case commandNameType.SelectTool:
 						SelectToolCommand stCmd = cmd as SelectToolCommand;
 						if (stCmd == null)
 						{
 							if (rd != null)
-								rd(new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.SelectTool"));
+								rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.SelectTool"));
 						}
 						else
 						{
@@ -453,18 +453,18 @@ namespace Vallerix.Cmm.Server.Ipp
 					default:
 						if (rd != null)
 						{
-							rd(new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand,"ServerIpp.Server.Catalogue.Set"));
+							rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand,"ServerIpp.Server.Catalogue.Set"));
 						}
 						break;
 				}
-				rd(new Response(cmd.getTag(), responseNameType.routingDone));
+				rd(new Response(cmd.getTag(), responseNameType.Complete));
 			}
 			else
 			{
 				if (rd != null)
 				{
-					rd(new ErrorResponse(cmd.getTag(), errorNameType.alreadyBlocked,"ServerIpp.Server.Catalogue.Set"));
-					rd(new Response(cmd.getTag(), responseNameType.routingDone));
+					rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions,"ServerIpp.Server.Catalogue.Set"));
+					rd(new Response(cmd.getTag(), responseNameType.Complete));
 				}
 			}
 		}
@@ -477,8 +477,8 @@ namespace Vallerix.Cmm.Server.Ipp
 				{
 					if (rd != null)
 					{
-						rd(new ErrorResponse(cmd.getTag(), errorNameType.noSafetyRequestGiven, "ServerIpp.Server.Catalogue.Create"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.Catalogue.Create"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -487,8 +487,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			if (IsClearAllErrorsNeeded != null) {
 				if (IsClearAllErrorsNeeded()) {
 					if (rd != null) {
-						rd (new ErrorResponse (cmd.getTag (), errorNameType.CmmMustEvokeAllErrors, "ServerIpp.Server.Catalogue.Create"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd (new ErrorResponse (cmd.getTag (), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Catalogue.Create"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -500,11 +500,11 @@ namespace Vallerix.Cmm.Server.Ipp
 				ErrorResponse er = null;
 				switch (cmd.getCommandName())
 				{
-					case commandNameType.createJoint:
+					case commandNameType.CreateJoint:
 						CreateJointCommand cjCmd = cmd as CreateJointCommand;
 						if (cjCmd == null)
 						{
-							er = new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.CreateJoint");
+							er = new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.CreateJoint");
 						}
 						else
 						{
@@ -552,7 +552,7 @@ namespace Vallerix.Cmm.Server.Ipp
 							}
 							catch (Exception ex)
 							{
-								er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateJoint", "exception occurred while creating joint (" + ex.Message + ")");
+								er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateJoint", "exception occurred while creating joint (" + ex.Message + ")");
 							}
 							if (er == null)
 							{
@@ -574,7 +574,7 @@ namespace Vallerix.Cmm.Server.Ipp
 										}
 										else
 										{
-											er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateJoint", "property " + prop_i.KeysToString() + " has no values");
+											er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateJoint", "property " + prop_i.KeysToString() + " has no values");
 										}
 										if (er == null) 
 										{
@@ -585,12 +585,12 @@ namespace Vallerix.Cmm.Server.Ipp
 												// a Code of -1 counts as failure.
 												Vallerix.Cmm.Driver.Interface.v400.tResponse res = jointObj.SetProp("[new]" + jointObj.GetType().Name, prop_i.KeysToString(), data);
 												if (res.Code == -1) {
-													er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateJoint.SetProp return("+res.Code+", "+res.ErrorResponse.Text+")");
+													er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateJoint.SetProp return("+res.Code+", "+res.ErrorResponse.Text+")");
 												}
 											}
 											else
 											{
-												er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateJoint", "error occurred while creating joint");
+												er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateJoint", "error occurred while creating joint");
 											}
 										}
 										// The first failing property stops the loop. The object is
@@ -601,7 +601,7 @@ namespace Vallerix.Cmm.Server.Ipp
 								}
 								catch (Exception ex)
 								{
-									er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateJoint", "exception occurred while creating joint (" + ex.Message + ")");
+									er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateJoint", "exception occurred while creating joint (" + ex.Message + ")");
 								}
 							}
 							if (er == null)
@@ -614,16 +614,16 @@ namespace Vallerix.Cmm.Server.Ipp
 								}
 								else
 								{
-									er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateJoint", "joint property name is empty");
+									er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateJoint", "joint property name is empty");
 								}
 							}
 						}
 						break;
-					case commandNameType.createModule:
+					case commandNameType.CreateModule:
 						CreateModuleCommand cmCmd = cmd as CreateModuleCommand;
 						if (cmCmd == null)
 						{
-							er = new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.CreateModule");
+							er = new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.CreateModule");
 						}
 						else
 						{
@@ -679,7 +679,7 @@ namespace Vallerix.Cmm.Server.Ipp
 							}
 							catch (Exception ex)
 							{
-								er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateModule", "exception occurred while creating module (" + ex.Message + ")");
+								er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateModule", "exception occurred while creating module (" + ex.Message + ")");
 							}
 
 							if (er == null)
@@ -699,7 +699,7 @@ namespace Vallerix.Cmm.Server.Ipp
 										}
 										else
 										{
-											er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateModule", "property " + prop_i.KeysToString() + " has no values");
+											er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateModule", "property " + prop_i.KeysToString() + " has no values");
 										}
 										if (er == null) 
 										{
@@ -707,12 +707,12 @@ namespace Vallerix.Cmm.Server.Ipp
 											{
 												Vallerix.Cmm.Driver.Interface.v400.tResponse res = moduleObj.SetProp("[new]" + moduleObj.GetType().Name, prop_i.KeysToString(), data);
 												if (res.Code == -1) {
-													er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateModule.SetProp return("+res.Code+", "+res.ErrorResponse.Text+")");
+													er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateModule.SetProp return("+res.Code+", "+res.ErrorResponse.Text+")");
 												}
 											}
 											else
 											{
-												er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateModule", "error occurred while creating module");
+												er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateModule", "error occurred while creating module");
 											}
 										}
 										if (er != null) break;
@@ -720,7 +720,7 @@ namespace Vallerix.Cmm.Server.Ipp
 								}
 								catch (Exception ex)
 								{
-									er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateModule", "exception occurred while creating module (" + ex.Message + ")");
+									er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateModule", "exception occurred while creating module (" + ex.Message + ")");
 								}
 							}
 							if (er == null)
@@ -735,21 +735,21 @@ namespace Vallerix.Cmm.Server.Ipp
 									}
 									else
 									{
-										er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateModule", "module property name is empty");
+										er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateModule", "module property name is empty");
 									}
 								}
 								else
 								{
-									er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateModule", "module object could not be created");
+									er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateModule", "module object could not be created");
 								}
 							}
 						}
 						break;
-					case commandNameType.createTool:
+					case commandNameType.CreateTool:
 						CreateToolCommand ctCmd = cmd as CreateToolCommand;
 						if (ctCmd == null)
 						{
-							er = new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.CreateTool");
+							er = new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.CreateTool");
 						}
 						else
 						{
@@ -802,7 +802,7 @@ namespace Vallerix.Cmm.Server.Ipp
 							}
 							catch (Exception ex)
 							{
-								er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateTool", "exception occurred while creating tool (" + ex.Message + ")");
+								er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateTool", "exception occurred while creating tool (" + ex.Message + ")");
 							}
 							if (er == null)
 							{
@@ -821,7 +821,7 @@ namespace Vallerix.Cmm.Server.Ipp
 										}
 										else
 										{
-											er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateTool", "property " + prop_i.KeysToString() + " has no values");
+											er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateTool", "property " + prop_i.KeysToString() + " has no values");
 										}
 										if (er == null) 
 										{
@@ -829,12 +829,12 @@ namespace Vallerix.Cmm.Server.Ipp
 											{
 												Vallerix.Cmm.Driver.Interface.v400.tResponse res = toolObj.SetProp("[new]" + toolObj.GetType().Name, prop_i.KeysToString(), data);
 												if (res.Code == -1) {
-													er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateTool.SetProp return("+res.Code+", "+res.ErrorResponse.Text+")");
+													er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateTool.SetProp return("+res.Code+", "+res.ErrorResponse.Text+")");
 												}
 											}
 											else
 											{
-												er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateTool", "error occurred while creating tool");
+												er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateTool", "error occurred while creating tool");
 											}
 										}
 										if (er != null) break;
@@ -842,7 +842,7 @@ namespace Vallerix.Cmm.Server.Ipp
 								}
 								catch (Exception ex)
 								{
-									er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateTool", "exception occurred while creating tool (" + ex.Message + ")");
+									er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateTool", "exception occurred while creating tool (" + ex.Message + ")");
 								}
 							}
 							if (er == null)
@@ -856,13 +856,13 @@ namespace Vallerix.Cmm.Server.Ipp
 								}
 								else
 								{
-									er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CreateTool", "tool property name is empty");
+									er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateTool", "tool property name is empty");
 								}
 							}
 						}
 						break;
 					default:
-						er = new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand,"ServerIpp.Server.Catalogue.Create");
+						er = new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand,"ServerIpp.Server.Catalogue.Create");
 						break;
 				}
 				if (rd != null)
@@ -871,15 +871,15 @@ namespace Vallerix.Cmm.Server.Ipp
 					{
 						rd(er);
 					}
-					rd(new Response(cmd.getTag(), responseNameType.routingDone));
+					rd(new Response(cmd.getTag(), responseNameType.Complete));
 				}
 			}
 			else
 			{
 				if (rd != null)
 				{
-					rd(new ErrorResponse(cmd.getTag(), errorNameType.alreadyBlocked,"ServerIpp.Server.Catalogue.Create"));
-					rd(new Response(cmd.getTag(), responseNameType.routingDone));
+					rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions,"ServerIpp.Server.Catalogue.Create"));
+					rd(new Response(cmd.getTag(), responseNameType.Complete));
 				}
 			}
 		}
@@ -892,8 +892,8 @@ namespace Vallerix.Cmm.Server.Ipp
 				{
 					if (rd != null)
 					{
-						rd(new ErrorResponse(cmd.getTag(), errorNameType.noSafetyRequestGiven, "ServerIpp.Server.Catalogue.Delete"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.Catalogue.Delete"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -902,8 +902,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			if (IsClearAllErrorsNeeded != null) {
 				if (IsClearAllErrorsNeeded()) {
 					if (rd != null) {
-						rd (new ErrorResponse (cmd.getTag (), errorNameType.CmmMustEvokeAllErrors, "ServerIpp.Server.Catalogue.Delete"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd (new ErrorResponse (cmd.getTag (), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Catalogue.Delete"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -916,11 +916,11 @@ namespace Vallerix.Cmm.Server.Ipp
 				string name = null;
 				switch (cmd.getCommandName())
 				{
-					case commandNameType.deleteJoint:
+					case commandNameType.DeleteJoint:
 						DeleteJointCommand djCmd = cmd as DeleteJointCommand;
 						if (djCmd == null)
 						{
-							er = new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.DeleteJoint");
+							er = new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.DeleteJoint");
 						}
 						else
 						{
@@ -937,20 +937,20 @@ namespace Vallerix.Cmm.Server.Ipp
 								}
 								else
 								{
-									er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.DeleteJoint", "joint does not exist in catalogue");
+									er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.DeleteJoint", "joint does not exist in catalogue");
 								}
 							}
 							else
 							{
-								er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.DeleteJoint", "joint name is empty");
+								er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.DeleteJoint", "joint name is empty");
 							}
 						}
 						break;
-					case commandNameType.deleteModule:
+					case commandNameType.DeleteModule:
 						DeleteModuleCommand dmCmd = cmd as DeleteModuleCommand;
 						if (dmCmd == null)
 						{
-							er = new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.DeleteModule");
+							er = new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.DeleteModule");
 						}
 						else
 						{
@@ -963,20 +963,20 @@ namespace Vallerix.Cmm.Server.Ipp
 								}
 								else
 								{
-									er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.DeleteModule", "module does not exist in catalogue");
+									er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.DeleteModule", "module does not exist in catalogue");
 								}
 							}
 							else
 							{
-								er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.DeleteModule", "module name is empty");
+								er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.DeleteModule", "module name is empty");
 							}
 						}
 						break;
-					case commandNameType.deleteTool:
+					case commandNameType.DeleteTool:
 						DeleteToolCommand dtCmd = cmd as DeleteToolCommand;
 						if (dtCmd == null)
 						{
-							er = new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.DeleteTool");
+							er = new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.DeleteTool");
 						}
 						else
 						{
@@ -992,17 +992,17 @@ namespace Vallerix.Cmm.Server.Ipp
 								}
 								else
 								{
-									er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.DeleteTool", "tool does not exist in catalogue");
+									er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.DeleteTool", "tool does not exist in catalogue");
 								}
 							}
 							else
 							{
-								er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.DeleteTool", "tool name is empty");
+								er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.DeleteTool", "tool name is empty");
 							}
 						}
 						break;
 					default:
-						er = new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand,"ServerIpp.Server.Catalogue.Delete");
+						er = new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand,"ServerIpp.Server.Catalogue.Delete");
 						break;
 				}
 				if (rd != null)
@@ -1011,15 +1011,15 @@ namespace Vallerix.Cmm.Server.Ipp
 					{
 						rd(er);
 					}
-					rd(new Response(cmd.getTag(), responseNameType.routingDone));
+					rd(new Response(cmd.getTag(), responseNameType.Complete));
 				}
 			}
 			else
 			{
 				if (rd != null)
 				{
-					rd(new ErrorResponse(cmd.getTag(), errorNameType.alreadyBlocked,"ServerIpp.Server.Catalogue.Delete"));
-					rd(new Response(cmd.getTag(), responseNameType.routingDone));
+					rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions,"ServerIpp.Server.Catalogue.Delete"));
+					rd(new Response(cmd.getTag(), responseNameType.Complete));
 				}
 			}
 		}
@@ -1038,8 +1038,8 @@ namespace Vallerix.Cmm.Server.Ipp
 				{
 					if (rd != null)
 					{
-						rd(new ErrorResponse(cmd.getTag(), errorNameType.noSafetyRequestGiven, "ServerIpp.Server.Catalogue.Prop"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.Catalogue.Prop"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -1048,8 +1048,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			if (IsClearAllErrorsNeeded != null) {
 				if (IsClearAllErrorsNeeded()) {
 					if (rd != null) {
-						rd (new ErrorResponse (cmd.getTag (), errorNameType.CmmMustEvokeAllErrors, "ServerIpp.Server.Catalogue.Prop"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd (new ErrorResponse (cmd.getTag (), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Catalogue.Prop"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -1062,12 +1062,12 @@ namespace Vallerix.Cmm.Server.Ipp
 				Response er = null;
 				switch (cmd.getCommandName())
 				{
-					case commandNameType.setProp:
+					case commandNameType.SetProp:
 						SetPropCommand cmd500 = cmd as SetPropCommand;
 						if (cmd500 == null)
 						{
 							if (rd != null)
-								rd(new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.SetProp"));
+								rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.SetProp"));
 						}
 						else
 						{
@@ -1107,17 +1107,17 @@ namespace Vallerix.Cmm.Server.Ipp
 																	}
 																	else
 																	{
-																		er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp", "the active joint is not in the collection anymore, use the SelectJoint() command");
+																		er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp", "the active joint is not in the collection anymore, use the SelectJoint() command");
 																	}
 																}
 																else
 																{
-																	er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp", "the active joint is not set, use the SelectJoint() command");
+																	er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp", "the active joint is not set, use the SelectJoint() command");
 																}
 															}
 															else
 															{
-																er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp", "the joints collection is empty, can not access properties");
+																er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp", "the joints collection is empty, can not access properties");
 															}
 															break;
 														case "Module":
@@ -1131,17 +1131,17 @@ namespace Vallerix.Cmm.Server.Ipp
 																	}
 																	else
 																	{
-																		er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp", "the active module is not in the collection anymore, use the SelectModule() command");
+																		er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp", "the active module is not in the collection anymore, use the SelectModule() command");
 																	}
 																}
 																else
 																{
-																	er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp", "the active module is not set, use the SelectModule() command");
+																	er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp", "the active module is not set, use the SelectModule() command");
 																}
 															}
 															else
 															{
-																er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp", "the modules collection is empty, can not access properties");
+																er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp", "the modules collection is empty, can not access properties");
 															}
 															break;
 														case "Tool":
@@ -1155,38 +1155,38 @@ namespace Vallerix.Cmm.Server.Ipp
 																	}
 																	else
 																	{
-																		er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp", "the active tool is not in the collection anymore, use the SelectTool() command");
+																		er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp", "the active tool is not in the collection anymore, use the SelectTool() command");
 																	}
 																}
 																else
 																{
-																	er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp", "the active tool is not set, use the SelectTool() command");
+																	er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp", "the active tool is not set, use the SelectTool() command");
 																}
 															}
 															else
 															{
-																er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp", "the tools collection is empty, can not access properties");
+																er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp", "the tools collection is empty, can not access properties");
 															}
 															break;
 														default:
-															er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp");
+															er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp");
 															break;
 													}
 												}
 												else
 												{
-													er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp");
+													er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp");
 												}
 												break;
 
 											default:
-												er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp");
+												er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp");
 												break;
 										}
 									}
 									else
 									{
-										er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp");
+										er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp");
 									}
 									#endregion
 
@@ -1203,7 +1203,7 @@ namespace Vallerix.Cmm.Server.Ipp
 										}
 										else
 										{
-											er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp");
+											er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp");
 										}
 										if (er == null) 
 										{
@@ -1213,7 +1213,7 @@ namespace Vallerix.Cmm.Server.Ipp
 											Vallerix.Cmm.Driver.Interface.v400.tResponse res = kbase.SetProp(null, prop_i.KeysToString(), data);
 											if (res.Code == -1) 
 											{
-												er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.SetProp","return("+res.Code+", "+res.ErrorResponse.Text+")");
+												er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp","return("+res.Code+", "+res.ErrorResponse.Text+")");
 											}
 										}
 									}
@@ -1224,7 +1224,7 @@ namespace Vallerix.Cmm.Server.Ipp
 							}
 							else
 							{
-								er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "the catalogue is empty, can not access properties");
+								er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "the catalogue is empty, can not access properties");
 							}
 							// On success setProp sends no value response, only the routingDone
 							// that follows.
@@ -1235,18 +1235,18 @@ namespace Vallerix.Cmm.Server.Ipp
 							}
 						}
 						break;
-					case commandNameType.getProp:
+					case commandNameType.GetProp:
 						GetPropCommand cmd600 = cmd as GetPropCommand;
 						if (cmd600 == null)
 						{
 							if (rd != null)
-								rd(new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.GetProp"));
+								rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.GetProp"));
 						}
 						else
 						{
 							// One GetPropResponse collects every requested property. It is sent
 							// only if none of them failed; otherwise only the error is sent.
-							GetPropResponse gpr = new GetPropResponse(id, tagIdType.commandTag);
+							GetPropResponse gpr = new GetPropResponse(id, tagIdType.CommandTag);
 							er = null;
 							if (this.config != null)
 							{
@@ -1277,17 +1277,17 @@ namespace Vallerix.Cmm.Server.Ipp
 																	}
 																	else
 																	{
-																		er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "the active joint is not in the collection anymore, use the SelectJoint() command");
+																		er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "the active joint is not in the collection anymore, use the SelectJoint() command");
 																	}
 																}
 																else
 																{
-																	er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "the active joint is not set, use the SelectJoint() command");
+																	er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "the active joint is not set, use the SelectJoint() command");
 																}
 															}
 															else
 															{
-																er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "the joints collection is empty, can not access properties");
+																er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "the joints collection is empty, can not access properties");
 															}
 															break;
 														case "Module":
@@ -1301,17 +1301,17 @@ namespace Vallerix.Cmm.Server.Ipp
 																	}
 																	else
 																	{
-																		er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "the active module is not in the collection anymore, use the SelectModule() command");
+																		er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "the active module is not in the collection anymore, use the SelectModule() command");
 																	}
 																}
 																else
 																{
-																	er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "the active module is not set, use the SelectModule() command");
+																	er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "the active module is not set, use the SelectModule() command");
 																}
 															}
 															else
 															{
-																er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "the modules collection is empty, can not access properties");
+																er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "the modules collection is empty, can not access properties");
 															}
 															break;
 														case "Tool":
@@ -1325,37 +1325,37 @@ namespace Vallerix.Cmm.Server.Ipp
 																	}
 																	else
 																	{
-																		er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "the active tool is not in the collection anymore, use the SelectTool() command");
+																		er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "the active tool is not in the collection anymore, use the SelectTool() command");
 																	}
 																}
 																else
 																{
-																	er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "the active tool is not set, use the SelectTool() command");
+																	er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "the active tool is not set, use the SelectTool() command");
 																}
 															}
 															else
 															{
-																er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "the tools collection is empty, can not access properties");
+																er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "the tools collection is empty, can not access properties");
 															}
 															break;
 														default:
-															er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp");
+															er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp");
 															break;
 													}
 												}
 												else
 												{
-													er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp");
+													er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp");
 												}
 												break;
 											default:
-												er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp");
+												er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp");
 												break;
 										}
 									}
 									else
 									{
-										er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp");
+										er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp");
 									}
 									#endregion
 
@@ -1365,7 +1365,7 @@ namespace Vallerix.Cmm.Server.Ipp
 										Vallerix.Cmm.Driver.Interface.v400.tResponse res = kbase.GetProp(null, prop_i.KeysToString(), ref data);
 										if (res.Code == -1)
 										{
-											er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "return(" + res.Code + ", " + res.ErrorResponse.Text + ")");
+											er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "return(" + res.Code + ", " + res.ErrorResponse.Text + ")");
 										}
 										else
 										{
@@ -1406,7 +1406,7 @@ namespace Vallerix.Cmm.Server.Ipp
 													lo.AddRange((object[])data);
 													break;
 												default:
-													er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "type not supported " + data.GetType().Name);
+													er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "type not supported " + data.GetType().Name);
 													break;
 											}
 
@@ -1422,7 +1422,7 @@ namespace Vallerix.Cmm.Server.Ipp
 							}
 							else
 							{
-								er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "the catalogue is empty, can not access properties");
+								er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "the catalogue is empty, can not access properties");
 							}
 							if (rd != null)
 							{
@@ -1437,12 +1437,12 @@ namespace Vallerix.Cmm.Server.Ipp
 							}
 						}
 						break;
-					case commandNameType.enumProp:
+					case commandNameType.EnumProp:
 						EnumPropCommand cmd700 = cmd as EnumPropCommand;
 						if (cmd700 == null)
 						{
 							if (rd != null)
-								rd(new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.EnumProp"));
+								rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.EnumProp"));
 						}
 						else
 						{
@@ -1476,17 +1476,17 @@ namespace Vallerix.Cmm.Server.Ipp
 																	}
 																	else
 																	{
-																		resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp", "the active joint is not in the collection anymore, use the SelectJoint() command");
+																		resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp", "the active joint is not in the collection anymore, use the SelectJoint() command");
 																	}
 																}
 																else
 																{
-																	resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp", "the active joint is not set, use the SelectJoint() command");
+																	resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp", "the active joint is not set, use the SelectJoint() command");
 																}
 															}
 															else
 															{
-																resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp", "the joints collection is empty, can not access properties");
+																resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp", "the joints collection is empty, can not access properties");
 															}
 															break;
 														case "Module":
@@ -1500,17 +1500,17 @@ namespace Vallerix.Cmm.Server.Ipp
 																	}
 																	else
 																	{
-																		resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp", "the active module is not in the collection anymore, use the SelectModule() command");
+																		resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp", "the active module is not in the collection anymore, use the SelectModule() command");
 																	}
 																}
 																else
 																{
-																	resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp", "the active module is not set, use the SelectModule() command");
+																	resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp", "the active module is not set, use the SelectModule() command");
 																}
 															}
 															else
 															{
-																resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp", "the modules collection is empty, can not access properties");
+																resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp", "the modules collection is empty, can not access properties");
 															}
 															break;
 														case "Tool":
@@ -1524,37 +1524,37 @@ namespace Vallerix.Cmm.Server.Ipp
 																	}
 																	else
 																	{
-																		resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp", "the active tool is not in the collection anymore, use the SelectTool() command");
+																		resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp", "the active tool is not in the collection anymore, use the SelectTool() command");
 																	}
 																}
 																else
 																{
-																	resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp", "the active tool is not set, use the SelectTool() command");
+																	resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp", "the active tool is not set, use the SelectTool() command");
 																}
 															}
 															else
 															{
-																resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp", "the tools collection is empty, can not access properties");
+																resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp", "the tools collection is empty, can not access properties");
 															}
 															break;
 														default:
-															resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp");
+															resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp");
 															break;
 													}
 												}
 												else
 												{
-													resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp");
+													resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp");
 												}
 												break;
 											default:
-												resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp");
+												resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp");
 												break;
 										}
 									}
 									else
 									{
-										resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp");
+										resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp");
 									}
 									#endregion
 
@@ -1567,7 +1567,7 @@ namespace Vallerix.Cmm.Server.Ipp
 										tResponse tr = kbase.EnumProp(null, prop_i.KeysToString(), externalProps);
 										if (tr.Code == -1)
 										{
-											resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumProp return(" + tr.Code + ", " + tr.ErrorResponse.Text + ")");
+											resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp return(" + tr.Code + ", " + tr.ErrorResponse.Text + ")");
 										}
 										else
 										{
@@ -1585,7 +1585,7 @@ namespace Vallerix.Cmm.Server.Ipp
 							}
 							else
 							{
-								resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "the catalogue is empty, can not access properties");
+								resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "the catalogue is empty, can not access properties");
 							}
 							if (rd != null && resp != null)
 							{
@@ -1593,12 +1593,12 @@ namespace Vallerix.Cmm.Server.Ipp
 							}
 						}
 						break;
-					case commandNameType.enumAllProp:
+					case commandNameType.EnumAllProp:
 						EnumAllPropCommand cmd800 = cmd as EnumAllPropCommand;
 						if(cmd800 == null)
 						{
 							if (rd != null)
-								rd(new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.EnumAllProp"));
+								rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.EnumAllProp"));
 						}
 						else
 						{
@@ -1632,17 +1632,17 @@ namespace Vallerix.Cmm.Server.Ipp
 																	}
 																	else
 																	{
-																		resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp", "the active joint is not in the collection anymore, use the SelectJoint() command");
+																		resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp", "the active joint is not in the collection anymore, use the SelectJoint() command");
 																	}
 																}
 																else
 																{
-																	resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp", "the active joint is not set, use the SelectJoint() command");
+																	resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp", "the active joint is not set, use the SelectJoint() command");
 																}
 															}
 															else
 															{
-																resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp", "the joints collection is empty, can not access properties");
+																resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp", "the joints collection is empty, can not access properties");
 															}
 															break;
 														case "Module":
@@ -1656,17 +1656,17 @@ namespace Vallerix.Cmm.Server.Ipp
 																	}
 																	else
 																	{
-																		resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp", "the active module is not in the collection anymore, use the SelectModule() command");
+																		resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp", "the active module is not in the collection anymore, use the SelectModule() command");
 																	}
 																}
 																else
 																{
-																	resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp", "the active module is not set, use the SelectModule() command");
+																	resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp", "the active module is not set, use the SelectModule() command");
 																}
 															}
 															else
 															{
-																resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp", "the modules collection is empty, can not access properties");
+																resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp", "the modules collection is empty, can not access properties");
 															}
 															break;
 														case "Tool":
@@ -1680,37 +1680,37 @@ namespace Vallerix.Cmm.Server.Ipp
 																	}
 																	else
 																	{
-																		resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp", "the active tool is not in the collection anymore, use the SelectTool() command");
+																		resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp", "the active tool is not in the collection anymore, use the SelectTool() command");
 																	}
 																}
 																else
 																{
-																	resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp", "the active tool is not set, use the SelectTool() command");
+																	resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp", "the active tool is not set, use the SelectTool() command");
 																}
 															}
 															else
 															{
-																resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp", "the tools collection is empty, can not access properties");
+																resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp", "the tools collection is empty, can not access properties");
 															}
 															break;
 														default:
-															resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp");
+															resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp");
 															break;
 													}
 												}
 												else
 												{
-													resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp");
+													resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp");
 												}
 												break;
 											default:
-												resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp");
+												resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp");
 												break;
 										}
 									}
 									else
 									{
-										resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp");
+										resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp");
 									}
 									#endregion
 
@@ -1722,7 +1722,7 @@ namespace Vallerix.Cmm.Server.Ipp
 										tResponse tr = kbase.EnumAllProp(null, prop_i.KeysToString(), externalProps);
 										if (tr.Code == -1)
 										{
-											resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.EnumAllProp return(" + tr.Code + ", " + tr.ErrorResponse.Text + ")");
+											resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp return(" + tr.Code + ", " + tr.ErrorResponse.Text + ")");
 										}
 										else
 										{
@@ -1740,7 +1740,7 @@ namespace Vallerix.Cmm.Server.Ipp
 							}
 							else
 							{
-								resp = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetProp", "the catalogue is empty, can not access properties");
+								resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "the catalogue is empty, can not access properties");
 							}
 							if (rd != null && resp != null)
 							{
@@ -1751,18 +1751,18 @@ namespace Vallerix.Cmm.Server.Ipp
 					default:
 						if (rd != null)
 						{
-							rd(new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand,"ServerIpp.Server.Catalogue.Prop"));
+							rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand,"ServerIpp.Server.Catalogue.Prop"));
 						}
 						break;
 				}
-				rd(new Response(cmd.getTag(), responseNameType.routingDone));				
+				rd(new Response(cmd.getTag(), responseNameType.Complete));				
 			}
 			else
 			{
 				if (rd != null)
 				{
-					rd(new ErrorResponse(cmd.getTag(), errorNameType.alreadyBlocked,"ServerIpp.Server.Catalogue.Prop"));
-					rd(new Response(cmd.getTag(), responseNameType.routingDone));
+					rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions,"ServerIpp.Server.Catalogue.Prop"));
+					rd(new Response(cmd.getTag(), responseNameType.Complete));
 				}
 			}
 		}
@@ -1780,8 +1780,8 @@ namespace Vallerix.Cmm.Server.Ipp
 				{
 					if (rd != null)
 					{
-						rd(new ErrorResponse(cmd.getTag(), errorNameType.noSafetyRequestGiven, "ServerIpp.Server.Catalogue.Calculate"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.Catalogue.Calculate"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -1790,8 +1790,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			if (IsClearAllErrorsNeeded != null) {
 				if (IsClearAllErrorsNeeded()) {
 					if (rd != null) {
-						rd (new ErrorResponse (cmd.getTag (), errorNameType.CmmMustEvokeAllErrors, "ServerIpp.Server.Catalogue.Calculate"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd (new ErrorResponse (cmd.getTag (), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Catalogue.Calculate"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -1803,7 +1803,7 @@ namespace Vallerix.Cmm.Server.Ipp
 				ErrorResponse er = null;
 				switch (cmd.getCommandName())
 				{
-					case commandNameType.calcJoint:
+					case commandNameType.CalculateJoint:
 						// Calculation runs on the active object in place. Calculate is given no
 						// result for the response, so success is reported only through routingDone
 						// without an error.
@@ -1815,15 +1815,15 @@ namespace Vallerix.Cmm.Server.Ipp
 							}
 							else
 							{
-								er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CalculateJoint", "active joint does not exist in catalogue");
+								er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CalculateJoint", "active joint does not exist in catalogue");
 							}
 						}
 						else
 						{
-							er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CalculateJoint", "active joint name is empty");
+							er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CalculateJoint", "active joint name is empty");
 						}
 						break;
-					case commandNameType.calcModule:
+					case commandNameType.CalculateModule:
 						if (this.activeModule != null)
 						{
 							if (this.config.Modules.ContainsKey(this.activeModule))
@@ -1832,15 +1832,15 @@ namespace Vallerix.Cmm.Server.Ipp
 							}
 							else
 							{
-								er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CalculateModule", "active module does not exist in catalogue");
+								er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CalculateModule", "active module does not exist in catalogue");
 							}
 						}
 						else
 						{
-							er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CalculateModule", "active module name is empty");
+							er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CalculateModule", "active module name is empty");
 						}
 						break;
-					case commandNameType.calcTool:
+					case commandNameType.CalculateTool:
 						if (this.activeTool != null)
 						{
 							if (this.config.Tools.ContainsKey(this.activeTool))
@@ -1849,16 +1849,16 @@ namespace Vallerix.Cmm.Server.Ipp
 							}
 							else
 							{
-								er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CalculateTool", "active tool does not exist in catalogue");
+								er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CalculateTool", "active tool does not exist in catalogue");
 							}
 						}
 						else
 						{
-							er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.CalculateTool", "active tool name is empty");
+							er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CalculateTool", "active tool name is empty");
 						}
 						break;
 					default:
-						er = new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand,"ServerIpp.Server.Catalogue.Calculate");
+						er = new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand,"ServerIpp.Server.Catalogue.Calculate");
 						break;
 				}
 				if (rd != null)
@@ -1867,15 +1867,15 @@ namespace Vallerix.Cmm.Server.Ipp
 					{
 						rd(er);
 					}
-					rd(new Response(cmd.getTag(), responseNameType.routingDone));
+					rd(new Response(cmd.getTag(), responseNameType.Complete));
 				}
 			}
 			else
 			{
 				if (rd != null)
 				{
-					rd(new ErrorResponse(cmd.getTag(), errorNameType.alreadyBlocked,"ServerIpp.Server.Catalogue.Calculate"));
-					rd(new Response(cmd.getTag(), responseNameType.routingDone));
+					rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions,"ServerIpp.Server.Catalogue.Calculate"));
+					rd(new Response(cmd.getTag(), responseNameType.Complete));
 				}
 			}
 		}
@@ -1893,8 +1893,8 @@ namespace Vallerix.Cmm.Server.Ipp
 				{
 					if (rd != null)
 					{
-						rd(new ErrorResponse(cmd.getTag(), errorNameType.noSafetyRequestGiven, "ServerIpp.Server.Catalogue.GetTool"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.Catalogue.GetTool"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -1903,8 +1903,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			if (IsClearAllErrorsNeeded != null) {
 				if (IsClearAllErrorsNeeded()) {
 					if (rd != null) {
-						rd (new ErrorResponse (cmd.getTag (), errorNameType.CmmMustEvokeAllErrors, "ServerIpp.Server.Catalogue.GetTool"));
-						rd(new Response(cmd.getTag(), responseNameType.routingDone));
+						rd (new ErrorResponse (cmd.getTag (), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Catalogue.GetTool"));
+						rd(new Response(cmd.getTag(), responseNameType.Complete));
 					}
 					return;
 				}
@@ -1918,11 +1918,11 @@ namespace Vallerix.Cmm.Server.Ipp
 				string name = null;
 				switch (cmd.getCommandName())
 				{
-					case commandNameType.getTool:
+					case commandNameType.GetTool:
 						GetToolCommand gtCmd = cmd as GetToolCommand;
 						if (gtCmd == null)
 						{
-							er = new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand, "ServerIpp.Server.Catalogue.GetTool");
+							er = new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Catalogue.GetTool");
 						}
 						else
 						{
@@ -1945,22 +1945,22 @@ namespace Vallerix.Cmm.Server.Ipp
 									}
 									else
 									{
-										er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetTool", "tool does not exist in catalogue");
+										er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetTool", "tool does not exist in catalogue");
 									}
 								}
 								else
 								{
-									er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetTool", "tool does not exist in catalogue");
+									er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetTool", "tool does not exist in catalogue");
 								}
 							}
 							else
 							{
-								er = new ErrorResponse(cmd.getTag(), errorNameType.commandFailed, "ServerIpp.Server.Catalogue.GetTool", "tool name is empty");
+								er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetTool", "tool name is empty");
 							}
 						}
 						break;
 					default:
-						er = new ErrorResponse(cmd.getTag(), errorNameType.unknownCommand,"ServerIpp.Server.Catalogue.GetTool");
+						er = new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand,"ServerIpp.Server.Catalogue.GetTool");
 						break;
 				}
 				// At most one of an error or a tool response is sent, always followed by
@@ -1975,15 +1975,15 @@ namespace Vallerix.Cmm.Server.Ipp
 					{
 						rd(tr);
 					}
-					rd(new Response(cmd.getTag(), responseNameType.routingDone));
+					rd(new Response(cmd.getTag(), responseNameType.Complete));
 				}
 			}
 			else
 			{
 				if (rd != null)
 				{
-					rd(new ErrorResponse(cmd.getTag(), errorNameType.alreadyBlocked,"ServerIpp.Server.Catalogue.GetTool"));
-					rd(new Response(cmd.getTag(), responseNameType.routingDone));
+					rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions,"ServerIpp.Server.Catalogue.GetTool"));
+					rd(new Response(cmd.getTag(), responseNameType.Complete));
 				}
 			}
 		}

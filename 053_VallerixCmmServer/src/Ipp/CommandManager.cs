@@ -81,7 +81,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     // of what the command queues are doing.
                     if (t_abort != null)
                     {
-                        if (t_abort.State == TransactionState.READY)
+                        if (t_abort.State == TransactionState.EXECUTING)
                         {
                             errorNameType err = errorNameType.OK;
                             err = Execute(t_abort.Cmd);
@@ -90,7 +90,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                 // The handler runs synchronously inside Execute. Any responses it
                                 // sends meanwhile wait in respQ and are matched at the end of this
                                 // pass, when the state is already ACQUIRED.
-                                t_abort.State = TransactionState.ACQUIRED;
+                                t_abort.State = TransactionState.EXECUTE;
                             }
                             else
                             {
@@ -98,20 +98,20 @@ namespace Vallerix.Cmm.Server.Ipp
                                 // pair a failed queued command gets, so the client always sees the
                                 // transaction close.
                                 t_abort.Responses.Enqueue(new ErrorResponse(t_abort.Tag.getTagNumber(), t_abort.Tag.getTagType(), err, "ServerIpp.Server.CommandManager.Execute"));
-                                t_abort.Responses.Enqueue(new Response(t_abort.Tag.getTagNumber(), t_abort.Tag.getTagType(), responseNameType.done));
-                                t_abort.State = TransactionState.DONE;
+                                t_abort.Responses.Enqueue(new Response(t_abort.Tag.getTagNumber(), t_abort.Tag.getTagType(), responseNameType.Complete));
+                                t_abort.State = TransactionState.COMPLETING;
                             }
                         }
                         // Also checked in the same pass as the READY branch, so a failed abort is
                         // released at once. A successful abort is released once its handler's done
                         // response has moved it to DONE.
-                        if (t_abort.State == TransactionState.DONE)
+                        if (t_abort.State == TransactionState.COMPLETING)
                         {
                             // The tag must be removed from the map it was added to. Otherwise the
                             // number stays taken and a later Add with it throws.
-                            if (t_abort.Tag.getTagType() == tagIdType.SEQUENTIAL_TAG) tagsSQ.Remove(t_abort.Tag.getTagNumber());
+                            if (t_abort.Tag.getTagType() == tagIdType.CommandTag) tagsSQ.Remove(t_abort.Tag.getTagNumber());
                             else tagsFQ.Remove(t_abort.Tag.getTagNumber());
-                            t_abort.State = TransactionState.FINISHED;
+                            t_abort.State = TransactionState.COMPLETE;
                             // Clearing the slot is what lets the loop stop looking at this abort.
                             t_abort = null;
                         }
@@ -125,7 +125,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         t = execQ.Peek();
                         // Only the head is looked at. If it is not READY yet, everything behind it
                         // waits too, which keeps commands executing in arrival order.
-                        if (t.State == TransactionState.READY)
+                        if (t.State == TransactionState.EXECUTING)
                         {
                             t = execQ.Dequeue();
                             // Moved to acquQ before Execute, so the transaction is tracked for
@@ -135,16 +135,16 @@ namespace Vallerix.Cmm.Server.Ipp
                             err = Execute(t.Cmd);
                             if (err == errorNameType.OK)
                             {
-                                t.State = TransactionState.ACQUIRED;
+                                t.State = TransactionState.EXECUTE;
                             }
                             else
                             {
                                 t.Responses.Enqueue(new ErrorResponse(t.Tag.getTagNumber(), t.Tag.getTagType(), err, "ServerIpp.Server.CommandManager.Execute"));
-                                t.Responses.Enqueue(new Response(t.Tag.getTagNumber(), t.Tag.getTagType(), responseNameType.done));
+                                t.Responses.Enqueue(new Response(t.Tag.getTagNumber(), t.Tag.getTagType(), responseNameType.Complete));
                                 // A DONE set here is seen by the release step in the same pass,
                                 // because this transaction is now the newest entry of acquQ. It is
                                 // released there if it is also the oldest.
-                                t.State = TransactionState.DONE;
+                                t.State = TransactionState.COMPLETING;
                             }
                         }
                     }
@@ -157,14 +157,14 @@ namespace Vallerix.Cmm.Server.Ipp
                         // unfinished one stays until everything ahead of it is released, so
                         // transactions finish in the order they were executed.
                         Transaction t = acquQ.Peek();
-                        if (t.State == TransactionState.DONE)
+                        if (t.State == TransactionState.COMPLETING)
                         {
                             // Removing the tag frees its number for a new transaction. After this,
                             // late responses carrying that tag are reported as unassignable.
-                            if (t.Tag.getTagType() == tagIdType.SEQUENTIAL_TAG) tagsSQ.Remove(t.Tag.getTagNumber());
+                            if (t.Tag.getTagType() == tagIdType.CommandTag) tagsSQ.Remove(t.Tag.getTagNumber());
                             else tagsFQ.Remove(t.Tag.getTagNumber());
                             acquQ.Dequeue();
-                            t.State = TransactionState.FINISHED;
+                            t.State = TransactionState.COMPLETE;
                         }
                     }
 
@@ -176,7 +176,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         int tagNum = r.getTag().getTagNumber();
                         // The response's tag type chooses the map, matching how i_Execute stored
                         // the transaction.
-                        if (r.getTag().getTagType() == tagIdType.SEQUENTIAL_TAG)
+                        if (r.getTag().getTagType() == tagIdType.CommandTag)
                         {
                             if (tagsSQ.ContainsKey(tagNum)) t = tagsSQ[tagNum];
                         }
@@ -189,17 +189,17 @@ namespace Vallerix.Cmm.Server.Ipp
                             // Responses are attached only while ACQUIRED. Anything arriving for a
                             // transaction that is still waiting, or already DONE, is reported
                             // through o_Error and dropped.
-                            if (t.State == TransactionState.ACQUIRED)
+                            if (t.State == TransactionState.EXECUTE)
                             {
                                 t.Responses.Enqueue(r);
                                 // Status responses are also forwarded at once to o_Status, besides
                                 // being stored with the transaction.
-                                if (r.getResponseName() == responseNameType.status && o_Status != null)
+                                if (r.getResponseName() == responseNameType.DataString && o_Status != null)
                                     o_Status(r);
                                 // A done response closes the transaction. The release step picks
                                 // it up on the next pass, when it is at the head of acquQ.
-                                if (r.getResponseName() == responseNameType.done)
-                                    t.State = TransactionState.DONE;
+                                if (r.getResponseName() == responseNameType.Complete)
+                                    t.State = TransactionState.COMPLETING;
                             }
                             else
                             {
@@ -260,7 +260,7 @@ namespace Vallerix.Cmm.Server.Ipp
         private errorNameType Execute(Command cmd)
         {
             errorNameType err = errorNameType.OK;
-            if (cmd == null) err = errorNameType.IncompatibleCommand_507;
+            if (cmd == null) err = errorNameType.IllegalCommand;
             else
             {
                 try
@@ -269,426 +269,426 @@ namespace Vallerix.Cmm.Server.Ipp
                     {
                         //-----------------------------------------------------------
                         // AbortAll
-                        case commandNameType.abortAll_1:
+                        case commandNameType.AbortE:
                             if (o_Abort != null)
                             {
                                 // The handler may reply synchronously or later from another
                                 // thread. Either way its replies go through i_Response into respQ.
                                 o_Abort(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // StartSession
-			case commandNameType.startSession_50:
+			case commandNameType.StartSession:
                             if (o_StartSession != null)
                             {
                                 o_StartSession(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // EndSession
-                        case commandNameType.endSession_9:
+                        case commandNameType.EndSession:
                             if (o_EndSession != null)
                             {
                                 o_EndSession(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // GetMachineClass
-                        case commandNameType.getMachineClass_21:
+                        case commandNameType.GetMachineClass:
                             if (o_GetMachineClass != null)
                             {
                                 o_GetMachineClass(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // GetDMEVersion
-                        case commandNameType.getDMEVersion_18:
+                        case commandNameType.GetDMEVersion:
                             if (o_GetDMEVersion != null)
                             {
                                 o_GetDMEVersion(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // ClearAllErrors
-                        case commandNameType.clearAllErrors_6:
+                        case commandNameType.ClearAllErrors:
                             if (o_ClearAllErrors != null)
                             {
                                 o_ClearAllErrors(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // Get
-                        case commandNameType.get_14:
+                        case commandNameType.Get:
                             if (o_Get != null)
                             {
                                 o_Get(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // GoTo
-                        case commandNameType.goTo_25:
+                        case commandNameType.GoTo:
                             if (o_GoTo != null)
                             {
                                 o_GoTo(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // EnableUser
-                        case commandNameType.enableUser_8:
+                        case commandNameType.EnableUser:
                             if (o_EnableUser != null)
                             {
                                 o_EnableUser(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // DisableUser
-                        case commandNameType.disableUser_7:
+                        case commandNameType.DisableUser:
                             if (o_DisableUser != null)
                             {
                                 o_DisableUser(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // IsUserEnabled
-                        case commandNameType.isUserEnabled_29:
+                        case commandNameType.IsUserEnabled:
                             if (o_IsUserEnabled != null)
                             {
                                 o_IsUserEnabled(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // DataAcquire
-                        case commandNameType.dataAcquire_63:
+                        case commandNameType.DataAcquire:
                             if (o_DataAcquire != null)
                             {
                                 o_DataAcquire(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // GetRawDataFile
-                        case commandNameType.getRawDataFile_64:
+                        case commandNameType.GetRawDataFile:
                             if (o_GetRawDataFile != null)
                             {
                                 o_GetRawDataFile(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // DelRawDataFile
-                        case commandNameType.delRawDataFile_65:
+                        case commandNameType.DelRawDataFile:
                             if (o_DelRawDataFile != null)
                             {
                                 o_DelRawDataFile(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // DeleteAcquisition
-                        case commandNameType.deleteAcquisition_66:
+                        case commandNameType.DeleteAcquisition:
                             if (o_DeleteAcquisition != null)
                             {
                                 o_DeleteAcquisition(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // DeleteAllAcquisitions
-                        case commandNameType.deleteAllAcquisitions_67:
+                        case commandNameType.DeleteAllAcquisitions:
                             if (o_DeleteAllAcquisitions != null)
                             {
                                 o_DeleteAllAcquisitions(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // Home
-                        case commandNameType.home_26:
+                        case commandNameType.Home:
                             if (o_Home != null)
                             {
                                 o_Home(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // IsHomed
-                        case commandNameType.isHomed_28:
+                        case commandNameType.IsHomed:
                             if (o_IsHomed != null)
                             {
                                 o_IsHomed(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // GetErrorInfo
-                        case commandNameType.getErrorInfo_19:
+                        case commandNameType.GetErrorInfo:
                             if (o_GetErrorInfo != null)
                             {
                                 o_GetErrorInfo(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // GetErrStatus
-                        case commandNameType.getErrStatus_20:
+                        case commandNameType.GetErrStatusE:
                             if (o_GetErrStatus != null)
                             {
                                 o_GetErrStatus(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // GetXtdErrStatus
-                        case commandNameType.getXtdErrStatus_24:
+                        case commandNameType.GetXtdErrStatus:
                             if (o_GetXtdErrStatus != null)
                             {
                                 o_GetXtdErrStatus(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // Calibrate
-                        case commandNameType.calibrate_69:
+                        case commandNameType.Calibrate:
                             if (o_Calibrate != null)
                             {
                                 o_Calibrate(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // Qualify
-                        case commandNameType.qualify_70:
+                        case commandNameType.Qualify:
                             if (o_Qualify != null)
                             {
                                 o_Qualify(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // IsAlignable
-                        case commandNameType.isAlignable_27:
+                        case commandNameType.IsAlignable:
                             if (o_IsAlignable != null)
                             {
                                 o_IsAlignable(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // SetTool
-                        case commandNameType.setTool_49:
+                        case commandNameType.SetTool:
                             if (o_SetTool != null)
                             {
                                 o_SetTool(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // ChangeTool
-                        case commandNameType.changeTool_5:
+                        case commandNameType.ChangeTool:
                             if (o_ChangeTool != null)
                             {
                                 o_ChangeTool(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // FindTool
-                        case commandNameType.findTool_13:
+                        case commandNameType.FindTool:
                             if (o_FindTool != null)
                             {
                                 o_FindTool(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // GetChangeToolAction
-                        case commandNameType.getChangeToolAction_15:
+                        case commandNameType.GetChangeToolAction:
                             if (o_GetChangeToolAction != null)
                             {
                                 o_GetChangeToolAction(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // EnumTools
-                        case commandNameType.enumTools_12:
+                        case commandNameType.EnumTools:
                             if (o_EnumTools != null)
                             {
                                 o_EnumTools(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // Prop
-                        case commandNameType.enumAllProp_10:
-                        case commandNameType.enumProp_11:
-                        case commandNameType.getProp_22:
-                        case commandNameType.getPropE_23:
-                        case commandNameType.setProp_48:
+                        case commandNameType.EnumAllProp:
+                        case commandNameType.EnumProp:
+                        case commandNameType.GetProp:
+                        case commandNameType.GetPropE:
+                        case commandNameType.SetProp:
                             if (o_Prop != null)
                             {
                                 o_Prop(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // EnumJoints
-                        case commandNameType.enumJoints_71:
+                        case commandNameType.EnumJoints:
                             if (o_EnumJoints != null)
                             {
                                 o_EnumJoints(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // EnumModules
-                        case commandNameType.enumModules_75:
+                        case commandNameType.EnumModules:
                             if (o_EnumModules != null)
                             {
                                 o_EnumModules(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // SelectJoint
-                        case commandNameType.selectJoint_72:
+                        case commandNameType.SelectJoint:
                             if (o_SelectJoint != null)
                             {
                                 o_SelectJoint(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // SelectModule
-                        case commandNameType.selectModule_76:
+                        case commandNameType.SelectModule:
                             if (o_SelectModule != null)
                             {
                                 o_SelectModule(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // SelectTool
-                        case commandNameType.selectTool_79:
+                        case commandNameType.SelectTool:
                             if (o_SelectTool != null)
                             {
                                 o_SelectTool(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // CreateJoint
-                        case commandNameType.createJoint_73:
+                        case commandNameType.CreateJoint:
                             if (o_CreateJoint != null)
                             {
                                 o_CreateJoint(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // CreateModule
-                        case commandNameType.createModule_77:
+                        case commandNameType.CreateModule:
                             if (o_CreateModule != null)
                             {
                                 o_CreateModule(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // CreateTool
-                        case commandNameType.createTool_80:
+                        case commandNameType.CreateTool:
                             if (o_CreateTool != null)
                             {
                                 o_CreateTool(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // DeleteJoint
-                        case commandNameType.deleteJoint_74:
+                        case commandNameType.DeleteJoint:
                             if (o_DeleteJoint != null)
                             {
                                 o_DeleteJoint(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // DeleteModule
-                        case commandNameType.deleteModule_78:
+                        case commandNameType.DeleteModule:
                             if (o_DeleteModule != null)
                             {
                                 o_DeleteModule(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // DeleteTool
-                        case commandNameType.deleteTool_81:
+                        case commandNameType.DeleteTool:
                             if (o_DeleteTool != null)
                             {
                                 o_DeleteTool(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // CalculateJoint
-                        case commandNameType.calculateJoint_82:
+                        case commandNameType.CalculateJoint:
                             if (o_CalculateJoint != null)
                             {
                                 o_CalculateJoint(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // CalculateModule
-                        case commandNameType.calculateModule_83:
+                        case commandNameType.CalculateModule:
                             if (o_CalculateModule != null)
                             {
                                 o_CalculateModule(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // CalculateTool
-                        case commandNameType.calculateTool_84:
+                        case commandNameType.CalculateTool:
                             if (o_CalculateTool != null)
                             {
                                 o_CalculateTool(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
                         // ControllerSend
-                        case commandNameType.controllerSend_86:
-                        case commandNameType.controllerRecv_87:
-                        case commandNameType.controllerCmd_88:
+                        case commandNameType.ControllerSend:
+                        case commandNameType.ControllerSendQuery:
+                        case commandNameType.ControllerSendAssignment:
                             if (o_ControllerSend != null)
                             {
                                 o_ControllerSend(cmd, i_Response);
                             }
-                            else { err = errorNameType.NotImplemented_501; }
+                            else { err = errorNameType.UnsupportedCommand; }
                             break;
 
                         //-----------------------------------------------------------
                         // Not implemented yet, return an error response
                         default:
-                            err = errorNameType.NotImplemented_501;
+                            err = errorNameType.UnsupportedCommand;
                             break;
                     }
                 }
-                catch (Exception) { err = errorNameType.OperationError_511; }
+                catch (Exception) { err = errorNameType.ErrorProcessingMethod; }
 
             }
             return err;
@@ -707,12 +707,12 @@ namespace Vallerix.Cmm.Server.Ipp
         {
             if (execQ.Count == 0 && acquQ.Count == 0
               || (canBeQueued && t.Cmd.getCommandCanBeQueued())
-              || t.Cmd.getCommandName() == commandNameType.abortAll_1
+              || t.Cmd.getCommandName() == commandNameType.AbortE
          )
             {
                 // Only a WAIT transaction is taken. A transaction passed in a second time is
                 // already ACQUIRING or later, so it is ignored rather than queued twice.
-                if (t.State == TransactionState.WAIT)
+                if (t.State == TransactionState.ACK)
                 {
                     // Records the queueing permission of the most recently admitted command. The
                     // next call tests this value together with its own command's permission.
@@ -721,7 +721,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     // exist once in each. Dictionary.Add throws ArgumentException if the number is
                     // already in its map; that happens before the state changes and before the
                     // transaction is queued.
-                    if (t.Tag.getTagType() == tagIdType.SEQUENTIAL_TAG) tagsSQ.Add(t.Tag.getTagNumber(), t);
+                    if (t.Tag.getTagType() == tagIdType.CommandTag) tagsSQ.Add(t.Tag.getTagNumber(), t);
                     else tagsFQ.Add(t.Tag.getTagNumber(), t);
                     // ACQUIRING marks the transaction as admitted. The worker loop picks it up
                     // only after someone sets it to READY.
@@ -729,7 +729,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     if (o_Execute != null) { o_Execute(t); }
 
                     //abort is a special case because it bypasses the queue entirely
-                    if (t.Cmd.getCommandName() == commandNameType.abortAll_1)
+                    if (t.Cmd.getCommandName() == commandNameType.AbortE)
                     {
                         t_abort = t;
                     }

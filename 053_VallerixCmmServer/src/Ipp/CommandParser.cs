@@ -534,7 +534,7 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 // A failed parse always replaces the command with an Undefined one built from
                 // whatever tag was read, so the server never runs a partly parsed command.
-                command = new Command(tag, (isEvent ? tagIdType.Event : tagIdType.Command), commandNameType.Undefined);
+                command = new Command(tag, (isEvent ? tagIdType.EventTag : tagIdType.CommandTag), commandNameType.Null);
                 retVal = new Transaction(command);
                 // Ack and complete need a real tag, so with tag number 0 only the error reply is
                 // queued. Replies are queued in the order ack, error, complete.
@@ -553,7 +553,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     Response completeResponse = new CompleteResponse(command.getTag().getTagNumber(), command.getTag().getTagType());
                     retVal.Responses.Enqueue(completeResponse);
                 }
-                retVal.State = TransactionState.PARSE_ERROR;
+                retVal.State = TransactionState.COMPLETE;
             }
 
             // prepare for the next parse call

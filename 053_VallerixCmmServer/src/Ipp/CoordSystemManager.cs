@@ -74,7 +74,7 @@ namespace Vallerix.Cmm.Server.Ipp
         {
             if (rd != null)
             {
-                rd(new Response(cmd.getTag(), Interface.responseNameType.normalCommunicationEnd));
+                rd(new Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
         //DesignDocSync END - COMBINE_LINE_AND_METHOD_CALLS - i_StartSession
@@ -84,7 +84,7 @@ namespace Vallerix.Cmm.Server.Ipp
         {
             if (rd != null)
             {
-                rd(new Response(cmd.getTag(), Interface.responseNameType.normalCommunicationEnd));
+                rd(new Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
         //DesignDocSync END - COMBINE_LINE_AND_METHOD_CALLS - i_EndSession
@@ -100,7 +100,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 rd(new PtMeasOrGetResponse(cmd.getTag().getTagNumber(), false, false, false, false,
                     false, false, true, true, true, 0, 0, 0, 0, 0, 0,
                     0, 0, this.lastX, this.lastY, this.lastZ));
-                rd(new Response(cmd.getTag(), Interface.responseNameType.normalCommunicationEnd));
+                rd(new Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
         //DesignDocSync END - COMBINE_LINE_AND_METHOD_CALLS - i_Get
@@ -117,8 +117,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     // The error is still followed by the end line, so the tag is always closed
                     // even when the request is rejected.
-                    rd(new ErrorResponse(cmd.getTag(), Interface.errorNameType.illegalCoordinate, "ServerIpp.Server.SessionManager.CoordSystemManager"));
-                    rd(new Response(cmd.getTag(), Interface.responseNameType.normalCommunicationEnd));
+                    rd(new ErrorResponse(cmd.getTag(), Interface.errorNameType.TargetPosOutOfMachVol, "ServerIpp.Server.SessionManager.CoordSystemManager"));
+                    rd(new Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -129,7 +129,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 // rotation applied. For example, a request for (10, 20, 5) is answered with (10,
                 // 20, 5).
                 rd(new CsyTransformResponse(cmd.getTag().getTagNumber(), c.getContext(), false, false, false, false, true, true, true, 0, 0, 0, 0, c.getX(), c.getY(), c.getZ()));
-                rd(new Response(cmd.getTag(), Interface.responseNameType.normalCommunicationEnd));
+                rd(new Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
         //DesignDocSync END - COMBINE_LINE_AND_METHOD_CALLS - i_CsyTransform

@@ -46,7 +46,7 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 // The reply reuses the incoming command's tag so the client can match the
                 // acknowledgement to its request.
-                rd(new Response(cmd.getTag(), Interface.responseNameType.normalCommunicationEnd));
+                rd(new Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
         //DesignDocSync END - COMBINE_LINE_AND_METHOD_CALLS - i_StopAllDaemons
@@ -58,7 +58,7 @@ namespace Vallerix.Cmm.Server.Ipp
             // nothing when there is no callback.
             if (rd != null)
             {
-                rd(new Response(cmd.getTag(), Interface.responseNameType.normalCommunicationEnd));
+                rd(new Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
         //DesignDocSync END - COMBINE_LINE_AND_METHOD_CALLS - i_StopDaemon
@@ -70,7 +70,7 @@ namespace Vallerix.Cmm.Server.Ipp
             // class, and position events passed to i_ActualPositionEvt are ignored.
             if (rd != null)
             {
-                rd(new Response(cmd.getTag(), Interface.responseNameType.normalCommunicationEnd));
+                rd(new Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
         //DesignDocSync END - COMBINE_LINE_AND_METHOD_CALLS - i_OnMoveReport

@@ -15,11 +15,11 @@ namespace Vallerix.Cmm.Server.Ipp
         /// </summary>
         public void i_Abort(Command cmd, Action<Response> rd)
         {
-            if (cmd.getCommandName() != commandNameType.cmAbort)
+            if (cmd.getCommandName() != commandNameType.AbortE)
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.OutOfBounds, "ServerIpp.Server.ErrorsManager.Abort"));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.ArgumentOutOfRange, "ServerIpp.Server.ErrorsManager.Abort"));
                     rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
@@ -31,7 +31,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     {
                         if (rd != null)
                         {
-                            rd(new ErrorResponse(cmd.getTag(), errorNameType.InvalidSession, "ServerIpp.Server.ErrorsManager.Abort"));
+                            rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.ErrorsManager.Abort"));
                             rd(new Response(cmd.getTag(), responseNameType.Complete));
                         }
                         return;
@@ -41,7 +41,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(cmd.getTag(), errorNameType.OutOfBounds, "ServerIpp.Server.ErrorsManager.Abort"));
+                        rd(new ErrorResponse(cmd.getTag(), errorNameType.ArgumentOutOfRange, "ServerIpp.Server.ErrorsManager.Abort"));
                         rd(new Response(cmd.getTag(), responseNameType.Complete));
                     }
                 }
@@ -55,7 +55,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(ti.Tag, errorNameType.OutOfBounds, "ServerIpp.Server.ErrorsManager.Abort"));
+                        rd(new ErrorResponse(ti.Tag, errorNameType.ArgumentOutOfRange, "ServerIpp.Server.ErrorsManager.Abort"));
                         rd(new Response(ti.Tag, responseNameType.Complete));
                     }
                     ti.Dispose();
@@ -65,7 +65,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     // The internal abort command reuses the client's tag number, so responses from
                     // the handlers go back under the tag the client sent.
                     int newTagNumber = ti.Tag.getTagNumber();
-                    Command c = new Command(newTagNumber, commandNameType.cmAbort);
+                    Command c = new Command(newTagNumber, commandNameType.AbortE);
                     Transaction t = new Transaction(c);
                     // Invks is set to the number of subscribers currently attached to o_Abort. For
                     // example, with two handlers it is 2, so the transaction expects one
@@ -81,11 +81,11 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_ClearAllErrors(Command cmd, Action<Response> rd)
         {
-            if (cmd.getCommandName() != commandNameType.cmClearAllErrors)
+            if (cmd.getCommandName() != commandNameType.ClearAllErrors)
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.OutOfBounds, "ServerIpp.Server.ErrorsManager.ClearAllErrors"));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.ArgumentOutOfRange, "ServerIpp.Server.ErrorsManager.ClearAllErrors"));
                     rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
@@ -95,7 +95,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(cmd.getTag(), errorNameType.InvalidSession, "ServerIpp.Server.ErrorsManager.ClearAllErrors"));
+                        rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.ErrorsManager.ClearAllErrors"));
                         rd(new Response(cmd.getTag(), responseNameType.Complete));
                     }
                 }
@@ -125,7 +125,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     {
                         if (rd != null)
                         {
-                            rd(new ErrorResponse(cmd.getTag(), errorNameType.ServerBusy, "ServerIpp.Server.ErrorsManager.ClearAllErrors"));
+                            rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.ErrorsManager.ClearAllErrors"));
                             rd(new Response(cmd.getTag(), responseNameType.Complete));
                         }
                     }
@@ -135,11 +135,11 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_GetErrorInfo(Command cmd, Action<Response> rd)
         {
-            if (cmd.getCommandName() != commandNameType.cmGetErrorInfo)
+            if (cmd.getCommandName() != commandNameType.GetErrorInfo)
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.OutOfBounds, "ServerIpp.Server.ErrorsManager.GetErrorInfo"));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.ArgumentOutOfRange, "ServerIpp.Server.ErrorsManager.GetErrorInfo"));
                     rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
@@ -150,7 +150,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(cmd.getTag(), errorNameType.OutOfBounds, "ServerIpp.Server.ErrorsManager.GetErrorInfo"));
+                        rd(new ErrorResponse(cmd.getTag(), errorNameType.ArgumentOutOfRange, "ServerIpp.Server.ErrorsManager.GetErrorInfo"));
                         rd(new Response(cmd.getTag(), responseNameType.Complete));
                     }
                 }
@@ -160,7 +160,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     {
                         if (rd != null)
                         {
-                            rd(new ErrorResponse(cmd.getTag(), errorNameType.InvalidSession, "ServerIpp.Server.ErrorsManager.GetErrorInfo"));
+                            rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.ErrorsManager.GetErrorInfo"));
                             rd(new Response(cmd.getTag(), responseNameType.Complete));
                         }
                     }
@@ -203,7 +203,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         {
                             if (rd != null)
                             {
-                                rd(new ErrorResponse(cmd.getTag(), errorNameType.ServerBusy, "ServerIpp.Server.ErrorsManager.GetErrorInfo"));
+                                rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.ErrorsManager.GetErrorInfo"));
                                 rd(new Response(cmd.getTag(), responseNameType.Complete));
                             }
                         }
@@ -214,11 +214,11 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_GetErrStatus(Command cmd, Action<Response> rd)
         {
-            if (cmd.getCommandName() != commandNameType.cmGetErrStatus)
+            if (cmd.getCommandName() != commandNameType.GetErrStatusE)
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.OutOfBounds, "ServerIpp.Server.ErrorsManager.GetErrStatus"));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.ArgumentOutOfRange, "ServerIpp.Server.ErrorsManager.GetErrStatus"));
                     rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
@@ -228,7 +228,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(cmd.getTag(), errorNameType.InvalidSession, "ServerIpp.Server.ErrorsManager.GetErrStatus"));
+                        rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.ErrorsManager.GetErrStatus"));
                         rd(new Response(cmd.getTag(), responseNameType.Complete));
                     }
                 }
@@ -245,7 +245,7 @@ namespace Vallerix.Cmm.Server.Ipp
                             // The tag type picks the response variant. An ordinary tag gets
                             // GetErrStatusResponse, and any other tag type gets the E variant.
                             // Both report only whether errsQ holds any error.
-                            if (ti.Tag.getTagType() == tagIdType.ordinary)
+                            if (ti.Tag.getTagType() == tagIdType.CommandTag)
                             {
                                 rd(new GetErrStatusResponse(newTagNumber, (errsQ.Count > 0)));
                             }
@@ -261,7 +261,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     {
                         if (rd != null)
                         {
-                            rd(new ErrorResponse(cmd.getTag(), errorNameType.ServerBusy, "ServerIpp.Server.ErrorsManager.GetErrStatus"));
+                            rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.ErrorsManager.GetErrStatus"));
                             rd(new Response(cmd.getTag(), responseNameType.Complete));
                         }
                     }
@@ -271,11 +271,11 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_GetXtdErrStatus(Command cmd, Action<Response> rd)
         {
-            if (cmd.getCommandName() != commandNameType.cmGetXtdErrStatus)
+            if (cmd.getCommandName() != commandNameType.GetXtdErrStatus)
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.OutOfBounds, "ServerIpp.Server.ErrorsManager.GetXtdErrStatus"));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.ArgumentOutOfRange, "ServerIpp.Server.ErrorsManager.GetXtdErrStatus"));
                     rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
@@ -285,7 +285,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(cmd.getTag(), errorNameType.InvalidSession, "ServerIpp.Server.ErrorsManager.GetXtdErrStatus"));
+                        rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.ErrorsManager.GetXtdErrStatus"));
                         rd(new Response(cmd.getTag(), responseNameType.Complete));
                     }
                 }
@@ -345,7 +345,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     {
                         if (rd != null)
                         {
-                            rd(new ErrorResponse(cmd.getTag(), errorNameType.ServerBusy, "ServerIpp.Server.ErrorsManager.GetXtdErrStatus"));
+                            rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.ErrorsManager.GetXtdErrStatus"));
                             rd(new Response(cmd.getTag(), responseNameType.Complete));
                         }
                     }
@@ -396,17 +396,17 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 // Indicate that the error registers should be cleared.... Should be done before 
                 // the next command can be sent to the controller.
-                if ((eResp.getTheError().getSeverity() >= 2) && (eResp.getTheError().getType() != errorNameType.NotCausedBy3000))
+                if ((eResp.getTheError().getSeverity() >= 2) && (eResp.getTheError().getType() != errorNameType.OK))
                 {
                     clearAllErrorsNeeded = true;
                 }
 
                 // clear the queue if the error is in the preconditions, otherwise if an error add it to the queue
-                if (eResp.getTag().getTagType() == tagIdType.additionalResults)
+                if (eResp.getTag().getTagType() == tagIdType.CommandTag)
                 {
                     // A NotCausedBy3000 error empties the whole stored list instead of being added
                     // to it.
-                    if (eResp.getTheError().getType() == errorNameType.NotCausedBy3000)
+                    if (eResp.getTheError().getType() == errorNameType.OK)
                     {
                         while (errsQ.Count > 0)
                         {
@@ -455,7 +455,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
             switch (type)
             {
-                case commandNameType.cmAbort: // 1
+                case commandNameType.AbortE: // 1
                     // If every handler was removed after the abort was queued, nothing is invoked
                     // here.
                     if (o_Abort != null)
@@ -464,7 +464,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     }
                     break;
                 default:
-                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.OutOfBounds, "ServerIpp.Server.ErrorsManager.Execute"));
+                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.ArgumentOutOfRange, "ServerIpp.Server.ErrorsManager.Execute"));
                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                     break;
             }
@@ -481,22 +481,22 @@ namespace Vallerix.Cmm.Server.Ipp
             Response startDelayResp = null;
             switch (type)
             {
-                case commandNameType.cmAbort: // 1
+                case commandNameType.AbortE: // 1
                     // When the inner command is an abort, clearAllErrorsNeeded is set, so the
                     // client must send ClearAllErrors before further commands run. A mismatched
                     // inner command is closed with OutOfBounds and Complete.
-                    if (t.Cmd.getCommandName() == commandNameType.cmAbort)
+                    if (t.Cmd.getCommandName() == commandNameType.AbortE)
                     {
                         clearAllErrorsNeeded = true;
                     }
                     else
                     {
-                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.OutOfBounds, "ServerIpp.Server.ErrorsManager.Abort"));
+                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.ArgumentOutOfRange, "ServerIpp.Server.ErrorsManager.Abort"));
                         t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                     }
                     break;
                 default:
-                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.OutOfBounds, "ServerIpp.Server.ErrorsManager.Acquire"));
+                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.ArgumentOutOfRange, "ServerIpp.Server.ErrorsManager.Acquire"));
                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                     break;
             }

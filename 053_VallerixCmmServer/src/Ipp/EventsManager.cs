@@ -55,7 +55,7 @@ namespace Vallerix.Cmm.Server.Ipp
         {
             if (rd != null)
             {
-                rd(new Response(cmd.getTag(), responseNameType.ok));
+                rd(new Response(cmd.getTag(), responseNameType.Ack));
             }
         }
 

@@ -101,11 +101,11 @@ namespace Vallerix.Cmm.Server.Ipp
                             c = this.pendFQ.Dequeue();
                             if (this.o_EnqR != null)
                             {
-                                ErrorResponse er = new ErrorResponse(c.Tag.getTagNumber(), c.Tag.getTagType(), errorNameType.ABORT, c.Cmd.getCommandNameString());
+                                ErrorResponse er = new ErrorResponse(c.Tag.getTagNumber(), c.Tag.getTagType(), errorNameType.TransactionAborted, c.Cmd.getCommandNameString());
                                 this.o_EnqR(er);
                             }
-                            c.State = TransactionState.ABORTED;
-                            if (c.State == TransactionState.ABORTED)
+                            c.State = TransactionState.COMPLETE;
+                            if (c.State == TransactionState.COMPLETE)
                             {
                                 this.tagsFQ.Remove(c.Tag.getTagNumber());
                                 c.Dispose();
@@ -117,11 +117,11 @@ namespace Vallerix.Cmm.Server.Ipp
                             c = this.pendSQ.Dequeue();
                             if (this.o_EnqR != null)
                             {
-                                ErrorResponse er = new ErrorResponse(c.Tag.getTagNumber(), c.Tag.getTagType(), errorNameType.ABORT, c.Cmd.getCommandNameString());
+                                ErrorResponse er = new ErrorResponse(c.Tag.getTagNumber(), c.Tag.getTagType(), errorNameType.TransactionAborted, c.Cmd.getCommandNameString());
                                 this.o_EnqR(er);
                             }
-                            c.State = TransactionState.ABORTED;
-                            if (c.State == TransactionState.ABORTED)
+                            c.State = TransactionState.COMPLETE;
+                            if (c.State == TransactionState.COMPLETE)
                             {
                                 this.tagsSQ.Remove(c.Tag.getTagNumber());
                                 c.Dispose();
@@ -136,7 +136,7 @@ namespace Vallerix.Cmm.Server.Ipp
                             if (this.o_EnqR != null)
                                 this.o_EnqR(r);
                         }
-                        if (this.t_abort.State == TransactionState.ABORTED)
+                        if (this.t_abort.State == TransactionState.COMPLETE)
                         {
                             // The abort's tag was registered in the fast tag table by i_DeqF, so
                             // it is removed from that table.
@@ -164,7 +164,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         // A transaction leaves the executing queue only in the ABORTED state.
                         // Until then it stays at the head, and its responses are forwarded as they
                         // arrive.
-                        if (t.State == TransactionState.ABORTED)
+                        if (t.State == TransactionState.COMPLETE)
                         {
                             t = this.execFQ.Dequeue();
                             this.tagsFQ.Remove(t.Tag.getTagNumber());
@@ -182,7 +182,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                 this.o_EnqR(r);
                         }
 
-                        if (t.State == TransactionState.ABORTED)
+                        if (t.State == TransactionState.COMPLETE)
                         {
                             t = this.execSQ.Dequeue();
                             this.tagsSQ.Remove(t.Tag.getTagNumber());
@@ -240,7 +240,7 @@ namespace Vallerix.Cmm.Server.Ipp
         {
             // Only freshly ALLOCATED transactions are scheduled. Any other transaction just has
             // its queued responses forwarded and is then disposed.
-            if (t.State == TransactionState.ALLOCATED)
+            if (t.State == TransactionState.IDLE)
             {
                 // Tag numbers are unique within a queue only. The same number may be live in the
                 // fast and the slow table at once.
@@ -250,7 +250,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     {
                         // The rejection is reported under tag 0 rather than the duplicate's tag,
                         // and the duplicate is disposed without being issued.
-                        ErrorResponse er = new ErrorResponse(0, tagIdType.QUERY, errorNameType.TAG_MISSING, t.Cmd.getCommandNameString());
+                        ErrorResponse er = new ErrorResponse(0, tagIdType.CommandTag, errorNameType.IllegalTag, t.Cmd.getCommandNameString());
                         this.o_EnqR(er);
                     }
                     t.Dispose();
@@ -264,11 +264,11 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     // ISSUED is reported before the transaction is queued, so it always precedes
                     // any of its later responses.
-                    Response r = new Response(t.Tag.getTagNumber(), t.Tag.getTagType(), responseNameType.ISSUED);
+                    Response r = new Response(t.Tag.getTagNumber(), t.Tag.getTagType(), responseNameType.Ack);
                     this.o_EnqR(r);
                 }
                 // An abort bypasses the pending queue and replaces any abort already held.
-                if (t.Cmd.getCommandName() == commandNameType.ABORT)
+                if (t.Cmd.getCommandName() == commandNameType.AbortE)
                 {
                     this.t_abort = t;
                 }
@@ -276,7 +276,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     this.pendFQ.Enqueue(t);
                 }
-                t.State = TransactionState.ISSUING;
+                t.State = TransactionState.ACK;
             }
             else
             {
@@ -293,14 +293,14 @@ namespace Vallerix.Cmm.Server.Ipp
         }
         public void i_DeqS(Transaction t)
         {
-            if (t.State == TransactionState.ALLOCATED)
+            if (t.State == TransactionState.IDLE)
             {
                 // This is the same duplicate check as the fast path, against the slow tag table.
                 if (this.tagsSQ.ContainsKey(t.Tag.getTagNumber()))
                 {
                     if (this.o_EnqR != null)
                     {
-                        ErrorResponse er = new ErrorResponse(0, tagIdType.QUERY, errorNameType.TAG_MISSING, t.Cmd.getCommandNameString());
+                        ErrorResponse er = new ErrorResponse(0, tagIdType.CommandTag, errorNameType.IllegalTag, t.Cmd.getCommandNameString());
                         this.o_EnqR(er);
                     }
                     t.Dispose();
@@ -312,11 +312,11 @@ namespace Vallerix.Cmm.Server.Ipp
                 }
                 if (this.o_EnqR != null)
                 {
-                    Response r = new Response(t.Tag.getTagNumber(), t.Tag.getTagType(), responseNameType.ISSUED);
+                    Response r = new Response(t.Tag.getTagNumber(), t.Tag.getTagType(), responseNameType.Ack);
                     this.o_EnqR(r);
                 }
                 this.pendSQ.Enqueue(t);
-                t.State = TransactionState.ISSUING;
+                t.State = TransactionState.ACK;
             }
             else
             {
@@ -343,13 +343,13 @@ namespace Vallerix.Cmm.Server.Ipp
         {
             // Any call in another state is ignored, so repeated offers of the same head are
             // harmless until it is marked sent.
-            if (t.State == TransactionState.ISSUE_SENT)
+            if (t.State == TransactionState.ACQUIRING)
             {
                 // Query-tagged transactions belong to the fast queues and all others to the slow
                 // ones. The dequeue here must match the queue the transaction was offered from.
-                if (t.Tag.getTagType() == tagIdType.QUERY)
+                if (t.Tag.getTagType() == tagIdType.CommandTag)
                 {
-                    if (t.Cmd.getCommandName() != commandNameType.ABORT)
+                    if (t.Cmd.getCommandName() != commandNameType.AbortE)
                     {
                         // This removes the head of the pending fast queue without comparing it
                         // with t, so t must be the transaction last offered from that head. An

@@ -38,9 +38,9 @@ namespace Vallerix.Cmm.Server.Ipp
             if (rd != null)
             {
                //The error log for use by the developer.
-               rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.GoTo"));
+               rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               rd(new Response(cmd.getTag(), responseNameType.Error));
             }
             return;
          }
@@ -50,9 +50,9 @@ namespace Vallerix.Cmm.Server.Ipp
          if (c == null)
          {
             if (rd != null)
-               rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.GoTo"));
+               rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
             if (rd != null)
-               rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               rd(new Response(cmd.getTag(), responseNameType.Error));
             return;
          }
          // When no session handler is attached, the session check is skipped and the request goes
@@ -61,8 +61,8 @@ namespace Vallerix.Cmm.Server.Ipp
          {
             if (!IsInSession())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.NotInSession, "ServerIpp.Server.Mover.GoTo"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.GoTo"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          }
@@ -78,8 +78,8 @@ namespace Vallerix.Cmm.Server.Ipp
             if (o_GoTo == null)
             {
                //Wrong here. Answer the commands.
-               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.GoTo"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
                // The transaction was never queued, so it is disposed here to release it.
                ti.Dispose();
                return;
@@ -129,8 +129,8 @@ namespace Vallerix.Cmm.Server.Ipp
          }
          else
          {
-            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.TransactionManagement, "ServerIpp.Server.Mover.GoTo"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.GoTo"));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
          }
       }
  
@@ -141,9 +141,9 @@ namespace Vallerix.Cmm.Server.Ipp
             if (rd != null)
             {
                //The error log for use by the developer.
-               rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.PtMeas"));
+               rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               rd(new Response(cmd.getTag(), responseNameType.Error));
             }
             return;
          }
@@ -151,17 +151,17 @@ namespace Vallerix.Cmm.Server.Ipp
          if (c == null)
          {
             if (rd != null)
-               rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.PtMeas"));
+               rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
             if (rd != null)
-               rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               rd(new Response(cmd.getTag(), responseNameType.Error));
             return;
          }
          if (IsInSession != null)
          {
             if (!IsInSession())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.NotInSession, "ServerIpp.Server.Mover.PtMeas"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.PtMeas"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          }
@@ -172,8 +172,8 @@ namespace Vallerix.Cmm.Server.Ipp
             if (o_PtMeas == null)
             {
                //Wrong here. Answer the commands.
-               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.PtMeas"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
                ti.Dispose();
                return;
             }
@@ -219,8 +219,8 @@ namespace Vallerix.Cmm.Server.Ipp
          }
          else
          {
-            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.TransactionManagement, "ServerIpp.Server.Mover.PtMeas"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.PtMeas"));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
          }
       }
       
@@ -231,9 +231,9 @@ namespace Vallerix.Cmm.Server.Ipp
             if (rd != null)
             {
                //The error log for use by the developer.
-               rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.EnableUser"));
+               rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.EnableUser"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               rd(new Response(cmd.getTag(), responseNameType.Error));
             }
             return;
          }
@@ -241,8 +241,8 @@ namespace Vallerix.Cmm.Server.Ipp
          {
             if (!IsInSession())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.NotInSession, "ServerIpp.Server.Mover.EnableUser"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.EnableUser"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          }
@@ -251,8 +251,8 @@ namespace Vallerix.Cmm.Server.Ipp
          if (IsClearAllErrorsNeeded != null)
             if (IsClearAllErrorsNeeded())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ClearAllErrors, "ServerIpp.Server.Mover.EnableUser"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Mover.EnableUser"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          if ((execQ.Count == 0) || (canBeQueued && cmd.getCommandCanBeQueued()))
@@ -262,8 +262,8 @@ namespace Vallerix.Cmm.Server.Ipp
             if (o_EnableUser == null)
             {
                //Wrong here. Answer the commands.
-               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.EnableUser"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.EnableUser"));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
                ti.Dispose();
                return;
             }
@@ -275,7 +275,7 @@ namespace Vallerix.Cmm.Server.Ipp
                if (IsUserEnabled() == 1)
                {
                   //Already enabled.
-                  if (rd != null) rd(new Response(ti.Tag, responseNameType.ImplementationError));
+                  if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
                   ti.Dispose();
                   return;
                }
@@ -286,16 +286,16 @@ namespace Vallerix.Cmm.Server.Ipp
             else
             {
                //Wrong here. Answer the command.
-               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.EnableUser"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.EnableUser"));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
                ti.Dispose();
                return;
             }
          }
          else
          {
-            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.TransactionManagement, "ServerIpp.Server.Mover.EnableUser"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.EnableUser"));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
          }
       }
 
@@ -306,9 +306,9 @@ namespace Vallerix.Cmm.Server.Ipp
             if (rd != null)
             {
                //The error log for use by the developer.
-               rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.DisableUser"));
+               rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.DisableUser"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               rd(new Response(cmd.getTag(), responseNameType.Error));
             }
             return;
          }
@@ -316,16 +316,16 @@ namespace Vallerix.Cmm.Server.Ipp
          {
             if (!IsInSession())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.NotInSession, "ServerIpp.Server.Mover.DisableUser"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.DisableUser"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          }
          if (IsClearAllErrorsNeeded != null)
             if (IsClearAllErrorsNeeded())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ClearAllErrors, "ServerIpp.Server.Mover.DisableUser"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Mover.DisableUser"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          if ((execQ.Count == 0) || (canBeQueued && cmd.getCommandCanBeQueued()))
@@ -335,8 +335,8 @@ namespace Vallerix.Cmm.Server.Ipp
             if (o_DisableUser == null)
             {
                //Wrong here. Answer the commands.
-               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.DisableUser"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.DisableUser"));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
                ti.Dispose();
                return;
             }
@@ -347,7 +347,7 @@ namespace Vallerix.Cmm.Server.Ipp
                if (IsUserEnabled() == 0)
                {
                   //Already Disabled.
-                  if (rd != null) rd(new Response(ti.Tag, responseNameType.ImplementationError));
+                  if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
                   ti.Dispose();
                   return;
                }
@@ -358,16 +358,16 @@ namespace Vallerix.Cmm.Server.Ipp
             else
             {
                //Wrong here. Answer the command.
-               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.DisableUser"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.DisableUser"));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
                ti.Dispose();
                return;
             }
          }
          else
          {
-            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.TransactionManagement, "ServerIpp.Server.Mover.DisableUser"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.DisableUser"));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
          }
       }
 
@@ -378,9 +378,9 @@ namespace Vallerix.Cmm.Server.Ipp
             if (rd != null)
             {
                //The error log for use by the developer.
-               rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Home"));
+               rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Home"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               rd(new Response(cmd.getTag(), responseNameType.Error));
             }
             return;
          }
@@ -388,16 +388,16 @@ namespace Vallerix.Cmm.Server.Ipp
          {
             if (!IsInSession())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.NotInSession, "ServerIpp.Server.Mover.Home"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.Home"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          }
          if (IsClearAllErrorsNeeded != null)
             if (IsClearAllErrorsNeeded())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ClearAllErrors, "ServerIpp.Server.Mover.Home"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Mover.Home"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          if ((execQ.Count == 0) || (canBeQueued && cmd.getCommandCanBeQueued()))
@@ -407,8 +407,8 @@ namespace Vallerix.Cmm.Server.Ipp
             if (o_Home == null)
             {
                //Wrong here. Answer the commands.
-               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Home"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Home"));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
                ti.Dispose();
                return;
             }
@@ -429,8 +429,8 @@ namespace Vallerix.Cmm.Server.Ipp
          }
          else
          {
-            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.TransactionManagement, "ServerIpp.Server.Mover.Home"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.Home"));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
          }
       }
       /// <summary>
@@ -444,9 +444,9 @@ namespace Vallerix.Cmm.Server.Ipp
             if (rd != null)
             {
                //The error log for use by the developer.
-               rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.IsUserEnabled"));
+               rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.IsUserEnabled"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               rd(new Response(cmd.getTag(), responseNameType.Error));
             }
             return;
          }
@@ -454,16 +454,16 @@ namespace Vallerix.Cmm.Server.Ipp
          {
             if (!IsInSession())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.NotInSession, "ServerIpp.Server.Mover.IsUserEnabled"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.IsUserEnabled"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          }
          if (IsClearAllErrorsNeeded != null)
             if (IsClearAllErrorsNeeded())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ClearAllErrors, "ServerIpp.Server.Mover.IsUserEnabled"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Mover.IsUserEnabled"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          if ((execQ.Count == 0) || (canBeQueued && cmd.getCommandCanBeQueued()))
@@ -479,17 +479,17 @@ namespace Vallerix.Cmm.Server.Ipp
             }
             else
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.IsUserEnabled"));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.IsUserEnabled"));
             }
             //Final response is used in order to keep the transaction linked to operation.
-            if (rd!=null) rd(new Response(ti.Tag, responseNameType.ImplementationError));
+            if (rd!=null) rd(new Response(ti.Tag, responseNameType.Error));
             //Dispose the ti.
             ti.Dispose();
          }
          else
          {
-            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.TransactionManagement, "ServerIpp.Server.Mover.IsUserEnabled"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.IsUserEnabled"));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
          }
       }
 
@@ -500,9 +500,9 @@ namespace Vallerix.Cmm.Server.Ipp
             if (rd != null)
             {
                //The error log for use by the developer.
-               rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.IsHomed"));
+               rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.IsHomed"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               rd(new Response(cmd.getTag(), responseNameType.Error));
             }
             return;
          }
@@ -510,16 +510,16 @@ namespace Vallerix.Cmm.Server.Ipp
          {
             if (!IsInSession())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.NotInSession, "ServerIpp.Server.Mover.IsHomed"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.IsHomed"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          }
          if (IsClearAllErrorsNeeded != null)
             if (IsClearAllErrorsNeeded())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ClearAllErrors, "ServerIpp.Server.Mover.IsHomed"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Mover.IsHomed"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          if ((execQ.Count == 0) || (canBeQueued && cmd.getCommandCanBeQueued()))
@@ -533,17 +533,17 @@ namespace Vallerix.Cmm.Server.Ipp
             }
             else
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.IsHomed"));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.IsHomed"));
             }
             //Final response is used in order to keep the transaction linked to operation.
-            if (rd != null) rd(new Response(ti.Tag, responseNameType.ImplementationError));
+            if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
             //Dispose the ti.
             ti.Dispose();
          }
          else
          {
-            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.TransactionManagement, "ServerIpp.Server.Mover.IsHomed"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.IsHomed"));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
          }
       }
 
@@ -555,9 +555,9 @@ namespace Vallerix.Cmm.Server.Ipp
             if (rd != null)
             {
                //The error log for use by the developer.
-               rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Calibrate"));
+               rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Calibrate"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               rd(new Response(cmd.getTag(), responseNameType.Error));
             }
             return;
          }
@@ -565,17 +565,17 @@ namespace Vallerix.Cmm.Server.Ipp
          if (c == null)
          {
             if (rd != null)
-               rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Calibrate"));
+               rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Calibrate"));
             if (rd != null)
-               rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               rd(new Response(cmd.getTag(), responseNameType.Error));
             return;
          }
          if (IsInSession != null)
          {
             if (!IsInSession())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.NotInSession, "ServerIpp.Server.Mover.Calibrate"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.Calibrate"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          }
@@ -586,8 +586,8 @@ namespace Vallerix.Cmm.Server.Ipp
             if (o_Calibrate == null)
             {
                //Wrong here. Answer the commands.
-               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Calibrate"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Calibrate"));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
                ti.Dispose();
                return;
             }
@@ -608,8 +608,8 @@ namespace Vallerix.Cmm.Server.Ipp
          }
          else
          {
-            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.TransactionManagement, "ServerIpp.Server.Mover.Calibrate"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.Calibrate"));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
          }
       }
 
@@ -621,9 +621,9 @@ namespace Vallerix.Cmm.Server.Ipp
             if (rd != null)
             {
                //The error log for use by the developer.
-               rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Qualify"));
+               rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Qualify"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               rd(new Response(cmd.getTag(), responseNameType.Error));
             }
             return;
          }
@@ -631,17 +631,17 @@ namespace Vallerix.Cmm.Server.Ipp
          if (c == null)
          {
             if (rd != null)
-               rd(new ErrorResponse(cmd.getTag(), errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Qualify"));
+               rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Qualify"));
             if (rd != null)
-               rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               rd(new Response(cmd.getTag(), responseNameType.Error));
             return;
          }
          if (IsInSession != null)
          {
             if (!IsInSession())
             {
-               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.NotInSession, "ServerIpp.Server.Mover.Qualify"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.Qualify"));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
                return;
             }
          }
@@ -652,8 +652,8 @@ namespace Vallerix.Cmm.Server.Ipp
             if (o_Qualify == null)
             {
                //Wrong here. Answer the commands.
-               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Qualify"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.ImplementationError));
+               if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Qualify"));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
                ti.Dispose();
                return;
             }
@@ -689,8 +689,8 @@ namespace Vallerix.Cmm.Server.Ipp
          }
          else
          {
-            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.TransactionManagement, "ServerIpp.Server.Mover.Qualify"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.ImplementationError));
+            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.Qualify"));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
          }
       }
       #region IRelay
@@ -746,8 +746,8 @@ namespace Vallerix.Cmm.Server.Ipp
                   PtMeasCommand c2 = (c as PtMeasCommand);
                   if (c2 == null)
                   {
-                     t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.PtMeas"));
-                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                     t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
+                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                      return;
                   }
                   switch (t.Cmd.getCommandName())
@@ -804,8 +804,8 @@ namespace Vallerix.Cmm.Server.Ipp
                         o_PtMeas(c2, i_Response);
                         break;
                      default:
-                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.PtMeas"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                         break;
                   }
                   break;
@@ -813,8 +813,8 @@ namespace Vallerix.Cmm.Server.Ipp
                   GoToCommand c1 = (c as GoToCommand);
                   if (c1 == null)
                   {
-                     t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.GoTo"));
-                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                     t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
+                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                      return;
                   }
                   switch (t.Cmd.getCommandName())
@@ -867,8 +867,8 @@ namespace Vallerix.Cmm.Server.Ipp
                         o_GoTo(c1, i_Response);
                         break;
                      default:
-                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.GoTo"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                         break;
                   }
                   break;
@@ -885,8 +885,8 @@ namespace Vallerix.Cmm.Server.Ipp
                         o_DisableUser(t.Cmd, i_Response);
                         break;
                      default:
-                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.EnableUser/DisableUser"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.EnableUser/DisableUser"));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                         break;
                   }
                   break;
@@ -902,8 +902,8 @@ namespace Vallerix.Cmm.Server.Ipp
                         o_Home(t.Cmd, i_Response);
                         break;
                      default:
-                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Home"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Home"));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                         break;
                   }
                   break;
@@ -919,8 +919,8 @@ namespace Vallerix.Cmm.Server.Ipp
                         o_Calibrate(t.Cmd, i_Response);
                         break;
                      default:
-                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Calibrate"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Calibrate"));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                         break;
                   }
                   break;
@@ -942,14 +942,14 @@ namespace Vallerix.Cmm.Server.Ipp
                         o_Qualify(t.Cmd, i_Response);
                         break;
                      default:
-                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Qualify"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Qualify"));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                         break;
                   }
                   break;
             default:
-               t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Execute"));
-               t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+               t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Execute"));
+               t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                break;
          }
       }
@@ -976,8 +976,8 @@ namespace Vallerix.Cmm.Server.Ipp
                   PtMeasCommand c2 = (c as PtMeasCommand);
                   if (c2 == null)
                   {
-                     t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.PtMeas"));
-                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                     t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
+                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                      return ret;
                   }
                   //The PtMeas must be updated to be used in other commands. This is importante because the compkate coordinate
@@ -990,7 +990,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      case commandNameType.Get:
                         {
-                           if (r.getResponseName() != responseNameType.XYZ) break;
+                           if (r.getResponseName() != responseNameType.DataPtMeasOrGet) break;
                            //Mean an updat on the raster position (the inner must be a Command).
                            PtMeasOrGetResponse a = (r as PtMeasOrGetResponse);
                            if (a == null) break;
@@ -1003,7 +1003,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      case commandNameType.CsyTransform:
                         {
-                           if (r.getResponseName() != responseNameType.XYZ) break;
+                           if (r.getResponseName() != responseNameType.DataPtMeasOrGet) break;
                            //Mean an updat on the raster position (the inner must be a Command).
                            PtMeasOrGetResponse b = (r as PtMeasOrGetResponse);
                            if (b == null) break;
@@ -1022,8 +1022,8 @@ namespace Vallerix.Cmm.Server.Ipp
                         ret = r;
                         break;
                      default:
-                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.PtMeas"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                         break;
                   }
                }
@@ -1033,8 +1033,8 @@ namespace Vallerix.Cmm.Server.Ipp
                   CalibrateCommand c3 = (c as CalibrateCommand);
                   if (c3 == null)
                   {
-                     t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Calibrate"));
-                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                     t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Calibrate"));
+                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                      return ret;
                   }
                   commandNameType cNameCommand = t.Cmd.getCommandName();
@@ -1047,8 +1047,8 @@ namespace Vallerix.Cmm.Server.Ipp
                         ret = r;
                         break;
                      default:
-                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Calibrate"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Calibrate"));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                         break;
                   }
                }
@@ -1058,8 +1058,8 @@ namespace Vallerix.Cmm.Server.Ipp
                   QualifyCommand c4 = (c as QualifyCommand);
                   if (c4 == null)
                   {
-                     t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Qualify"));
-                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                     t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Qualify"));
+                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                      return ret;
                   }
                   switch (t.Cmd.getCommandName())
@@ -1067,7 +1067,7 @@ namespace Vallerix.Cmm.Server.Ipp
                      case commandNameType.DisableUser:
                         break;
                      case commandNameType.CsyTransform:
-                        if (r.getResponseName() != responseNameType.CsyTransform) break;
+                        if (r.getResponseName() != responseNameType.DataCsyTransform) break;
                         CsyTransformResponse ctr = r as CsyTransformResponse;
                         if (ctr == null) break;
                         // Only a SphereCenter-context reply is taken as the sphere center; a
@@ -1083,8 +1083,8 @@ namespace Vallerix.Cmm.Server.Ipp
                         ret = r;
                         break;
                      default:
-                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Qualify"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Qualify"));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                         break;
                   }
                }
@@ -1094,8 +1094,8 @@ namespace Vallerix.Cmm.Server.Ipp
                   GoToCommand c1 = (c as GoToCommand);
                   if (c1 == null)
                   {
-                     t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.GoTo"));
-                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                     t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
+                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                      return ret;
                   }
                   //Updates ai transtar.
@@ -1106,7 +1106,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      case commandNameType.Get:
                         {
-                           if (r.getResponseName() != responseNameType.XYZ) break;
+                           if (r.getResponseName() != responseNameType.DataPtMeasOrGet) break;
                            //Mean an updat on the raster position (the inner must be a Command).
                            PtMeasOrGetResponse a = (r as PtMeasOrGetResponse);
                            if (a == null) break;
@@ -1117,7 +1117,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      case commandNameType.CsyTransform:
                         {
-                           if (r.getResponseName() != responseNameType.XYZ) break;
+                           if (r.getResponseName() != responseNameType.DataPtMeasOrGet) break;
                            //Mean an updat on the raster position (the inner must be a Command).
                            PtMeasOrGetResponse b = (r as PtMeasOrGetResponse);
                            if (b == null) break;
@@ -1132,8 +1132,8 @@ namespace Vallerix.Cmm.Server.Ipp
                         ret = r;
                         break;
                      default:
-                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.GoTo"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                         break;
                   }
                }
@@ -1146,8 +1146,8 @@ namespace Vallerix.Cmm.Server.Ipp
                // response is passed on here.
                break;
             default:
-               t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.NotImplementedHere, "ServerIpp.Server.Mover.Acquire"));
-               t.Responses.Enqueue(new Response(t.Tag, responseNameType.ImplementationError));
+               t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Acquire"));
+               t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
                break;
          }
          // Only the reply to the client's own command becomes the result. Replies to the extra

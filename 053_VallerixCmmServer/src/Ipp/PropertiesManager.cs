@@ -50,8 +50,8 @@ namespace Vallerix.Cmm.Server.Ipp
                     {
                         // Here the error and taskCompleted are both sent on ti.Tag, the tag of the
                         // new transaction.
-                        rd(new ErrorResponse(ti.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.Prop"));
-                        rd(new Response(ti.Tag, responseNameType.taskCompleted));
+                        rd(new ErrorResponse(ti.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.Prop"));
+                        rd(new Response(ti.Tag, responseNameType.Complete));
                     }
                     // ti is never queued on this path, so it is disposed here.
                     ti.Dispose();
@@ -70,11 +70,11 @@ namespace Vallerix.Cmm.Server.Ipp
 
                     switch (cmd.getCommandName())
                     {
-                        case commandNameType.getProp:
+                        case commandNameType.GetProp:
                             GetPropCommand getProp = cmd as GetPropCommand;
                             if (getProp == null)
                             {
-                                er = new ErrorResponse(cmd.getTag(), errorNameType.internalError, "ServerIpp.Server.PropertiesManager.GetProp");
+                                er = new ErrorResponse(cmd.getTag(), errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.GetProp");
                             }
                             else
                             {
@@ -82,7 +82,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                 // rejected as badValue before any grouping.
                                 if (getProp.Props.Count == 0)
                                 {
-                                    er = new ErrorResponse(cmd.getTag(), errorNameType.badValue, "ServerIpp.Server.PropertiesManager.GetProp");
+                                    er = new ErrorResponse(cmd.getTag(), errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.GetProp");
                                     break;
                                 }
                                 foreach (OneProperty p in getProp.Props)
@@ -109,24 +109,24 @@ namespace Vallerix.Cmm.Server.Ipp
                                             // badValue, and the command is answered with an error
                                             // instead of being queued.
                                             default:
-                                                er = new ErrorResponse(cmd.getTag(), errorNameType.badValue, "ServerIpp.Server.PropertiesManager.GetProp");
+                                                er = new ErrorResponse(cmd.getTag(), errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.GetProp");
                                                 break;
                                         }
                                     }
                                     else
                                     {
-                                        er = new ErrorResponse(cmd.getTag(), errorNameType.badValue, "ServerIpp.Server.PropertiesManager.GetProp");
+                                        er = new ErrorResponse(cmd.getTag(), errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.GetProp");
                                     }
                                 }
                                 separateProperties(cmd, ti, t, ti_tag, tool, foundtool, configuration, catalogue,
                                     (tag, props) => new GetPropCommand(tag, props));
                             }
                             break;
-                        case commandNameType.setProp:
+                        case commandNameType.SetProp:
                             SetPropCommand setProp = cmd as SetPropCommand;
                             if (setProp == null)
                             {
-                                er = new ErrorResponse(cmd.getTag(), errorNameType.internalError, "ServerIpp.Server.PropertiesManager.SetProp");
+                                er = new ErrorResponse(cmd.getTag(), errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.SetProp");
                             }
                             else
                             {
@@ -134,7 +134,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                 // getProp.
                                 if (setProp.Props.Count == 0)
                                 {
-                                    er = new ErrorResponse(cmd.getTag(), errorNameType.badValue, "ServerIpp.Server.PropertiesManager.SetProp");
+                                    er = new ErrorResponse(cmd.getTag(), errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.SetProp");
                                     break;
                                 }
                                 foreach (OneProperty p in setProp.Props)
@@ -156,24 +156,24 @@ namespace Vallerix.Cmm.Server.Ipp
                                                 catalogue.Add(p);
                                                 break;
                                             default:
-                                                er = new ErrorResponse(cmd.getTag(), errorNameType.badValue, "ServerIpp.Server.PropertiesManager.GetProp");
+                                                er = new ErrorResponse(cmd.getTag(), errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.GetProp");
                                                 break;
                                         }
                                     }
                                     else
                                     {
-                                        er = new ErrorResponse(cmd.getTag(), errorNameType.badValue, "ServerIpp.Server.PropertiesManager.GetProp");
+                                        er = new ErrorResponse(cmd.getTag(), errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.GetProp");
                                     }
                                 }
                                 separateProperties(cmd, ti, t, ti_tag, tool, foundtool, configuration, catalogue,
                                     (tag, props) => new SetPropCommand(tag, props));
                             }
                             break;
-                        case commandNameType.enumAllProp:
+                        case commandNameType.EnumAllProp:
                             EnumAllPropCommand enumAllProp = cmd as EnumAllPropCommand;
                             if (enumAllProp == null)
                             {
-                                er = new ErrorResponse(cmd.getTag(), errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumAllProp");
+                                er = new ErrorResponse(cmd.getTag(), errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumAllProp");
                             }
                             else
                             {
@@ -206,24 +206,24 @@ namespace Vallerix.Cmm.Server.Ipp
                                                 catalogue.Add(p);
                                                 break;
                                             default:
-                                                er = new ErrorResponse(cmd.getTag(), errorNameType.badValue, "ServerIpp.Server.PropertiesManager.EnumAllProp");
+                                                er = new ErrorResponse(cmd.getTag(), errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.EnumAllProp");
                                                 break;
                                         }
                                     }
                                     else
                                     {
-                                        er = new ErrorResponse(cmd.getTag(), errorNameType.badValue, "ServerIpp.Server.PropertiesManager.EnumAllProp");
+                                        er = new ErrorResponse(cmd.getTag(), errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.EnumAllProp");
                                     }
                                 }
                                 separateProperties(cmd, ti, t, ti_tag, tool, foundtool, configuration, catalogue,
                                     (tag, props) => new EnumAllPropCommand(tag, props));
                             }
                             break;
-                        case commandNameType.enumProp:
+                        case commandNameType.EnumProp:
                             EnumPropCommand enumProp = cmd as EnumPropCommand;
                             if (enumProp == null)
                             {
-                                er = new ErrorResponse(cmd.getTag(), errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumProp");
+                                er = new ErrorResponse(cmd.getTag(), errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumProp");
                             }
                             else
                             {
@@ -256,13 +256,13 @@ namespace Vallerix.Cmm.Server.Ipp
                                                 catalogue.Add(p);
                                                 break;
                                             default:
-                                                er = new ErrorResponse(cmd.getTag(), errorNameType.badValue, "ServerIpp.Server.PropertiesManager.EnumProp");
+                                                er = new ErrorResponse(cmd.getTag(), errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.EnumProp");
                                                 break;
                                         }
                                     }
                                     else
                                     {
-                                        er = new ErrorResponse(cmd.getTag(), errorNameType.badValue, "ServerIpp.Server.PropertiesManager.EnumProp");
+                                        er = new ErrorResponse(cmd.getTag(), errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.EnumProp");
                                     }
                                 }
                                 separateProperties(cmd, ti, t, ti_tag, tool, foundtool, configuration, catalogue,
@@ -271,7 +271,7 @@ namespace Vallerix.Cmm.Server.Ipp
                             break;
                         // Any other command name reaching this manager is reported as badValue.
                         default:
-                            er = new ErrorResponse(cmd.getTag(), errorNameType.badValue, "ServerIpp.Server.PropertiesManager.Prop");
+                            er = new ErrorResponse(cmd.getTag(), errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.Prop");
                             break;
                     }
                     if (er != null)
@@ -281,7 +281,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         if (rd != null)
                         {
                             rd(er);
-                            rd(new Response(ti.Tag, responseNameType.taskCompleted));
+                            rd(new Response(ti.Tag, responseNameType.Complete));
                         }
                         ti.Dispose();
                         return;
@@ -297,8 +297,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 // a refused command.
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.busy, "ServerIpp.Server.PropertiesManager.Prop"));
-                    rd(new Response(cmd.getTag(), responseNameType.taskCompleted));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.PropertiesManager.Prop"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
         }
@@ -316,17 +316,17 @@ namespace Vallerix.Cmm.Server.Ipp
             Command ti_cmd = ti.Cmd;
             switch (ti_cmdn)
             {
-                case commandNameType.getProp:
+                case commandNameType.GetProp:
                     switch (t.Cmd.getCommandName())
                     {
-                        case commandNameType.getProp:
+                        case commandNameType.GetProp:
                             // A sub-command whose name matches but whose type does not cast is
                             // reported as internalError, not badValue.
                             GetPropCommand getProp = t.Cmd as GetPropCommand;
                             if (getProp == null)
                             {
-                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.GetProp"));
-                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.GetProp"));
+                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                             }
                             else
                             {
@@ -351,8 +351,8 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_ToolProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.GetProp.Tool"));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.GetProp.Tool"));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             case "FoundTool":
@@ -360,8 +360,8 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_FoundToolProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.GetProp.FoundTool"));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.GetProp.FoundTool"));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             case "Configuration":
@@ -369,8 +369,8 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_ConfigurationProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.GetProp.Configuration"));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.GetProp.Configuration"));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             case "Catalogue":
@@ -378,48 +378,48 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_CatalogueProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.GetProp." + getProp.Props[0].Keys[0]));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.GetProp." + getProp.Props[0].Keys[0]));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             // A root key outside the four groups in a sub-command
                                             // is reported as badValue.
                                             default:
-                                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.badValue, "ServerIpp.Server.PropertiesManager.GetProp"));
-                                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.GetProp"));
+                                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 break;
                                         }
                                     }
                                     else
                                     {
-                                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.GetProp"));
-                                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.GetProp"));
+                                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                     }
                                 }
                                 else
                                 {
-                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.GetProp"));
-                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.GetProp"));
+                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                 }
                             }
                             break;
                         // The sub-command type differs from the parent command, which is treated
                         // as internalError.
                         default:
-                            t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.GetProp"));
-                            t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                            t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.GetProp"));
+                            t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                             break;
                     }
                     break;
-                case commandNameType.setProp:
+                case commandNameType.SetProp:
                     switch (t.Cmd.getCommandName())
                     {
-                        case commandNameType.setProp:
+                        case commandNameType.SetProp:
                             SetPropCommand setProp = t.Cmd as SetPropCommand;
                             if (setProp == null)
                             {
-                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.SetProp"));
-                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.SetProp"));
+                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                             }
                             else
                             {
@@ -434,8 +434,8 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_ToolProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.SetProp.Tool"));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.SetProp.Tool"));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             case "FoundTool":
@@ -443,8 +443,8 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_FoundToolProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.SetProp.FoundTool"));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.SetProp.FoundTool"));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             case "Configuration":
@@ -452,8 +452,8 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_ConfigurationProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.SetProp.Configuration"));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.SetProp.Configuration"));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             case "Catalogue":
@@ -461,44 +461,44 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_CatalogueProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.SetProp." + setProp.Props[0].Keys[0]));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.SetProp." + setProp.Props[0].Keys[0]));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             default:
-                                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.badValue, "ServerIpp.Server.PropertiesManager.SetProp"));
-                                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.SetProp"));
+                                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 break;
                                         }
                                     }
                                     else
                                     {
-                                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.SetProp"));
-                                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.SetProp"));
+                                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                     }
                                 }
                                 else
                                 {
-                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.SetProp"));
-                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.SetProp"));
+                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                 }
                             }
                             break;
                         default:
-                            t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.SetProp"));
-                            t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                            t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.SetProp"));
+                            t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                             break;
                     }
                     break;
-                case commandNameType.enumAllProp:
+                case commandNameType.EnumAllProp:
                     switch (t.Cmd.getCommandName())
                     {
-                        case commandNameType.enumAllProp:
+                        case commandNameType.EnumAllProp:
                             EnumAllPropCommand enumAllProp = t.Cmd as EnumAllPropCommand;
                             if (enumAllProp == null)
                             {
-                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumAllProp"));
-                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumAllProp"));
+                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                             }
                             else
                             {
@@ -513,8 +513,8 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_ToolProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumAllProp.Tool"));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumAllProp.Tool"));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             case "FoundTool":
@@ -522,8 +522,8 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_FoundToolProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumAllProp.FoundTool"));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumAllProp.FoundTool"));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             case "Configuration":
@@ -531,8 +531,8 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_ConfigurationProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumAllProp.Configuration"));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumAllProp.Configuration"));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             case "Catalogue":
@@ -540,44 +540,44 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_CatalogueProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumAllProp." + enumAllProp.Props[0].Keys[0]));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumAllProp." + enumAllProp.Props[0].Keys[0]));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             default:
-                                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.badValue, "ServerIpp.Server.PropertiesManager.EnumAllProp"));
-                                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.EnumAllProp"));
+                                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 break;
                                         }
                                     }
                                     else
                                     {
-                                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumAllProp"));
-                                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumAllProp"));
+                                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                     }
                                 }
                                 else
                                 {
-                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumAllProp"));
-                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumAllProp"));
+                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                 }
                             }
                             break;
                         default:
-                            t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumAllProp"));
-                            t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                            t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumAllProp"));
+                            t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                             break;
                     }
                     break;
-                case commandNameType.enumProp:
+                case commandNameType.EnumProp:
                     switch (t.Cmd.getCommandName())
                     {
-                        case commandNameType.enumProp:
+                        case commandNameType.EnumProp:
                             EnumPropCommand enumProp = t.Cmd as EnumPropCommand;
                             if (enumProp == null)
                             {
-                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumProp"));
-                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumProp"));
+                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                             }
                             else
                             {
@@ -592,8 +592,8 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_ToolProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumProp.Tool"));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumProp.Tool"));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             case "FoundTool":
@@ -601,8 +601,8 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_FoundToolProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumProp.FoundTool"));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumProp.FoundTool"));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             case "Configuration":
@@ -610,8 +610,8 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_ConfigurationProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumProp.Configuration"));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumProp.Configuration"));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             case "Catalogue":
@@ -619,40 +619,40 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     o_CatalogueProp(t.Cmd, i_Response);
                                                 else
                                                 {
-                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumProp." + enumProp.Props[0].Keys[0]));
-                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumProp." + enumProp.Props[0].Keys[0]));
+                                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 }
                                                 break;
                                             default:
-                                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.badValue, "ServerIpp.Server.PropertiesManager.EnumProp"));
-                                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.EnumProp"));
+                                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                                 break;
                                         }
                                     }
                                     else
                                     {
-                                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumProp"));
-                                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumProp"));
+                                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                     }
                                 }
                                 else
                                 {
-                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumProp"));
-                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumProp"));
+                                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                                 }
                             }
                             break;
                         default:
-                            t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.EnumProp"));
-                            t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                            t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.EnumProp"));
+                            t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                             break;
                     }
                     break;
                 // Parent command types other than the four property commands are rejected with
                 // internalError on t.
                 default:
-                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.Execute"));
-                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.Execute"));
+                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                     break;
             }
         }
@@ -673,13 +673,13 @@ namespace Vallerix.Cmm.Server.Ipp
             Response nr = null;
             switch (ti_cmdn)
             {
-                case commandNameType.getProp:
-                case commandNameType.setProp:
-                case commandNameType.enumAllProp:
-                case commandNameType.enumProp:
+                case commandNameType.GetProp:
+                case commandNameType.SetProp:
+                case commandNameType.EnumAllProp:
+                case commandNameType.EnumProp:
                     // Only getPropResponse replies are merged. This applies to all four property
                     // commands, including setProp and the enumerations.
-                    if (r.getResponseName() == responseNameType.getPropResponse)
+                    if (r.getResponseName() == responseNameType.DataGetProp)
                     {
                         GetPropResponse gpr = r as GetPropResponse;
                         GetPropResponse tigpr = null;
@@ -712,16 +712,16 @@ namespace Vallerix.Cmm.Server.Ipp
                             }
                             else
                             {
-                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.Acquire.DataGetProp"));
-                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.Acquire.DataGetProp"));
+                                t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                             }
                         }
                         else
                         {
                             // A response named getPropResponse that is not a GetPropResponse
                             // object is reported as internalError on t.
-                            t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.Acquire.DataGetProp"));
-                            t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                            t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.Acquire.DataGetProp"));
+                            t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                         }
                         break;
                     }
@@ -734,8 +734,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 // Replies for any other parent command type are not forwarded and produce
                 // internalError on t.
                 default:
-                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.internalError, "ServerIpp.Server.PropertiesManager.Acquire"));
-                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.taskCompleted));
+                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.Acquire"));
+                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                     break;
             }
             return nr;

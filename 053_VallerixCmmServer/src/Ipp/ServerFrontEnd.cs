@@ -150,7 +150,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     // Supplemental tags go to the supplementary queue and every other tag type
                     // goes to the standard queue.
-                    if (ts.Tag.getTagType() == tagIdType.Supplemental)
+                    if (ts.Tag.getTagType() == tagIdType.CommandTag)
                     {
                         if (o_EnqF != null)
                             o_EnqF(ts);

@@ -21,12 +21,12 @@ namespace Vallerix.Cmm.Server.Ipp
 		/// </summary>
 		public void i_StartSession(Command cmd, Action<Response> rd)
         {
-        	if (cmd.getCommandName() != commandNameType.STARTSESSION)
+        	if (cmd.getCommandName() != commandNameType.StartSession)
         	{
                 if (rd != null)
                 {
-                	rd(new ErrorResponse(cmd.getTag(),errorNameType.COMMANDNOTRECOGNISED,"ServerIpp.Server.SessionManager.StartSession"));
-                	rd(new Response(cmd.getTag(),responseNameType.DONE)); 
+                	rd(new ErrorResponse(cmd.getTag(),errorNameType.UnsupportedCommand,"ServerIpp.Server.SessionManager.StartSession"));
+                	rd(new Response(cmd.getTag(),responseNameType.Complete)); 
                 }
                 return;
         	}
@@ -34,8 +34,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			{
                 if (rd != null)
                 {
-                	rd(new ErrorResponse(cmd.getTag(),errorNameType.NOTINSESSION,"ServerIpp.Server.SessionManager.StartSession"));
-                	rd(new Response(cmd.getTag(),responseNameType.DONE)); 
+                	rd(new ErrorResponse(cmd.getTag(),errorNameType.BadContext,"ServerIpp.Server.SessionManager.StartSession"));
+                	rd(new Response(cmd.getTag(),responseNameType.Complete)); 
                 }
                 return;
 			}
@@ -56,7 +56,7 @@ namespace Vallerix.Cmm.Server.Ipp
 				
 				if(o_ClearAllErrors != null)
 				{
-					Command c = new Command(tag,commandNameType.DEVICESTATUS);
+					Command c = new Command(tag,commandNameType.GetErrStatusE);
 					Transaction t = new Transaction(c);
 					// Invks is the number of handlers subscribed to the event, since each
 					// subscriber is invoked once and answers separately. With two handlers on
@@ -67,7 +67,7 @@ namespace Vallerix.Cmm.Server.Ipp
 				
 				if(o_StartSession != null)
 				{
-					Command c = new Command(tag,commandNameType.STARTSESSION);
+					Command c = new Command(tag,commandNameType.StartSession);
 					Transaction t = new Transaction(c);
 					t.Invks = o_StartSession.GetInvocationList().Length;
 					ti.PendQ.Enqueue(t);
@@ -78,7 +78,7 @@ namespace Vallerix.Cmm.Server.Ipp
 				// daemons, point report, scan report.
 				if(o_ClearAllErrors != null)
 				{
-					Command c = new Command(tag,commandNameType.DEVICESTATUS);
+					Command c = new Command(tag,commandNameType.GetErrStatusE);
 					Transaction t = new Transaction(c);
 					t.Invks = o_ClearAllErrors.GetInvocationList().Length;
 					ti.PendQ.Enqueue(t);
@@ -89,7 +89,7 @@ namespace Vallerix.Cmm.Server.Ipp
 					// STARTMACHINE is the command name used for the stop-daemons step; Execute
 					// routes STARTMACHINE to o_StopAllDaemons, so these two places must change
 					// together.
-					Command c = new Command(tag,commandNameType.STARTMACHINE);
+					Command c = new Command(tag,commandNameType.Home);
 					Transaction t = new Transaction(c);
 					t.Invks = o_StopAllDaemons.GetInvocationList().Length;
 					ti.PendQ.Enqueue(t);
@@ -120,8 +120,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			{
                 if (rd != null)
                 {
-                	rd(new ErrorResponse(cmd.getTag(),errorNameType.ANOTHERCOMMANDALREADYINPROGRESS,"ServerIpp.Server.SessionManager.StartSession"));
-                	rd(new Response(cmd.getTag(),responseNameType.DONE));
+                	rd(new ErrorResponse(cmd.getTag(),errorNameType.CustErrBadConditions,"ServerIpp.Server.SessionManager.StartSession"));
+                	rd(new Response(cmd.getTag(),responseNameType.Complete));
                 }
                 return;
 			}
@@ -132,18 +132,18 @@ namespace Vallerix.Cmm.Server.Ipp
 		/// </summary>
 		public void i_EndSession(Command cmd, Action<Response> rd)
         {
-        	if (cmd.getCommandName() != commandNameType.ENDSESSION)
+        	if (cmd.getCommandName() != commandNameType.EndSession)
         	{
                 if (rd != null)
                 {
-                	rd(new ErrorResponse(cmd.getTag(),errorNameType.COMMANDNOTRECOGNISED,"ServerIpp.Server.SessionManager.EndSession"));
-                	rd(new Response(cmd.getTag(),responseNameType.DONE)); 
+                	rd(new ErrorResponse(cmd.getTag(),errorNameType.UnsupportedCommand,"ServerIpp.Server.SessionManager.EndSession"));
+                	rd(new Response(cmd.getTag(),responseNameType.Complete)); 
                 }
                 return;
         	}
         	if(!inSession)
 			{
-                if (rd != null) rd(new Response(cmd.getTag(),responseNameType.DONE));
+                if (rd != null) rd(new Response(cmd.getTag(),responseNameType.Complete));
                 return;
 			}
 			// If ExecQ is empty or command can be queued then we can proceed to add the transaction to PendQ
@@ -156,7 +156,7 @@ namespace Vallerix.Cmm.Server.Ipp
 				// Daemons are stopped before the end-session step reaches the handlers.
 				if(o_StopAllDaemons != null)
 				{
-					Command c = new Command(tag,commandNameType.STARTMACHINE);
+					Command c = new Command(tag,commandNameType.Home);
 					Transaction t = new Transaction(c);
 					t.Invks = o_StopAllDaemons.GetInvocationList().Length;
 					ti.PendQ.Enqueue(t);
@@ -164,7 +164,7 @@ namespace Vallerix.Cmm.Server.Ipp
 					
 				if(o_EndSession != null)
 				{
-					Command c = new Command(tag,commandNameType.ENDSESSION);
+					Command c = new Command(tag,commandNameType.EndSession);
 					Transaction t = new Transaction(c);
 					t.Invks = o_EndSession.GetInvocationList().Length;
 					ti.PendQ.Enqueue(t);
@@ -175,8 +175,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			{
                 if (rd != null)
                 {
-                	rd(new ErrorResponse(cmd.getTag(),errorNameType.ANOTHERCOMMANDALREADYINPROGRESS,"ServerIpp.Server.SessionManager.EndSession"));
-                	rd(new Response(cmd.getTag(),responseNameType.DONE));
+                	rd(new ErrorResponse(cmd.getTag(),errorNameType.CustErrBadConditions,"ServerIpp.Server.SessionManager.EndSession"));
+                	rd(new Response(cmd.getTag(),responseNameType.Complete));
                 }
                 return;
 			}
@@ -187,12 +187,12 @@ namespace Vallerix.Cmm.Server.Ipp
 		/// </summary>
 		public void i_GetMachineClass(Command cmd, Action<Response> rd)
         {
-        	if (cmd.getCommandName() != commandNameType.GETMACHINECLASS)
+        	if (cmd.getCommandName() != commandNameType.GetMachineClass)
         	{
                 if (rd != null)
                 {
-                	rd(new ErrorResponse(cmd.getTag(),errorNameType.COMMANDNOTRECOGNISED,"ServerIpp.Server.SessionManager.GetMachineClass"));
-                	rd(new Response(cmd.getTag(),responseNameType.DONE)); 
+                	rd(new ErrorResponse(cmd.getTag(),errorNameType.UnsupportedCommand,"ServerIpp.Server.SessionManager.GetMachineClass"));
+                	rd(new Response(cmd.getTag(),responseNameType.Complete)); 
                 }
                 return;
         	}
@@ -200,8 +200,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			{
                 if (rd != null)
                 {
-                	rd(new ErrorResponse(cmd.getTag(),errorNameType.NOTINSESSION,"ServerIpp.Server.SessionManager.GetMachineClass"));
-                	rd(new Response(cmd.getTag(),responseNameType.DONE)); 
+                	rd(new ErrorResponse(cmd.getTag(),errorNameType.BadContext,"ServerIpp.Server.SessionManager.GetMachineClass"));
+                	rd(new Response(cmd.getTag(),responseNameType.Complete)); 
                 }
                 return;
 			}
@@ -216,7 +216,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 if (rd != null)
                 {
                 	rd(new GetMachineClassResponse(cmd.getTag().getTagNumber(),"CartCMM_TouchTrigger_Fixed_Cartesian_None_None_None"));
-                	rd(new Response(cmd.getTag(),responseNameType.DONE));
+                	rd(new Response(cmd.getTag(),responseNameType.Complete));
         			return;
                 }
 			}
@@ -224,8 +224,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			{
                 if (rd != null)
                 {
-                	rd(new ErrorResponse(cmd.getTag(),errorNameType.ANOTHERCOMMANDALREADYINPROGRESS,"ServerIpp.Server.SessionManager.GetMachineClass"));
-                	rd(new Response(cmd.getTag(),responseNameType.DONE)); 
+                	rd(new ErrorResponse(cmd.getTag(),errorNameType.CustErrBadConditions,"ServerIpp.Server.SessionManager.GetMachineClass"));
+                	rd(new Response(cmd.getTag(),responseNameType.Complete)); 
                 }
                 return;
 			}
@@ -236,12 +236,12 @@ namespace Vallerix.Cmm.Server.Ipp
 		/// </summary>
 		public void i_GetDMEVersion(Command cmd, Action<Response> rd)
         {
-        	if (cmd.getCommandName() != commandNameType.GETDMEVERSION)
+        	if (cmd.getCommandName() != commandNameType.GetDMEVersion)
         	{
                 if (rd != null)
                 {
-                	rd(new ErrorResponse(cmd.getTag(),errorNameType.COMMANDNOTRECOGNISED,"ServerIpp.Server.SessionManager.GetDMEVersion"));
-                	rd(new Response(cmd.getTag(),responseNameType.DONE)); 
+                	rd(new ErrorResponse(cmd.getTag(),errorNameType.UnsupportedCommand,"ServerIpp.Server.SessionManager.GetDMEVersion"));
+                	rd(new Response(cmd.getTag(),responseNameType.Complete)); 
                 }
                 return;
         	}
@@ -249,8 +249,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			{
                 if (rd != null)
                 {
-                	rd(new ErrorResponse(cmd.getTag(),errorNameType.NOTINSESSION,"ServerIpp.Server.SessionManager.GetDMEVersion"));
-                	rd(new Response(cmd.getTag(),responseNameType.DONE)); 
+                	rd(new ErrorResponse(cmd.getTag(),errorNameType.BadContext,"ServerIpp.Server.SessionManager.GetDMEVersion"));
+                	rd(new Response(cmd.getTag(),responseNameType.Complete)); 
                 }
                 return;
 			}
@@ -263,7 +263,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 if (rd != null)
                 {
                 	rd(new GetDMEVersionResponse(cmd.getTag().getTagNumber(),"1.4"));
-                	rd(new Response(cmd.getTag(),responseNameType.DONE));
+                	rd(new Response(cmd.getTag(),responseNameType.Complete));
         			return;
                 }
 			}
@@ -271,8 +271,8 @@ namespace Vallerix.Cmm.Server.Ipp
 			{
                 if (rd != null)
                 {
-                	rd(new ErrorResponse(cmd.getTag(),errorNameType.ANOTHERCOMMANDALREADYINPROGRESS,"ServerIpp.Server.SessionManager.GetDMEVersion"));
-                	rd(new Response(cmd.getTag(),responseNameType.DONE)); 
+                	rd(new ErrorResponse(cmd.getTag(),errorNameType.CustErrBadConditions,"ServerIpp.Server.SessionManager.GetDMEVersion"));
+                	rd(new Response(cmd.getTag(),responseNameType.Complete)); 
                 }
                 return;
 			}
@@ -315,27 +315,27 @@ namespace Vallerix.Cmm.Server.Ipp
 
             switch(t.Cmd.getCommandName())
             {
-            	case commandNameType.STARTSESSION:
+            	case commandNameType.StartSession:
             		if(o_StartSession != null) o_StartSession(t.Cmd,i_Response);
             		break;
-            	case commandNameType.ENDSESSION:
+            	case commandNameType.EndSession:
             		if(o_EndSession != null) o_EndSession(t.Cmd,i_Response);
             		break;
-            	case commandNameType.ONPTMEASREPORT:
+            	case commandNameType.OnPtMeasReport:
             		if(o_OnPtMeasReport != null) o_OnPtMeasReport(t.Cmd,i_Response);
             		break;
-            	case commandNameType.ONSCANREPORT:
+            	case commandNameType.OnScanReport:
             		if(o_OnScanReport != null) o_OnScanReport(t.Cmd,i_Response);
             		break;
-            	case commandNameType.DEVICESTATUS:
+            	case commandNameType.GetErrStatusE:
             		if(o_ClearAllErrors != null) o_ClearAllErrors(t.Cmd,i_Response);
             		break;
-            	case commandNameType.STARTMACHINE:
+            	case commandNameType.Home:
             		if(o_StopAllDaemons != null) o_StopAllDaemons(t.Cmd,i_Response);
             		break;
             	default:
-					t.Responses.Enqueue(new ErrorResponse(t.Tag,errorNameType.COMMANDNOTRECOGNISED,"ServerIpp.Server.SessionManager.Execute"));
-					t.Responses.Enqueue(new Response(t.Tag,responseNameType.DONE));            		
+					t.Responses.Enqueue(new ErrorResponse(t.Tag,errorNameType.UnsupportedCommand,"ServerIpp.Server.SessionManager.Execute"));
+					t.Responses.Enqueue(new Response(t.Tag,responseNameType.Complete));            		
             		break;
             }
 		}
@@ -356,26 +356,26 @@ namespace Vallerix.Cmm.Server.Ipp
             
 			switch(t.Cmd.getCommandName())
 			{
-				case commandNameType.ENDSESSION:
+				case commandNameType.EndSession:
 					// The session flag is cleared here when the end-session step responds, not
 					// when the command is accepted, so commands queued before it still see the
 					// session.
 					inSession = false;		// Indicate we are no longer in session
 					break;
-				case commandNameType.STARTSESSION:
+				case commandNameType.StartSession:
 					break;
-				case commandNameType.ONPTMEASREPORT:
+				case commandNameType.OnPtMeasReport:
 					break;
-				case commandNameType.ONSCANREPORT:
+				case commandNameType.OnScanReport:
 					break;
-				case commandNameType.DEVICESTATUS:
+				case commandNameType.GetErrStatusE:
 					break;
-				case commandNameType.STARTMACHINE:
+				case commandNameType.Home:
 					break;
             	default:
 					// The location string names Execute although this is Acquire.
-					t.Responses.Enqueue(new ErrorResponse(t.Tag,errorNameType.COMMANDNOTRECOGNISED,"ServerIpp.Server.SessionManager.Execute"));
-					t.Responses.Enqueue(new Response(t.Tag,responseNameType.DONE));            		
+					t.Responses.Enqueue(new ErrorResponse(t.Tag,errorNameType.UnsupportedCommand,"ServerIpp.Server.SessionManager.Execute"));
+					t.Responses.Enqueue(new Response(t.Tag,responseNameType.Complete));            		
             		break;
             }
             return res;

@@ -113,12 +113,12 @@ namespace Vallerix.Cmm.Server.Ipp
         public void i_Get(Interface.Command cmd, Action<Interface.Response> rd)
         {
 
-            if (cmd.getCommandName() != Interface.commandNameType.get)
+            if (cmd.getCommandName() != Interface.commandNameType.Get)
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Get"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Get"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -128,8 +128,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Get"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Get"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -143,8 +143,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.unknownTool, "ServerIpp.Server.Tool.Get"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ToolNotFound, "ServerIpp.Server.Tool.Get"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -157,8 +157,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.Get"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.Get"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -177,8 +177,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Get"));
-                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Get"));
+                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                     }
                     // The transaction was never queued, so it is disposed here. Otherwise it would
                     // never be released.
@@ -200,19 +200,19 @@ namespace Vallerix.Cmm.Server.Ipp
 
             if (rd != null)
             {
-                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverBusy, "ServerIpp.Server.Tool.Get"));
-                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrBadConditions, "ServerIpp.Server.Tool.Get"));
+                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
 
         public void i_GoTo(Interface.Command cmd, Action<Interface.Response> rd)
         {
-            if (cmd.getCommandName() != Interface.commandNameType.goTo)
+            if (cmd.getCommandName() != Interface.commandNameType.GoTo)
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.GoTo"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.GoTo"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -222,8 +222,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.GoTo"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.GoTo"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -233,8 +233,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.unknownTool, "ServerIpp.Server.Tool.GoTo"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ToolNotFound, "ServerIpp.Server.Tool.GoTo"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -246,8 +246,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.GoTo"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.GoTo"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -262,8 +262,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.GoTo"));
-                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.GoTo"));
+                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                     }
                     ti.Dispose();
                     return;
@@ -279,8 +279,8 @@ namespace Vallerix.Cmm.Server.Ipp
 
             if (rd != null)
             {
-                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverBusy, "ServerIpp.Server.Tool.GoTo"));
-                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrBadConditions, "ServerIpp.Server.Tool.GoTo"));
+                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
 
@@ -288,12 +288,12 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_PtMeas(Interface.Command cmd, Action<Interface.Response> rd)
         {
-            if (cmd.getCommandName() != Interface.commandNameType.measurePoint)
+            if (cmd.getCommandName() != Interface.commandNameType.PtMeas)
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.PtMeas"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.PtMeas"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -302,8 +302,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.PtMeas"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.PtMeas"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -313,8 +313,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.unknownTool, "ServerIpp.Server.Tool.PtMeas"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ToolNotFound, "ServerIpp.Server.Tool.PtMeas"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -326,8 +326,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.PtMeas"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.PtMeas"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -342,8 +342,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.PtMeas"));
-                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.PtMeas"));
+                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                     }
                     ti.Dispose();
                     return;
@@ -359,19 +359,19 @@ namespace Vallerix.Cmm.Server.Ipp
 
             if (rd != null)
             {
-                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverBusy, "ServerIpp.Server.Tool.PtMeas"));
-                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrBadConditions, "ServerIpp.Server.Tool.PtMeas"));
+                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
 
         public void i_DataAcquire(Interface.Command cmd, Action<Interface.Response> rd)
         {
-            if (cmd.getCommandName() != Interface.commandNameType.dataAcquire)
+            if (cmd.getCommandName() != Interface.commandNameType.DataAcquire)
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.DataAcquire"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.DataAcquire"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -381,8 +381,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.DataAcquire"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.DataAcquire"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -393,8 +393,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.unknownTool, "ServerIpp.Server.Tool.DataAcquire"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ToolNotFound, "ServerIpp.Server.Tool.DataAcquire"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -406,8 +406,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.DataAcquire"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.DataAcquire"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -424,8 +424,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.DataAcquire"));
-                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.DataAcquire"));
+                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                     }
                     ti.Dispose();
                     return;
@@ -440,8 +440,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.DataAcquire"));
-                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.DataAcquire"));
+                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                     }
                     ti.Dispose();
                     return;
@@ -454,8 +454,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.invalidAquisitionName, "ServerIpp.Server.Tool.DataAcquire"));
-                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.BadArgument, "ServerIpp.Server.Tool.DataAcquire"));
+                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                     }
                     ti.Dispose();
                     return;
@@ -475,8 +475,8 @@ namespace Vallerix.Cmm.Server.Ipp
 
             if (rd != null)
             {
-                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverBusy, "ServerIpp.Server.Tool.DataAcquire"));
-                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrBadConditions, "ServerIpp.Server.Tool.DataAcquire"));
+                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
 
         }
@@ -485,12 +485,12 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_GetRawDataFile(Interface.Command cmd, Action<Interface.Response> rd)
         {
-            if (cmd.getCommandName() != Interface.commandNameType.getRawDataFile)
+            if (cmd.getCommandName() != Interface.commandNameType.GetRawDataFile)
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.GetRawDataFile"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.GetRawDataFile"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -501,8 +501,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.GetRawDataFile"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.GetRawDataFile"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -513,8 +513,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.unknownTool, "ServerIpp.Server.Tool.GetRawDataFile"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ToolNotFound, "ServerIpp.Server.Tool.GetRawDataFile"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -526,8 +526,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.GetRawDataFile"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.GetRawDataFile"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -546,8 +546,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.noSuchQuality, "ServerIpp.Server.Tool.GetRawDataFile"));
-                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.BadArgument, "ServerIpp.Server.Tool.GetRawDataFile"));
+                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                     }
                     ti.Dispose();
                     return;
@@ -561,8 +561,8 @@ namespace Vallerix.Cmm.Server.Ipp
 
             if (rd != null)
             {
-                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverBusy, "ServerIpp.Server.Tool.GetRawDataFile"));
-                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrBadConditions, "ServerIpp.Server.Tool.GetRawDataFile"));
+                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
 
 
@@ -570,12 +570,12 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_DelRawDataFile(Interface.Command cmd, Action<Interface.Response> rd)
         {
-            if (cmd.getCommandName() != Interface.commandNameType.delRawDataFile)
+            if (cmd.getCommandName() != Interface.commandNameType.DelRawDataFile)
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.DelRawDataFile"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.DelRawDataFile"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -584,8 +584,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.DelRawDataFile"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.DelRawDataFile"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -596,8 +596,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.unknownTool, "ServerIpp.Server.Tool.DelRawDataFile"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ToolNotFound, "ServerIpp.Server.Tool.DelRawDataFile"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -609,8 +609,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.DelRawDataFile"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.DelRawDataFile"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -631,8 +631,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.DelRawDataFile"));
-                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.DelRawDataFile"));
+                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                     }
                     ti.Dispose();
                     return;
@@ -649,7 +649,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
                 if (rd != null)
                 {
-                    rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                    rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                 }
                 ti.Dispose();
                 return;
@@ -657,8 +657,8 @@ namespace Vallerix.Cmm.Server.Ipp
 
             if (rd != null)
             {
-                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverBusy, "ServerIpp.Server.Tool.DelRawDataFile"));
-                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrBadConditions, "ServerIpp.Server.Tool.DelRawDataFile"));
+                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
 
         }
@@ -667,12 +667,12 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_DeleteAcquisition(Interface.Command cmd, Action<Interface.Response> rd)
         {
-            if (cmd.getCommandName() != Interface.commandNameType.delAcq)
+            if (cmd.getCommandName() != Interface.commandNameType.DeleteAcquisition)
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.DeleteAcquisition"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.DeleteAcquisition"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -682,8 +682,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.DeleteAcquisition"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.DeleteAcquisition"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -694,8 +694,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.unknownTool, "ServerIpp.Server.Tool.DeleteAcquisition"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ToolNotFound, "ServerIpp.Server.Tool.DeleteAcquisition"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -707,8 +707,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.DeleteAcquisition"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.DeleteAcquisition"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -729,7 +729,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
                 if (rd != null)
                 {
-                    rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                    rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                 }
                 ti.Dispose();
                 return;
@@ -737,8 +737,8 @@ namespace Vallerix.Cmm.Server.Ipp
 
             if (rd != null)
             {
-                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverBusy, "ServerIpp.Server.Tool.DeleteAcquisition"));
-                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrBadConditions, "ServerIpp.Server.Tool.DeleteAcquisition"));
+                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
 
 
@@ -746,12 +746,12 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_DeleteAllAcquisitions(Interface.Command cmd, Action<Interface.Response> rd)
         {
-            if (cmd.getCommandName() != Interface.commandNameType.delAllAcq)
+            if (cmd.getCommandName() != Interface.commandNameType.DeleteAllAcquisitions)
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.DeleteAllAcquisitions"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.DeleteAllAcquisitions"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -761,8 +761,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.unknownTool, "ServerIpp.Server.Tool.DeleteAllAcquisitions"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ToolNotFound, "ServerIpp.Server.Tool.DeleteAllAcquisitions"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -774,8 +774,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.DeleteAllAcquisitions"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.DeleteAllAcquisitions"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -794,7 +794,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
                 if (rd != null)
                 {
-                    rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                    rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                 }
                 ti.Dispose();
                 return;
@@ -802,8 +802,8 @@ namespace Vallerix.Cmm.Server.Ipp
 
             if (rd != null)
             {
-                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverBusy, "ServerIpp.Server.Tool.DeleteAllAcquisitions"));
-                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrBadConditions, "ServerIpp.Server.Tool.DeleteAllAcquisitions"));
+                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
 
 
@@ -811,12 +811,12 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_Calibrate(Interface.Command cmd, Action<Interface.Response> rd)
         {
-            if (cmd.getCommandName() != Interface.commandNameType.calibrate)
+            if (cmd.getCommandName() != Interface.commandNameType.Calibrate)
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Calibrate"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Calibrate"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -826,8 +826,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Calibrate"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Calibrate"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -839,8 +839,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.unknownTool, "ServerIpp.Server.Tool.Calibrate"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ToolNotFound, "ServerIpp.Server.Tool.Calibrate"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -852,8 +852,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.Calibrate"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.Calibrate"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -868,8 +868,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Calibrate"));
-                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Calibrate"));
+                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                     }
                     ti.Dispose();
                     return;
@@ -885,20 +885,20 @@ namespace Vallerix.Cmm.Server.Ipp
 
             if (rd != null)
             {
-                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverBusy, "ServerIpp.Server.Tool.Calibrate"));
-                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrBadConditions, "ServerIpp.Server.Tool.Calibrate"));
+                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
 
         public void i_Qualify(Interface.Command cmd, Action<Interface.Response> rd)
         {
 
-            if (cmd.getCommandName() != Interface.commandNameType.qualify)
+            if (cmd.getCommandName() != Interface.commandNameType.Qualify)
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Qualify"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Qualify"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -908,8 +908,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Qualify"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Qualify"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -920,8 +920,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.unknownTool, "ServerIpp.Server.Tool.Qualify"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ToolNotFound, "ServerIpp.Server.Tool.Qualify"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -933,8 +933,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.Qualify"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.Qualify"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -949,8 +949,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Qualify"));
-                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Qualify"));
+                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                     }
                     ti.Dispose();
                     return;
@@ -966,19 +966,19 @@ namespace Vallerix.Cmm.Server.Ipp
 
             if (rd != null)
             {
-                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverBusy, "ServerIpp.Server.Tool.Qualify"));
-                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrBadConditions, "ServerIpp.Server.Tool.Qualify"));
+                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
 
         public void i_IsAlignable(Interface.Command cmd, Action<Interface.Response> rd)
         {
-            if (cmd.getCommandName() != Interface.commandNameType.isAlignable)
+            if (cmd.getCommandName() != Interface.commandNameType.IsAlignable)
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.IsAlignable"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.IsAlignable"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -990,8 +990,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.unknownTool, "ServerIpp.Server.Tool.IsAlignable"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ToolNotFound, "ServerIpp.Server.Tool.IsAlignable"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -1002,8 +1002,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.IsAlignable"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.IsAlignable"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -1020,7 +1020,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
                 if (rd != null)
                 {
-                    rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                    rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                 }
                 ti.Dispose();
                 return;
@@ -1028,8 +1028,8 @@ namespace Vallerix.Cmm.Server.Ipp
 
             if (rd != null)
             {
-                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverBusy, "ServerIpp.Server.Tool.IsAlignable"));
-                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrBadConditions, "ServerIpp.Server.Tool.IsAlignable"));
+                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
 
@@ -1037,12 +1037,12 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_SetTool(Interface.Command cmd, Action<Interface.Response> rd)
         {
-            if (cmd.getCommandName() != Interface.commandNameType.setTool)
+            if (cmd.getCommandName() != Interface.commandNameType.SetTool)
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.SetTool"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.SetTool"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -1052,8 +1052,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.SetTool"));
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.SetTool"));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 }
                 return;
             }
@@ -1067,8 +1067,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.unknownTool, "ServerIpp.Server.Tool.SetTool"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ToolNotFound, "ServerIpp.Server.Tool.SetTool"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -1085,8 +1085,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.SetTool"));
-                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(ti.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.SetTool"));
+                        rd(new Interface.Response(ti.Tag, Interface.responseNameType.Complete));
                     }
                     ti.Dispose();
                     return;
@@ -1137,8 +1137,8 @@ namespace Vallerix.Cmm.Server.Ipp
 
             if (rd != null)
             {
-                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverBusy, "ServerIpp.Server.Tool.SetTool"));
-                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrBadConditions, "ServerIpp.Server.Tool.SetTool"));
+                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
 
@@ -1157,8 +1157,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.unknownTool, "ServerIpp.Server.Tool.Prop"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ToolNotFound, "ServerIpp.Server.Tool.Prop"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -1170,8 +1170,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.Prop"));
-                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                        rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.Prop"));
+                        rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                     }
                     return;
                 }
@@ -1187,19 +1187,19 @@ namespace Vallerix.Cmm.Server.Ipp
 
                 switch (cmd.getCommandName())
                 {
-                    case Interface.commandNameType.getProp:
+                    case Interface.commandNameType.GetProp:
                         {
                             Interface.GetPropCommand getPropCmd = cmd as Interface.GetPropCommand;
                             if (getPropCmd == null)
                             {
                                 if (rd != null)
                                 {
-                                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.GetProp"));
+                                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.GetProp"));
                                 }
                             }
                             else
                             {
-                                Interface.GetPropResponse r = new Interface.GetPropResponse(toolTag, Interface.tagIdType.machine);
+                                Interface.GetPropResponse r = new Interface.GetPropResponse(toolTag, Interface.tagIdType.CommandTag);
                                 Interface.ErrorResponse er = null;
                                 // Processing stops at the first failing property. On an error,
                                 // only the error is sent and the partially built GetPropResponse
@@ -1213,7 +1213,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                     }
                                     else
                                     {
-                                        er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.GetProp");
+                                        er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.GetProp");
                                     }
                                     
                                     if (devProp != null)
@@ -1226,7 +1226,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                         Vallerix.Cmm.Driver.Interface.v400.tResponse lr = devProp.GetProp(null, pr.KeysToString(), out value);
                                         if (lr.Code < 0)
                                         {
-                                            er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.Tool.GetProp return(" + lr.Code + ", " + lr.ErrorResponse.Text + ")");
+                                            er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.Tool.GetProp return(" + lr.Code + ", " + lr.ErrorResponse.Text + ")");
                                         }
                                         else
                                         {
@@ -1276,7 +1276,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                                         data.AddRange((object[])value);
                                                         break;
                                                     default:
-                                                        er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.GetProp");
+                                                        er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.GetProp");
                                                         break;
                                                 }
                                             }
@@ -1303,7 +1303,7 @@ namespace Vallerix.Cmm.Server.Ipp
                             }
                             break;
                         }
-                    case Interface.commandNameType.setProp:
+                    case Interface.commandNameType.SetProp:
                         {
                             Interface.SetPropCommand setPropCmd = cmd as Interface.SetPropCommand;
 
@@ -1311,7 +1311,7 @@ namespace Vallerix.Cmm.Server.Ipp
                             {
                                 if (rd != null)
                                 {
-                                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.SetProp"));
+                                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.SetProp"));
                                 }
                             }
                             else
@@ -1327,7 +1327,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                     }
                                     else
                                     {
-                                        er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.SetProp");
+                                        er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.SetProp");
                                     }
 
                                     if (devProp != null)
@@ -1340,14 +1340,14 @@ namespace Vallerix.Cmm.Server.Ipp
                                         else if (pr.Data.Count > 1)
                                             data = pr.Data.ToArray();
                                         else
-                                            er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.Tool.SetProp");
+                                            er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.Tool.SetProp");
 
                                         if (er == null)
                                         {
                                             Vallerix.Cmm.Driver.Interface.v400.tResponse lr = devProp.SetProp(null, pr.KeysToString(), data);
                                             if (lr.Code < 0)
                                             {
-                                                er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.Tool.SetProp return(" + lr.Code + ", " + lr.ErrorResponse.Text + ")");
+                                                er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.Tool.SetProp return(" + lr.Code + ", " + lr.ErrorResponse.Text + ")");
                                             }
                                         }
                                     }
@@ -1366,14 +1366,14 @@ namespace Vallerix.Cmm.Server.Ipp
 
                             break;
                         }
-                    case Interface.commandNameType.enumAllProp:
+                    case Interface.commandNameType.EnumAllProp:
                         {
                             Interface.EnumAllPropCommand getEaPropCmd = cmd as Interface.EnumAllPropCommand;
                             if (getEaPropCmd == null)
                             {
                                 if (rd != null)
                                 {
-                                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.EnumAllProp"));
+                                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.EnumAllProp"));
                                 }
                             }
                             else
@@ -1388,7 +1388,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                     }
                                     else
                                     {
-                                        er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.EnumAllProp");
+                                        er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.EnumAllProp");
                                     }
 
                                     if (devProp != null)
@@ -1397,7 +1397,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                         Vallerix.Cmm.Driver.Interface.v400.tResponse lr = devProp.EnumAllProp(null, pr.KeysToString(), data);
                                         if (lr.Code < 0)
                                         {
-                                            er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.Tool.EnumAllProp return(" + lr.Code + ", " + lr.ErrorResponse.Text + ")");
+                                            er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.Tool.EnumAllProp return(" + lr.Code + ", " + lr.ErrorResponse.Text + ")");
                                         }
                                         else
                                         {
@@ -1425,14 +1425,14 @@ namespace Vallerix.Cmm.Server.Ipp
                             }
                             break;
                         }
-                    case Interface.commandNameType.enumProp:
+                    case Interface.commandNameType.EnumProp:
                         {
                             Interface.EnumPropCommand getEPropCmd = cmd as Interface.EnumPropCommand;
                             if (getEPropCmd == null)
                             {
                                 if (rd != null)
                                 {
-                                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.cmd, "ServerIpp.Server.Tool.EnumProp"));
+                                    rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.EnumProp"));
                                 }
                             }
                             else
@@ -1447,7 +1447,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                     }
                                     else
                                     {
-                                        er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.EnumProp");
+                                        er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.EnumProp");
                                     }
 
                                     if (devProp != null)
@@ -1456,7 +1456,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                         Vallerix.Cmm.Driver.Interface.v400.tResponse lr = devProp.EnumProp(null, pr.KeysToString(), data);
                                         if (lr.Code < 0)
                                         {
-                                            er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.Tool.EnumProp return(" + lr.Code + ", " + lr.ErrorResponse.Text + ")");
+                                            er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.Tool.EnumProp return(" + lr.Code + ", " + lr.ErrorResponse.Text + ")");
                                         }
                                         else
                                         {
@@ -1484,20 +1484,20 @@ namespace Vallerix.Cmm.Server.Ipp
                         {
                             if (rd != null)
                             {
-                                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverErr, "ServerIpp.Server.Tool.Prop"));
+                                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.Prop"));
                             }
                             break;
                         }
                 }
                 if (rd != null)
-                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                    rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
                 return;
             }
 
             if (rd != null)
             {
-                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.driverBusy, "ServerIpp.Server.Tool.Prop"));
-                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.completed));
+                rd(new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrBadConditions, "ServerIpp.Server.Tool.Prop"));
+                rd(new Interface.Response(cmd.getTag(), Interface.responseNameType.Complete));
             }
         }
 
@@ -1573,11 +1573,11 @@ namespace Vallerix.Cmm.Server.Ipp
 
             switch (cname)
             {
-                case Interface.commandNameType.get:
-                    if (t.Cmd.getCommandName() != Interface.commandNameType.get)
+                case Interface.commandNameType.Get:
+                    if (t.Cmd.getCommandName() != Interface.commandNameType.Get)
                     {
-                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Get"));
-                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Get"));
+                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                         return;
                     }
                     if (o_Get != null)
@@ -1587,11 +1587,11 @@ namespace Vallerix.Cmm.Server.Ipp
                     break;
 
 
-                case Interface.commandNameType.goTo:
-                    if (t.Cmd.getCommandName() != Interface.commandNameType.goTo)
+                case Interface.commandNameType.GoTo:
+                    if (t.Cmd.getCommandName() != Interface.commandNameType.GoTo)
                     {
-                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.GoTo"));
-                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.GoTo"));
+                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                         return;
                     }
                     if (o_GoTo != null)
@@ -1600,11 +1600,11 @@ namespace Vallerix.Cmm.Server.Ipp
                     }
                     break;
 
-                case Interface.commandNameType.measurePoint:
-                    if (t.Cmd.getCommandName() != Interface.commandNameType.measurePoint)
+                case Interface.commandNameType.PtMeas:
+                    if (t.Cmd.getCommandName() != Interface.commandNameType.PtMeas)
                     {
-                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.PtMeas"));
-                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.PtMeas"));
+                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                         return;
                     }
                     if (o_PtMeas != null)
@@ -1616,11 +1616,11 @@ namespace Vallerix.Cmm.Server.Ipp
 
                 // A data acquisition runs as a measure point step, so the step command is expected
                 // to be measurePoint rather than dataAcquire.
-                case Interface.commandNameType.dataAcquire:
-                    if (t.Cmd.getCommandName() != Interface.commandNameType.measurePoint)
+                case Interface.commandNameType.DataAcquire:
+                    if (t.Cmd.getCommandName() != Interface.commandNameType.PtMeas)
                     {
-                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.DataAcquire"));
-                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.DataAcquire"));
+                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                         return;
                     }
                     if (o_PtMeas != null)
@@ -1633,12 +1633,12 @@ namespace Vallerix.Cmm.Server.Ipp
                 // i_GetRawDataFile only queues this step when the name is present in acqQ, and
                 // only the ASCII writer is used here. If the name was deleted from acqQ between
                 // queueing and running, the dictionary lookup throws.
-                case Interface.commandNameType.getRawDataFile:
+                case Interface.commandNameType.GetRawDataFile:
                     Interface.GetRawDataFileCommand cmdGetRawDataFile = cmd as Interface.GetRawDataFileCommand;
                     if (cmdGetRawDataFile == null)
                     {
-                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.GetRawDataFile"));
-                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.GetRawDataFile"));
+                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                         return;
                     }
 
@@ -1646,25 +1646,25 @@ namespace Vallerix.Cmm.Server.Ipp
                     string rawPath = GetAcqPath(cmdGetRawDataFile.getAcqName());
                     // A null path means the name resolved outside the data folder. No file is
                     // written, and a command error is queued instead.
-                    if (cmdName == Interface.commandNameType.getRawDataFile && rawPath != null)
+                    if (cmdName == Interface.commandNameType.GetRawDataFile && rawPath != null)
                     {
                         Interface.WriteRawDataFileCommand cmdut = new Interface.WriteRawDataFileCommand(t.Cmd.getTag().getTagNumber(), rawPath, acqQ[cmdGetRawDataFile.getAcqName()].ToArray());
                         rdwAscii.i_WriteRawDataFile(cmdut, new Action<Interface.Response>(base.i_Response));
                     }
                     else
                     {
-                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.GetRawDataFile"));
-                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.GetRawDataFile"));
+                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                         return;
                     }
                     break;
 
 
-                case Interface.commandNameType.calibrate:
-                    if (t.Cmd.getCommandName() != Interface.commandNameType.calibrate)
+                case Interface.commandNameType.Calibrate:
+                    if (t.Cmd.getCommandName() != Interface.commandNameType.Calibrate)
                     {
-                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Calibrate"));
-                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Calibrate"));
+                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                         return;
                     }
 
@@ -1676,11 +1676,11 @@ namespace Vallerix.Cmm.Server.Ipp
 
 
 
-                case Interface.commandNameType.qualify:
-                    if (t.Cmd.getCommandName() != Interface.commandNameType.qualify)
+                case Interface.commandNameType.Qualify:
+                    if (t.Cmd.getCommandName() != Interface.commandNameType.Qualify)
                     {
-                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Qualify"));
-                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Qualify"));
+                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                         return;
                     }
 
@@ -1693,36 +1693,36 @@ namespace Vallerix.Cmm.Server.Ipp
                 // A SetTool expands into up to four CsyTransform steps followed by the SetTool
                 // step itself, so each step type is routed to its own driver event. The setProp
                 // case is routed here as well, although i_SetTool never queues a setProp step.
-                case Interface.commandNameType.setTool:
+                case Interface.commandNameType.SetTool:
                     switch (t.Cmd.getCommandName())
                     {
-                        case Interface.commandNameType.setTool:
+                        case Interface.commandNameType.SetTool:
                             if (o_SetTool != null)
                             {
                                 o_SetTool(t.Cmd, new Action<Interface.Response>(base.i_Response));
                             }
                             break;
-                        case Interface.commandNameType.setProp:
+                        case Interface.commandNameType.SetProp:
                             if (o_Prop != null)
                             {
                                 o_Prop(t.Cmd, new Action<Interface.Response>(base.i_Response));
                             }
                             break;
-                        case Interface.commandNameType.csyTransform:
+                        case Interface.commandNameType.CsyTransform:
                             if (o_CsyTransform != null)
                             {
                                 o_CsyTransform(t.Cmd, new Action<Interface.Response>(base.i_Response));
                             }
                             break;
                         default:
-                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.SetTool"));
-                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.SetTool"));
+                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                             break;
                     }
                     break;
                 default:
-                    t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Execute"));
-                    t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                    t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Execute"));
+                    t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                     break;
             }
         }
@@ -1740,21 +1740,21 @@ namespace Vallerix.Cmm.Server.Ipp
 
             switch (cname)
             {
-                case Interface.commandNameType.get:
-                    if (t.Cmd.getCommandName() == Interface.commandNameType.get)
+                case Interface.commandNameType.Get:
+                    if (t.Cmd.getCommandName() == Interface.commandNameType.Get)
                     {
                         Interface.GetCommand getCmd = cmd as Interface.GetCommand;
                         if (getCmd == null)
                         {
-                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Get"));
-                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Get"));
+                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                             break;
                         }
                         // Only point or get responses are accepted. The Has flags are copied from
                         // the client's original Get, because the step sent to the driver only
                         // asked for X, Y and Z. This limits the reply to the axes the client
                         // requested.
-                        if (r.getResponseName() == Interface.responseNameType.ptOrGet)
+                        if (r.getResponseName() == Interface.responseNameType.DataPtMeasOrGet)
                         {
                             Interface.PtMeasOrGetResponse res1 = r as Interface.PtMeasOrGetResponse;
                             if (res1 != null)
@@ -1771,42 +1771,42 @@ namespace Vallerix.Cmm.Server.Ipp
                         }
                         else
                         {
-                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Get"));
-                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Get"));
+                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                         }
                     }
                     else
                     {
-                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Get"));
-                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Get"));
+                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                     }
                     break;
 
-                case Interface.commandNameType.goTo:
+                case Interface.commandNameType.GoTo:
                     break;
 
-                case Interface.commandNameType.measurePoint:
+                case Interface.commandNameType.PtMeas:
                     break;
 
-                case Interface.commandNameType.dataAcquire:
+                case Interface.commandNameType.DataAcquire:
                     // The goTo test adds nothing once the step is required to be measurePoint.
                     // Scan and point responses are accumulated into acqQ and never forwarded, so
                     // res stays null and the client sees only the final completion.
-                    if (t.Cmd.getCommandName() != Interface.commandNameType.goTo && t.Cmd.getCommandName() == Interface.commandNameType.measurePoint)
+                    if (t.Cmd.getCommandName() != Interface.commandNameType.GoTo && t.Cmd.getCommandName() == Interface.commandNameType.PtMeas)
                     {
                         Interface.DataAcquireCommand acqCmd = cmd as Interface.DataAcquireCommand;
 
                         if (acqCmd == null)
                         {
-                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.DataAcquire"));
-                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.DataAcquire"));
+                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                             break;
                         }
 
                         // Scan data is appended as delivered. A point response instead adds three
                         // values in X, Y, Z order, so a list built from point responses alone
                         // always has a length that is a multiple of three.
-                        if (r.getResponseName() == Interface.responseNameType.scan)
+                        if (r.getResponseName() == Interface.responseNameType.DataScan)
                         {
                             if (acqQ.ContainsKey(acqCmd.getAcqName()))
                             {
@@ -1820,7 +1820,7 @@ namespace Vallerix.Cmm.Server.Ipp
                             }
                         }
 
-                        if (r.getResponseName() == Interface.responseNameType.ptOrGet)
+                        if (r.getResponseName() == Interface.responseNameType.DataPtMeasOrGet)
                         {
                             if (!acqQ.ContainsKey(acqCmd.getAcqName()))
                             {
@@ -1834,64 +1834,64 @@ namespace Vallerix.Cmm.Server.Ipp
                             break;
                         }
 
-                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.DataAcquire"));
-                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.DataAcquire"));
+                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                     }
                     break;
 
                 // Responses from the raw data writer are passed straight back to the client.
-                case Interface.commandNameType.getRawDataFile:
+                case Interface.commandNameType.GetRawDataFile:
                     res = r;
                     break;
 
-                case Interface.commandNameType.calibrate:
-                    if (t.Cmd.getCommandName() == Interface.commandNameType.calibrate)
+                case Interface.commandNameType.Calibrate:
+                    if (t.Cmd.getCommandName() == Interface.commandNameType.Calibrate)
                     {
-                        if (r.getResponseName() == Interface.responseNameType.calibrate)
+                        if (r.getResponseName() == Interface.responseNameType.DataCalibrate)
                         {
                             res = r;
                         }
                         else
                         {
-                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Calibrate"));
-                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Calibrate"));
+                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                         }
                     }
                     else
                     {
-                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Calibrate"));
-                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Calibrate"));
+                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                     }
 
 
                     break;
-                case Interface.commandNameType.qualify:
-                    if (t.Cmd.getCommandName() == Interface.commandNameType.qualify)
+                case Interface.commandNameType.Qualify:
+                    if (t.Cmd.getCommandName() == Interface.commandNameType.Qualify)
                     {
-                        if (r.getResponseName() == Interface.responseNameType.qualify)
+                        if (r.getResponseName() == Interface.responseNameType.DataQualify)
                         {
                             res = r;
                         }
                         else
                         {
-                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Qualify"));
-                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Qualify"));
+                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                         }
                     }
                     else
                     {
-                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Qualify"));
-                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                        t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Qualify"));
+                        t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                     }
                     break;
-                case Interface.commandNameType.setTool:
+                case Interface.commandNameType.SetTool:
                     {
                         Interface.SetToolCommand setToolCommand = cmd as Interface.SetToolCommand;
 
                         if (setToolCommand == null)
                         {
-                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.SetTool"));
-                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                            t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.SetTool"));
+                            t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                             break;
                         }
 
@@ -1903,8 +1903,8 @@ namespace Vallerix.Cmm.Server.Ipp
                         // before the SetTool step completes.
                         switch (t.Cmd.getCommandName())
                         {
-                            case Interface.commandNameType.csyTransform:
-                                if (r.getResponseName() == Interface.responseNameType.csyTransform)
+                            case Interface.commandNameType.CsyTransform:
+                                if (r.getResponseName() == Interface.responseNameType.DataCsyTransform)
                                 {
                                     Interface.CsyTransformResponse corkResp = r as Interface.CsyTransformResponse;
                                     if (corkResp != null)
@@ -1954,8 +1954,8 @@ namespace Vallerix.Cmm.Server.Ipp
                             // such tool has been set, that fallback leaves actTool null, and Prop
                             // requests for "Tool" then match nothing. A null tool on a completed
                             // response throws on the Name check.
-                            case Interface.commandNameType.setTool:
-                                if (r.getResponseName() == Interface.responseNameType.completed)
+                            case Interface.commandNameType.SetTool:
+                                if (r.getResponseName() == Interface.responseNameType.Complete)
                                 {
                                     if (!ti.HasError)
                                     {
@@ -1966,18 +1966,18 @@ namespace Vallerix.Cmm.Server.Ipp
                                         }
                                     }
                                 }
-                                else if (r.getResponseName() == Interface.responseNameType.empty)
+                                else if (r.getResponseName() == Interface.responseNameType.Null)
                                 {
                                     actTool = unDefTool;
                                 }
 
                                 break;
 
-                            case Interface.commandNameType.setProp:
+                            case Interface.commandNameType.SetProp:
                                 break;
                             default:
-                                t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.SetTool"));
-                                t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                                t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.SetTool"));
+                                t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                                 break;
                         }
                         break;
@@ -1985,8 +1985,8 @@ namespace Vallerix.Cmm.Server.Ipp
 
 
                 default:
-                    t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.cmd, "ServerIpp.Server.Tool.Acquire"));
-                    t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.completed));
+                    t.Responses.Enqueue(new Interface.ErrorResponse(t.Tag, Interface.errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Tool.Acquire"));
+                    t.Responses.Enqueue(new Interface.Response(t.Tag, Interface.responseNameType.Complete));
                     break;
             }
             return res;

@@ -153,34 +153,34 @@ namespace Vallerix.Cmm.Server.Ipp
 			// the work is queued. In that case the queue machinery finishes the response.
 			switch (cmd.getCommandName())
 			{
-				case commandNameType.startSession:
+				case commandNameType.StartSession:
 					i_StartSession(cmd, rd);
 					return;
 
-				case commandNameType.endSession:
+				case commandNameType.EndSession:
 					i_EndSession(cmd, rd);
 					return;
 
-                case commandNameType.getProp:
-                case commandNameType.enumProp:
-                case commandNameType.enumAllProp:
-                case commandNameType.setProp:
+                case commandNameType.GetProp:
+                case commandNameType.EnumProp:
+                case commandNameType.EnumAllProp:
+                case commandNameType.SetProp:
                     i_Prop(cmd, rd);
                     return;
 
-                case commandNameType.changeTool:
+                case commandNameType.ChangeTool:
                     i_ChangeTool(cmd, rd);
                     return;
 
-                case commandNameType.setTool:
+                case commandNameType.SetTool:
                     i_SetTool(cmd, rd);
                     return;
 
-                case commandNameType.findTool:
+                case commandNameType.FindTool:
                     i_FindTool(cmd, rd);
                     return;
 
-                case commandNameType.getChangeToolAction:
+                case commandNameType.GetChangeToolAction:
                     i_GetChangeToolAction(cmd, rd);
                     return;
 
@@ -191,8 +191,8 @@ namespace Vallerix.Cmm.Server.Ipp
 
                         if (rd != null) 
                         {
-                            rd(new ErrorResponse(cmd.getTag(), errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger"));
-                            rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                            rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger"));
+                            rd(new Response(cmd.getTag(), responseNameType.Complete));
                         }
                     }
                     return;
@@ -217,8 +217,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(ti.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.StartSession"));
-                        rd(new Response(ti.Tag, responseNameType.endOfResponse));
+                        rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.StartSession"));
+                        rd(new Response(ti.Tag, responseNameType.Complete));
                     }
 
                     ti.Dispose();
@@ -254,8 +254,8 @@ namespace Vallerix.Cmm.Server.Ipp
             // return busy
             if (rd != null) 
             {
-                rd(new ErrorResponse(cmd.getTag(), errorNameType.busy, "ServerIpp.Server.ToolChanger.StartSession"));
-                rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.ToolChanger.StartSession"));
+                rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
         }
 
@@ -272,7 +272,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
             if (rd != null)
             {
-                rd( new Response(cmd.getTag(), responseNameType.endOfResponse));
+                rd( new Response(cmd.getTag(), responseNameType.Complete));
             }
         }
 
@@ -287,8 +287,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.outOfSession, "ServerIpp.Server.ToolChanger.ChangeTool"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.ToolChanger.ChangeTool"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -298,8 +298,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.invalidDriverState, "ServerIpp.Server.ToolChanger.ChangeTool"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.MachineInErrorState, "ServerIpp.Server.ToolChanger.ChangeTool"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -313,8 +313,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 // return error
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.ChangeTool"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.ChangeTool"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -332,8 +332,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(ti.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.ChangeTool"));
-                        rd(new Response(ti.Tag, responseNameType.endOfResponse));
+                        rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.ChangeTool"));
+                        rd(new Response(ti.Tag, responseNameType.Complete));
                     }
 
                     ti.Dispose();
@@ -349,8 +349,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(ti.Tag, errorNameType.invalidParameter, "ServerIpp.Server.ToolChanger.ChangeTool: " + toolName));
-                        rd(new Response(ti.Tag, responseNameType.endOfResponse));
+                        rd(new ErrorResponse(ti.Tag, errorNameType.IncorrectArguments, "ServerIpp.Server.ToolChanger.ChangeTool: " + toolName));
+                        rd(new Response(ti.Tag, responseNameType.Complete));
                     }
 
                     ti.Dispose();
@@ -372,8 +372,8 @@ namespace Vallerix.Cmm.Server.Ipp
             // return busy
             if (rd != null)
             {
-                rd(new ErrorResponse(cmd.getTag(), errorNameType.busy, "ServerIpp.Server.ToolChanger.ChangeTool"));
-                rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.ToolChanger.ChangeTool"));
+                rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
         }
 
@@ -386,8 +386,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.outOfSession, "ServerIpp.Server.ToolChanger.FindTool"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.ToolChanger.FindTool"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -397,8 +397,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.invalidDriverState, "ServerIpp.Server.ToolChanger.FindTool"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.MachineInErrorState, "ServerIpp.Server.ToolChanger.FindTool"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -412,8 +412,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 // return error
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.FindTool"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.FindTool"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -431,8 +431,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(ti.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.FindTool"));
-                        rd(new Response(ti.Tag, responseNameType.endOfResponse));
+                        rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.FindTool"));
+                        rd(new Response(ti.Tag, responseNameType.Complete));
                     }
 
                     ti.Dispose();
@@ -446,8 +446,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(ti.Tag, errorNameType.invalidParameter, "ServerIpp.Server.ToolChanger.FindTool: " + toolName));
-                        rd(new Response(ti.Tag, responseNameType.endOfResponse));
+                        rd(new ErrorResponse(ti.Tag, errorNameType.IncorrectArguments, "ServerIpp.Server.ToolChanger.FindTool: " + toolName));
+                        rd(new Response(ti.Tag, responseNameType.Complete));
                     }
 
                     ti.Dispose();
@@ -469,8 +469,8 @@ namespace Vallerix.Cmm.Server.Ipp
             // return busy
             if (rd != null)
             {
-                rd(new ErrorResponse(cmd.getTag(), errorNameType.busy, "ServerIpp.Server.ToolChanger.FindTool"));
-                rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.ToolChanger.FindTool"));
+                rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
         }
 
@@ -483,8 +483,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.outOfSession, "ServerIpp.Server.ToolChanger.SetTool"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.ToolChanger.SetTool"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -494,8 +494,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.invalidDriverState, "ServerIpp.Server.ToolChanger.SetTool"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.MachineInErrorState, "ServerIpp.Server.ToolChanger.SetTool"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -509,8 +509,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 // return error
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.SetTool"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.SetTool"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -526,8 +526,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(ti.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.SetTool"));
-                        rd(new Response(ti.Tag, responseNameType.endOfResponse));
+                        rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.SetTool"));
+                        rd(new Response(ti.Tag, responseNameType.Complete));
                     }
 
                     ti.Dispose();
@@ -541,8 +541,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(ti.Tag, errorNameType.invalidParameter, "ServerIpp.Server.ToolChanger.SetTool: " + toolName));
-                        rd(new Response(ti.Tag, responseNameType.endOfResponse));
+                        rd(new ErrorResponse(ti.Tag, errorNameType.IncorrectArguments, "ServerIpp.Server.ToolChanger.SetTool: " + toolName));
+                        rd(new Response(ti.Tag, responseNameType.Complete));
                     }
 
                     ti.Dispose();
@@ -564,8 +564,8 @@ namespace Vallerix.Cmm.Server.Ipp
             // return busy
             if (rd != null)
             {
-                rd(new ErrorResponse(cmd.getTag(), errorNameType.busy, "ServerIpp.Server.ToolChanger.SetTool"));
-                rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.ToolChanger.SetTool"));
+                rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
         }
 
@@ -578,8 +578,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.outOfSession, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -589,8 +589,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.invalidDriverState, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.MachineInErrorState, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -604,8 +604,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 // return error
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -621,8 +621,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(ti.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
-                        rd(new Response(ti.Tag, responseNameType.endOfResponse));
+                        rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
+                        rd(new Response(ti.Tag, responseNameType.Complete));
                     }
 
                     ti.Dispose();
@@ -636,8 +636,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd(new ErrorResponse(ti.Tag, errorNameType.invalidParameter, "ServerIpp.Server.ToolChanger.GetChangeToolAction: " + toolName));
-                        rd(new Response(ti.Tag, responseNameType.endOfResponse));
+                        rd(new ErrorResponse(ti.Tag, errorNameType.IncorrectArguments, "ServerIpp.Server.ToolChanger.GetChangeToolAction: " + toolName));
+                        rd(new Response(ti.Tag, responseNameType.Complete));
                     }
 
                     ti.Dispose();
@@ -659,8 +659,8 @@ namespace Vallerix.Cmm.Server.Ipp
             // return busy
             if (rd != null)
             {
-                rd(new ErrorResponse(cmd.getTag(), errorNameType.busy, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
-                rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
+                rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
         }
 
@@ -673,8 +673,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.outOfSession, "ServerIpp.Server.ToolChanger.Prop"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.ToolChanger.Prop"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -684,8 +684,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd(new ErrorResponse(cmd.getTag(), errorNameType.invalidDriverState, "ServerIpp.Server.ToolChanger.Prop"));
-                    rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                    rd(new ErrorResponse(cmd.getTag(), errorNameType.MachineInErrorState, "ServerIpp.Server.ToolChanger.Prop"));
+                    rd(new Response(cmd.getTag(), responseNameType.Complete));
                 }
 
                 return;
@@ -702,16 +702,16 @@ namespace Vallerix.Cmm.Server.Ipp
 
                 switch (cmd.getCommandName())
                 {
-                    case commandNameType.getProp:
+                    case commandNameType.GetProp:
                         {
                             GetPropCommand getProp = cmd as GetPropCommand;
                             if (getProp == null)
                             {
-                                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.GetProp"));
+                                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.GetProp"));
                                 break;
                             }
 
-                            GetPropResponse getPropResponse = new GetPropResponse(tag, tagIdType.command);
+                            GetPropResponse getPropResponse = new GetPropResponse(tag, tagIdType.CommandTag);
                             ErrorResponse error = null;
 
                             foreach (var p in getProp.Props)
@@ -726,7 +726,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                 }
                                 else
                                 {
-                                    error = new ErrorResponse(cmd.getTag(), errorNameType.invalidPropKey, "ServerIpp.Server.ToolChanger.GetProp");
+                                    error = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.ToolChanger.GetProp");
                                 }
 
                                 // If no tool has been found yet, a FoundTool key yields neither a
@@ -744,7 +744,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
                                     if (r.Code < 0)
                                     {
-                                        error = new ErrorResponse(cmd.getTag(), errorNameType.invalidPropKey, "ServerIpp.Server.ToolChanger.FoundTool.GetProp return(" + r.Code + ", " + r.ErrorResponse.Text + ")");
+                                        error = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.ToolChanger.FoundTool.GetProp return(" + r.Code + ", " + r.ErrorResponse.Text + ")");
                                     }
                                     else
                                     {
@@ -795,7 +795,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                                 break;
 
                                             default:
-                                                error = new ErrorResponse(cmd.getTag(), errorNameType.invalidPropKey, "ServerIpp.Server.ToolChanger.GetProp");
+                                                error = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.ToolChanger.GetProp");
                                                 break;
                                         }
 
@@ -817,12 +817,12 @@ namespace Vallerix.Cmm.Server.Ipp
                         }
                         break;
 
-                    case commandNameType.setProp:
+                    case commandNameType.SetProp:
                         {
                             SetPropCommand setProp = cmd as SetPropCommand;
                             if (setProp == null)
                             {
-                                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.SetProp"));
+                                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.SetProp"));
                                 break;
                             }
 
@@ -838,7 +838,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                 }
                                 else
                                 {
-                                    error = new ErrorResponse(cmd.getTag(), errorNameType.invalidPropKey, "ServerIpp.Server.ToolChanger.SetProp");
+                                    error = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.ToolChanger.SetProp");
                                 }
 
                                 if (t != null)
@@ -849,7 +849,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                     // Object[]. With no data the key is rejected.
                                     if (p.Data.Count == 1) value = (Object)p.Data[0];
                                     else if (p.Data.Count > 1) value = (Object)(p.Data.ToArray());
-                                    else error = new ErrorResponse(cmd.getTag(), errorNameType.invalidPropKey, "ServerIpp.Server.ToolChanger.FoundTool.SetProp");
+                                    else error = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.ToolChanger.FoundTool.SetProp");
 
                                     if (error == null)
                                     {
@@ -859,7 +859,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
                                         if (r.Code < 0)
                                         {
-                                            error = new ErrorResponse(cmd.getTag(), errorNameType.invalidPropKey, "ServerIpp.Server.ToolChanger.FoundTool.SetProp return(" + r.Code + ", " + r.ErrorResponse.Text + ")");
+                                            error = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.ToolChanger.FoundTool.SetProp return(" + r.Code + ", " + r.ErrorResponse.Text + ")");
                                         }
                                     }
                                 }
@@ -872,12 +872,12 @@ namespace Vallerix.Cmm.Server.Ipp
                         }
                         break;
 
-                    case commandNameType.enumAllProp:
+                    case commandNameType.EnumAllProp:
                         {
                             EnumAllPropCommand enumProp = cmd as EnumAllPropCommand;
                             if (enumProp == null)
                             {
-                                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.EnumAllProp"));
+                                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.EnumAllProp"));
                                 break;
                             }
 
@@ -893,7 +893,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                 }
                                 else
                                 {
-                                    error = new ErrorResponse(cmd.getTag(), errorNameType.invalidPropKey, "ServerIpp.Server.ToolChanger.EnumAllProp");
+                                    error = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.ToolChanger.EnumAllProp");
                                 }
 
                                 if (t != null)
@@ -906,7 +906,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
                                     if (r.Code < 0)
                                     {
-                                        error = new ErrorResponse(cmd.getTag(), errorNameType.invalidPropKey, "ServerIpp.Server.ToolChanger.FoundTool.EnumAllProp return(" + r.Code + ", " + r.ErrorResponse.Text + ")");
+                                        error = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.ToolChanger.FoundTool.EnumAllProp return(" + r.Code + ", " + r.ErrorResponse.Text + ")");
                                     }
                                     else
                                     {
@@ -932,12 +932,12 @@ namespace Vallerix.Cmm.Server.Ipp
                         }
                         break;
 
-                    case commandNameType.enumProp:
+                    case commandNameType.EnumProp:
                         {
                             EnumPropCommand enumProp = cmd as EnumPropCommand;
                             if (enumProp == null)
                             {
-                                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.EnumProp"));
+                                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.EnumProp"));
                                 break;
                             }
 
@@ -953,7 +953,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                 }
                                 else
                                 {
-                                    error = new ErrorResponse(cmd.getTag(), errorNameType.invalidPropKey, "ServerIpp.Server.ToolChanger.EnumProp");
+                                    error = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.ToolChanger.EnumProp");
                                 }
 
                                 if (t != null)
@@ -966,7 +966,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
                                     if (r.Code < 0)
                                     {
-                                        error = new ErrorResponse(cmd.getTag(), errorNameType.invalidPropKey, "ServerIpp.Server.ToolChanger.FoundTool.EnumProp return(" + r.Code + ", " + r.ErrorResponse.Text + ")");
+                                        error = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.ToolChanger.FoundTool.EnumProp return(" + r.Code + ", " + r.ErrorResponse.Text + ")");
                                     }
                                     else
                                     {
@@ -987,13 +987,13 @@ namespace Vallerix.Cmm.Server.Ipp
 
                     default:
                         {
-                            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.invalidPropKey, "ServerIpp.Server.ToolChanger.Prop"));
+                            if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.ToolChanger.Prop"));
                         }
                         break;
                 }
 
                 // Property commands get exactly one endOfResponse, sent after any error or data.
-                rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                rd(new Response(cmd.getTag(), responseNameType.Complete));
 
                 return;
             }
@@ -1001,8 +1001,8 @@ namespace Vallerix.Cmm.Server.Ipp
             // return busy
             if (rd != null)
             {
-                rd(new ErrorResponse(cmd.getTag(), errorNameType.busy, "ServerIpp.Server.ToolChanger.Prop"));
-                rd(new Response(cmd.getTag(), responseNameType.endOfResponse));
+                rd(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.ToolChanger.Prop"));
+                rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
         }
 
@@ -1020,10 +1020,10 @@ namespace Vallerix.Cmm.Server.Ipp
 			Command cmd = ti.Cmd;
 			switch (n)
 			{
-				case commandNameType.startSession:
+				case commandNameType.StartSession:
                     switch(t.Cmd.getCommandName())
                     {
-                        case commandNameType.setTool:
+                        case commandNameType.SetTool:
                         {
 		                    // When a handler is missing, the step returns without a response. The
 		                    // transaction then receives nothing for that step here.
@@ -1033,7 +1033,7 @@ namespace Vallerix.Cmm.Server.Ipp
 		                    return;
                         }
 
-                        case commandNameType.getTool:
+                        case commandNameType.GetTool:
                         {
 		                    if (o_GetTool == null) return;
 
@@ -1042,14 +1042,14 @@ namespace Vallerix.Cmm.Server.Ipp
                         }
                     }
 
-					t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.StartSession"));
-					t.Responses.Enqueue(new Response(t.Tag, responseNameType.endOfResponse));
+					t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.StartSession"));
+					t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
 					return;
 				
-				case commandNameType.changeTool:
+				case commandNameType.ChangeTool:
                     switch(t.Cmd.getCommandName())
                     {
-                        case commandNameType.alignTool:
+                        case commandNameType.AlignTool:
                         {
 		                    if (o_AlignTool == null) return;
 
@@ -1057,7 +1057,7 @@ namespace Vallerix.Cmm.Server.Ipp
 		                    return;
                         }
 
-                        case commandNameType.setTool:
+                        case commandNameType.SetTool:
                         {
 		                    if (o_SetTool == null) return;
 
@@ -1065,7 +1065,7 @@ namespace Vallerix.Cmm.Server.Ipp
 		                    return;
                         }
 
-                        case commandNameType.getTool:
+                        case commandNameType.GetTool:
                         {
 		                    if (o_GetTool == null) return;
 
@@ -1074,14 +1074,14 @@ namespace Vallerix.Cmm.Server.Ipp
                         }
                     }
 
-					t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.ChangeTool"));
-					t.Responses.Enqueue(new Response(t.Tag, responseNameType.endOfResponse));
+					t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.ChangeTool"));
+					t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
 					return;
 
-                case commandNameType.setTool:
+                case commandNameType.SetTool:
                     switch (t.Cmd.getCommandName())
                     {
-                        case commandNameType.setTool:
+                        case commandNameType.SetTool:
                             {
                                 if (o_SetTool == null) return;
 
@@ -1089,7 +1089,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                 return;
                             }
 
-                        case commandNameType.getTool:
+                        case commandNameType.GetTool:
                             {
                                 if (o_GetTool == null) return;
 
@@ -1098,16 +1098,16 @@ namespace Vallerix.Cmm.Server.Ipp
                             }
                     }
 
-                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.SetTool"));
-                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.endOfResponse));
+                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.SetTool"));
+                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                     return;
 
                 // Find and getChangeToolAction only ever queue getTool, so setTool is not routed
                 // for them.
-                case commandNameType.findTool:
+                case commandNameType.FindTool:
                     switch (t.Cmd.getCommandName())
                     {
-                        case commandNameType.getTool:
+                        case commandNameType.GetTool:
                             {
                                 if (o_GetTool == null) return;
 
@@ -1116,14 +1116,14 @@ namespace Vallerix.Cmm.Server.Ipp
                             }
                     }
 
-                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.FindTool"));
-                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.endOfResponse));
+                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.FindTool"));
+                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                     return;
 
-                case commandNameType.getChangeToolAction:
+                case commandNameType.GetChangeToolAction:
                     switch (t.Cmd.getCommandName())
                     {
-                        case commandNameType.getTool:
+                        case commandNameType.GetTool:
                             {
                                 if (o_GetTool == null) return;
 
@@ -1132,13 +1132,13 @@ namespace Vallerix.Cmm.Server.Ipp
                             }
                     }
 
-                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
-                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.endOfResponse));
+                    t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
+                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                     return;
 				
 				default :
-					t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.Execute"));
-                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.endOfResponse));
+					t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.Execute"));
+                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                     break;
 			}
 		}
@@ -1161,10 +1161,10 @@ namespace Vallerix.Cmm.Server.Ipp
 
 			switch (n)
 			{
-				case commandNameType.startSession:
+				case commandNameType.StartSession:
                     switch(t.Cmd.getCommandName())
                     {
-                        case commandNameType.setTool:
+                        case commandNameType.SetTool:
                         {
 						    #region log
 						    #endregion
@@ -1218,12 +1218,12 @@ namespace Vallerix.Cmm.Server.Ipp
 	                        break;
 	                    }
 
-                        case commandNameType.getTool:
+                        case commandNameType.GetTool:
                         {
 						    #region log
 						    #endregion
 						
-						    if (r.getResponseName() != responseNameType.tool) break;
+						    if (r.getResponseName() != responseNameType.DataTool) break;
 
 	                        ToolResponse resp = r as ToolResponse;
 
@@ -1264,18 +1264,18 @@ namespace Vallerix.Cmm.Server.Ipp
                         }
 
                         default:
-					        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.StartSession"));
-					        t.Responses.Enqueue(new Response(t.Tag, responseNameType.endOfResponse));
+					        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.StartSession"));
+					        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
 					        break;
                     }
 					break;
 
-				case commandNameType.changeTool:
+				case commandNameType.ChangeTool:
                     switch(t.Cmd.getCommandName())
                     {
                         // Nothing is recorded for the align result. The set-tool step queued
                         // alongside it runs no matter what the align outcome is.
-                        case commandNameType.alignTool:
+                        case commandNameType.AlignTool:
                         {
 						    #region log
 						    #endregion
@@ -1283,7 +1283,7 @@ namespace Vallerix.Cmm.Server.Ipp
 					        break;
                         }
                     
-                        case commandNameType.setTool:
+                        case commandNameType.SetTool:
                         {
 						    #region log
 						    #endregion
@@ -1291,18 +1291,18 @@ namespace Vallerix.Cmm.Server.Ipp
 					        // The saved active tool name is updated only after the driver has
 					        // confirmed setTool with end-of-response. A failed set therefore
 					        // leaves the configuration pointing at the previous tool.
-					        if (r.getResponseName() != responseNameType.endOfResponse || actTool == null) break;
+					        if (r.getResponseName() != responseNameType.Complete || actTool == null) break;
 					        config.ActiveTool = actTool.Name;
 
 					        break;
                         }
                         
-                        case commandNameType.getTool:
+                        case commandNameType.GetTool:
                         {
 						    #region log
 						    #endregion
 						
-						    if (r.getResponseName() == responseNameType.tool)
+						    if (r.getResponseName() == responseNameType.DataTool)
 						    {
 	                            ToolResponse resp = r as ToolResponse;
 
@@ -1313,7 +1313,7 @@ namespace Vallerix.Cmm.Server.Ipp
 		                            actTool = resp.getTool();
 	                            }
 						    }
-						    else if (r.getResponseName() == responseNameType.endOfResponse)
+						    else if (r.getResponseName() == responseNameType.Complete)
 						    {
 						        if (actTool != null) 
                                 {
@@ -1363,8 +1363,8 @@ namespace Vallerix.Cmm.Server.Ipp
 						                    }
 						                    else
 						                    {
-						                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.ChangeTool", "Probe head not supported " + head.Type  + " '" + head.Name + "'"));
-						                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.endOfResponse));
+						                        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.ChangeTool", "Probe head not supported " + head.Type  + " '" + head.Name + "'"));
+						                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
 						                    }
 						                }
 						            }
@@ -1389,7 +1389,7 @@ namespace Vallerix.Cmm.Server.Ipp
 						        // A changeToolWarning response also resets the active tool to the
 						        // undefined tool. Any other non-tool, non-end response re-sends
 						        // the current actTool unchanged.
-						        if (r.getResponseName() == responseNameType.changeToolWarning)
+						        if (r.getResponseName() == responseNameType.DataGetChangeToolAction)
 						        {
 						            actTool = unDefTool;
 						        }
@@ -1402,32 +1402,32 @@ namespace Vallerix.Cmm.Server.Ipp
 						}
 
                         default:
-					        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.ChangeTool"));
-					        t.Responses.Enqueue(new Response(t.Tag, responseNameType.endOfResponse));
+					        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.ChangeTool"));
+					        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
 					        break;
                     }
 					break;
 				
-				case commandNameType.setTool:
+				case commandNameType.SetTool:
                     switch(t.Cmd.getCommandName())
                     {
-                        case commandNameType.setTool:
+                        case commandNameType.SetTool:
                         {
 						    #region log
 						    #endregion
 						
-					        if (r.getResponseName() != responseNameType.endOfResponse || actTool == null) break;
+					        if (r.getResponseName() != responseNameType.Complete || actTool == null) break;
 					        config.ActiveTool = actTool.Name;
 
 						    break;
                         }
                         
-                        case commandNameType.getTool:
+                        case commandNameType.GetTool:
                         {
 						    #region log
 						    #endregion
 						
-						    if (r.getResponseName() == responseNameType.tool)
+						    if (r.getResponseName() == responseNameType.DataTool)
 						    {
 	                            ToolResponse resp = r as ToolResponse;
 
@@ -1438,9 +1438,9 @@ namespace Vallerix.Cmm.Server.Ipp
 		                            actTool = resp.getTool();
 	                            }
 						    }
-						    else if (r.getResponseName() != responseNameType.endOfResponse)
+						    else if (r.getResponseName() != responseNameType.Complete)
 						    {
-						        if (r.getResponseName() == responseNameType.changeToolWarning)
+						        if (r.getResponseName() == responseNameType.DataGetChangeToolAction)
 						        {
 						            actTool = unDefTool;
 						        }
@@ -1453,21 +1453,21 @@ namespace Vallerix.Cmm.Server.Ipp
 						}
 
                         default:
-					        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.SetTool"));
-					        t.Responses.Enqueue(new Response(t.Tag, responseNameType.endOfResponse));
+					        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.SetTool"));
+					        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
 					        break;
                     }
 					break;
 				
-				case commandNameType.findTool:
+				case commandNameType.FindTool:
                     switch(t.Cmd.getCommandName())
                     {
-                        case commandNameType.getTool:
+                        case commandNameType.GetTool:
                         {
 						    #region log
 						    #endregion
 						
-						    if (r.getResponseName() == responseNameType.tool)
+						    if (r.getResponseName() == responseNameType.DataTool)
 						    {
 	                            ToolResponse resp = r as ToolResponse;
 
@@ -1483,7 +1483,7 @@ namespace Vallerix.Cmm.Server.Ipp
 						        // A failed lookup leaves fndTool unchanged unless the driver sends
 						        // changeToolWarning. In that case it falls back to the undefined
 						        // tool.
-						        if (r.getResponseName() == responseNameType.changeToolWarning)
+						        if (r.getResponseName() == responseNameType.DataGetChangeToolAction)
 						        {
 						            fndTool = unDefTool;
 						        }
@@ -1493,21 +1493,21 @@ namespace Vallerix.Cmm.Server.Ipp
 						}
 
                         default:
-					        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.FindTool"));
-					        t.Responses.Enqueue(new Response(t.Tag, responseNameType.endOfResponse));
+					        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.FindTool"));
+					        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
 					        break;
                     }
 					break;
 
-                case commandNameType.getChangeToolAction:
+                case commandNameType.GetChangeToolAction:
                     switch(t.Cmd.getCommandName())
                     {
-                        case commandNameType.getTool:
+                        case commandNameType.GetTool:
                         {
 						    #region log
 						    #endregion
 						
-						    if (r.getResponseName() == responseNameType.tool)
+						    if (r.getResponseName() == responseNameType.DataTool)
 						    {
 	                            ToolResponse resp = r as ToolResponse;
 
@@ -1527,15 +1527,15 @@ namespace Vallerix.Cmm.Server.Ipp
 						}
 
                         default:
-					        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
-					        t.Responses.Enqueue(new Response(t.Tag, responseNameType.endOfResponse));
+					        t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.GetChangeToolAction"));
+					        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
 					        break;
                     }
 					break;
 				
 				default:
-					t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.undefinedCommand, "ServerIpp.Server.ToolChanger.Acquire"));
-                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.endOfResponse));
+					t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.ToolChanger.Acquire"));
+                    t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                     break;
             }
 

@@ -241,12 +241,12 @@ namespace Vallerix.Cmm.Server.Ipp
 		// I/S IN
 		public void i_StartSession (Command cmd, Action<Response> rd)
 		{
-            if (cmd.getCommandName() != commandNameType.StartSessionCommand)
+            if (cmd.getCommandName() != commandNameType.StartSession)
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.StartSession"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.StartSession"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -275,8 +275,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_Busy, "ServerIpp.Server.WPCServerManager.StartSession"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.WPCServerManager.StartSession"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
 		}
@@ -308,12 +308,12 @@ namespace Vallerix.Cmm.Server.Ipp
 		// I/S IN
 		public void i_EndSession (Command cmd, Action<Response> rd)
 		{
-            if (cmd.getCommandName() != commandNameType.EndSessionCommand)
+            if (cmd.getCommandName() != commandNameType.EndSession)
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.EndSession"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.EndSession"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -340,8 +340,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_Busy, "ServerIpp.Server.WPCServerManager.EndSession"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.WPCServerManager.EndSession"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
 		}
@@ -370,12 +370,12 @@ namespace Vallerix.Cmm.Server.Ipp
 		// I/S IN
 		public void i_Abort (Command cmd, Action<Response> rd)
 		{
-            if (cmd.getCommandName() != commandNameType.AbortCommand)
+            if (cmd.getCommandName() != commandNameType.AbortE)
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.Abort"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.Abort"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -389,10 +389,10 @@ namespace Vallerix.Cmm.Server.Ipp
         
             // Create a transactionInternal for this command with a command Cmd with tag [-3][performAbort]
             TransactionInternal tq = new TransactionInternal(cmd, rd);              // create internal transaction
-            execQ.Add(tq.Tag.getTagType() == tagIdType.Action ? tq.Tag.getTagNumber() : -tq.Tag.getTagNumber(), tq);
+            execQ.Add(tq.Tag.getTagType() == tagIdType.CommandTag ? tq.Tag.getTagNumber() : -tq.Tag.getTagNumber(), tq);
             // Internal tag -3 is the one i_WpcAborted answers on. Its PartComplete is what closes
             // this transaction.
-            Command cmd1 = new Command(-3, Vallerix.Cmm.Server.Interface.commandNameType.AbortCommand);
+            Command cmd1 = new Command(-3, Vallerix.Cmm.Server.Interface.commandNameType.AbortE);
             tq.Tags.Add(cmd1.getTag().getTagNumber(), new Transaction(cmd1));       // add command
 
 
@@ -432,12 +432,12 @@ namespace Vallerix.Cmm.Server.Ipp
 		public void i_Home (Command cmd, Action<Response> rd)
 		{
 
-            if (cmd.getCommandName() != commandNameType.HomeCommand)
+            if (cmd.getCommandName() != commandNameType.Home)
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.Home"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.Home"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -454,7 +454,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 // Home waits on internal tag -1. i_WpcHomeStatus later completes it, so any other
                 // command using -1 must not be pending at the same time.
                 execQ.Add(tq.Tag.getTagNumber(), tq);
-                Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.HomeCommand);
+                Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.Home);
                 tq.Tags.Add(cmd1.getTag().getTagNumber(), new Transaction(cmd1));       // add command
 
                 err = DoHome();
@@ -469,8 +469,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_Busy, "ServerIpp.Server.WPCServerManager.Home"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.WPCServerManager.Home"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
 		}
@@ -499,12 +499,12 @@ namespace Vallerix.Cmm.Server.Ipp
         // I/S IN
         public void i_GoTo (Command cmd, Action<Response> rd)
 		{
-            if (cmd.getCommandName() != Vallerix.Cmm.Server.Interface.commandNameType.GoToCommand)
+            if (cmd.getCommandName() != Vallerix.Cmm.Server.Interface.commandNameType.GoTo)
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.GoTo"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.GoTo"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -514,8 +514,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.GoTo"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.GoTo"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -549,8 +549,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(gtc.getTag(), errorNameType.ERROR_Busy, "ServerIpp.Server.WPCServerManager.GoTo"));
-                    rd.Invoke(new Response(gtc.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(gtc.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.WPCServerManager.GoTo"));
+                    rd.Invoke(new Response(gtc.getTag(), responseNameType.Complete));
                 }
             }
         }
@@ -586,12 +586,12 @@ namespace Vallerix.Cmm.Server.Ipp
 		// I/S IN
 		public void i_PtMeas (Command cmd, Action<Response> rd)
 		{		    
-            if (cmd.getCommandName() != commandNameType.PtMeasCommand)
+            if (cmd.getCommandName() != commandNameType.PtMeas)
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.PtMeas"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.PtMeas"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -601,8 +601,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.PtMeas"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.PtMeas"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -631,8 +631,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(pmc.getTag(), errorNameType.ERROR_Busy, "ServerIpp.Server.WPCServerManager.PtMeas"));
-                    rd.Invoke(new Response(pmc.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(pmc.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.WPCServerManager.PtMeas"));
+                    rd.Invoke(new Response(pmc.getTag(), responseNameType.Complete));
                 }
             }
 
@@ -667,12 +667,12 @@ namespace Vallerix.Cmm.Server.Ipp
 		// I/S IN
 		public void i_EnableUser (Command cmd, Action<Response> rd)
 		{
-            if (cmd.getCommandName() != commandNameType.EnableUserCommand)
+            if (cmd.getCommandName() != commandNameType.EnableUser)
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.EnableUser"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.EnableUser"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -683,7 +683,7 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -718,8 +718,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_Busy, "ServerIpp.Server.WPCServerManager.EnableUser"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.WPCServerManager.EnableUser"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
 		}
@@ -727,12 +727,12 @@ namespace Vallerix.Cmm.Server.Ipp
 		// I/S IN
 		public void i_DisableUser (Command cmd, Action<Response> rd)
 		{
-            if (cmd.getCommandName() != commandNameType.DisableUserCommand)
+            if (cmd.getCommandName() != commandNameType.DisableUser)
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.DisableUser"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.DisableUser"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -742,7 +742,7 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -774,8 +774,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_Busy, "ServerIpp.Server.WPCServerManager.DisableUser"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.WPCServerManager.DisableUser"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
         }
@@ -830,12 +830,12 @@ namespace Vallerix.Cmm.Server.Ipp
         {
 		    const String s = "Tool";
 
-            if (cmd.getCommandName() != commandNameType.SetToolCommand)
+            if (cmd.getCommandName() != commandNameType.SetTool)
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.SetTool"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.SetTool"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -845,8 +845,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.SetTool"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.SetTool"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -944,8 +944,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_Busy, "ServerIpp.Server.WPCServerManager.SetTool"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.WPCServerManager.SetTool"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
 		}
@@ -1004,19 +1004,19 @@ namespace Vallerix.Cmm.Server.Ipp
                 int tag = tq.Tag.getTagNumber();
                 switch (cmd.getCommandName())
                 {
-                    case commandNameType.GetPropCommand:
+                    case commandNameType.GetProp:
                         GetPropCommand gpc = cmd as GetPropCommand;
                         if (gpc == null)
                         {
                             if (rd != null)
                             {
-                                rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.GetProp"));
+                                rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.GetProp"));
                             }
                         }
                         else
                         {
                             LastErrorType err;
-                            GetPropResponse gpr = new GetPropResponse(tag, tagIdType.Action);         // create response
+                            GetPropResponse gpr = new GetPropResponse(tag, tagIdType.CommandTag);         // create response
                             Response r1 = null;
                             Int32 i;
                             // Stops at the first property that fails. Values already collected are
@@ -1064,14 +1064,14 @@ namespace Vallerix.Cmm.Server.Ipp
                                         tResponse resp = config.SetProp(null, name, value);
                                         if (resp.Code == -1)
                                         {
-                                            r1 = new ErrorResponse(cmd.getTag(), errorNameType.ERROR_PropertyNotSupported, "ServerIpp.Server.WPCServerManager.GetProp Error on config.SetProp("
+                                            r1 = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.GetProp Error on config.SetProp("
                                                 + name + ", " + value + ") message: " + resp.ErrorResponse.Text);
                                         }
                                     }
                                 }
                                 else
                                 {
-                                    r1 = new ErrorResponse(cmd.getTag(), errorNameType.ERROR_PropertyNotSupported, "ServerIpp.Server.WPCServerManager.GetProp");
+                                    r1 = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.GetProp");
                                 }
                                 if (r1 != null)
                                 {
@@ -1091,14 +1091,14 @@ namespace Vallerix.Cmm.Server.Ipp
                             }
                         }
                         break;
-                    case commandNameType.SetPropCommand:
+                    case commandNameType.SetProp:
 
                         SetPropCommand spc = cmd as SetPropCommand;
                         if (spc == null)
                         {
                             if (rd != null)
                             {
-                                rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.SetProp"));
+                                rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.SetProp"));
                             }
                         }
                         else
@@ -1128,14 +1128,14 @@ namespace Vallerix.Cmm.Server.Ipp
                                         tResponse resp = config.SetProp(null, name, value);
                                         if (resp.Code == -1)
                                         {
-                                            r1 = new ErrorResponse(cmd.getTag(), errorNameType.ERROR_PropertyNotSupported, "ServerIpp.Server.WPCServerManager.SetProp Error on config.SetProp("
+                                            r1 = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.SetProp Error on config.SetProp("
                                                 + name + ", " + value + ") message: " + resp.ErrorResponse.Text);
                                         }
                                     }
                                 }
                                 else
                                 {
-                                    r1 = new ErrorResponse(cmd.getTag(), errorNameType.ERROR_PropertyNotSupported, "ServerIpp.Server.WPCServerManager.SetProp");
+                                    r1 = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.SetProp");
                                 }
                                 if (r1 != null)
                                 {
@@ -1154,13 +1154,13 @@ namespace Vallerix.Cmm.Server.Ipp
                         }
                         break;
 
-                    case commandNameType.EnumAllPropCommand:
+                    case commandNameType.EnumAllProp:
                         EnumAllPropCommand eapc = cmd as EnumAllPropCommand;
                         if (eapc == null)
                         {
                             if (rd != null)
                             {
-                                rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.EnumAllProp"));
+                                rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.EnumAllProp"));
                             }
                         }
                         else
@@ -1195,7 +1195,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                 }
                                 else
                                 {
-                                    r1 = new ErrorResponse(cmd.getTag(), errorNameType.ERROR_PropertyNotSupported, "ServerIpp.Server.WPCServerManager.EnumAllProp");
+                                    r1 = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.EnumAllProp");
                                 }
                                 if (r1 != null)
                                 {
@@ -1209,13 +1209,13 @@ namespace Vallerix.Cmm.Server.Ipp
                         }
                         break;
 
-                    case commandNameType.EnumPropCommand:
+                    case commandNameType.EnumProp:
                         EnumPropCommand epc = cmd as EnumPropCommand;
                         if (epc == null)
                         {
                             if (rd != null)
                             {
-                                rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.EnumProp"));
+                                rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.EnumProp"));
                             }
                         }
                         else
@@ -1246,7 +1246,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                 }
                                 else
                                 {
-                                    r1 = new ErrorResponse(cmd.getTag(), errorNameType.ERROR_PropertyNotSupported, "ServerIpp.Server.WPCServerManager.EnumProp");
+                                    r1 = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.EnumProp");
                                 }
                                 if (r1 != null)
                                 {
@@ -1262,20 +1262,20 @@ namespace Vallerix.Cmm.Server.Ipp
                     default:
                         if (rd != null)
                         {
-                            rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_PropertyNotSupported, "ServerIpp.Server.WPCServerManager.Prop"));
+                            rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.Prop"));
                         }
                         break;
                 }
                 // Every accepted property command ends with PartComplete here, whichever branch
                 // ran.
-                rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
             }
             else
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_Busy, "ServerIpp.Server.WPCServerManager.Prop"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.WPCServerManager.Prop"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
 		}
@@ -1408,35 +1408,35 @@ namespace Vallerix.Cmm.Server.Ipp
                     case CMM_ERROR.CMM_ERROR_OK:
                         // An OK report is still forwarded as an Internal-tag error response, with
                         // ERROR_Unknown.
-                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.Internal, errorNameType.ERROR_Unknown, ""));
+                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.EventTag, errorNameType.Unknown, ""));
                         break;
                     case CMM_ERROR.CMM_ERROR_POWERON:
-                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.Internal, errorNameType.ERROR_POWERON, ""));
+                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.EventTag, errorNameType.MachineInErrorState, ""));
                         break;
                     case CMM_ERROR.CMM_ERROR_EMERGENCY:
-                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.Internal, errorNameType.ERROR_EMERGENCY, ""));
+                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.EventTag, errorNameType.EmergencyStop, ""));
                         break;
                     case CMM_ERROR.CMM_ERROR_NOTRUNNING:
-                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.Internal, errorNameType.ERROR_NOTRUNNING, ""));
+                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.EventTag, errorNameType.MachineInErrorState, ""));
                         break;
                     case CMM_ERROR.CMM_ERROR_REQUEST:
-                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.Internal, errorNameType.ERROR_REQUEST, ""));
+                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.EventTag, errorNameType.IllegalCommand, ""));
                         break;
                     case CMM_ERROR.CMM_ERROR_RANGE:
-                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.Internal, errorNameType.ERROR_RANGE, ""));
+                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.EventTag, errorNameType.ArgumentOutOfRange, ""));
                         break;
                     case CMM_ERROR.CMM_ERROR_CONTROL:
                     case CMM_ERROR.CMM_ERROR_CONTROL2:
                     case CMM_ERROR.CMM_ERROR_CONTROL3:
-                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.Internal, errorNameType.ERROR_CONTROL, "Control position error"));
+                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.EventTag, errorNameType.ControllerCommFailure, "Control position error"));
                         break;
                     case CMM_ERROR.CMM_ERROR_AXISLAG:
                     case CMM_ERROR.CMM_ERROR_AXISLAG2:
                     case CMM_ERROR.CMM_ERROR_AXISLAG3:
-                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.Internal, errorNameType.ERROR_CONTROL, "Axis counter error"));
+                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.EventTag, errorNameType.ControllerCommFailure, "Axis counter error"));
                         break;
                     default:
-                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.Internal, errorNameType.ERROR_OperationFailed, "Generic controller error"));
+                        o_Status(new ErrorResponse(0, Vallerix.Cmm.Server.Interface.tagIdType.EventTag, errorNameType.ErrorProcessingMethod, "Generic controller error"));
                         break;
                 }
             }
@@ -1457,14 +1457,14 @@ namespace Vallerix.Cmm.Server.Ipp
         {
             // Rebuilds the -1 tag used by i_Home, so these responses reach the pending Home
             // transaction through i_Response.
-            Command cmd = new Command(-1, commandNameType.HomeCommand);
+            Command cmd = new Command(-1, commandNameType.Home);
             switch (cmmStatus)
             {
                 case CMM_HOME_STATUS.CMM_HOME_ERROR:
                     {
                         // fake response, only for internal tag. The real response will be sent to driver client as response to home command
                         i_Response(new ErrorResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType(),
-                            errorNameType.ERROR_REFERENCE, "ServerIpp.Server.WPCServerManager.Home"));
+                            errorNameType.ErrorDuringHome, "ServerIpp.Server.WPCServerManager.Home"));
                         i_Response(new CompleteResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType()));
                         isHomed = false;
                         break;
@@ -1477,7 +1477,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
                 case CMM_HOME_STATUS.CMM_HOME_ABORT:
                     // fake response, only for internal tag. The real response will be sent to driver client as response to home command
-                    i_Response(new ErrorResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType(), errorNameType.ERROR_Aborted, "ServerIpp.Server.WPCServerManager.Home"));
+                    i_Response(new ErrorResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType(), errorNameType.TransactionAborted, "ServerIpp.Server.WPCServerManager.Home"));
                     i_Response(new CompleteResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType()));
                     isHomed = false;
                     break;
@@ -1488,7 +1488,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     break;
                 default:
                     // fake response, only for internal tag. The real response will be sent to driver client as response to home command
-                    i_Response(new ErrorResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType(), errorNameType.ERROR_REFERENCE, "ServerIpp.Server.WPCServerManager.Home"));
+                    i_Response(new ErrorResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType(), errorNameType.ErrorDuringHome, "ServerIpp.Server.WPCServerManager.Home"));
                     i_Response(new CompleteResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType()));
                     isHomed = false;
                     break;
@@ -1506,7 +1506,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 case EOM_STATUS.EOM_BUSY:
                 case EOM_STATUS.EOM_MORE:
                     // Abortable
-                    i_Response(new Response(tag, tagIdType.Action, responseNameType.PartComplete));
+                    i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                     return;
                 
                 // End of move raises only the o_GoTo event. No response goes to the transaction.
@@ -1519,42 +1519,42 @@ namespace Vallerix.Cmm.Server.Ipp
 
                 case EOM_STATUS.EOM_ERROR:
                     // fake response, only for internal tag. The real response will be sent to driver client as response to goto command
-                    i_Response(new ErrorResponse(tag, tagIdType.Action, errorNameType.ERROR_OperationFailed, "ServerIpp.Server.WPCServerManager.GoTo: Unable to complete movement"));
+                    i_Response(new ErrorResponse(tag, tagIdType.CommandTag, errorNameType.ErrorProcessingMethod, "ServerIpp.Server.WPCServerManager.GoTo: Unable to complete movement"));
                    
                     // fake response, only for internal tag. The real response will be sent to driver client as response to goto command
-                    i_Response(new Response(tag, tagIdType.Action, responseNameType.PartComplete));
+                    i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                     break;
 
                 case EOM_STATUS.EOM_LAG:
                     // fake response, only for internal tag. The real response will be sent to driver client as response to goto command
-                    i_Response(new ErrorResponse(tag, tagIdType.Action, errorNameType.ERROR_RANGE, "ServerIpp.Server.WPCServerManager.GoTo"));
+                    i_Response(new ErrorResponse(tag, tagIdType.CommandTag, errorNameType.ArgumentOutOfRange, "ServerIpp.Server.WPCServerManager.GoTo"));
 
                     // fake response, only for internal tag. The real response will be sent to driver client as response to goto command
-                    i_Response(new Response(tag, tagIdType.Action, responseNameType.PartComplete));
+                    i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                     break;
 
                 case EOM_STATUS.EOM_SFTYTO:
                     // fake response, only for internal tag. The real response will be sent to driver client as response to goto command
-                    i_Response(new ErrorResponse(tag, tagIdType.Action, errorNameType.ERROR_LIMIT, "ServerIpp.Server.WPCServerManager.GoTo"));
+                    i_Response(new ErrorResponse(tag, tagIdType.CommandTag, errorNameType.MachineLimitEncountered, "ServerIpp.Server.WPCServerManager.GoTo"));
                     
                     // fake response, only for internal tag. The real response will be sent to driver client as response to goto command
-                    i_Response(new Response(tag, tagIdType.Action, responseNameType.PartComplete));
+                    i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                     break;
 
                 case EOM_STATUS.EOM_ALARM:
                     // fake response, only for internal tag. The real response will be sent to driver client as response to goto command
-                    i_Response(new ErrorResponse(tag, tagIdType.Action, errorNameType.ERROR_OperationFailed, "ServerIpp.Server.WPCServerManager.GoTo: Unable to complete movement"));
+                    i_Response(new ErrorResponse(tag, tagIdType.CommandTag, errorNameType.ErrorProcessingMethod, "ServerIpp.Server.WPCServerManager.GoTo: Unable to complete movement"));
 
                     // fake response, only for internal tag. The real response will be sent to driver client as response to goto command
-                    i_Response(new Response(tag, tagIdType.Action, responseNameType.PartComplete));
+                    i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                     break;
 
                 case EOM_STATUS.EOM_OT:
                     // fake response, only for internal tag. The real response will be sent to driver client as response to goto command
-                    i_Response(new ErrorResponse(tag, tagIdType.Action, errorNameType.ERROR_Aborted, "ServerIpp.Server.WPCServerManager.GoTo"));
+                    i_Response(new ErrorResponse(tag, tagIdType.CommandTag, errorNameType.TransactionAborted, "ServerIpp.Server.WPCServerManager.GoTo"));
 
                     // fake response, only for internal tag. The real response will be sent to driver client as response to goto command
-                    i_Response(new Response(tag, tagIdType.Action, responseNameType.PartComplete));
+                    i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                     break;
 
                 // Unlisted statuses send nothing, so a pending GoTo stays in execQ.
@@ -1599,7 +1599,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
                     // The points are sent before PartComplete so they reach the client while the
                     // transaction is still in execQ. Points sent after it would find no match.
-                    i_Response(new Response(tag, tagIdType.Action, responseNameType.PartComplete));
+                    i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                     break;
 
                 // Single-point notifications go only to the o_PtMeas event and are not routed to
@@ -1633,8 +1633,8 @@ namespace Vallerix.Cmm.Server.Ipp
 
                     // Error follows the points and comes before PartComplete, so HasError is set
                     // before the transaction closes.
-                    i_Response(new ErrorResponse(tag, tagIdType.Action, errorNameType.ERROR_PROBE, "ServerIpp.Server.WPCServerManager.PtMeas"));
-                    i_Response(new Response(tag, tagIdType.Action, responseNameType.PartComplete));
+                    i_Response(new ErrorResponse(tag, tagIdType.CommandTag, errorNameType.ProbeNotArmed, "ServerIpp.Server.WPCServerManager.PtMeas"));
+                    i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                     break;
 
                 case MEAS_STATUS.MEAS_ABORT:
@@ -1647,8 +1647,8 @@ namespace Vallerix.Cmm.Server.Ipp
                             p.X, p.Y, p.Z));
                     }
 
-                    i_Response(new ErrorResponse(tag, tagIdType.Action, errorNameType.ERROR_OperationFailed, "ServerIpp.Server.WPCServerManager.PtMeas: Measure aborted"));
-                    i_Response(new Response(tag, tagIdType.Action, responseNameType.PartComplete));
+                    i_Response(new ErrorResponse(tag, tagIdType.CommandTag, errorNameType.ErrorProcessingMethod, "ServerIpp.Server.WPCServerManager.PtMeas: Measure aborted"));
+                    i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                     break;
 
                 case MEAS_STATUS.MEAS_TO:
@@ -1661,8 +1661,8 @@ namespace Vallerix.Cmm.Server.Ipp
                             p.X, p.Y, p.Z));
                     }
                     
-                    i_Response(new ErrorResponse(tag, tagIdType.Action, errorNameType.ERROR_LIMIT, "ServerIpp.Server.WPCServerManager.PtMeas"));
-                    i_Response(new Response(tag, tagIdType.Action, responseNameType.PartComplete));
+                    i_Response(new ErrorResponse(tag, tagIdType.CommandTag, errorNameType.MachineLimitEncountered, "ServerIpp.Server.WPCServerManager.PtMeas"));
+                    i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                     break;
 
                 case MEAS_STATUS.MEAS_SFTYTO:
@@ -1679,15 +1679,15 @@ namespace Vallerix.Cmm.Server.Ipp
                                 p.X, p.Y, p.Z));
                         }
                         
-                        i_Response(new ErrorResponse(tag, tagIdType.Action, errorNameType.ERROR_OperationFailed, "ServerIpp.Server.WPCServerManager.PtMeas: Unable to complete measure"));
-                        i_Response(new Response(tag, tagIdType.Action, responseNameType.PartComplete));
+                        i_Response(new ErrorResponse(tag, tagIdType.CommandTag, errorNameType.ErrorProcessingMethod, "ServerIpp.Server.WPCServerManager.PtMeas: Unable to complete measure"));
+                        i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                         break;
                     }
                 // A stylus status reports ERROR_Aborted and sends no points.
                 case MEAS_STATUS.MEAS_STYLUS:
                     {
-                        i_Response(new ErrorResponse(tag, tagIdType.Action, errorNameType.ERROR_Aborted, "ServerIpp.Server.WPCServerManager.PtMeas"));
-                        i_Response(new Response(tag, tagIdType.Action, responseNameType.PartComplete));
+                        i_Response(new ErrorResponse(tag, tagIdType.CommandTag, errorNameType.TransactionAborted, "ServerIpp.Server.WPCServerManager.PtMeas"));
+                        i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                         break;
                     }
                 // Unlisted statuses send nothing, and the measurement transaction stays pending.
@@ -1711,7 +1711,7 @@ namespace Vallerix.Cmm.Server.Ipp
         /// </summary>
         public void i_Response(Response r)
         {
-            int tag = r.getTag().getTagType() == tagIdType.Action ? r.getTag().getTagNumber() : -r.getTag().getTagNumber();
+            int tag = r.getTag().getTagType() == tagIdType.CommandTag ? r.getTag().getTagNumber() : -r.getTag().getTagNumber();
             // Iterates over a copy because completing a transaction removes it from execQ inside
             // the loop.
             List<TransactionInternal> list = new List<TransactionInternal>(execQ.Values);
@@ -1729,18 +1729,18 @@ namespace Vallerix.Cmm.Server.Ipp
                     // PartComplete closes only its own sub-tag. The transaction is removed and
                     // disposed once no sub-tags remain. The response is still passed to rd after
                     // the disposal.
-                    if (r.getResponseName() == responseNameType.PartComplete)
+                    if (r.getResponseName() == responseNameType.Complete)
                     {
                         tq.Tags.Remove(tag);
                         if (tq.Tags.Count == 0)
                         {
                             OnCommandComplete(tq);
-                            execQ.Remove(tq.Tag.getTagType() == tagIdType.Action ? tq.Tag.getTagNumber() : -tq.Tag.getTagNumber());
+                            execQ.Remove(tq.Tag.getTagType() == tagIdType.CommandTag ? tq.Tag.getTagNumber() : -tq.Tag.getTagNumber());
                             tq.Dispose();
                         }
                     }
 
-                    else if (r.getResponseName() == responseNameType.Error_)
+                    else if (r.getResponseName() == responseNameType.Error)
                     {
                         tq.HasError = true;
                     }
@@ -1771,116 +1771,116 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 case LastErrorType.ComComponentError:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_MemoryOverflow, inErrorCausingMethod + ": Driver component communication error");
+                        errorNameType.BufferFull, inErrorCausingMethod + ": Driver component communication error");
                     break;
                 case LastErrorType.MissingServerConfigFile:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_MemoryOverflow, inErrorCausingMethod + ": Missing or bad Server ConfigManClass.Config file");
+                        errorNameType.BufferFull, inErrorCausingMethod + ": Missing or bad Server ConfigManClass.Config file");
                     break;
                 case LastErrorType.MissingDriverConfigFile:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_MemoryOverflow, inErrorCausingMethod + ": Missing or bad Driver ConfigManClass.Config file");
+                        errorNameType.BufferFull, inErrorCausingMethod + ": Missing or bad Driver ConfigManClass.Config file");
                     break;
                 case LastErrorType.MissingControlConfigFile:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_MemoryOverflow, inErrorCausingMethod + ": Missing or bad Vallerix Control ConfigManClass.Config file");
+                        errorNameType.BufferFull, inErrorCausingMethod + ": Missing or bad Vallerix Control ConfigManClass.Config file");
                     break;
 
                 case LastErrorType.ComunicationError:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_NOTRUNNING, inErrorCausingMethod + ": Error on Vallerix Control communication");
+                        errorNameType.MachineInErrorState, inErrorCausingMethod + ": Error on Vallerix Control communication");
                     break;
 
                 case LastErrorType.InitNeverDone:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_COMMAND, inErrorCausingMethod + ": Initialization never done");
+                        errorNameType.IllegalCommand, inErrorCausingMethod + ": Initialization never done");
                     break;
 
                 case LastErrorType.InitAlreadyDone:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_COMMAND, inErrorCausingMethod + ": Initialization already done");				
+                        errorNameType.IllegalCommand, inErrorCausingMethod + ": Initialization already done");				
                     break;
 
                 case LastErrorType.PHNotPresent:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_NOTRUNNING, inErrorCausingMethod + ": PH not present or not configured");
+                        errorNameType.MachineInErrorState, inErrorCausingMethod + ": PH not present or not configured");
                     break;
 
                 case LastErrorType.Unknown_Control:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_OperationFailed, inErrorCausingMethod + ": Unknown_Control : the controller type is unknown");
+                        errorNameType.ErrorProcessingMethod, inErrorCausingMethod + ": Unknown_Control : the controller type is unknown");
                     break;
 
                 case LastErrorType.Control_Mismatch:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_OperationFailed, inErrorCausingMethod + ": Control_Mismatch : current controller mismatches with configured type");
+                        errorNameType.ErrorProcessingMethod, inErrorCausingMethod + ": Control_Mismatch : current controller mismatches with configured type");
                     break;
 
                 case LastErrorType.Interface_Error:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_OperationFailed, inErrorCausingMethod + ": Interface_Error : generic interface error");
+                        errorNameType.ErrorProcessingMethod, inErrorCausingMethod + ": Interface_Error : generic interface error");
                     break;
 
                 case LastErrorType.Runtime_Not_Running:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_OperationFailed, inErrorCausingMethod + ": Runtime_Not_Running : controller firmware not running or not updated");
+                        errorNameType.ErrorProcessingMethod, inErrorCausingMethod + ": Runtime_Not_Running : controller firmware not running or not updated");
                     break;
 
                 case LastErrorType.PowerOnFail:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_OperationFailed, inErrorCausingMethod + ": Power-ON Fail : check controller error status");
+                        errorNameType.ErrorProcessingMethod, inErrorCausingMethod + ": Power-ON Fail : check controller error status");
                     break;
 
                 case LastErrorType.AutoModeSetFail:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_OperationFailed, inErrorCausingMethod + ": Unable to set controller in Auto mode");
+                        errorNameType.ErrorProcessingMethod, inErrorCausingMethod + ": Unable to set controller in Auto mode");
                     break;
 
                 case LastErrorType.JogModeSetFail:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_OperationFailed, inErrorCausingMethod + ": Unable to set controller in Joystick mode");
+                        errorNameType.ErrorProcessingMethod, inErrorCausingMethod + ": Unable to set controller in Joystick mode");
                     break;
 
                 case LastErrorType.NotValidRequest:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_OperationFailed, inErrorCausingMethod + ": Unable to change Joystick/Auto mode");
+                        errorNameType.ErrorProcessingMethod, inErrorCausingMethod + ": Unable to change Joystick/Auto mode");
                     break;
 
                 case LastErrorType.ConfigFileError:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_OperationFailed, inErrorCausingMethod + ": Error in .PMC configuration file");
+                        errorNameType.ErrorProcessingMethod, inErrorCausingMethod + ": Error in .PMC configuration file");
                     break;
                 case LastErrorType.WPCTimeout:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_OperationFailed, inErrorCausingMethod + ": WPC Timeout");
+                        errorNameType.ErrorProcessingMethod, inErrorCausingMethod + ": WPC Timeout");
                     break;
                 case LastErrorType.UnableToDoHome:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_REFERENCE, inErrorCausingMethod + ": Unable to do home procedure");
+                        errorNameType.ErrorDuringHome, inErrorCausingMethod + ": Unable to do home procedure");
                     break;
                 case LastErrorType.UnableToDoCalibrate:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_CALIBRATE, inErrorCausingMethod + ": Unable to do calibration procedure");
+                        errorNameType.CustErrorDuringCalibrate, inErrorCausingMethod + ": Unable to do calibration procedure");
                     break;
                 case LastErrorType.UnableToDoQualify:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_CALIBRATE, inErrorCausingMethod + ": Unable to do qualification procedure");
+                        errorNameType.CustErrorDuringCalibrate, inErrorCausingMethod + ": Unable to do qualification procedure");
                     break;
                 case LastErrorType.GenericDrvError:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_COMMAND, inErrorCausingMethod + ": Generic driver error");
+                        errorNameType.IllegalCommand, inErrorCausingMethod + ": Generic driver error");
                     break;
                 case LastErrorType.GenericError:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_COMMAND, inErrorCausingMethod + ": Generic error");
+                        errorNameType.IllegalCommand, inErrorCausingMethod + ": Generic error");
                     break;
                 case LastErrorType.UnsupportedCommand:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_NotAvailable, inErrorCausingMethod);
+                        errorNameType.BadProperty, inErrorCausingMethod);
                     break;
                 default:
                     response = new ErrorResponse(tag.getTagNumber(), tag.getTagType(),
-                        errorNameType.ERROR_OperationFailed, inErrorCausingMethod + ": Unable to initialize controller. Check if controller is powered and reset error status");
+                        errorNameType.ErrorProcessingMethod, inErrorCausingMethod + ": Unable to initialize controller. Check if controller is powered and reset error status");
                     break;
             }
             return response;
@@ -1890,12 +1890,12 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_Calibrate(Command cmd, Action<Response> rd)
         {
-            if (cmd.getCommandName() != commandNameType.CalibrateCommand)
+            if (cmd.getCommandName() != commandNameType.Calibrate)
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.Calibrate"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.Calibrate"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -1905,8 +1905,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.Calibrate"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.Calibrate"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -1934,8 +1934,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_CALIBRATE, "ServerIpp.Server.WPCServerManager.Calibrate: Parameter Sphere.Diameter/Radius is missing"));
-                        rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                        rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrorDuringCalibrate, "ServerIpp.Server.WPCServerManager.Calibrate: Parameter Sphere.Diameter/Radius is missing"));
+                        rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                     }
                     return;
                 }
@@ -1944,7 +1944,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 execQ.Add(tq.Tag.getTagNumber(), tq);
                 // Uses internal tag -1, the same tag as Home and Align. i_WpcCalibrated answers on
                 // it.
-                Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.CalibrateCommand);
+                Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.Calibrate);
                 tq.Tags.Add(cmd1.getTag().getTagNumber(), new Transaction(cmd1));       // add command
 
                 err = DoCalibrate(arg);
@@ -1959,8 +1959,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_Busy, "ServerIpp.Server.WPCServerManager.Calibrate"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.WPCServerManager.Calibrate"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
 
@@ -1990,12 +1990,12 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_Qualify(Command cmd, Action<Response> rd)
         {
-            if (cmd.getCommandName() != commandNameType.QualifyCommand)
+            if (cmd.getCommandName() != commandNameType.Qualify)
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.Qualify"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.Qualify"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -2005,8 +2005,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.Qualify"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.Qualify"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -2030,8 +2030,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_CALIBRATE, "ServerIpp.Server.WPCServerManager.Qualify: Parameter Sphere.Diameter/Radius is missing"));
-                        rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                        rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrorDuringCalibrate, "ServerIpp.Server.WPCServerManager.Qualify: Parameter Sphere.Diameter/Radius is missing"));
+                        rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                     }
                     return;
                 }
@@ -2049,15 +2049,15 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     if (rd != null)
                     {
-                        rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_CALIBRATE, "ServerIpp.Server.WPCServerManager.Qualify: Parameter Sphere.Center is missing"));
-                        rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                        rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrorDuringCalibrate, "ServerIpp.Server.WPCServerManager.Qualify: Parameter Sphere.Center is missing"));
+                        rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                     }
                     return;
                 }
 
                 TransactionInternal tq = new TransactionInternal(cmd, rd);              // create internal transaction
                 execQ.Add(tq.Tag.getTagNumber(), tq);
-                Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.QualifyCommand);
+                Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.Qualify);
                 tq.Tags.Add(cmd1.getTag().getTagNumber(), new Transaction(cmd1));       // add command
 
                 err = DoQualify(arg);
@@ -2072,8 +2072,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_Busy, "ServerIpp.Server.WPCServerManager.Qualify"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.WPCServerManager.Qualify"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
         }
@@ -2102,12 +2102,12 @@ namespace Vallerix.Cmm.Server.Ipp
         {
             // Complete is sent after the switch for every status, including CALIB_BUSY. Any status
             // closes the calibration transaction.
-            Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.CalibrateCommand);
+            Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.Calibrate);
             switch (status)
             {
                 case CALIB_RETURN_CODE.CALIB_ERROR:
                     i_Response(new ErrorResponse(cmd1.getTag().getTagNumber(), cmd1.getTag().getTagType(),
-                        errorNameType.ERROR_CALIBRATE, "ServerIpp.Server.WPCServerManager.Calibrate"));
+                        errorNameType.CustErrorDuringCalibrate, "ServerIpp.Server.WPCServerManager.Calibrate"));
                     break;
                 case CALIB_RETURN_CODE.CALIB_FINISH:
                     // The result carries the sigma value and the measured sphere center.
@@ -2116,13 +2116,13 @@ namespace Vallerix.Cmm.Server.Ipp
                     break;
                 case CALIB_RETURN_CODE.CALIB_ABORT:
                     i_Response(new ErrorResponse(cmd1.getTag().getTagNumber(), cmd1.getTag().getTagType(),
-                        errorNameType.ERROR_Aborted, "ServerIpp.Server.WPCServerManager.Calibrate"));
+                        errorNameType.TransactionAborted, "ServerIpp.Server.WPCServerManager.Calibrate"));
                     break;
                 case CALIB_RETURN_CODE.CALIB_BUSY:
                     break;
                 default:
                     i_Response(new ErrorResponse(cmd1.getTag().getTagNumber(), cmd1.getTag().getTagType(),
-                        errorNameType.ERROR_CALIBRATE, "ServerIpp.Server.WPCServerManager.Calibrate"));
+                        errorNameType.CustErrorDuringCalibrate, "ServerIpp.Server.WPCServerManager.Calibrate"));
                     break;
             }
             i_Response(new CompleteResponse(cmd1.getTag().getTagNumber(), cmd1.getTag().getTagType()));
@@ -2132,12 +2132,12 @@ namespace Vallerix.Cmm.Server.Ipp
         {
             // As with calibration, every status, including CALIB_BUSY, ends with Complete on tag
             // -1.
-            Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.QualifyCommand);
+            Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.Qualify);
             switch (status)
             {
                 case CALIB_RETURN_CODE.CALIB_ERROR:
                     i_Response(new ErrorResponse(cmd1.getTag().getTagNumber(), cmd1.getTag().getTagType(),
-                        errorNameType.ERROR_CALIBRATE, "ServerIpp.Server.WPCServerManager.Qualify"));
+                        errorNameType.CustErrorDuringCalibrate, "ServerIpp.Server.WPCServerManager.Qualify"));
                     break;
                 case CALIB_RETURN_CODE.CALIB_FINISH:
                     i_Response(new QualifyResponse(cmd1.getTag().getTagNumber(), result.SigmaValue,
@@ -2146,13 +2146,13 @@ namespace Vallerix.Cmm.Server.Ipp
                     break;
                 case CALIB_RETURN_CODE.CALIB_ABORT:
                     i_Response(new ErrorResponse(cmd1.getTag().getTagNumber(), cmd1.getTag().getTagType(),
-                        errorNameType.ERROR_Aborted, "ServerIpp.Server.WPCServerManager.Qualify"));
+                        errorNameType.TransactionAborted, "ServerIpp.Server.WPCServerManager.Qualify"));
                     break;
                 case CALIB_RETURN_CODE.CALIB_BUSY:
                     break;
                 default:
                     i_Response(new ErrorResponse(cmd1.getTag().getTagNumber(), cmd1.getTag().getTagType(),
-                        errorNameType.ERROR_CALIBRATE, "ServerIpp.Server.WPCServerManager.Qualify"));
+                        errorNameType.CustErrorDuringCalibrate, "ServerIpp.Server.WPCServerManager.Qualify"));
                     break;
             }
             i_Response(new CompleteResponse(cmd1.getTag().getTagNumber(), cmd1.getTag().getTagType()));
@@ -2160,12 +2160,12 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_AlignTool(Command cmd, Action<Response> rd)
         {
-            if (cmd.getCommandName() != commandNameType.AlignCommand)
+            if (cmd.getCommandName() != commandNameType.AlignTool)
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.AlignTool"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.AlignTool"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -2175,8 +2175,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.Tool.AlignTool"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.Tool.AlignTool"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
                 return;
             }
@@ -2198,7 +2198,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     TransactionInternal tq = new TransactionInternal(cmd, rd);              // create internal transaction
                     execQ.Add(tq.Tag.getTagNumber(), tq);
                     // Alignment waits on internal tag -1, and i_WpcToolAligned answers on it.
-                    Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.AlignCommand);
+                    Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.AlignTool);
                     tq.Tags.Add(cmd1.getTag().getTagNumber(), new Transaction(cmd1));       // add command
 
                     err = DoAlign(arg);
@@ -2214,7 +2214,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     // no probe head: nothing to align
                     if (rd != null)
                     {
-                        rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                        rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                     }
                 }
             }
@@ -2222,8 +2222,8 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_Busy, "ServerIpp.Server.WPCServerManager.AlignTool"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.WPCServerManager.AlignTool"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
         }
@@ -2249,13 +2249,13 @@ namespace Vallerix.Cmm.Server.Ipp
 
         public void i_WpcToolAligned(CMM_ALIGN_STATUS status)
         {
-            Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.AlignCommand);
+            Command cmd1 = new Command(-1, Vallerix.Cmm.Server.Interface.commandNameType.AlignTool);
             switch (status)
             {
                 case CMM_ALIGN_STATUS.CMM_ALIGN_ERROR:
                     {
                         i_Response(new ErrorResponse(cmd1.getTag().getTagNumber(), cmd1.getTag().getTagType(),
-                                    errorNameType.ERROR_ALIGN, "ServerIpp.Server.WPCServerManager.AlignTool"));
+                                    errorNameType.ToolNotAlignable, "ServerIpp.Server.WPCServerManager.AlignTool"));
                         i_Response(new CompleteResponse(cmd1.getTag().getTagNumber(), cmd1.getTag().getTagType()));
                     }
                     break;
@@ -2270,7 +2270,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
                 default:
                     i_Response(new ErrorResponse(cmd1.getTag().getTagNumber(), cmd1.getTag().getTagType(), 
-                        errorNameType.ERROR_ALIGN, "ServerIpp.Server.WPCServerManager.AlignTool"));
+                        errorNameType.ToolNotAlignable, "ServerIpp.Server.WPCServerManager.AlignTool"));
                     i_Response(new CompleteResponse(cmd1.getTag().getTagNumber(), cmd1.getTag().getTagType()));
                     break;
             }
@@ -2281,12 +2281,12 @@ namespace Vallerix.Cmm.Server.Ipp
         {
             // Only tag -3 matters for matching the pending Abort transaction in i_Response. The
             // command name given here plays no part in that match.
-            Command cmd = new Command(-3, Vallerix.Cmm.Server.Interface.commandNameType.AlignCommand);
+            Command cmd = new Command(-3, Vallerix.Cmm.Server.Interface.commandNameType.AlignTool);
             switch (status)
             {
                 case CMM_ABORT_STATUS.CMM_ABORT_ERROR:
                     // fake response, only for internal tag. The real response will be sent to driver client as response to abort command
-                    i_Response(new ErrorResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType(), errorNameType.ERROR_Aborted, "ServerIpp.Server.WPCServerManager.Abort"));
+                    i_Response(new ErrorResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType(), errorNameType.TransactionAborted, "ServerIpp.Server.WPCServerManager.Abort"));
                     i_Response(new CompleteResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType()));
                     break;
                   
@@ -2301,7 +2301,7 @@ namespace Vallerix.Cmm.Server.Ipp
                
                 default:
                     // fake response, only for internal tag. The real response will be sent to driver client as response to abort command
-                    i_Response(new ErrorResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType(), errorNameType.ERROR_Aborted, "ServerIpp.Server.WPCServerManager.Abort"));
+                    i_Response(new ErrorResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType(), errorNameType.TransactionAborted, "ServerIpp.Server.WPCServerManager.Abort"));
                     i_Response(new CompleteResponse(cmd.getTag().getTagNumber(), cmd.getTag().getTagType()));
                     break;
             }
@@ -2322,14 +2322,14 @@ namespace Vallerix.Cmm.Server.Ipp
                 int tag = tq.Tag.getTagNumber();
                 switch (cmd.getCommandName())
                 {
-                    case commandNameType.ControllerSendCommand:
+                    case commandNameType.ControllerSend:
                         {
                             ControllerSendCommand gpc = cmd as ControllerSendCommand;
                             if (gpc == null)
                             {
                                 if (rd != null)
                                 {
-                                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.ControllerSend"));
+                                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.ControllerSend"));
                                 }
                             }
                             else
@@ -2351,7 +2351,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                     }
                                     else
                                     {
-                                        r1 = new ErrorResponse(cmd.getTag(), errorNameType.ERROR_PropertyNotSupported, "ServerIpp.Server.WPCServerManager.ControllerSend");
+                                        r1 = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.ControllerSend");
                                     }
                                     if (r1 != null)
                                     {
@@ -2373,19 +2373,19 @@ namespace Vallerix.Cmm.Server.Ipp
                             }
                             break;
                         }
-                    case commandNameType.ControllerSendQueryCommand:
+                    case commandNameType.ControllerSendQuery:
                         {
                             ControllerSendQueryCommand gpc = cmd as ControllerSendQueryCommand;
                             if (gpc == null)
                             {
                                 if (rd != null)
                                 {
-                                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.ControllerSendQuery"));
+                                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.ControllerSendQuery"));
                                 }
                             }
                             else
                             {
-                                ControllerSendQueryResponse gpr = new ControllerSendQueryResponse(tag, tagIdType.Action);
+                                ControllerSendQueryResponse gpr = new ControllerSendQueryResponse(tag, tagIdType.CommandTag);
                                 Response r1 = null;
                                 string value = null;
                                 string values = null;
@@ -2402,7 +2402,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                     }
                                     else
                                     {
-                                        r1 = new ErrorResponse(cmd.getTag(), errorNameType.ERROR_PropertyNotSupported, "ServerIpp.Server.WPCServerManager.ControllerSendQuery");
+                                        r1 = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.ControllerSendQuery");
                                     }
                                     if (r1 != null)
                                     {
@@ -2471,14 +2471,14 @@ namespace Vallerix.Cmm.Server.Ipp
                             }
                             break;
                         }
-                    case commandNameType.ControllerSendAssignmentCommand:
+                    case commandNameType.ControllerSendAssignment:
                         {
                             ControllerSendAssignmentCommand gpc = cmd as ControllerSendAssignmentCommand;
                             if (gpc == null)
                             {
                                 if (rd != null)
                                 {
-                                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_NotAvailable, "ServerIpp.Server.WPCServerManager.ControllerSendAssignment"));
+                                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.ControllerSendAssignment"));
                                 }
                             }
                             else
@@ -2499,7 +2499,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                     }
                                     else
                                     {
-                                        r1 = new ErrorResponse(cmd.getTag(), errorNameType.ERROR_PropertyNotSupported, "ServerIpp.Server.WPCServerManager.ControllerSendAssignment");
+                                        r1 = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.ControllerSendAssignment");
                                     }
                                     if (r1 != null)
                                     {
@@ -2522,19 +2522,19 @@ namespace Vallerix.Cmm.Server.Ipp
                     default:
                         if (rd != null)
                         {
-                            rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_PropertyNotSupported, "ServerIpp.Server.WPCServerManager.ControllerSend"));
+                            rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.ControllerSend"));
                         }
                         break;
                 }
                 // Ends every accepted controller command, after any error or query response.
-                rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
             }
             else
             {
                 if (rd != null)
                 {
-                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.ERROR_Busy, "ServerIpp.Server.WPCServerManager.ControllerSend"));
-                    rd.Invoke(new Response(cmd.getTag(), responseNameType.PartComplete));
+                    rd.Invoke(new ErrorResponse(cmd.getTag(), errorNameType.CustErrBadConditions, "ServerIpp.Server.WPCServerManager.ControllerSend"));
+                    rd.Invoke(new Response(cmd.getTag(), responseNameType.Complete));
                 }
             }
         }

@@ -5,6 +5,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.TestRunner
     using System.Linq;
     using System.Threading;
     using System.Threading.Tasks;
+    using TaskExtensions = Meltazo.Calibration.TaskExtensions;
     using Meltazo.Calibration.Devices.Infrastructure;
     using Meltazo.Calibration.Jalvifen.Api;
     using Meltazo.Calibration.Jalvifen.Properties;

@@ -6,6 +6,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.XM60
     using System.Linq;
     using System.Threading;
     using System.Threading.Tasks;
+    using TaskExtensions = Meltazo.Calibration.TaskExtensions;
     using System.Windows.Media.Media3D;
     using Infrastructure;
     using Microsoft.Practices.Prism.PubSubEvents;

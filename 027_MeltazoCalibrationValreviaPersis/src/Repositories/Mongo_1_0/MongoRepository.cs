@@ -20,7 +20,6 @@ using Meltazo.Calibration.Valrevia.Model.Constants;
 using Meltazo.Calibration.Valrevia.Model.Library;
 using Meltazo.Calibration.Valrevia.Model.Machine;
 using Meltazo.Calibration.Valrevia.Model.Test;
-using Meltazo.Calibration.Valrevia.Persistence.Readers;
 using Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0.Models;
 using Meltazo.Calibration.Valrevia.Persistence.Writers;
 using Meltazo.Calibration.Sensors;
@@ -38,6 +37,9 @@ using Meltazo.Calibration.UnitService.Interface;
 using IDatabaseConfigurationService = Meltazo.Calibration.Valrevia.Infrastructure.Library.Services.IDatabaseConfigurationService;
 using Tag = Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0.Models.Tag;
 using Target = Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0.Models.Target;
+using TargetSequenceKind = Meltazo.Calibration.Valrevia.Model.Constants.TargetSequenceKind;
+using SensorStatus = Meltazo.Calibration.Sensors.SensorStatus;
+using SoftwareRecord = Meltazo.Calibration.Valrevia.Model.Library.SoftwareRecord;
 namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
 {
     /// <summary>
@@ -149,6 +151,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
             // Every DateTime is read back as Local kind. The server stores UTC, so timestamps and
             // StartDate reach the analysis model in local time.
             BsonSerializer.RegisterSerializer(new DateTimeSerializer(DateTimeKind.Local));
+            BsonSerializer.RegisterSerializer(new GuidSerializer(GuidRepresentation.Standard));
         }
 
         /// <summary>
@@ -223,7 +226,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
                 {
                     var filter = Builders<BsonDocument>.Filter.Eq("_id", testId);
                     var buildDocument = new BsonDocument()
-                        .Add("_id", Guid.NewGuid())
+                        .Add("_id", new BsonBinaryData(Guid.NewGuid(), GuidRepresentation.Standard))
                         .Add("Name", tagName.ToLower())
                         .Add("UserDefined", "true");
                     // AddToSet skips only an identical sub-document. Each call builds a new _id,
@@ -271,7 +274,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
                 {
                     var filter = Builders<BsonDocument>.Filter.Eq("_id", entity);
                     var buildDocument = new BsonDocument()
-                        .Add("_id", Guid.NewGuid())
+                        .Add("_id", new BsonBinaryData(Guid.NewGuid(), GuidRepresentation.Standard))
                         .Add("Name", deletedTagName.ToLower())
                         .Add("UserDefined", "false");
                     var update = Builders<BsonDocument>.Update.AddToSet("Tags", buildDocument);
@@ -1644,7 +1647,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
             var ChannelAxisUnderTestName = string.Empty;
             // Both the sequence kind and the target type must say ISO-10360, matching the check in
             // PopulateDeviations.
-            if (calibrationTestDoc.Method.TargetInfo.TargetSequenceKind == TargetSequenceKind.Iso10360 &&
+            if (calibrationTestDoc.Method.TargetInfo.TargetSequenceKind == TargetSequenceKind.ISO10360 &&
                 calibrationTestDoc.Method.TargetInfo.TargetType == "ISO-10360")
             {
                 var iso10360Channel = new ChannelInfo("ISO-10360 data",
@@ -1660,10 +1663,10 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
                 calibrationTestDoc.Channels = CreateMeasurementChannels(channelInfo);
                 ChannelAxisUnderTestName = GetAxisUnderTestFromChannelName(channelInfo); 
 
-                // Six channels mean two-axis artefact mode, overriding the stored measurement
+                // Six channels mean six-degrees-of-freedom mode, overriding the stored measurement
                 // mode. PopulateSearchableHeader applies the same rule.
                 if (channelInfo.Count == 6)
-                    calibrationTestDoc.Method.MeasurementMode = MeasurementModes.TwoAxisArtefactWithPositioner;
+                    calibrationTestDoc.Method.MeasurementMode = MeasurementModes.SixDoF;
             }           
             ConvertMachine(doc, calibrationTestDoc, ChannelAxisUnderTestName);
         }
@@ -1719,7 +1722,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
             method.AveragingPeriod = new Measurement(doc.TestMethod.AveragingPeriod, m_seconds);
             method.TriggerMethod = ConvertTriggerMethod(doc);
             
-            TargetSequenceKind tsKind = TargetSequenceKind.Iso10360;
+            TargetSequenceKind tsKind = TargetSequenceKind.ISO10360;
 
             // Enum.TryParse sets tsKind to the default value when parsing fails, not to Iso10360.
             // The string check below catches the hyphenated name, which cannot parse.
@@ -1728,11 +1731,11 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
 
             if (doc.TestMethod.TargetSequenceKind.Equals("ISO-10360",StringComparison.InvariantCultureIgnoreCase))
             {
-                method.TargetInfo.TargetSequenceKind = TargetSequenceKind.Iso10360;
+                method.TargetInfo.TargetSequenceKind = TargetSequenceKind.ISO10360;
                 method.TargetInfo.TargetType = "ISO-10360";
             }
 
-            method.MeasurementMode = doc.TestMethod.MeasurementMode;
+            method.MeasurementMode = (MeasurementModes)doc.TestMethod.MeasurementMode;
             
             return method;
         }
@@ -1944,7 +1947,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
 
         private List<ITestRun> PopulateDeviations(IDictionary<string, ChannelInfo> channels, ITestMethod method, TestDocument doc, IList<Target> targets, IUnit errorUnit, IUnit targetUnit)
         {
-            if ((method.TargetInfo.TargetSequenceKind == TargetSequenceKind.Iso10360) &&
+            if ((method.TargetInfo.TargetSequenceKind == TargetSequenceKind.ISO10360) &&
                 (method.TargetInfo.TargetType == "ISO-10360"))
             {
                 return PopulateIso10360Readings(method, doc, targets, errorUnit, targetUnit);
@@ -2070,23 +2073,23 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
         }
         private void PopulateSearchableHeader(TestDocument td, SearchableTestHeader header)
         {
-            TargetSequenceKind tsKind = TargetSequenceKind.Iso10360;
+            TargetSequenceKind tsKind = TargetSequenceKind.ISO10360;
 
             Enum.TryParse(td.TestMethod.TargetSequenceKind.Trim(), out tsKind);
             header.TargetSequenceKind = tsKind;
 
             if (td.TestMethod.TargetSequenceKind.Equals("ISO-10360", StringComparison.InvariantCultureIgnoreCase))
             {
-                header.TargetSequenceKind = TargetSequenceKind.Iso10360;
+                header.TargetSequenceKind = TargetSequenceKind.ISO10360;
             }
 
             if (td.ChannelInformation.Count == 6)
             {
-                header.MeasurementMode = MeasurementModes.TwoAxisArtefactWithPositioner;
+                header.MeasurementMode = MeasurementModes.SixDoF;
             }
             else
             {
-                header.MeasurementMode = td.TestMethod.MeasurementMode;
+                header.MeasurementMode = (MeasurementModes)td.TestMethod.MeasurementMode;
             }
             
             header.Notes = td.TestInfo.TestNotes;
@@ -2164,7 +2167,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
             {
                 var filter = Builders<BsonDocument>.Filter.Eq("_id", entity);
                 var update = Builders<BsonDocument>.Update.Pull("Tags",
-                    new BsonDocument { { "_id", deletedTag.Id } });
+                    new BsonDocument { { "_id", new BsonBinaryData(deletedTag.Id, GuidRepresentation.Standard) } });
                 m_testDocCollection.UpdateOne(filter, update);
                 return true;
             }

@@ -148,11 +148,11 @@ namespace Meltazo.Calibration.Valrevia.BusinessEntities.Adapters
       {
          Measurement? measurement = null;
 
-         // Only Linear target sequences with Forward run sequences are handled. Anything else
+         // Only Linear target sequences with Alternate run sequences are handled. Anything else
          // returns null.
          if (targetInfo != null &&
              targetInfo.TargetSequenceKind == Model.Constants.TargetSequenceKind.Linear &&
-             targetInfo.RunSequenceKind == Model.Constants.RunSequenceKind.Forward)
+             targetInfo.RunSequenceKind == Model.Constants.RunSequenceKind.Alternate)
          {
             int index = GetIndex(run, target, direction, targetInfo);
             // ElementAt throws when GetIndex returns -1 or an index past the end. It does not
@@ -196,7 +196,7 @@ namespace Meltazo.Calibration.Valrevia.BusinessEntities.Adapters
 
          if (targetInfo != null &&
              targetInfo.TargetSequenceKind == Model.Constants.TargetSequenceKind.Linear &&
-             targetInfo.RunSequenceKind == Model.Constants.RunSequenceKind.Forward)
+             targetInfo.RunSequenceKind == Model.Constants.RunSequenceKind.Alternate)
          {
             // The run is the stored bidirectional run, so the direction comes from its parity.
             int index = GetIndex(runIndexBidirectional, target, out direction, targetInfo);
@@ -233,7 +233,7 @@ namespace Meltazo.Calibration.Valrevia.BusinessEntities.Adapters
       {
          Target? targ = null;
 
-         if (targetInfo != null && targetInfo.TargetSequenceKind == Model.Constants.TargetSequenceKind.Linear && targetInfo.RunSequenceKind == Model.Constants.RunSequenceKind.Forward)
+         if (targetInfo != null && targetInfo.TargetSequenceKind == Model.Constants.TargetSequenceKind.Linear && targetInfo.RunSequenceKind == Model.Constants.RunSequenceKind.Alternate)
          {
             int index = GetIndex(run, target, direction, targetInfo);
             // As with measurements, an index of -1 or an index past the end throws here.
@@ -272,7 +272,7 @@ namespace Meltazo.Calibration.Valrevia.BusinessEntities.Adapters
          // as Forward.
          direction = default(ApproachDirectionKind);
 
-         if (targetInfo != null && targetInfo.TargetSequenceKind == Model.Constants.TargetSequenceKind.Linear && targetInfo.RunSequenceKind == Model.Constants.RunSequenceKind.Forward)
+         if (targetInfo != null && targetInfo.TargetSequenceKind == Model.Constants.TargetSequenceKind.Linear && targetInfo.RunSequenceKind == Model.Constants.RunSequenceKind.Alternate)
          {
             int index = GetIndex(runIndexBidirectional, target, out direction, targetInfo);
             targ = targets.ElementAt(index);
