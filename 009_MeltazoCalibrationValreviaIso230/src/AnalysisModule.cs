@@ -128,7 +128,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988
         /// <summary>
         /// Gets the graph plot view model.
         /// </summary>
-        public Lonsbrough.Iso230.Part2.ViewModels.PlotViewModel IsographPlotModel
+        public Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels.PlotViewModel IsographPlotModel
         {
             get { return m_iso1988GraphPlotModel; }
         }
@@ -136,7 +136,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988
         /// <summary>
         /// Gets the isotriplet plot view model.
         /// </summary>
-        public Lonsbrough.Iso230.Part2.ViewModels.PlotViewModel IsoTripletPlotModel
+        public Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels.PlotViewModel IsoTripletPlotModel
         {
             get { return m_iso1988TripletPlotModel; }
         }

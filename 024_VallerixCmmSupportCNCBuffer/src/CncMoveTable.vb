@@ -401,7 +401,7 @@ Public Class CncMoveTable
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bCNCmode.Click
-        TalkCmc.Mode = CmcModes.CncMode
+        TalkCmc.Mode = CmcModes.CNC
     End Sub
 
 #End Region

@@ -148,4 +148,13 @@ Public Enum TickMark
     Caret
     Bowtie
     Diamond
+    X
+    UpTriangle
+    FilledSquare
+    Star
+    FilledDiamond
+    FilledStar
+    Point
+    Seventy
+    Hexagon
 End Enum

@@ -12,7 +12,6 @@ using Meltazo.Calibration.Valrevia.Iso230.Part2.Properties;
 using Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Model.Test;
-using Meltazo.Calibration.Valrevia.Model.Types;
 using Meltazo.Calibration.UnitService.Interface;
 
 using System;

@@ -3,11 +3,7 @@ using System.Collections.Generic;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Services;
 using Meltazo.Calibration.Valrevia.Iso230.Part2;
-using Meltazo.Calibration.Valrevia.Iso230.Part2.Constants;
-using Meltazo.Calibration.Valrevia.Iso230.Part2.Services;
 using Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels;
-using Meltazo.Calibration.Valrevia.Iso230.Part2.V2006.Constants;
-using Meltazo.Calibration.Valrevia.Iso230.Part2.V2006.Features;
 using Meltazo.Calibration.Valrevia.Model.Constants;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 

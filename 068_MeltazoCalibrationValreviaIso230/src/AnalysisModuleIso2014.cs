@@ -7,7 +7,7 @@ using Microsoft.Practices.Prism.PubSubEvents;
 using Microsoft.Practices.Prism.Modularity;
 using Microsoft.Practices.Prism.Regions;
 using Microsoft.Practices.Unity;
-using Meltazo.Calibration.Valrevia.Infrastructure.EventAggregatorEvents;
+using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;

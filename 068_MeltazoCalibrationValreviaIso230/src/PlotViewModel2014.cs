@@ -7,8 +7,6 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Services;
 using Meltazo.Calibration.Valrevia.Iso230.Part2;
 using Meltazo.Calibration.Valrevia.Model.Constants;
 using Meltazo.Calibration.Valrevia.Model.Interface;
-using Meltazo.Calibration.Valrevia.Iso230.Part2.Constants;
-using Meltazo.Calibration.Valrevia.Iso230.Part2.Services;
 using Iso230V2006ViewModels = Meltazo.Calibration.Valrevia.Iso230.Part2.V2006.ViewModels;
 
 namespace Meltazo.Calibration.Valrevia.Iso230_2_2014

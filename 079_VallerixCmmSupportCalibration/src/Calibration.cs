@@ -1175,31 +1175,25 @@ namespace Vallerix.Cmm.Support.Calibration
 
             switch (TalkCmc.Options.ProbeType1)
             {
-                case ProbeType.ProbeTp2:
-                case ProbeType.ProbeTp6:
-                case ProbeType.ProbeEagleTouch:
-                case ProbeType.ProbeTp20:
-                case ProbeType.ProbeTp200:
-                case ProbeType.Probe3dTouch:
+                case ProbeType.TP2:
+                case ProbeType.TP6:
+                case ProbeType.TP20:
+                case ProbeType.TP200:
                     // Setting SelectedValue raises SelectedIndexChanged when the selection
                     // changes. That calls Reset and clears earlier results.
                     cmbModuleType.SelectedValue = Vallerix.Cmm.Server.Devices.Interface.CMM_PROBE_TYPE.PROBE_TYPE_EAGLE_TOUCH;
                     break;
-                case ProbeType.ProbeEagleScan:
-                    cmbModuleType.SelectedValue = Vallerix.Cmm.Server.Devices.Interface.CMM_PROBE_TYPE.PROBE_TYPE_EAGLE_SCAN;
-                    break;
-                case ProbeType.ProbeSp25m_1:
+                case ProbeType.SP25:
                     cmbModuleType.SelectedValue = Vallerix.Cmm.Server.Devices.Interface.CMM_PROBE_TYPE.PROBE_TYPE_SP25_SH25_2;
                     break;
-                case ProbeType.ProbeSp80:
+                case ProbeType.SP80:
                     cmbModuleType.SelectedValue = Vallerix.Cmm.Server.Devices.Interface.CMM_PROBE_TYPE.PROBE_TYPE_SP80;
                     break;
-                case ProbeType.ProbeSp600m:
-                case (ProbeType.ProbeSp600z):
+                case ProbeType.SP600_1mm:
+                case (ProbeType.SP600_2mm):
                     cmbModuleType.SelectedValue = Vallerix.Cmm.Server.Devices.Interface.CMM_PROBE_TYPE.PROBE_TYPE_SP600;
                     break;
-                // Eagle.touch QC and unlisted probe types leave the current selection unchanged.
-                case ProbeType.ProbeEagleTouchQc:
+                // Unlisted probe types leave the current selection unchanged.
                 default:
                     // Nothing to do...
                     break;
@@ -1223,11 +1217,11 @@ namespace Vallerix.Cmm.Support.Calibration
             System.GC.Collect();
         }
 
-        private void Controller_CommunicationOpened(Vallerix.Cmm.Driver.Devices.Cmc sender, Vallerix.Cmm.Driver.Devices.CommunicationOpenedEventArgs e)
+        private void Controller_CommunicationOpened(object sender, Vallerix.Services.CommunicationOpenedEventArgs e)
         {
-            // Controllers with a CPU below Cpu903 get neither the menu entry nor the toolbar
+            // Controllers with a CPU older than Turbo PMAC get neither the menu entry nor the toolbar
             // button, and an open window is hidden.
-            if (e.CpuType < CpuType.Cpu903)
+            if (e.CpuType < Vallerix.BrileLin.Driver.PmacTypes.TURBO1)
             {
                 Hide();
                 tsb.Visible = false;
@@ -1257,7 +1251,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 btnAlign.Visible = false;
         }
 
-        private void Controller_CommunicationClosed(Vallerix.Cmm.Driver.Devices.Cmc sender, System.EventArgs e)
+        private void Controller_CommunicationClosed(object sender, System.EventArgs e)
         {
         }
 
@@ -1306,7 +1300,7 @@ namespace Vallerix.Cmm.Support.Calibration
             {
                 // Blocks the event thread for 500 ms before switching to Align mode.
                 System.Threading.Thread.Sleep(500);
-                TalkCmc.Mode = CmcModes.Align;
+                TalkCmc.Mode = CmcModes.CalibrationMatrix;
             }
         }
 
@@ -1363,8 +1357,8 @@ namespace Vallerix.Cmm.Support.Calibration
             // A rotation is needed when either entered angle differs from the last reported
             // alignment by more than 0.01 degrees. Before any report the reference is A = 0, B =
             // 0.
-            if ((Math.Abs(_alignment.A - _CurrentAlignment.A) > 0.01) ||
-                (Math.Abs(_alignment.B - _CurrentAlignment.B) > 0.01))
+            if ((System.Math.Abs(_alignment.A - _CurrentAlignment.A) > 0.01) ||
+                (System.Math.Abs(_alignment.B - _CurrentAlignment.B) > 0.01))
                 rotationRequired = true;
 
             return true;
@@ -1783,7 +1777,7 @@ namespace Vallerix.Cmm.Support.Calibration
             // Blocks the thread that raised the event, polling every 100 ms. It switches to Auto
             // mode only after M950 no longer reads 1.
             do { System.Threading.Thread.Sleep(100); } while (TalkCmc.Controller.SendQueryInt("M950") == 1);
-            TalkCmc.Mode = CmcModes.Auto;
+            TalkCmc.Mode = CmcModes.CNC;
         }
         
         private void Qualify()
@@ -2043,7 +2037,7 @@ namespace Vallerix.Cmm.Support.Calibration
 
             // Same wait as after calibration before returning the controller to Auto mode.
             do { System.Threading.Thread.Sleep(100); } while (TalkCmc.Controller.SendQueryInt("M950") == 1);
-            TalkCmc.Mode = CmcModes.Auto;
+            TalkCmc.Mode = CmcModes.CNC;
         }
 
         /// <summary>
@@ -2195,7 +2189,7 @@ namespace Vallerix.Cmm.Support.Calibration
         private void btnHomeProbe_Click(object sender, EventArgs e)
         {
             // Homing the probe is done by switching the controller to Align mode.
-            TalkCmc.Mode = CmcModes.Align;
+            TalkCmc.Mode = CmcModes.CalibrationMatrix;
         }
 
         private void btnHelp_Click(object sender, EventArgs e)

@@ -147,7 +147,7 @@ namespace Vallerix.Cmm.Support.Forms
             // the same names under another set collide.
             string key = ChartDataAxis.GetKey(item_name, plot_name);
             if (cdas.ContainsKey(key))
-                throw new Exception("Can not create ChartDataAxis with key: " + key + ", because it already exists");
+                throw new System.Exception("Can not create ChartDataAxis with key: " + key + ", because it already exists");
 
             cdas.Add(key, this);
             _name = item_name;
@@ -155,7 +155,7 @@ namespace Vallerix.Cmm.Support.Forms
 
             string set_key = Vallerix.BrileLin.Driver.DataBaseItem.GetKey(set_name, item_name);
             if (Vallerix.BrileLin.Driver.DataBaseItem.DataItems.ContainsKey(set_key) == false)
-                throw new Exception("Can not create ChartDataAxis, because DataItem with key: " + set_key + " does not exist");
+                throw new System.Exception("Can not create ChartDataAxis, because DataItem with key: " + set_key + " does not exist");
 
             mPoints = Vallerix.BrileLin.Driver.DataBaseItem.DataItems[set_key];
             ObservableCollection<PointF> ops = mPoints[plot_name];

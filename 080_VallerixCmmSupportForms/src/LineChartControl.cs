@@ -585,7 +585,7 @@ namespace Vallerix.Cmm.Support.Forms {
                 nval = 0;
                 foreach (LineChartSeries myseries in series.Values) {
                     // The row count is the length of the longest series.
-                    nval = Math.Max(nval, myseries.Data.Values.Count);
+                    nval = System.Math.Max(nval, myseries.Data.Values.Count);
                 }
                 idim = 0;
                 jval = 0;
@@ -1319,8 +1319,8 @@ namespace Vallerix.Cmm.Support.Forms {
                     // E3 labels are used when the step is above 9999.99 or below 0.001. A zero
                     // step (maximum equal to minimum) keeps the plain format, so all six labels
                     // show the same value.
-                    if (Math.Abs(yMajorTickValue) > 9999.99 || Math.Abs(yMajorTickValue) < 0.001) {
-                        if (Math.Abs(yMajorTickValue) != 0) {
+                    if (System.Math.Abs(yMajorTickValue) > 9999.99 || System.Math.Abs(yMajorTickValue) < 0.001) {
+                        if (System.Math.Abs(yMajorTickValue) != 0) {
                             label = displayValue.ToString("E3");
                         } else {
                             label = displayValue.ToString("0.###") + " ";
@@ -1339,8 +1339,8 @@ namespace Vallerix.Cmm.Support.Forms {
                     g.DrawLine(axisPen, graphExtent.X, majorTickY, graphExtent.X + 7, majorTickY);
 
                     displayValue = y2MajorTickValue * j + y2MinVal;
-                    if (Math.Abs(y2MajorTickValue) > 9999.99 || Math.Abs(y2MajorTickValue) < 0.001) {
-                        if (Math.Abs(y2MajorTickValue) != 0) {
+                    if (System.Math.Abs(y2MajorTickValue) > 9999.99 || System.Math.Abs(y2MajorTickValue) < 0.001) {
+                        if (System.Math.Abs(y2MajorTickValue) != 0) {
                             label = displayValue.ToString("E3");
                         } else {
                             label = displayValue.ToString("0.###") + " ";
@@ -1386,8 +1386,8 @@ namespace Vallerix.Cmm.Support.Forms {
                     g.DrawLine(new Pen(gridBrushMajor, 1.5f), majorTickX, graphOrigin.Y, majorTickX, graphExtent.Y);
                 }
                 displayValue = xMajorTickValue * j + xMinVal;
-                if (Math.Abs(xMajorTickValue) > 9999.99 || Math.Abs(xMajorTickValue) < 0.001) {
-                    if (Math.Abs(xMajorTickValue) != 0) {
+                if (System.Math.Abs(xMajorTickValue) > 9999.99 || System.Math.Abs(xMajorTickValue) < 0.001) {
+                    if (System.Math.Abs(xMajorTickValue) != 0) {
                         label = displayValue.ToString("E3");
                     } else {
                         label = displayValue.ToString("0.###");
@@ -1536,13 +1536,13 @@ namespace Vallerix.Cmm.Support.Forms {
                     string stringCoords = "(";
                     // E3 is used for magnitudes below 0.0001 (zero included) or above 9999.99,
                     // otherwise four decimals: 12.5 prints "12.5000" and 0 prints "0.000E+000".
-                    if (Math.Abs(pointClicked[0])<0.0001 || Math.Abs(pointClicked[0])>9999.99) {
+                    if (System.Math.Abs(pointClicked[0])<0.0001 || System.Math.Abs(pointClicked[0])>9999.99) {
                         stringCoords += pointClicked[0].ToString("E3");
                     } else {
                         stringCoords += pointClicked[0].ToString("F4");
                     }
                     stringCoords += ", ";
-                    if (Math.Abs(pointClicked[1]) < 0.0001 || Math.Abs(pointClicked[1]) > 9999.99) {
+                    if (System.Math.Abs(pointClicked[1]) < 0.0001 || System.Math.Abs(pointClicked[1]) > 9999.99) {
                         stringCoords += pointClicked[1].ToString("E3");
                     } else {
                         stringCoords += pointClicked[1].ToString("F4");
@@ -1615,9 +1615,9 @@ namespace Vallerix.Cmm.Support.Forms {
                     // are √3·thickness times 1, 1.25 and 1.75.
                     PointF[] poin = new PointF[] { new PointF(DrawScale * (iData.Thickness + 1.0f), (float)(DrawScale * (iData.Thickness + 1.0f))),
                                                    new PointF(DrawScale *  (iData.Thickness + 1.0f)*2, (float)(DrawScale *  (iData.Thickness + 1.0f)*2)),
-                                                   new PointF(DrawScale *  2*(0.5f * (float)Math.Sqrt(3)*iData.Thickness), (float)(DrawScale *  2*(0.5f * (float)Math.Sqrt(3)*iData.Thickness))),
-                                                   new PointF(DrawScale *  2.5f*(0.5f * (float)Math.Sqrt(3)*iData.Thickness), (float)(DrawScale *  2.5f*(0.5f * (float)Math.Sqrt(3)*iData.Thickness))),
-                                                   new PointF(DrawScale *  3.5f*(0.5f * (float)Math.Sqrt(3)*iData.Thickness), (float)(DrawScale *  3.5f*(0.5f * (float)Math.Sqrt(3)*iData.Thickness)))
+                                                   new PointF(DrawScale *  2*(0.5f * (float)System.Math.Sqrt(3)*iData.Thickness), (float)(DrawScale *  2*(0.5f * (float)System.Math.Sqrt(3)*iData.Thickness))),
+                                                   new PointF(DrawScale *  2.5f*(0.5f * (float)System.Math.Sqrt(3)*iData.Thickness), (float)(DrawScale *  2.5f*(0.5f * (float)System.Math.Sqrt(3)*iData.Thickness))),
+                                                   new PointF(DrawScale *  3.5f*(0.5f * (float)System.Math.Sqrt(3)*iData.Thickness), (float)(DrawScale *  3.5f*(0.5f * (float)System.Math.Sqrt(3)*iData.Thickness)))
 
                                                     };
                     // The pen transform holds the inverse scale, so this converts the sizes from
@@ -1788,10 +1788,10 @@ namespace Vallerix.Cmm.Support.Forms {
                 // series is scanned only up to that count.
                 int dataLength = graph.Axes["X"].Samples;
                 if (graph.Axes["Y1"].Samples > 0) {
-                    dataLength = Math.Min(dataLength, graph.Axes["Y1"].Samples);
+                    dataLength = System.Math.Min(dataLength, graph.Axes["Y1"].Samples);
                 }
                 if (graph.Axes["Y2"].Samples > 0) {
-                    dataLength = Math.Min(dataLength, graph.Axes["Y2"].Samples);
+                    dataLength = System.Math.Min(dataLength, graph.Axes["Y2"].Samples);
                 }
                 Graphics myg = chart.CreateGraphics();
                 myg.ResetTransform();
@@ -1806,7 +1806,7 @@ namespace Vallerix.Cmm.Support.Forms {
                     myg.TransformPoints(System.Drawing.Drawing2D.CoordinateSpace.Device, System.Drawing.Drawing2D.CoordinateSpace.World, points);
                     
                     for (int i = 0; i < dataLength; i++) {
-                        r = Math.Sqrt(Math.Pow(x - points[i].X, 2) + Math.Pow(y - points[i].Y, 2));
+                        r = System.Math.Sqrt(System.Math.Pow(x - points[i].X, 2) + System.Math.Pow(y - points[i].Y, 2));
                         if (r < rMin) {
                             pcy1[0] = serY.Values[i].X;
                             pcy1[1] = serY.Values[i].Y;
@@ -1824,7 +1824,7 @@ namespace Vallerix.Cmm.Support.Forms {
                     points = serY2.Values.ToArray();
                     myg.TransformPoints(System.Drawing.Drawing2D.CoordinateSpace.Device, System.Drawing.Drawing2D.CoordinateSpace.World, points);
                     for (int i = 0; i < dataLength; i++) {
-                        r = Math.Sqrt(Math.Pow(x - points[i].X, 2) + Math.Pow(y - points[i].Y, 2));
+                        r = System.Math.Sqrt(System.Math.Pow(x - points[i].X, 2) + System.Math.Pow(y - points[i].Y, 2));
                         if (r < rMinY2) {
                             pcy2[0] = serY2.Values[i].X;
                             pcy2[1] = serY2.Values[i].Y;
@@ -2295,7 +2295,7 @@ namespace Vallerix.Cmm.Support.Forms {
                         // at least 120 px taller than the panel and never shrinks. Example: 3 rows
                         // of 30 px give a 125 px panel and a dialog at least 245 px tall.
                         csd.fpSettingsSeries.Size = new Size(csd.fpSettingsSeries.Size.Width, 35 + csd.fpSettingsSeries.Controls.Count * css.Size.Height);
-                        csd.Size = new Size(csd.Size.Width, Math.Max(csd.fpSettingsSeries.Size.Height + 120, csd.Size.Height));
+                        csd.Size = new Size(csd.Size.Width, System.Math.Max(csd.fpSettingsSeries.Size.Height + 120, csd.Size.Height));
                     }
                 }
             }

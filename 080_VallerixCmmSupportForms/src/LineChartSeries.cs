@@ -33,7 +33,7 @@ namespace Vallerix.Cmm.Support.Forms
             // construction stops here before anything is added to the table.
             cur_key = DataBaseItem.GetKey(set_name, item_name);
             if (!(DataBaseItem.DataItems.ContainsKey(cur_key)))
-                throw new Exception("Can not create LineChartSeries, because DataItem with key: " + cur_key + " does not exist");
+                throw new System.Exception("Can not create LineChartSeries, because DataItem with key: " + cur_key + " does not exist");
 
             IDataItem format=DataBaseItem.DataItems[cur_key];
             // Looks up the source by the item's Name; a missing entry throws KeyNotFoundException

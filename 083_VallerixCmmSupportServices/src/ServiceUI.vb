@@ -35,22 +35,22 @@ Public Class ServiceUI
                     Dim t As Type = types(i)
                     ' Types already in RunningServices are skipped, so calling this again
                     ' creates no duplicates.
-                    If (t.IsSubclassOf(GetType(Service)) Or t.IsSubclassOf(GetType(ServiceUI))) AndAlso Not t.IsAbstract AndAlso Not Service.RunningServices.ContainsKey(t) Then
+                    If (t.IsSubclassOf(GetType(Service)) Or t.IsSubclassOf(GetType(ServiceUI))) AndAlso Not t.IsAbstract AndAlso Not RunningServices.ContainsKey(t) Then
                         Try
                             ' The instance is not kept here. It has to add itself to
                             ' RunningServices in its constructor, as New in this class does.
                             Dim s As IService = CType(Activator.CreateInstance(t), IService)
                             Trace.TraceData(GetType(Service).FullName, version, TraceEventType.Information, baseId + 1, s.Service_Name & " (" & t.Assembly.FullName & ") service created")
-                        Catch ex As Exception
+                        Catch ex As System.Exception
                             Trace.TraceData(GetType(Service).FullName, version, TraceEventType.Warning, baseId + 7, ex)
                         End Try
                     End If
                 Next
-            Catch ex As Exception
+            Catch ex As System.Exception
                 Trace.TraceData(GetType(Service).FullName, version, TraceEventType.Warning, baseId + 2, ex)
             End Try
         Next
-        Service.RunningServices.Sort()
+        RunningServices.Sort()
 
         ' Service_Load may register more services, so each pass works on a copy and passes
         ' repeat until the count stops changing. A newly loaded service is told about each
@@ -58,12 +58,12 @@ Public Class ServiceUI
         Dim list As New List(Of IService)
         Do
             list.Clear()
-            For Each svc As IService In Service.RunningServices.Values
+            For Each svc As IService In RunningServices.Values
                 list.Add(svc)
             Next
             For Each svc As IService In list
                 If Not svc.Service_Loaded Then
-                    svc.Service_Load()
+                    svc.Service_Load(Nothing)
 
                     For Each s As IService In list
                         svc.Service_ServiceLoaded(s)
@@ -71,7 +71,7 @@ Public Class ServiceUI
                 End If
             Next
 
-        Loop While Service.RunningServices.Count <> list.Count
+        Loop While RunningServices.Count <> list.Count
 
     End Sub
     Private Shared source As String = Assembly.GetExecutingAssembly().GetName().Name
@@ -109,6 +109,19 @@ Public Class ServiceUI
     Private _timerDisabledForced As Boolean
 
     Private Shared _cmcServer As WPCServer
+
+    ''' <summary>
+    ''' The plug-ins' part of Service.RunningServices: the services under Service.DefaultParentID,
+    ''' where the one-argument Service_AddRunningService and Service_GetRunningService work.
+    ''' </summary>
+    Private Shared ReadOnly Property RunningServices() As SortedDictionaryByValue(Of Type, IService)
+        Get
+            If Not Service.RunningServices.ContainsKey(Service.DefaultParentID) Then
+                Service.RunningServices.Add(Service.DefaultParentID, New SortedDictionaryByValue(Of Type, IService))
+            End If
+            Return Service.RunningServices(Service.DefaultParentID)
+        End Get
+    End Property
     Private Shared _talkCmc As Driver.Devices.Cmc
     Private Shared _talkDG As Vallerix.BrileLin.Driver.DataGathering
 
@@ -119,7 +132,7 @@ Public Class ServiceUI
     Private Shared Sub ServicesExclusiveBlockBegin(ByVal sender As IService, ByRef e As EventArgs)
         If exService Is Nothing Then
             exService = sender
-            For Each s As IService In Service.RunningServices.Values
+            For Each s As IService In RunningServices.Values
                 If sender IsNot s Then
                     s.Service_Enabled = False
                     s.Service_TimerDisabledForced = True
@@ -139,7 +152,7 @@ Public Class ServiceUI
     Private Shared Sub ServicesExclusiveBlockEnd(ByVal sender As IService, ByRef e As EventArgs)
         If sender Is exService Then
 
-            For Each s As IService In Service.RunningServices.Values
+            For Each s As IService In RunningServices.Values
                 If sender IsNot s Then
                     s.Service_Enabled = True
                     s.Service_TimerDisabledForced = False
@@ -160,7 +173,7 @@ Public Class ServiceUI
         Get
             ' Created and started on first access; later calls return that same server.
             If _cmcServer Is Nothing Then
-                _cmcServer = New WPCServer
+                _cmcServer = CType(Service_GetRunningService(GetType(WPCServer)), WPCServer)
                 _cmcServer.i_Start()
             End If
             Return _cmcServer
@@ -233,7 +246,7 @@ Public Class ServiceUI
         End Get
     End Property
 
-    Public Overridable ReadOnly Property Service_Settings() As System.Configuration.ApplicationSettingsBase Implements IService.Service_Settings
+    Public Overridable ReadOnly Property Service_Settings() As System.Configuration.ApplicationSettingsBase
         Get
             Throw New NotImplementedException
         End Get
@@ -295,12 +308,12 @@ Public Class ServiceUI
         End Set
     End Property
 
-    Public Overridable Sub Service_OnTimerEnabled(ByRef value As Boolean) Implements IService.Service_OnTimerEnabled
+    Public Overridable Sub Service_OnTimerEnabled(ByRef value As Boolean)
     End Sub
 
     Private _loaded As Boolean
 
-    Public Sub Service_Load() Implements IService.Service_Load
+    Public Sub Service_Load()
         ' _loaded is set before Service_OnLoad, so a nested call during loading returns at
         ' once and a load that throws still counts as loaded.
         If Not _loaded Then
@@ -360,7 +373,7 @@ Public Class ServiceUI
                 End If
 
             End If
-        Catch ex As Exception
+        Catch ex As System.Exception
             ' The guard is cleared before rethrowing so later calls are not locked out.
             Service_CriticalDispatchThread = False
             Throw ex
@@ -368,18 +381,18 @@ Public Class ServiceUI
         Service_CriticalDispatchThread = False
     End Sub
 
-    Public Overridable Sub Service_OnDispatchThread() Implements IService.Service_OnDispatchThread
+    Public Overridable Sub Service_OnDispatchThread()
     End Sub
 
     Private _unloaded As Boolean
 
-    Public Sub Service_Unload() Implements IService.Service_Unload
+    Public Sub Service_Unload()
         ' Runs once. The service leaves RunningServices before the others are told, then its
         ' own unload hook runs and its settings are saved.
         If Not _unloaded Then
             _unloaded = True
-            Service.RunningServices.Remove(Me.GetType)
-            For Each svc As IService In Service.RunningServices.Values
+            RunningServices.Remove(Me.GetType)
+            For Each svc As IService In RunningServices.Values
                 svc.Service_ServiceUnLoaded(CType(Me, IService))
             Next
             Service_OnUnload()
@@ -397,6 +410,38 @@ Public Class ServiceUI
             Return _unloaded
         End Get
     End Property
+    Private Sub IService_Load(ByVal configs As Dictionary(Of String, String)) Implements IService.Service_Load
+        Service_Load()
+    End Sub
+
+    Private Sub IService_Unload(ByVal configs As Dictionary(Of String, String)) Implements IService.Service_Unload
+        Service_Unload()
+    End Sub
+
+    Private ReadOnly Property IService_Settings() As Object Implements IService.Service_Settings
+        Get
+            Return Service_Settings
+        End Get
+    End Property
+
+    Public ReadOnly Property Service_ID() As Integer Implements IService.Service_ID
+        Get
+            Return GetHashCode()
+        End Get
+    End Property
+
+    Public ReadOnly Property Service_ParentID() As Integer Implements IService.Service_ParentID
+        Get
+            Return Service.DefaultParentID
+        End Get
+    End Property
+
+    Public ReadOnly Property Service_Source() As String Implements IService.Service_Source
+        Get
+            Return Me.GetType.Assembly.GetName.Name
+        End Get
+    End Property
+
     Public Function CompareTo(ByVal other As IService) As Integer Implements IService.CompareTo
         Return Service_Priority.CompareTo(other.Service_Priority)
     End Function
@@ -434,7 +479,7 @@ Public Class ServiceUI
 
     Public Event Service_DownloadFile(ByVal sender As IServiceUI, ByRef e As DownloadFileEventArgs) Implements IServiceUI.Service_DownloadFile
 
-    Public Overridable Property Service_MdiParent() As System.Windows.Forms.Form Implements IService.Service_MdiParent
+    Public Overridable Property Service_MdiParent() As System.Windows.Forms.Form
         Get
             Return MdiParent
         End Get
@@ -443,7 +488,7 @@ Public Class ServiceUI
         End Set
     End Property
 
-    Public Overridable ReadOnly Property Service_Tsb() As ToolStripButton Implements IService.Service_Tsb
+    Public Overridable ReadOnly Property Service_Tsb() As ToolStripButton
         Get
             Return tsb
         End Get
@@ -462,7 +507,7 @@ Public Class ServiceUI
         tsmi.PerformClick()
     End Sub
 
-    Public Overridable ReadOnly Property Service_Tsmi() As ToolStripMenuItem Implements IService.Service_Tsmi
+    Public Overridable ReadOnly Property Service_Tsmi() As ToolStripMenuItem
         Get
             Return tsmi
         End Get
@@ -481,7 +526,7 @@ Public Class ServiceUI
         Focus()
     End Sub
 
-    Public Overridable ReadOnly Property Service_TsmiSettings() As ToolStripMenuItem Implements IService.Service_TsmiSettings
+    Public Overridable ReadOnly Property Service_TsmiSettings() As ToolStripMenuItem
         Get
             Return tsmiSettings
         End Get

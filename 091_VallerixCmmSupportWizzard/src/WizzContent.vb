@@ -587,7 +587,7 @@ Public Class WizzContent
     ''' Clearing and reassigning each key makes its setter run again with the unchanged value. This
     ''' covers all items, not only active ones.
     ''' </summary>
-    Public Sub RefreshIOItems()
+    Public Sub RefreshIOItems() Implements IWizzardContent.RefreshIOItems
 
         Dim io_object As IIOItem()
         Dim item_key As String
@@ -601,7 +601,7 @@ Public Class WizzContent
 
     End Sub
 
-    Public Overridable Sub OnDispatch_Thread() Implements IWizzardContent.OnDispatch_Thread
+    Public Overridable Sub OnDispatch_Thread()
 
         Dim na As Boolean = Me.TalkCmc.IsAdvancedUser
 
@@ -716,7 +716,7 @@ Public Class WizzContent
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property MotorStatusError() As Boolean
+    Public ReadOnly Property MotorStatusError() As Boolean Implements IWizzardContent.MotorStatusError
         Get
             Dim m As Vallerix.BrileLin.Driver.Motor = TalkCmc.Controller.Motor(Me.pAxis)
             If (Not m Is Nothing) Then
@@ -770,7 +770,7 @@ Public Class WizzContent
     ''' </summary>
     ''' <param name="flag"></param>
     ''' <remarks></remarks>
-    Public Sub Service_AdvancedUser(ByVal flag As Boolean) Implements IService.AdvancedUser
+    Public Sub Service_AdvancedUser(ByVal flag As Boolean) Implements IWizzardContent.Service_AdvancedUser
         Service_OnAdvancedUser(flag)
     End Sub
 

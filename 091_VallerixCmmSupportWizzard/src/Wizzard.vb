@@ -496,7 +496,7 @@ Public Class Wizzard
     ''' CommunicationClosed cleared the variables, so the names are collected again, the values
     ''' re-read, and the page at the current index reloaded.
     ''' </summary>
-    Private Sub talkCmc_CommunicationOpened(sender As Cmc, e As CommunicationOpenedEventArgs)
+    Private Sub talkCmc_CommunicationOpened(sender As Cmc, e As Vallerix.Services.CommunicationOpenedEventArgs)
         Dim variables As String()
         Dim s As String
 

@@ -156,7 +156,7 @@ Public Class WizzardAvBoardBLDC
     ''' <returns>
     ''' </returns>
     ''' <remarks></remarks>
-    Public Overrides Function OnIsVisible(ByVal variables As Collections.Generic.Dictionary(Of String, String)) As Boolean
+    Public Overrides Function OnIsVisible(ByVal variables As System.Collections.Generic.Dictionary(Of String, String)) As Boolean
         Dim min_fw As String = "P1020"
         Dim version As String = "4"
         Dim enabled As Boolean

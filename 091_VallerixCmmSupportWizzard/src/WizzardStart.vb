@@ -37,7 +37,13 @@ Public Class WizzardStart
 #End Region
 #Region "Control"
 
-    Private Sub WizzardStart_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
+    ' Load here is the page's IWizzardContent.Load, which hides the control's Load event.
+    Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
+        MyBase.OnLoad(e)
+        WizzardStart_Load(Me, e)
+    End Sub
+
+    Private Sub WizzardStart_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
         Dim strDesc As String
 
         ' The designer placeholder text is replaced on load. Each paragraph ends with two line

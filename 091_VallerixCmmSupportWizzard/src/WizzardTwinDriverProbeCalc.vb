@@ -112,7 +112,13 @@ Public Class WizzardTwinDriverProbeCalc
         Return (False)
     End Function
 
-    Private Sub WizzardTwinDriveProbeCalc_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Me.Load
+    ' Load here is the page's IWizzardContent.Load, which hides the control's Load event.
+    Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
+        MyBase.OnLoad(e)
+        WizzardTwinDriveProbeCalc_Load(Me, e)
+    End Sub
+
+    Private Sub WizzardTwinDriveProbeCalc_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
     End Sub
 
     Private Sub AddHandlers()

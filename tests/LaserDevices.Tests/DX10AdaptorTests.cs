@@ -1,24 +1,46 @@
-using System;
+using System.Runtime.InteropServices;
 using Meltazo.Calibration.XLLaserSystem.DX10Sdk;
 using Xunit;
-using Xunit.Abstractions;
 
 namespace LaserDevices.Tests
 {
+    // The adaptor as the CAA wizard drives it. Connecting goes through the Windows device list
+    // (setupapi), which this machine lacks, so these calls are the ones made around a connection.
     public class DX10AdaptorTests
     {
-        private readonly ITestOutputHelper m_out;
-        public DX10AdaptorTests(ITestOutputHelper o) { m_out = o; }
+        [Fact]
+        public void WizardModeAndCompensationCallsReachTheLaserChain()
+        {
+            using (var dx10 = new ComDX10Adaptor())
+            {
+                Assert.True(dx10.XL10Status.HasFlag(XLStatus.NotResponding));
+                dx10.MeasurementMode = MeasurementModeKind.LinearPlane;
+                Assert.Equal(MeasurementModeKind.LinearPlane, dx10.MeasurementMode);
+                Assert.Equal(0.5, dx10.OpticsFactor, 9);
+
+                dx10.ResetCompensation();
+                Assert.Equal(AutoCompensationModeKind.Off, dx10.AutoCompensationMode);
+                Assert.Equal(0.0, dx10.MatCompFactor, 12);
+                dx10.ExpansionCoefficient = 11.5;
+                dx10.UpdateMatComp2(25.0);
+                Assert.Equal(5 * 11.5e-6, dx10.MatCompFactor, 12);
+            }
+        }
 
         [Fact]
-        public void Probe()
+        public void RefusedCallsReportWhy()
         {
-            var dx10 = new ComDX10Adaptor();
-            m_out.WriteLine("status " + dx10.XL10Status + " lambda " + dx10.MatCompFactor);
-            try { m_out.WriteLine("connect " + dx10.ConnectLaser("")); } catch (Exception e) { m_out.WriteLine(e.ToString()); }
-            try { m_out.WriteLine("connect xc " + dx10.ConnectWeatherStation("")); } catch (Exception e) { m_out.WriteLine(e.ToString()); }
-            try { CountStatus s; m_out.WriteLine("m " + dx10.GetLaserMeasurement(out s) + " " + s); } catch (Exception e) { m_out.WriteLine(e.ToString()); }
-            try { ComSensorStatus s; m_out.WriteLine("t " + dx10.GetAirTemp(out s) + " " + s); } catch (Exception e) { m_out.WriteLine(e.ToString()); }
+            using (var dx10 = new ComDX10Adaptor())
+            {
+                CountStatus status;
+                Assert.Equal("The laser is not connected.", Assert.Throws<COMException>(() => dx10.GetLaserMeasurement(out status)).Message);
+                Assert.Throws<COMException>(() => dx10.Datum());
+                Assert.Throws<COMException>(() => dx10.UpdateMatComp2(25.0)); // automatic compensation is Full
+
+                dx10.MeasurementMode = MeasurementModeKind.Angular;
+                Assert.Equal(AutoCompensationModeKind.Air, dx10.AutoCompensationMode);
+                Assert.Throws<COMException>(() => dx10.AutoCompensationMode = AutoCompensationModeKind.Full);
+            }
         }
     }
 }

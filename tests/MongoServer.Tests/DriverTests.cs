@@ -66,6 +66,10 @@ namespace MongoServer.Tests
             Assert.Equal(2, coll.CountDocuments(filter.Lt("Version", 4)));
             Assert.Equal(1, coll.CountDocuments(filter.Eq("Tags._id", tagId) | filter.Eq("_id", 99)));
 
+            // $project with field paths, as the capture program's browse list reads summaries
+            var summary = coll.Aggregate().Match(filter.Eq("_id", 1)).Project(new BsonDocument { { "Id", "$_id" }, { "TagNames", "$Tags.Name" }, { "No", "$Missing" } }).Single();
+            Assert.Equal(new BsonDocument { { "_id", 1 }, { "Id", 1 }, { "TagNames", new BsonArray { "deleted" } } }, summary);
+
             // $addToSet skips an identical element; $pull by a sub-document condition
             var tag = new BsonDocument { { "_id", tagId }, { "Name", "deleted" } };
             Assert.Equal(0, coll.UpdateOne(filter.Eq("_id", 1), Builders<BsonDocument>.Update.AddToSet("Tags", tag)).ModifiedCount);

@@ -10,7 +10,6 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Services;
 using Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels;
 using Meltazo.Calibration.Valrevia.Model.Analysis;
 using Meltazo.Calibration.Valrevia.Model.Constants;
-using Meltazo.Calibration.Valrevia.Model.Import;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.UnitService.Interface;
 using System;
@@ -149,7 +148,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.ViewModel
 
             GraphModel = new GraphControlViewModel(CurCulture, EventAggregator);
             GraphModel.Reset();
-            GraphModel.GraphData = new PlotModel(SettingsManager.Instance.DecodeChannelNamesToIsoStandard(Channel.DisplayName) ?? "");
+            GraphModel.GraphData = new PlotModel { Title = SettingsManager.Instance.DecodeChannelNamesToIsoStandard(Channel.DisplayName) ?? "" };
 
             GraphModel.AddXAxis(AxisPositionLabel, TargetUnit.Symbol, "X", AxisPosition.Bottom, true);
             // The three Y axes share the plot height as stacked fractions: M on top (0.68–1.0), B
@@ -273,7 +272,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.ViewModel
 
             double firstPosition, lastPosition, position, value;
 
-            Measurement mmt = null;
+            Measurement mmt = default(Measurement);
             // X positions come from the nominal targets of the first run. The reversal series is
             // indexed in step with them, so it must hold at least NumberOfTargets values.
             for (var i = 0; i < NumberOfTargets; i++)

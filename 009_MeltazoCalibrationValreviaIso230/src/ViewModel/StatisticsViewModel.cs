@@ -22,6 +22,8 @@ using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Model.Library;
 using Meltazo.Calibration.UnitService.Interface;
 using ITestRun = Meltazo.Calibration.Valrevia.Model.Interface.ITestRun;
+using StatisticsPrintModel = Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.Printing.StatisticsPrintModel;
+using Results7Set = Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.Printing.Results7Set;
 
 namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.ViewModel
 {
@@ -180,11 +182,11 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.ViewModel
         /// </summary>
         private void AddDeviationValuesToList(int targetNumber, ApproachDirectionKind rundirection, ICollection<string> deviationsList)
         {
-            if (rundirection == ApproachDirectionKind.Positive)
+            if (rundirection == ApproachDirectionKind.Forward)
             {
                 AddFwdDeviationValues(targetNumber, deviationsList);
             }
-            else if (rundirection == ApproachDirectionKind.Negative)
+            else if (rundirection == ApproachDirectionKind.Reverse)
             {
                 AddReverseDeviationValues(targetNumber, deviationsList);
             }
@@ -483,7 +485,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.ViewModel
                         //
                         // Single runs
                         //
-                        if (Test.Result.Runs[0].ApproachDirection == ApproachDirectionKind.Negative)
+                        if (Test.Result.Runs[0].ApproachDirection == ApproachDirectionKind.Reverse)
                         {
                             // bidirRunCount indexes Test.Result.Runs directly and advances by 2
                             // per bidirectional run or by 1 per unidirectional run (see
@@ -545,8 +547,8 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.ViewModel
             int numFwdRuns = 0;
             int numRevRuns = 0;
             bool bidir = Test.Method.TargetInfo.IsBidirectional;
-            numFwdRuns = Test.Result.GetRuns(ApproachDirectionKind.Positive).Count;
-            numRevRuns = Test.Result.GetRuns(ApproachDirectionKind.Negative).Count;
+            numFwdRuns = Test.Result.GetRuns(ApproachDirectionKind.Forward).Count;
+            numRevRuns = Test.Result.GetRuns(ApproachDirectionKind.Reverse).Count;
             //
             // Get the data for all targets from the analysis service
             //
@@ -559,8 +561,8 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.ViewModel
                 //
                 // Collect the readings and deviations for each direction
                 //
-                reading1 = AddRunStatsToDataColumn(ApproachDirectionKind.Positive, j, fwd);
-                reading2 = AddRunStatsToDataColumn(ApproachDirectionKind.Negative, j, rev);
+                reading1 = AddRunStatsToDataColumn(ApproachDirectionKind.Forward, j, fwd);
+                reading2 = AddRunStatsToDataColumn(ApproachDirectionKind.Reverse, j, rev);
                 //
                 // Then reversal type may be added if required
                 //

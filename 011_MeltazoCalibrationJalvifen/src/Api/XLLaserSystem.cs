@@ -147,7 +147,7 @@ namespace Meltazo.Calibration.Jalvifen.Api
         private void InitializeLinearLaser()
         {
             m_laser = m_laserService.Current;
-            if (m_laser.ConnectionStatus == ConnectionStatus.McuIdentified)
+            if (m_laser.ConnectionStatus == ConnectionStatus.Connected)
             {
                 m_configuration.SampleRate = m_laser.SampleRate;
                 // Derives the NTP wavelength the configuration works in from the laser's vacuum
@@ -566,7 +566,7 @@ namespace Meltazo.Calibration.Jalvifen.Api
                 }
 
                 // No communication with the laser
-                if (ConnectionStatus != ConnectionStatus.McuIdentified)
+                if (ConnectionStatus != ConnectionStatus.Connected)
                 {
                     return false;
                 }
@@ -582,7 +582,7 @@ namespace Meltazo.Calibration.Jalvifen.Api
         {
             get
             {
-                if (ConnectionStatus != ConnectionStatus.McuIdentified)
+                if (ConnectionStatus != ConnectionStatus.Connected)
                 {
                     return false;
                 }

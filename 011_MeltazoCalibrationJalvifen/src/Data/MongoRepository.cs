@@ -30,6 +30,9 @@ namespace Meltazo.Calibration.Jalvifen.Data
       [SuppressMessage( "Microsoft.Maintainability", "CA1506:AvoidExcessiveClassCoupling" )]
       static MongoRepository()
       {
+         // Guid ids are stored as standard UUIDs (the driver has no default representation).
+         BsonSerializer.RegisterSerializer( new GuidSerializer( GuidRepresentation.Standard ) );
+
          var pack = new ConventionPack
          {
             new IgnoreExtraElementsConvention( true )
@@ -86,14 +89,41 @@ namespace Meltazo.Calibration.Jalvifen.Data
       #region Constructors
 
       public MongoRepository( string databaseName )
+         : this( Properties.Settings.Default.MongoConnectionString, databaseName )
+      {
+      }
+
+      public MongoRepository( string connectionString, string databaseName )
       {
          // The connection string comes from application settings; only the database name varies
          // per instance.
-         m_client = new MongoClient( Properties.Settings.Default.MongoConnectionString );            
+         m_client = new MongoClient( connectionString );            
          m_db = m_client.GetDatabase( databaseName );
          m_testDocCollection = m_db.GetCollection<BsonDocument>( "TestDocuments" );
          m_machineCollection = m_db.GetCollection<BsonDocument>( "Machines" );
          m_gridFs = new GridFSBucket( m_db );
+      }
+
+      #endregion
+
+      #region Migration
+
+      /// <summary>
+      /// Adds a test that carries no separate channel list (the migration console's import).
+      /// </summary>
+      public Task<Guid> Add( TestDocument document )
+      {
+         return SaveTestAsync( document, Enumerable.Empty<ChannelInformation>() );
+      }
+
+      /// <summary>
+      /// Empties the store: tests, machines and the tests' error files.
+      /// </summary>
+      public async Task DeleteAll()
+      {
+         await m_testDocCollection.DeleteManyAsync( FilterDefinition<BsonDocument>.Empty );
+         await m_machineCollection.DeleteManyAsync( FilterDefinition<BsonDocument>.Empty );
+         await m_gridFs.DropAsync();
       }
 
       #endregion

@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using System.ComponentModel.DataAnnotations;
 using System.ComponentModel.DataAnnotations.Schema;
 
@@ -29,6 +30,14 @@ namespace Meltazo.Calibration.Jalvifen.Models
             get;
             set;
         }
+
+        /// <summary>
+        /// The test methods of this axis in the older SQL store (043's CartoDb); get-only, so the
+        /// Mongo class map leaves it out.
+        /// </summary>
+        public IList<TestMethod> TestMethods { get { return m_testMethods; } }
+
+        private readonly List<TestMethod> m_testMethods = new List<TestMethod>();
 
     }
 }

@@ -231,7 +231,7 @@ namespace Meltazo.Calibration.Jalvifen.Properties {
         
         [global::System.Configuration.UserScopedSettingAttribute()]
         [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
-        [global::System.Configuration.DefaultSettingValueAttribute("127.0.0.1")]
+        [global::System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8734/")]
         public string LicenceServer {
             get {
                 return ((string)(this["LicenceServer"]));

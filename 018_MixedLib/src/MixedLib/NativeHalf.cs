@@ -15,7 +15,7 @@ namespace NativeLib
     internal struct CShortCodeBase { }
 }
 
-namespace Logger
+namespace MixedLib.Logger
 {
     internal struct ILoggerWrapper { }
 }

@@ -132,23 +132,16 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Writers
                 // everything after that is read by the loop below.
                 WriteOnCurrentLine(temp, binReader);
                 string line = string.Empty;
-                // Lines after the measurement-data line are dropped unless they contain "EOF", so
-                // only the line holding the end marker is kept.
+                // Lines after the measurement-data line (the readings up to the end marker) are
+                // copied unchanged.
                 while (binReader.PeekChar() != -1)
                 {
-                    //wait to write out last line until EOF is found
                     char data = binReader.ReadChar();
                     line += data.ToString();
                     if (data.Equals('\n'))
                     {
-                        if (line.Contains("EOF"))
-                        {
-                            Write(line, temp);
-                        }
-                        else
-                        {
-                            line = string.Empty;
-                        }
+                        Write(line, temp);
+                        line = string.Empty;
                     }
 
                 }

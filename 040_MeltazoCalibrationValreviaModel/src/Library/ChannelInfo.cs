@@ -7,6 +7,15 @@ namespace Meltazo.Calibration.Valrevia.Model.Library
     public class ChannelInfo : ICloneable
     {
         /// <summary>
+        /// The data sets of a channel by approach direction (the values of <see cref="ApproachDirectionKind"/>).
+        /// </summary>
+        public enum DataSets
+        {
+            FWData = ApproachDirectionKind.Forward,
+            BWData = ApproachDirectionKind.Reverse
+        }
+
+        /// <summary>
         /// A channel created through this overload is never dynamic.
         /// </summary>
         public ChannelInfo(string name, string kind, IUnit unit)

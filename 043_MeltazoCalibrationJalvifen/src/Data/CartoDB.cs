@@ -51,7 +51,7 @@ namespace Meltazo.Calibration.Jalvifen.Data
         {
             // Runs pending migrations now, not at the first query. With forceCreate false, this is
             // skipped if the initializer has already run for this context in the AppDomain.
-            Database.Initialize( forceCreate: false );
+            Database.Initialize( force: false );
         }
 
         [SuppressMessage( "Microsoft.Design" , "CA1062:Validate arguments of public methods" , MessageId = "0" )]

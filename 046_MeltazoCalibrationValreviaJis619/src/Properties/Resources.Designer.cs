@@ -26,7 +26,7 @@ namespace Meltazo.Calibration.Valrevia.Jis6190.Part2.V2008.Properties {
         internal static global::System.Resources.ResourceManager ResourceManager {
             get {
                 if (object.ReferenceEquals(resourceMan, null)) {
-                    global::System.Resources.ResourceManager temp = new global::System.Resources.ResourceManager("Meltazo.Calibration.Lonsbrough.Jis6190.Part2.V2008.Properties.Resources" +
+                    global::System.Resources.ResourceManager temp = new global::System.Resources.ResourceManager("Meltazo.Calibration.Valrevia.Jis6190.Part2.V2008.Properties.Resources" +
                             "", typeof(Resources).Assembly);
                     resourceMan = temp;
                 }

@@ -8,6 +8,12 @@ namespace Meltazo.Calibration.Devices.XM
         Normal = 0,
         Diode1 = 1,
         Diode2 = 2,
-        Off = 3
+        Off = 3,
+
+        // The names the capture program uses for the same selections.
+        Alignment = Normal,
+        Xt1 = Diode1,
+        Xt2 = Diode2,
+        TestShoot = Off
     }
 }

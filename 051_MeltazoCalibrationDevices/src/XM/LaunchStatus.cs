@@ -85,6 +85,29 @@ namespace Meltazo.Calibration.Devices.XM
         LaunchLaserError = LaserError,
         LaunchBeamLow = BeamLow,
         LaunchBadChecksum = BadChecksum,
-        LaunchBufferOverflow = BufferOverflow
+        LaunchBufferOverflow = BufferOverflow,
+        LaunchBadTwinData = BadChecksum,
+        LaserBeamBreak = BeamBreak,
+        BeamBlocked = BeamBreak,
+        LaserBeamLow = BeamLow,
+        VeryLowSignal = BeamLow,
+        LaserDiodeTripped = DiodeTripped,
+        LaserOverspeed = Overspeed,
+        MaxSpeedExceeded = Overspeed,
+        LaserUnstable = Unstable,
+        LaserNotLocked = Unstable,
+        Preheating = Preheat,
+        PreheatStabilisation = Preheat,
+        LaserWarmingUp = Preheat,
+        DataLoss = BufferOverflow,
+        CommsError = BadChecksum,
+
+        // Flags the capture program reads that the documented packet format leaves undefined
+        // (bits 8 to 11 and 13); a unit that follows that format never sets them.
+        Busy =             1 << 8,
+        OverheatDanger =   1 << 9,
+        BadIpStatus =      1 << 10,
+        BadOpdStatus =     1 << 11,
+        LaunchBadSignal =  1 << 13
     }
 }

@@ -8,5 +8,9 @@ namespace Meltazo.Calibration.Devices.XM
         Off = 0,
         Diode1 = 1,
         Diode2 = 2,
+
+        // The capture program's name for the setting it uses with alignment; sent as no diode
+        // modulation.
+        SawTooth = Off,
     }
 }

@@ -58,6 +58,31 @@ namespace Meltazo.Calibration.Devices.XM
         ReceiverNotAvailable = NotAvailable,
         ReceiverBatteryLow = BatteryLow,
         ReceiverBufferOverflow = BufferOverflow,
-        ReceiverError = Error
+        ReceiverError = Error,
+        ReceiverDetatched = NotAvailable,
+        ReceiverSignalLost = BeamBreak,
+        ReceivedSignalTooWeak = BeamLow,
+        Signal4SumTooLow = BeamLow,
+        BatteryWarning = BatteryLow,
+        Sampling = BlankPulseSampled,
+        Xt1 = DiodeOneSampled,
+        Xt2 = DiodeTwoSampled,
+        Saturation1A = SaturationX1,
+        Saturation1B = SaturationX2,
+        Saturation2A = SaturationY1,
+        Saturation2B = SaturationY2,
+        RollSaturation = SaturationR,
+        SaturationRM = SaturationR,
+
+        // Flags the capture program reads that the documented status word does not define; a
+        // receiver that follows that format never sets them.
+        QuadrantSensor =            1 << 22,
+        SynchronisationBit =        1 << 23,
+        RxBadTwinReceived =         1 << 24,
+        ReceivedSignalTooStrong =   1 << 25,
+        ReceiverNotFacingLauncher = 1 << 26,
+        TooBackwardOfBeam =         1 << 27,
+        BatteryCritical =           1 << 28,
+        ExcessiveTemperature =      1 << 29
     }
 }

@@ -4,7 +4,6 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Maths;
 using Meltazo.Calibration.Valrevia.Infrastructure.Services;
 using Meltazo.Calibration.Valrevia.Model.Analysis;
 using Meltazo.Calibration.Valrevia.Model.Constants;
-using Meltazo.Calibration.Valrevia.Model.Operation;
 using Meltazo.Calibration.Valrevia.Model.Test;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Iso230.Part2.Properties;

@@ -307,7 +307,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
                 OxyColors.White,
                 96);
 
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Default);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             //local variables to hold input and output URIs for HTML file
 
@@ -475,7 +475,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
             //Adding additional annotation for Zero line in the Model
             this.AddAnnotationsForZeroLine();
 
-            this.GraphModel.UpdateGraph(graphFitToView: true);
+            this.GraphModel.UpdateGraph();
         }
 
         /// <summary>
@@ -501,8 +501,8 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
             // Create new model and axes.
             this.GraphModel = new GraphControlViewModel(this.CurCulture, EventAggregator);
             this.GraphModel.Reset();
-            this.GraphModel.GraphData = new PlotModel(
-                SettingsManager.Instance.DecodeChannelNamesToIsoStandard(Channel.DisplayName) ?? "");
+            this.GraphModel.GraphData = new PlotModel {
+                Title = SettingsManager.Instance.DecodeChannelNamesToIsoStandard(Channel.DisplayName) ?? "" };
 
             this.GraphModel.AddXAxis(
                 this.AxisPositionLabel, 
@@ -519,7 +519,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
             // Series find their panel through these keys, so the keys must match the YAxisKey
             // values set on the series.
             this.GraphModel.AddYAxis(bidirPlotName, unit.Symbol, bidirPlotName, AxisPosition.Left,
-                isVisible: true, startPosition: 0.35, endPosition: 0.66, fontSize: 20);
+                true, 0.35, 0.66, 20);
             this.GraphModel.AddYAxis(ForwardRepeatabilityLbl, unit.Symbol, ForwardRepeatabilityLbl,
                 AxisPosition.Left, true, 0, 0.33, 20);
 
@@ -586,7 +586,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
             }
 
             // add the series.
-            this.GraphModel.UpdateGraph(graphFitToView: true );
+            this.GraphModel.UpdateGraph();
         }
 
         /// <summary>
@@ -638,7 +638,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
                 repLineAnnotation.X = temp;
 
                 repLineAnnotation.Text = "R";
-                repLineAnnotation.TextPosition = 1;
+                repLineAnnotation.TextLinePosition = 1;
                 repLineAnnotation.TextMargin = 30;
 
                 // Add the lineAnnotation to the plot
@@ -916,7 +916,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
             MeasurementCollection dirMeanDeviation = null;
             MeasurementCollection meanDeviation = null;
             AnalysisFeature analysisFeature= null;
-            OxyColor annotationColor = null;
+            OxyColor annotationColor = OxyColors.Undefined;
             
             // loading the test run based on the run direction
             totalRuns = Test.Result.GetRuns(runDirection);
@@ -978,7 +978,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
                     {
                         double temp5 = 
                             run.ChannelMeasurements[this.ChannelName] [pointNum].Value.ValueOf.ToUnit(unit).Quantity;
-                        errorSeries.Points.Add(new DataPoint(targetPos, temp5));
+                        errorSeries.Points.Add(new OxyPlot.Series.ScatterPoint(targetPos, temp5));
                     }
                 }
             }
@@ -1064,7 +1064,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
             ITestRun currentRun)
         {
             double error = currentRun.ChannelMeasurements[this.ChannelName][i].Value.ValueOf.ToUnit(unit).Quantity;
-            errorSeries.Points.Add(new DataPoint(target, error));
+            errorSeries.Points.Add(new OxyPlot.Series.ScatterPoint(target, error));
             if (this.AxisMax <= error)
             {
                 this.AxisMax = error;
@@ -1213,8 +1213,8 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
             this.GraphModel = new GraphControlViewModel(this.CurCulture, EventAggregator);
             // The single plot has one X axis and one Y axis. Its Y axis is keyed by ErrorLabel.
             this.GraphModel.Reset();
-            this.GraphModel.GraphData = new PlotModel(
-                SettingsManager.Instance.DecodeChannelNamesToIsoStandard(Channel.DisplayName) ?? "");
+            this.GraphModel.GraphData = new PlotModel {
+                Title = SettingsManager.Instance.DecodeChannelNamesToIsoStandard(Channel.DisplayName) ?? "" };
 
             this.GraphModel.AddXAxis(
                 this.AxisPositionLabel, 
@@ -1262,7 +1262,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
             foreach (EquipmentItem equipmentItem in this.Test.Result.Equipment)
             {
                 TestEquipmentPrintItem item = new TestEquipmentPrintItem();
-                EquipmentInfo deviceInfo = equipmentItem.DeviceInfo;
+                DeviceInfo deviceInfo = equipmentItem.DeviceInfo;
                 item.SerialNumber = equipmentItem.DeviceInfo.SerialNumber;
                 // Model names are passed through localisation. TryGet suggests that an unknown key
                 // can still be passed through.
@@ -1487,7 +1487,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
                 OxyColors.White,
                 96);
 
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Default);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
         }
         
         /// <summary>
@@ -1530,7 +1530,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
             foreach (EquipmentItem equipmentItem in this.Test.Result.Equipment)
             {
                 TestEquipmentPrintItem item = new TestEquipmentPrintItem();
-                EquipmentInfo deviceInfo = equipmentItem.DeviceInfo;
+                DeviceInfo deviceInfo = equipmentItem.DeviceInfo;
                 item.SerialNumber = equipmentItem.DeviceInfo.SerialNumber;
                 item.Model = this.StringService.TryGetLocalisedString(equipmentItem.DeviceInfo.Model);
 

@@ -16,7 +16,6 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Services;
 using Meltazo.Calibration.Valrevia.Model.Constants;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Model.Library;
-using Meltazo.Calibration.Valrevia.Model.Measurements;
 using Meltazo.Calibration.Valrevia.Iso230.Part2.Printing;
 using Meltazo.Calibration.UnitService.Interface;
 

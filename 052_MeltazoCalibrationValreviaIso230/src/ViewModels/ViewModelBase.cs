@@ -73,8 +73,8 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
             // Counts are captured once at construction; UpdateFeatures re-reads the run counts
             // itself instead of using these.
             NumberOfTargets = Test.Method.TargetInfo.NumberOfTargets;
-            ForwardRunCount = Test.Result.GetRuns(ApproachDirectionKind.Positive).Count;
-            ReverseRunCount = Test.Result.GetRuns(ApproachDirectionKind.Negative).Count;
+            ForwardRunCount = Test.Result.GetRuns(ApproachDirectionKind.Forward).Count;
+            ReverseRunCount = Test.Result.GetRuns(ApproachDirectionKind.Reverse).Count;
             // Every value shown is formatted with this culture, so decimal separators follow the
             // user's settings rather than the thread culture.
             CurCulture = SettingsManager.Instance.GetCurrentCulture();
@@ -424,8 +424,8 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
             // and by the bare name for the bidirectional value.
             bool isBidirectional = Test.Method.TargetInfo.IsBidirectional;
             int numRuns = Test.Method.TargetInfo.NumberOfRuns;
-            int forwardCount = Test.Result.GetRuns(ApproachDirectionKind.Positive).Count;
-            int reverseCount = Test.Result.GetRuns(ApproachDirectionKind.Negative).Count;
+            int forwardCount = Test.Result.GetRuns(ApproachDirectionKind.Forward).Count;
+            int reverseCount = Test.Result.GetRuns(ApproachDirectionKind.Reverse).Count;
 
             FeatureList = new ArrayList();
             ArrayList analysisFeatSet1 = new ArrayList();

@@ -171,10 +171,10 @@ namespace Vallerix.Cmm.Server.Ipp
 		{
 			commandNameType eCmdName = cmd.getCommandName();
 
-			// abortExecution and clearSingleError have no catalogue state to change. They are
-			// acknowledged with routingDone only.
-			if ((eCmdName == commandNameType.AbortE) ||
-				(eCmdName == commandNameType.ClearAllErrors))
+			// StartSession and EndSession reach the catalogue from the session manager; it has no session
+			// state to change, so they are only completed.
+			if ((eCmdName == commandNameType.StartSession) ||
+				(eCmdName == commandNameType.EndSession))
 			{
 				if (rd != null)
 					rd(new Response(cmd.getTag(), responseNameType.Complete));        
@@ -584,7 +584,7 @@ namespace Vallerix.Cmm.Server.Ipp
 												// identify a not-yet-stored object to SetProp. Only
 												// a Code of -1 counts as failure.
 												Vallerix.Cmm.Driver.Interface.v400.tResponse res = jointObj.SetProp("[new]" + jointObj.GetType().Name, prop_i.KeysToString(), data);
-												if (res.Code == -1) {
+												if (res.Code == RETURN_CODES.RC_ERROR) {
 													er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateJoint.SetProp return("+res.Code+", "+res.ErrorResponse.Text+")");
 												}
 											}
@@ -706,7 +706,7 @@ namespace Vallerix.Cmm.Server.Ipp
 											if (moduleObj != null)
 											{
 												Vallerix.Cmm.Driver.Interface.v400.tResponse res = moduleObj.SetProp("[new]" + moduleObj.GetType().Name, prop_i.KeysToString(), data);
-												if (res.Code == -1) {
+												if (res.Code == RETURN_CODES.RC_ERROR) {
 													er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateModule.SetProp return("+res.Code+", "+res.ErrorResponse.Text+")");
 												}
 											}
@@ -828,7 +828,7 @@ namespace Vallerix.Cmm.Server.Ipp
 											if (toolObj != null)
 											{
 												Vallerix.Cmm.Driver.Interface.v400.tResponse res = toolObj.SetProp("[new]" + toolObj.GetType().Name, prop_i.KeysToString(), data);
-												if (res.Code == -1) {
+												if (res.Code == RETURN_CODES.RC_ERROR) {
 													er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.CreateTool.SetProp return("+res.Code+", "+res.ErrorResponse.Text+")");
 												}
 											}
@@ -1211,7 +1211,7 @@ namespace Vallerix.Cmm.Server.Ipp
 											// an object that is already stored, unlike the "[new]"
 											// prefix used during create.
 											Vallerix.Cmm.Driver.Interface.v400.tResponse res = kbase.SetProp(null, prop_i.KeysToString(), data);
-											if (res.Code == -1) 
+											if (res.Code == RETURN_CODES.RC_ERROR) 
 											{
 												er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.SetProp","return("+res.Code+", "+res.ErrorResponse.Text+")");
 											}
@@ -1363,7 +1363,7 @@ namespace Vallerix.Cmm.Server.Ipp
 									{
 										object data = null;
 										Vallerix.Cmm.Driver.Interface.v400.tResponse res = kbase.GetProp(null, prop_i.KeysToString(), ref data);
-										if (res.Code == -1)
+										if (res.Code == RETURN_CODES.RC_ERROR)
 										{
 											er = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.GetProp", "return(" + res.Code + ", " + res.ErrorResponse.Text + ")");
 										}
@@ -1565,7 +1565,7 @@ namespace Vallerix.Cmm.Server.Ipp
 										// named with the "Catalogue." prefix. An error ends the
 										// loop, but responses already sent are not withdrawn.
 										tResponse tr = kbase.EnumProp(null, prop_i.KeysToString(), externalProps);
-										if (tr.Code == -1)
+										if (tr.Code == RETURN_CODES.RC_ERROR)
 										{
 											resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumProp return(" + tr.Code + ", " + tr.ErrorResponse.Text + ")");
 										}
@@ -1720,7 +1720,7 @@ namespace Vallerix.Cmm.Server.Ipp
 										// This works like enumProp, except the object's
 										// EnumAllProp is called so that all properties are listed.
 										tResponse tr = kbase.EnumAllProp(null, prop_i.KeysToString(), externalProps);
-										if (tr.Code == -1)
+										if (tr.Code == RETURN_CODES.RC_ERROR)
 										{
 											resp = new ErrorResponse(cmd.getTag(), errorNameType.ErrorProcessingMethod, "ServerIpp.Server.Catalogue.EnumAllProp return(" + tr.Code + ", " + tr.ErrorResponse.Text + ")");
 										}

@@ -342,6 +342,15 @@ namespace Vallerix.Cmm.Server.Ipp
                             else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
+                        // PtMeas
+                        case commandNameType.PtMeas:
+                            if (o_PtMeas != null)
+                            {
+                                o_PtMeas(cmd, i_Response);
+                            }
+                            else { err = errorNameType.UnsupportedCommand; }
+                            break;
+                        //-----------------------------------------------------------
                         // EnableUser
                         case commandNameType.EnableUser:
                             if (o_EnableUser != null)
@@ -760,6 +769,7 @@ namespace Vallerix.Cmm.Server.Ipp
         public event Action<Command, Action<Response>> o_ClearAllErrors;
         public event Action<Command, Action<Response>> o_Get;
         public event Action<Command, Action<Response>> o_GoTo;
+        public event Action<Command, Action<Response>> o_PtMeas;
         public event Action<Command, Action<Response>> o_EnableUser;
         public event Action<Command, Action<Response>> o_DisableUser;
         public event Action<Command, Action<Response>> o_IsUserEnabled;

@@ -681,19 +681,19 @@ namespace Vallerix.Cmm.Server.Ipp
                 else if ((ch == 46) && (ch1 > CommandParser.INITARGS) && ch1 < 91)
                 {   // a start-of-argument dot followed by a capital letter
                     argTypes[argCount] =
-                        argItemType.ARGOP; // mode
+                        argItemType.ARGDOT; // mode
                 }
                 else if (ch == '(')
                 {
                     parenLevel++;
                     argTypes[argCount] =
-                        argItemType.ARGLP; // left paren
+                        argItemType.ARGPARENOPN; // left paren
                 }
                 else if (ch == ')')
                 {
                     parenLevel--;
                     argTypes[argCount] =
-                        argItemType.ARGRP; // right paren
+                        argItemType.ARGPARENCLS; // right paren
                 }
                 else if (ch == '"')
                 {
@@ -704,7 +704,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     parseNumber(ref argDoubles[argCount]);
 
                     argTypes[argCount] =
-                    argItemType.ARGNUMBER;
+                    argItemType.ARGDOUBLE;
                 }
                 else if (((ch >= 'A') && (ch <= 'Z')) || ((ch >= 'a') && (ch <= 'z')))
                 {
@@ -846,8 +846,8 @@ namespace Vallerix.Cmm.Server.Ipp
                 {
                     argTypes[argCount] =
                         ((argKeywords[argCount].Item1 == 37) ?
-                             argItemType.ARGEVENT :
-                             argItemType.ARGKEY
+                             argItemType.ARGETAG :
+                             argItemType.ARGKEYWORD
                         );
                 }
                 else

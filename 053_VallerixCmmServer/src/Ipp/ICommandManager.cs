@@ -61,6 +61,7 @@ namespace Vallerix.Cmm.Server.Ipp
         /// Motion, user mode and homing commands go to the mover.
         /// </summary>
         event Action< Command, Action<Response> > o_GoTo;
+        event Action< Command, Action<Response> > o_PtMeas;
         event Action< Command, Action<Response> > o_EnableUser;
         event Action< Command, Action<Response> > o_DisableUser;
         event Action< Command, Action<Response> > o_IsUserEnabled;

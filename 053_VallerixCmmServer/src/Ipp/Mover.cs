@@ -40,7 +40,7 @@ namespace Vallerix.Cmm.Server.Ipp
                //The error log for use by the developer.
                rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.Error));
+               rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
             return;
          }
@@ -52,7 +52,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (rd != null)
                rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
             if (rd != null)
-               rd(new Response(cmd.getTag(), responseNameType.Error));
+               rd(new Response(cmd.getTag(), responseNameType.Complete));
             return;
          }
          // When no session handler is attached, the session check is skipped and the request goes
@@ -62,7 +62,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (!IsInSession())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.GoTo"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          }
@@ -79,7 +79,7 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                //Wrong here. Answer the commands.
                if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Complete));
                // The transaction was never queued, so it is disposed here to release it.
                ti.Dispose();
                return;
@@ -130,7 +130,7 @@ namespace Vallerix.Cmm.Server.Ipp
          else
          {
             if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.GoTo"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
          }
       }
  
@@ -143,7 +143,7 @@ namespace Vallerix.Cmm.Server.Ipp
                //The error log for use by the developer.
                rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.Error));
+               rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
             return;
          }
@@ -153,7 +153,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (rd != null)
                rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
             if (rd != null)
-               rd(new Response(cmd.getTag(), responseNameType.Error));
+               rd(new Response(cmd.getTag(), responseNameType.Complete));
             return;
          }
          if (IsInSession != null)
@@ -161,7 +161,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (!IsInSession())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.PtMeas"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          }
@@ -173,7 +173,7 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                //Wrong here. Answer the commands.
                if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Complete));
                ti.Dispose();
                return;
             }
@@ -220,7 +220,7 @@ namespace Vallerix.Cmm.Server.Ipp
          else
          {
             if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.PtMeas"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
          }
       }
       
@@ -233,7 +233,7 @@ namespace Vallerix.Cmm.Server.Ipp
                //The error log for use by the developer.
                rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.EnableUser"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.Error));
+               rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
             return;
          }
@@ -242,7 +242,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (!IsInSession())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.EnableUser"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          }
@@ -252,7 +252,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (IsClearAllErrorsNeeded())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Mover.EnableUser"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          if ((execQ.Count == 0) || (canBeQueued && cmd.getCommandCanBeQueued()))
@@ -263,7 +263,7 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                //Wrong here. Answer the commands.
                if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.EnableUser"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Complete));
                ti.Dispose();
                return;
             }
@@ -275,7 +275,7 @@ namespace Vallerix.Cmm.Server.Ipp
                if (IsUserEnabled() == 1)
                {
                   //Already enabled.
-                  if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
+                  if (rd != null) rd(new Response(ti.Tag, responseNameType.Complete));
                   ti.Dispose();
                   return;
                }
@@ -287,7 +287,7 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                //Wrong here. Answer the command.
                if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.EnableUser"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Complete));
                ti.Dispose();
                return;
             }
@@ -295,7 +295,7 @@ namespace Vallerix.Cmm.Server.Ipp
          else
          {
             if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.EnableUser"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
          }
       }
 
@@ -308,7 +308,7 @@ namespace Vallerix.Cmm.Server.Ipp
                //The error log for use by the developer.
                rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.DisableUser"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.Error));
+               rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
             return;
          }
@@ -317,7 +317,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (!IsInSession())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.DisableUser"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          }
@@ -325,7 +325,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (IsClearAllErrorsNeeded())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Mover.DisableUser"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          if ((execQ.Count == 0) || (canBeQueued && cmd.getCommandCanBeQueued()))
@@ -336,7 +336,7 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                //Wrong here. Answer the commands.
                if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.DisableUser"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Complete));
                ti.Dispose();
                return;
             }
@@ -347,7 +347,7 @@ namespace Vallerix.Cmm.Server.Ipp
                if (IsUserEnabled() == 0)
                {
                   //Already Disabled.
-                  if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
+                  if (rd != null) rd(new Response(ti.Tag, responseNameType.Complete));
                   ti.Dispose();
                   return;
                }
@@ -359,7 +359,7 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                //Wrong here. Answer the command.
                if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.DisableUser"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Complete));
                ti.Dispose();
                return;
             }
@@ -367,7 +367,7 @@ namespace Vallerix.Cmm.Server.Ipp
          else
          {
             if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.DisableUser"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
          }
       }
 
@@ -380,7 +380,7 @@ namespace Vallerix.Cmm.Server.Ipp
                //The error log for use by the developer.
                rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Home"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.Error));
+               rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
             return;
          }
@@ -389,7 +389,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (!IsInSession())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.Home"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          }
@@ -397,7 +397,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (IsClearAllErrorsNeeded())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Mover.Home"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          if ((execQ.Count == 0) || (canBeQueued && cmd.getCommandCanBeQueued()))
@@ -408,7 +408,7 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                //Wrong here. Answer the commands.
                if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Home"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Complete));
                ti.Dispose();
                return;
             }
@@ -430,7 +430,7 @@ namespace Vallerix.Cmm.Server.Ipp
          else
          {
             if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.Home"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
          }
       }
       /// <summary>
@@ -446,7 +446,7 @@ namespace Vallerix.Cmm.Server.Ipp
                //The error log for use by the developer.
                rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.IsUserEnabled"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.Error));
+               rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
             return;
          }
@@ -455,7 +455,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (!IsInSession())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.IsUserEnabled"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          }
@@ -463,7 +463,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (IsClearAllErrorsNeeded())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Mover.IsUserEnabled"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          if ((execQ.Count == 0) || (canBeQueued && cmd.getCommandCanBeQueued()))
@@ -482,14 +482,14 @@ namespace Vallerix.Cmm.Server.Ipp
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.IsUserEnabled"));
             }
             //Final response is used in order to keep the transaction linked to operation.
-            if (rd!=null) rd(new Response(ti.Tag, responseNameType.Error));
+            if (rd!=null) rd(new Response(ti.Tag, responseNameType.Complete));
             //Dispose the ti.
             ti.Dispose();
          }
          else
          {
             if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.IsUserEnabled"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
          }
       }
 
@@ -502,7 +502,7 @@ namespace Vallerix.Cmm.Server.Ipp
                //The error log for use by the developer.
                rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.IsHomed"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.Error));
+               rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
             return;
          }
@@ -511,7 +511,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (!IsInSession())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.IsHomed"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          }
@@ -519,7 +519,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (IsClearAllErrorsNeeded())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UseClearAllErrorsToCont, "ServerIpp.Server.Mover.IsHomed"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          if ((execQ.Count == 0) || (canBeQueued && cmd.getCommandCanBeQueued()))
@@ -536,14 +536,14 @@ namespace Vallerix.Cmm.Server.Ipp
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.IsHomed"));
             }
             //Final response is used in order to keep the transaction linked to operation.
-            if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
+            if (rd != null) rd(new Response(ti.Tag, responseNameType.Complete));
             //Dispose the ti.
             ti.Dispose();
          }
          else
          {
             if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.IsHomed"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
          }
       }
 
@@ -557,7 +557,7 @@ namespace Vallerix.Cmm.Server.Ipp
                //The error log for use by the developer.
                rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Calibrate"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.Error));
+               rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
             return;
          }
@@ -567,7 +567,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (rd != null)
                rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Calibrate"));
             if (rd != null)
-               rd(new Response(cmd.getTag(), responseNameType.Error));
+               rd(new Response(cmd.getTag(), responseNameType.Complete));
             return;
          }
          if (IsInSession != null)
@@ -575,7 +575,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (!IsInSession())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.Calibrate"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          }
@@ -587,7 +587,7 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                //Wrong here. Answer the commands.
                if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Calibrate"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Complete));
                ti.Dispose();
                return;
             }
@@ -609,7 +609,7 @@ namespace Vallerix.Cmm.Server.Ipp
          else
          {
             if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.Calibrate"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
          }
       }
 
@@ -623,7 +623,7 @@ namespace Vallerix.Cmm.Server.Ipp
                //The error log for use by the developer.
                rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Qualify"));
                //A response, with the same tag informed the criptic log.
-               rd(new Response(cmd.getTag(), responseNameType.Error));
+               rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
             return;
          }
@@ -633,7 +633,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (rd != null)
                rd(new ErrorResponse(cmd.getTag(), errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Qualify"));
             if (rd != null)
-               rd(new Response(cmd.getTag(), responseNameType.Error));
+               rd(new Response(cmd.getTag(), responseNameType.Complete));
             return;
          }
          if (IsInSession != null)
@@ -641,7 +641,7 @@ namespace Vallerix.Cmm.Server.Ipp
             if (!IsInSession())
             {
                if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.BadContext, "ServerIpp.Server.Mover.Qualify"));
-               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+               if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
                return;
             }
          }
@@ -653,7 +653,7 @@ namespace Vallerix.Cmm.Server.Ipp
             {
                //Wrong here. Answer the commands.
                if (rd != null) rd(new ErrorResponse(ti.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Qualify"));
-               if (rd != null) rd(new Response(ti.Tag, responseNameType.Error));
+               if (rd != null) rd(new Response(ti.Tag, responseNameType.Complete));
                ti.Dispose();
                return;
             }
@@ -690,7 +690,7 @@ namespace Vallerix.Cmm.Server.Ipp
          else
          {
             if (rd != null) rd(new ErrorResponse(cmd.getTag(), errorNameType.ProtocolError, "ServerIpp.Server.Mover.Qualify"));
-            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Error));
+            if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
          }
       }
       #region IRelay
@@ -747,7 +747,7 @@ namespace Vallerix.Cmm.Server.Ipp
                   if (c2 == null)
                   {
                      t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
-                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                      return;
                   }
                   switch (t.Cmd.getCommandName())
@@ -805,7 +805,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      default:
                         t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                         break;
                   }
                   break;
@@ -814,7 +814,7 @@ namespace Vallerix.Cmm.Server.Ipp
                   if (c1 == null)
                   {
                      t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
-                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                      return;
                   }
                   switch (t.Cmd.getCommandName())
@@ -868,7 +868,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      default:
                         t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                         break;
                   }
                   break;
@@ -886,7 +886,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      default:
                         t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.EnableUser/DisableUser"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                         break;
                   }
                   break;
@@ -903,7 +903,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      default:
                         t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Home"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                         break;
                   }
                   break;
@@ -920,7 +920,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      default:
                         t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Calibrate"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                         break;
                   }
                   break;
@@ -943,13 +943,13 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      default:
                         t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Qualify"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                         break;
                   }
                   break;
             default:
                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Execute"));
-               t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+               t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                break;
          }
       }
@@ -977,7 +977,7 @@ namespace Vallerix.Cmm.Server.Ipp
                   if (c2 == null)
                   {
                      t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
-                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                      return ret;
                   }
                   //The PtMeas must be updated to be used in other commands. This is importante because the compkate coordinate
@@ -1023,7 +1023,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      default:
                         t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.PtMeas"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                         break;
                   }
                }
@@ -1034,7 +1034,7 @@ namespace Vallerix.Cmm.Server.Ipp
                   if (c3 == null)
                   {
                      t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Calibrate"));
-                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                      return ret;
                   }
                   commandNameType cNameCommand = t.Cmd.getCommandName();
@@ -1048,7 +1048,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      default:
                         t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Calibrate"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                         break;
                   }
                }
@@ -1059,7 +1059,7 @@ namespace Vallerix.Cmm.Server.Ipp
                   if (c4 == null)
                   {
                      t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Qualify"));
-                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                      return ret;
                   }
                   switch (t.Cmd.getCommandName())
@@ -1084,7 +1084,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      default:
                         t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Qualify"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                         break;
                   }
                }
@@ -1095,7 +1095,7 @@ namespace Vallerix.Cmm.Server.Ipp
                   if (c1 == null)
                   {
                      t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
-                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                     t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                      return ret;
                   }
                   //Updates ai transtar.
@@ -1133,7 +1133,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         break;
                      default:
                         t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.GoTo"));
-                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+                        t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                         break;
                   }
                }
@@ -1147,7 +1147,7 @@ namespace Vallerix.Cmm.Server.Ipp
                break;
             default:
                t.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.UnsupportedCommand, "ServerIpp.Server.Mover.Acquire"));
-               t.Responses.Enqueue(new Response(t.Tag, responseNameType.Error));
+               t.Responses.Enqueue(new Response(t.Tag, responseNameType.Complete));
                break;
          }
          // Only the reply to the client's own command becomes the result. Replies to the extra

@@ -210,6 +210,7 @@ namespace Vallerix.Cmm.Server.Ipp
       
       // setup goto path
       cmdm.o_GoTo += tool.i_GoTo;
+      cmdm.o_PtMeas += tool.i_PtMeas;
       tool.IsClearAllErrorsNeeded += errm.ro_IsClearAllErrorsNeeded;
       tool.IsInSession += sssm.ro_IsInSession;
       tool.o_GoTo += mover.i_GoTo;

@@ -56,7 +56,7 @@ namespace Vallerix.Cmm.Server.Ipp
 				
 				if(o_ClearAllErrors != null)
 				{
-					Command c = new Command(tag,commandNameType.GetErrStatusE);
+					Command c = new Command(tag,commandNameType.ClearAllErrors);
 					Transaction t = new Transaction(c);
 					// Invks is the number of handlers subscribed to the event, since each
 					// subscriber is invoked once and answers separately. With two handlers on
@@ -78,7 +78,7 @@ namespace Vallerix.Cmm.Server.Ipp
 				// daemons, point report, scan report.
 				if(o_ClearAllErrors != null)
 				{
-					Command c = new Command(tag,commandNameType.GetErrStatusE);
+					Command c = new Command(tag,commandNameType.ClearAllErrors);
 					Transaction t = new Transaction(c);
 					t.Invks = o_ClearAllErrors.GetInvocationList().Length;
 					ti.PendQ.Enqueue(t);
@@ -86,10 +86,10 @@ namespace Vallerix.Cmm.Server.Ipp
 
 				if(o_StopAllDaemons != null)
 				{
-					// STARTMACHINE is the command name used for the stop-daemons step; Execute
-					// routes STARTMACHINE to o_StopAllDaemons, so these two places must change
+					// StopAllDaemons is the command name used for the stop-daemons step; Execute
+					// routes StopAllDaemons to o_StopAllDaemons, so these two places must change
 					// together.
-					Command c = new Command(tag,commandNameType.Home);
+					Command c = new Command(tag,commandNameType.StopAllDaemons);
 					Transaction t = new Transaction(c);
 					t.Invks = o_StopAllDaemons.GetInvocationList().Length;
 					ti.PendQ.Enqueue(t);
@@ -156,7 +156,7 @@ namespace Vallerix.Cmm.Server.Ipp
 				// Daemons are stopped before the end-session step reaches the handlers.
 				if(o_StopAllDaemons != null)
 				{
-					Command c = new Command(tag,commandNameType.Home);
+					Command c = new Command(tag,commandNameType.StopAllDaemons);
 					Transaction t = new Transaction(c);
 					t.Invks = o_StopAllDaemons.GetInvocationList().Length;
 					ti.PendQ.Enqueue(t);
@@ -327,10 +327,10 @@ namespace Vallerix.Cmm.Server.Ipp
             	case commandNameType.OnScanReport:
             		if(o_OnScanReport != null) o_OnScanReport(t.Cmd,i_Response);
             		break;
-            	case commandNameType.GetErrStatusE:
+            	case commandNameType.ClearAllErrors:
             		if(o_ClearAllErrors != null) o_ClearAllErrors(t.Cmd,i_Response);
             		break;
-            	case commandNameType.Home:
+            	case commandNameType.StopAllDaemons:
             		if(o_StopAllDaemons != null) o_StopAllDaemons(t.Cmd,i_Response);
             		break;
             	default:
@@ -368,9 +368,9 @@ namespace Vallerix.Cmm.Server.Ipp
 					break;
 				case commandNameType.OnScanReport:
 					break;
-				case commandNameType.GetErrStatusE:
+				case commandNameType.ClearAllErrors:
 					break;
-				case commandNameType.Home:
+				case commandNameType.StopAllDaemons:
 					break;
             	default:
 					// The location string names Execute although this is Acquire.

@@ -436,7 +436,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 // Only point acquisitions with N equal to 2 are accepted. Just the element at
                 // index 1 of each coordinate array becomes the single point measured, so each
                 // array must hold at least two entries.
-                if (acqCommand.getType() != Interface.DataAcquireType.point || acqCommand.getN() != 2)
+                if (acqCommand.getType() != Interface.DataAcquireType.SingleShot || acqCommand.getN() != 2)
                 {
                     if (rd != null)
                     {
@@ -1223,7 +1223,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
                                         // A negative driver code counts as a failure, while zero
                                         // and positive codes count as success.
-                                        Vallerix.Cmm.Driver.Interface.v400.tResponse lr = devProp.GetProp(null, pr.KeysToString(), out value);
+                                        Vallerix.Cmm.Driver.Interface.v400.tResponse lr = devProp.GetProp(null, pr.KeysToString(), ref value);
                                         if (lr.Code < 0)
                                         {
                                             er = new Interface.ErrorResponse(cmd.getTag(), Interface.errorNameType.CustErrDriverError, "ServerIpp.Server.Tool.Tool.GetProp return(" + lr.Code + ", " + lr.ErrorResponse.Text + ")");

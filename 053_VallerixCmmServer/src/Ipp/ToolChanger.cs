@@ -1519,7 +1519,7 @@ namespace Vallerix.Cmm.Server.Ipp
 		                            // The fetched tool is not inspected. The reply is always the
 		                            // surface action with three zero values, for any tool the
 		                            // driver finds.
-		                            ti.Responses.Enqueue(new GetChangeToolActionResponse(t.Tag.getTagNumber(), Interface.changeToolActionType.surface, 0.0, 0.0, 0.0));
+		                            ti.Responses.Enqueue(new GetChangeToolActionResponse(t.Tag.getTagNumber(), Interface.changeToolActionType.Switch, 0.0, 0.0, 0.0));
 	                            }
 						    }
 

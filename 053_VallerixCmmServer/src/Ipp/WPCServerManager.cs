@@ -792,15 +792,15 @@ namespace Vallerix.Cmm.Server.Ipp
                 // joystick mode can not be activated if a touchprobe is selected
                 if (Auto)
                 {
-                    if (tool == ToolTypes.TouchProbe)
-                        e2 = o_WpcSetMode(CMM_MODES.CMM_MODE_AUTO_OVERRIDE);
+                    if (tool == ToolTypes.TOOL_TACTILE)
+                        e2 = o_WpcSetMode(CMM_MODES.CM_002_CNC);
                     else
-                        e2 = o_WpcSetMode(CMM_MODES.CMM_MODE_AUTO);
+                        e2 = o_WpcSetMode(CMM_MODES.CM_002_CNC);
                 }
-                else if (tool == ToolTypes.TouchProbe)
-                    e2 = o_WpcSetMode(CMM_MODES.CMM_MODE_MANUAL_OVERRIDE);
+                else if (tool == ToolTypes.TOOL_TACTILE)
+                    e2 = o_WpcSetMode(CMM_MODES.CM_009_MANUAL);
                 else
-                    e2 = o_WpcSetMode(CMM_MODES.CMM_MODE_MANUAL);
+                    e2 = o_WpcSetMode(CMM_MODES.CM_001_JOYSTICK);
 
                 if (e2 == RETURN_CODE.RETURN_OK)
 				{
@@ -1062,7 +1062,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
                                         // check if the property is in memory and try to store it
                                         tResponse resp = config.SetProp(null, name, value);
-                                        if (resp.Code == -1)
+                                        if (resp.Code == Vallerix.Cmm.Driver.Interface.v400.RETURN_CODES.RC_ERROR)
                                         {
                                             r1 = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.GetProp Error on config.SetProp("
                                                 + name + ", " + value + ") message: " + resp.ErrorResponse.Text);
@@ -1126,7 +1126,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                         
                                         // check if the property is in memory and try to store it
                                         tResponse resp = config.SetProp(null, name, value);
-                                        if (resp.Code == -1)
+                                        if (resp.Code == Vallerix.Cmm.Driver.Interface.v400.RETURN_CODES.RC_ERROR)
                                         {
                                             r1 = new ErrorResponse(cmd.getTag(), errorNameType.BadProperty, "ServerIpp.Server.WPCServerManager.SetProp Error on config.SetProp("
                                                 + name + ", " + value + ") message: " + resp.ErrorResponse.Text);
@@ -1376,10 +1376,10 @@ namespace Vallerix.Cmm.Server.Ipp
         /// </summary>
         public void i_WpcModeChanged(CMM_MODES mode)
         {
-            if (mode == CMM_MODES.CMM_MODE_MANUAL || mode == CMM_MODES.CMM_MODE_MANUAL_OVERRIDE)
+            if (mode == CMM_MODES.CM_001_JOYSTICK || mode == CMM_MODES.CM_009_MANUAL)
                 isUserEnabled = 1;
             else
-                if (mode == CMM_MODES.CMM_MODE_AUTO || mode == CMM_MODES.CMM_MODE_OVERRIDE)
+                if (mode == CMM_MODES.CM_002_CNC || mode == CMM_MODES.CM_002_CNC)
                     isUserEnabled = 0;
                 else
                     isUserEnabled = -1;

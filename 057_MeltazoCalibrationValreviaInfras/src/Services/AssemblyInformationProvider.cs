@@ -19,7 +19,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
         {
             // The executable is loaded from the directory of this library's assembly, not from the
             // current working directory, so it must sit beside this library.
-            Assembly driverAssembly = Assembly.LoadFile(GetApplicationPath() + "\\Meltazo.Calibration.Explore.exe");
+            Assembly driverAssembly = Assembly.LoadFile(System.IO.Path.Combine(GetApplicationPath(), "Meltazo.Calibration.Explore.exe"));
             var company = (AssemblyCompanyAttribute)driverAssembly.GetCustomAttributes(typeof(AssemblyCompanyAttribute), false).First();
             var product = (AssemblyProductAttribute)driverAssembly.GetCustomAttributes(typeof(AssemblyProductAttribute), false).First();
             // Uses the file's ProductVersion resource, which can differ from the assembly version
@@ -32,7 +32,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
 
         public static string GetVersionAsString()
         {
-            Assembly driverAssembly = Assembly.LoadFile(GetApplicationPath() + "\\Meltazo.Calibration.Explore.exe");
+            Assembly driverAssembly = Assembly.LoadFile(System.IO.Path.Combine(GetApplicationPath(), "Meltazo.Calibration.Explore.exe"));
             var version = driverAssembly.GetName().Version;
 
             return version.ToString();
@@ -40,7 +40,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
 
         public static string GetProductName()
         {
-            var driverAssembly = Assembly.LoadFile(GetApplicationPath() + "\\Meltazo.Calibration.Explore.exe");
+            var driverAssembly = Assembly.LoadFile(System.IO.Path.Combine(GetApplicationPath(), "Meltazo.Calibration.Explore.exe"));
             var product = (AssemblyProductAttribute)driverAssembly.GetCustomAttributes(typeof(AssemblyProductAttribute), false).First();
 
             return product.Product.ToString();

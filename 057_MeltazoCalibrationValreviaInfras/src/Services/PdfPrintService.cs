@@ -302,7 +302,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
             destinationDir = this.CreateResultStorageDirectory();
             // CreateResultStorageDirectory has already deleted older PDFs that were not locked, so
             // a revision suffix is only needed when a previous file is still open.
-            outFilePath = this.GetAnalysisResultDocName(Path.Combine(destinationDir + "\\" + "CombineAnalysisDocument.pdf"));
+            outFilePath = this.GetAnalysisResultDocName(Path.Combine(destinationDir, "CombineAnalysisDocument.pdf"));
 
             try
             {
@@ -399,7 +399,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
             pdfDocument.AutoCloseAppendedDocs = true;
 
             destinationDir = this.CreateResultStorageDirectory();
-            outFilePath = this.GetAnalysisResultDocName(Path.Combine(destinationDir + "\\" + this.m_pdfFileName));
+            outFilePath = this.GetAnalysisResultDocName(Path.Combine(destinationDir, this.m_pdfFileName));
 
             // Documnet file name is too long "ArgumentException was unhandled by user code;Cannot save to a file whose path is longer than 260 characters."
             // -- Save for documnet file name is to long

@@ -20,7 +20,6 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Services
             string folder = isUsingLocalFile
                 ? AppDomain.CurrentDomain.BaseDirectory
                 : Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData), "Meltazo", "Valrevia");
-            Directory.CreateDirectory(folder);
             return Path.Combine(folder, fileName);
         }
 
@@ -59,6 +58,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Services
 
         private static void Write<T>(string path, T value)
         {
+            Directory.CreateDirectory(Path.GetDirectoryName(path));
             using (var stream = File.Create(path))
             {
                 new XmlSerializer(typeof(T)).Serialize(stream, value);

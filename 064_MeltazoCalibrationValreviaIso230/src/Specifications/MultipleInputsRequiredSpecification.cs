@@ -38,9 +38,9 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.Specifications
         {
             if (Inputs != null)
             {
-                return SpecificationConformance.Conformed;
+                return SpecificationConformance.Satisfied;
             }
-            return SpecificationConformance.Conformed;
+            return SpecificationConformance.Satisfied;
         }
     }
 }

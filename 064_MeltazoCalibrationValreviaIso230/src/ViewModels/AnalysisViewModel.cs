@@ -25,7 +25,6 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.ViewModels
     using Meltazo.Calibration.Valrevia.Infrastructure.Library.Entities;
     using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
     using Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph;
-    using Meltazo.Calibration.Valrevia.Infrastructure.Library.ModelDocument;
     using Meltazo.Calibration.Valrevia.Infrastructure.Library.Print;
     using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
     using Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels;
@@ -1036,12 +1035,12 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.ViewModels
         /// </summary>
         private void LoadCurrentUnits()
         {
-            // Units and the channel come from the first channel key of the reference test. The ref
+            // Units and the channel come from the first channel key of the reference test. The out
             // arguments receive the display resolutions.
             string channelKey = this.m_lastLoadedTest.TestDoc.Channels.Keys.First();
 
-            this.m_channelUnit = SettingsManager.Instance.GetMeasurementUnit(this.m_lastLoadedTest.TestDoc.Channels[channelKey], ref this.m_measResolution);
-            this.m_targetUnit = SettingsManager.Instance.GetLocalTargetUnit(this.m_lastLoadedTest.TestDoc, ref this.m_targResolution);
+            this.m_channelUnit = SettingsManager.Instance.GetMeasurementUnit(this.m_lastLoadedTest.TestDoc.Channels[channelKey], out this.m_measResolution);
+            this.m_targetUnit = SettingsManager.Instance.GetLocalTargetUnit(this.m_lastLoadedTest.TestDoc, out this.m_targResolution);
             this.m_channel = this.m_lastLoadedTest.TestDoc.Channels[channelKey];
         }
 
@@ -1163,7 +1162,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.ViewModels
             // Reset comes before new data and axes so that a redraw after a settings change does
             // not keep the old series.
             this.GraphModel.Reset();
-            this.GraphModel.GraphData = new PlotModel(SettingsManager.Instance.DecodeChannelNamesToIsoStandard(this.m_channel.DisplayName) ?? string.Empty);
+            this.GraphModel.GraphData = new PlotModel { Title = SettingsManager.Instance.DecodeChannelNamesToIsoStandard(this.m_channel.DisplayName) ?? string.Empty };
 
             this.GraphModel.AddXAxis(this.m_axisPositionLbl, this.m_targetUnit.Symbol, "X", AxisPosition.Bottom, true);
             this.GraphModel.AddYAxis(this.m_errorLabel, analysisUnit.Symbol, this.m_errorLabel, AxisPosition.Left, true);
@@ -1375,9 +1374,9 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.ViewModels
         {
             // The graph is switched to the light style only while exporting: 1100×520 pixels at 96
             // dpi on white. It is then set back to dark.
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Light);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
             PngExporter.Export(this.GraphModel.GraphData, Path.GetTempPath() + "ISO230_6_Plot.png", 1100, 520, OxyColors.White, 96);
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Dark);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
         }
 
         /// <summary>

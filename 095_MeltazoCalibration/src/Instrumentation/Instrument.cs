@@ -32,9 +32,9 @@ namespace Meltazo.Calibration.Instrumentation {
             // Stored as given. The null and supported-kind checks of the MeasurementParameters
             // setter are not applied here, because IsMeasurementKindSupported is abstract.
             this.m_measurementParameters = measurementParameters;
-            // The instrument starts Orphaned, and no ConnectionStatusChanged event is raised for
-            // this initial value.
-            this.m_connectionStatus = ConnectionStatus.Orphaned;
+            // The instrument starts without a device (Detached, the state XLInstrument.Connect
+            // connects from), and no ConnectionStatusChanged event is raised for this initial value.
+            this.m_connectionStatus = ConnectionStatus.Detached;
             // These defaults are written straight into the field rather than through
             // ResetEnvironment. That route would call the virtual OnEnvironmentUpdated before any
             // derived constructor has run. They must be kept in step with the values in

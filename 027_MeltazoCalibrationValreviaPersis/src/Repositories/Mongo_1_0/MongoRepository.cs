@@ -64,7 +64,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
         /// <summary>
         /// The uniqueID value of this repository as an assembly.
         /// </summary>
-        public const string TestRepositoryId = "Meltazo.Calibration.Lonsbrough.Persistence.Repositories.Mongo_1_0.MongoRepository";
+        public const string TestRepositoryId = "Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0.MongoRepository";
 
         private readonly IUnit m_errorUnit;
         private readonly IStringService m_stringService;

@@ -196,6 +196,19 @@ Namespace Global.Vallerix.Services
       End If
     End Sub
 
+    ''' <summary>
+    ''' Parent of the one-argument forms, which the support application's plug-ins (083 ServiceUI and its subclasses) use.
+    ''' </summary>
+    Public Const DefaultParentID As Integer = 0
+
+    Public Shared Function Service_GetRunningService(type As Type) As Services.IService
+      Return Service_GetRunningService(DefaultParentID, type)
+    End Function
+
+    Public Shared Sub Service_AddRunningService(srv As Services.IService)
+      Service_AddRunningService(DefaultParentID, srv)
+    End Sub
+
     Public Shared ReadOnly Property RunningServices As Dictionary(Of Integer, SortedDictionaryByValue(Of Type, IService))
       Get
         Return _runningServices

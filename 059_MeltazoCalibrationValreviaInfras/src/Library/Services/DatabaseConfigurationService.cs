@@ -79,6 +79,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
         public void Save()
         {
             string path = XmlSerializationService.GetSettingsFile(m_isUsingLocalFile, ConfigurationPath);
+            Directory.CreateDirectory(Path.GetDirectoryName(path));
             using (var stream = File.Create(path))
             {
                 new XmlSerializer(typeof(DatabaseConfigurationService)).Serialize(stream, this);

@@ -1,0 +1,99 @@
+using System;
+using System.Linq;
+using System.Threading;
+using System.Threading.Tasks;
+using LaserInstruments;
+using Meltazo.Calibration;
+using Meltazo.Calibration.Devices.XC;
+using Meltazo.Calibration.Devices.XL;
+using Meltazo.Calibration.Jalvifen.Api;
+using Meltazo.Calibration.Jalvifen.Models;
+using Meltazo.Calibration.Jalvifen.Models.TestRunner;
+using Meltazo.Calibration.Jalvifen.Models.XL;
+using Meltazo.Calibration.Jalvifen.Services;
+using Microsoft.Practices.Prism.PubSubEvents;
+using Xunit;
+
+namespace Capture.Tests
+{
+    // Job 2: a test run by the XL80 test runner through the laser system, on the XL80 stand-in instrument.
+    public class TestRunnerTests
+    {
+        private const int StreamIn = 0x82;
+
+        internal sealed class Rig
+        {
+            public readonly UsbTmcInstrument Laser = new UsbTmcInstrument(0x14);
+            public readonly DevicePaths Paths = new DevicePaths();
+            public XLLaserSystem System;
+            public TestDocument Document;
+
+            public async Task<Rig> Start(string triggerMode)
+            {
+                Laser.Strings[4] = "2020-01-02";  // calibration date
+                Paths.Attach(XL80DevicePathEnumerator.DriverInterfaceGuid, "xl80");
+                var events = new EventAggregator();
+                var lasers = new XLDeviceService(new XL80Connector(new RealDelay(), Paths, Laser), new XL80DevicePathEnumerator(Paths));
+                var stations = new WeatherStationService(new XC80Connector(new RealTimer(), Paths, new UsbTmcInstrument((ushort)XCProductId.XC80)), new XCDevicePathEnumerator(Paths));
+                System = new XLLaserSystem(lasers, stations, new RealTimer(), events, new XL80TriggerFactory(events), new CompensationPolicyService());
+                for (int i = 0; i < 500 && System.ConnectionStatus != ConnectionStatus.Connected; i++) await Task.Delay(10);
+
+                var service = new TestDocumentService(new SoftwareInformationService(), events);
+                service.TestMethod.NumberOfRuns = 1;
+                service.TestMethod.TriggerSettings.TriggerMode = triggerMode;
+                service.TestMethod.TriggerSettings.TriggerPeriod = 0.1;
+                service.ModifyTargets(0, 0.002, 0.001, 3);
+                service.CreateTestDocument();
+                Document = service.Current;
+                return this;
+            }
+
+            public long Position;
+
+            public void Stream(CancellationToken token)
+            {
+                Task.Run(async () =>
+                {
+                    while (!token.IsCancellationRequested)
+                    {
+                        Laser.Stream(StreamIn, Enumerable.Range(0, 250).SelectMany(i => new XL80Packet { FullPosition = Position, SignalStrength = 255, LaserStatus = (XLLaserStatus)0x1C00 }.GetBytes()).ToArray());
+                        await Task.Delay(20);
+                    }
+                });
+            }
+        }
+
+        [Fact]
+        public async Task TimeTriggeredRunCapturesAnErrorAtEveryTarget()
+        {
+            var rig = await new Rig().Start("TimeBased");
+            Assert.Equal(ConnectionStatus.Connected, rig.System.ConnectionStatus);
+            using (var streaming = new CancellationTokenSource())
+            using (var timeout = new CancellationTokenSource(TimeSpan.FromSeconds(30)))
+            {
+                rig.Stream(streaming.Token);
+                var runner = new XL80TestRunnerFactory(rig.System).Create("TimeBased");
+                await runner.RunTest(rig.Document, timeout.Token, new Progress<TestProgress>());
+                streaming.Cancel();
+            }
+
+            Assert.Equal(rig.Document.TestMethod.TargetSequence, rig.Document.Errors.Select(e => e.Target));
+            Assert.All(rig.Document.Errors, e => Assert.False(e.IsMissed));
+        }
+
+        [Fact]
+        public async Task UnpluggingTheLaserDuringARunFailsTheTest()
+        {
+            var rig = await new Rig().Start("TimeBased");
+            using (var timeout = new CancellationTokenSource(TimeSpan.FromSeconds(30)))
+            {
+                var runner = new XL80TestRunnerFactory(rig.System).Create("TimeBased");
+                var run = runner.RunTest(rig.Document, timeout.Token, new Progress<TestProgress>());
+                await Task.Delay(200);
+                rig.Laser.Unplug();
+                rig.Paths.Detach(XL80DevicePathEnumerator.DriverInterfaceGuid, "xl80");
+                await Assert.ThrowsAsync<TestFailedException>(() => run);
+            }
+        }
+    }
+}
