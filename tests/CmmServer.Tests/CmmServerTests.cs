@@ -122,7 +122,7 @@ public class CmmServerTests
             using (var c = s.Connect())
             {
                 Done(c.Send("00001 StartSession()"), "00001");
-                Done(c.Send("00002 SetTool(\"RefTool\")"), "00002");
+                Done(c.Send("00005 ChangeTool(\"RefTool\")"), "00005");
                 Assert.Contains(c.Send("00002 EnumAllProp(Tool())"), l => l.StartsWith("00002 # \"Tool.PtMeasPar.Speed"));
                 Assert.Contains("00003 # \"Tool.PtMeasPar.Retract\", \"Number\"", c.Send("00003 EnumProp(Tool.PtMeasPar())"));
                 Assert.Contains("00004 # Tool.PtMeasPar.Speed(100.000000)", c.Send("00004 GetProp(Tool.PtMeasPar.Speed())"));

@@ -3,6 +3,7 @@ using Meltazo.Calibration.Devices.XL;
 using Meltazo.Calibration.Devices.XM;
 using Meltazo.IO;
 using Xunit;
+using OldXL = Meltazo.Calibration.XLLaserSystem.Laser;
 
 namespace LaserDevices.Tests
 {
@@ -89,12 +90,45 @@ namespace LaserDevices.Tests
             Assert.Same(ReceiverPacket.NotAvailablePacket, ReceiverPacketDecoder.Deserialize(Le, bytes, 0));
         }
 
+        private static byte[] OldXL30Packet(long count, byte tag, byte sync, byte signal)
+        {
+            var bytes = new byte[64];
+            BitConverter.GetBytes(count).CopyTo(bytes, 0);
+            BitConverter.GetBytes(0x1C42).CopyTo(bytes, 56); // stable, production stream, 3 kHz filter
+            bytes[60] = signal;
+            bytes[61] = tag;
+            bytes[62] = (byte)~tag;
+            bytes[63] = sync;
+            return bytes;
+        }
+
+        [Fact]
+        public void OldGenerationDecoderChecksTagsAndSyncOfEachPacket()
+        {
+            var decoder = OldXL.XLPacketDecoderFactory.CreateXL30Decoder();
+            decoder.Decode(OldXL30Packet(0x1234, 7, 0x55, 255), 0);
+            Assert.True(decoder.LoadNextFrame());
+            Assert.Equal(OldXL.XLDecodeErrors.None, decoder.DecodeErrors);
+            Assert.Equal(0x1200, decoder.CurrentFrame.FullCount);
+            Assert.Equal(141, decoder.CurrentFrame.SignalStrength);
+
+            decoder.Decode(OldXL30Packet(0, 8, 0xAA, 0), 0);
+            Assert.Equal(OldXL.XLDecodeErrors.None, decoder.DecodeErrors);
+            decoder.Decode(OldXL30Packet(0, 10, 0x55, 0), 0);
+            Assert.Equal(OldXL.XLDecodeErrors.TagSequenceError, decoder.DecodeErrors);
+            var corrupt = OldXL30Packet(0, 11, 0x11, 0);
+            corrupt[62] = 0;
+            decoder.Decode(corrupt, 0);
+            Assert.Equal(OldXL.XLDecodeErrors.TagMatchingError | OldXL.XLDecodeErrors.SyncError, decoder.DecodeErrors);
+        }
+
         [Fact]
         public void ShortPacketsAreRefused()
         {
             Assert.Throws<ArgumentOutOfRangeException>(() => LaunchPacketDecoder.Deserialize(Le, new byte[LaunchPacket.SizeOf], 1));
             Assert.Throws<ArgumentOutOfRangeException>(() => ReceiverPacketDecoder.Deserialize(Le, new byte[ReceiverPacket.SizeOf - 1], 0));
             Assert.ThrowsAny<ArgumentException>(() => XL80Packet.Unmarshal(new byte[XL80Packet.Length], 8));
+            Assert.Throws<ArgumentException>(() => OldXL.XLPacketDecoderFactory.CreateXL30Decoder().Decode(new byte[63], 0));
         }
     }
 }
