@@ -46,6 +46,27 @@ Public Class DataChart
 
     End Sub
 
+    ''' <summary>
+    ''' Joins the shared toolbar's save, copy and delete buttons to this chart; handlers keeps it once.
+    ''' </summary>
+    Public Sub AddHandlers(ByVal tsControl As Forms.ChartControlToolStrip)
+        If handlers Then Return
+        AddHandler tsControl.tsbSaveAs.Click, AddressOf LineChart.tsbSaveAs_Click
+        AddHandler tsControl.tsbSaveWithCommentAs.Click, AddressOf LineChart.tsbSaveAs_Click
+        AddHandler tsControl.tsbCopy.Click, AddressOf LineChart.tsbCopy_Click
+        AddHandler tsControl.tsbDelete.Click, AddressOf LineChart.tsbDelete_Click
+        handlers = True
+    End Sub
+
+    Public Sub RemoveHandlers(ByVal tsControl As Forms.ChartControlToolStrip)
+        If Not handlers Then Return
+        RemoveHandler tsControl.tsbSaveAs.Click, AddressOf LineChart.tsbSaveAs_Click
+        RemoveHandler tsControl.tsbSaveWithCommentAs.Click, AddressOf LineChart.tsbSaveAs_Click
+        RemoveHandler tsControl.tsbCopy.Click, AddressOf LineChart.tsbCopy_Click
+        RemoveHandler tsControl.tsbDelete.Click, AddressOf LineChart.tsbDelete_Click
+        handlers = False
+    End Sub
+
     Public Sub SetData(ByVal title As String, ByVal subtitle As String, ByVal footnote As String, ByVal serieslist As List(Of Forms.LineChartSeries))
 
         LineChart.Title = title

@@ -5,19 +5,19 @@ namespace Meltazo.Calibration.Analysis.Iso10360
     using System.Linq;
     using Meltazo.Calibration.Valrevia.Infrastructure.Services;
     using UnitService.Interface;
-    using Lonsbrough.Infrastructure.Entities;
-    using Lonsbrough.Infrastructure.Library.ViewModels;
-    using Lonsbrough.Model.Analysis;
-    using Lonsbrough.Model.Interface;
-    using Lonsbrough.Model.Library;
-    using Lonsbrough.Model.Test;
+    using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
+    using Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels;
+    using Meltazo.Calibration.Valrevia.Model.Analysis;
+    using Meltazo.Calibration.Valrevia.Model.Interface;
+    using Meltazo.Calibration.Valrevia.Model.Library;
+    using Meltazo.Calibration.Valrevia.Model.Test;
 
     /// <summary>
     /// This class evaluates one characteristic of a test. Its per-run pair errors become summary
     /// columns, and the largest absolute error and the largest scaled range are recorded as
     /// analysis features.
     /// </summary>
-    public class ISO_10360_Analysis : Lonsbrough.Infrastructure.Services.IAnalysisService, IAnalysisInfo, IIdentifyable
+    public class ISO_10360_Analysis : Meltazo.Calibration.Valrevia.Infrastructure.Services.IAnalysisService, IAnalysisInfo, IIdentifyable
     {
         /// <summary>
         /// This is the multiplier applied to each cross-run range. It is given the error unit's
@@ -38,7 +38,7 @@ namespace Meltazo.Calibration.Analysis.Iso10360
         private int m_targetRes;
         private IUnit m_targetUnit;
         private AnalysisTestDocument m_test;
-        private Lonsbrough.Infrastructure.Maths.MathUtility m_util;
+        private Meltazo.Calibration.Valrevia.Infrastructure.Maths.MathUtility m_util;
 
         private List<double> repeatabilityRangeError;
 
@@ -124,7 +124,7 @@ namespace Meltazo.Calibration.Analysis.Iso10360
             protected set { m_year = value; }
         }
 
-        protected Lonsbrough.Infrastructure.Maths.MathUtility MathsUtility
+        protected Meltazo.Calibration.Valrevia.Infrastructure.Maths.MathUtility MathsUtility
         {
             set { m_util = value; }
         }
@@ -143,7 +143,7 @@ namespace Meltazo.Calibration.Analysis.Iso10360
         {
             m_charId = characteristic;
             m_test = test;
-            m_util = new Lonsbrough.Infrastructure.Maths.MathUtility(test.TestDoc, characteristic);
+            m_util = new Meltazo.Calibration.Valrevia.Infrastructure.Maths.MathUtility(test.TestDoc, characteristic);
 
             // so now we build the analysis documnet
             List<ChannelRecord> records = new List<ChannelRecord>();

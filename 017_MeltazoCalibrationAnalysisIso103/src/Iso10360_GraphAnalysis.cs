@@ -6,7 +6,6 @@ namespace Meltazo.Calibration.Analysis.Iso10360 {
     using Meltazo.Calibration.Valrevia.Infrastructure.Constants;
     using Meltazo.Calibration.Valrevia.Infrastructure.Library;
     using Meltazo.Calibration.Valrevia.Infrastructure.Maths;
-    using Meltazo.Calibration.Valrevia.Infrastructure.Models;
     using Meltazo.Calibration.Valrevia.Infrastructure.Services;
     using Meltazo.Calibration.Valrevia.Model.Analysis;
     using Meltazo.Calibration.Valrevia.Model.Interface;

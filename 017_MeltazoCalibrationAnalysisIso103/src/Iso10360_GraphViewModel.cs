@@ -60,7 +60,7 @@ namespace Meltazo.Calibration.Analysis.Iso10360
         private double m_apValue = 2.5*Math.Pow(10, -6);
         private Measurement m_bp;
         private double m_bpValue = 5*Math.Pow(10, -6);
-        private IView m_busyWindow;
+        private Meltazo.Calibration.Valrevia.Infrastructure.Interfaces.IView m_busyWindow;
 
         private bool m_canAnalyse = true;
         private ArrayList m_characteristicValues;

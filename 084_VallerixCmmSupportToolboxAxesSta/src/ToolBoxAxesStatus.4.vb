@@ -11,25 +11,9 @@ Partial Public Class ToolBoxAxesStatus
     Private ip09 As Integer
     ''' <summary>PMAC Scale [m.rev]</summary>
     Private ip60 As Integer
-    ''' <summary>DataItemSet Name</summary>
-    Private dis_name As String
-
-    Friend WithEvents LabelApEn As System.Windows.Forms.CheckBox
-    Friend WithEvents LabelApDn As System.Windows.Forms.CheckBox
-    Friend WithEvents LabelApRn As System.Windows.Forms.CheckBox
-    Friend WithEvents LabelApZn As System.Windows.Forms.CheckBox
-    Friend WithEvents LabelApYn As System.Windows.Forms.CheckBox
-    Friend WithEvents LabelApXn As System.Windows.Forms.CheckBox
-    Friend WithEvents LabelApM12n As System.Windows.Forms.CheckBox
-    Friend WithEvents LabelApM11n As System.Windows.Forms.CheckBox
 
 #Region "Events: Plot"
     Private Delegate Sub tps_StateChangingDelegate(ByVal sender As Object, ByVal e As StateEventArgs)
-    ''' <summary>
-    ''' This field must hold this handler before the event is raised from a worker thread, since the
-    ''' dispatch above passes it to Invoke.
-    ''' </summary>
-    Private _tps_StateChangingDelegate As tps_StateChangingDelegate
 
     ''' <summary>
     ''' Sources are rebuilt only on the Starting state, so checkbox changes made during a run take
@@ -310,7 +294,6 @@ Partial Public Class ToolBoxAxesStatus
     End Sub
 
     Private Delegate Sub tps_StateChangedDelegate(ByVal sender As Object, ByVal e As StateEventArgs)
-    Private _tps_StateChangedDelegate As tps_StateChangedDelegate
     ''' <summary>
     ''' BeginInvoke returns without waiting; the Else keeps the body from also running on the
     ''' calling thread.

@@ -47,9 +47,6 @@ Partial Public Class ToolBoxAxesStatus
     Public PRODUCT_NAME As String
 
     Private Const DefaultHeight As Integer = 374
-    Private ip08 As Integer
-    Private ip09 As Integer
-    Private ip60 As Integer
 
 #End Region
 End Class

@@ -223,7 +223,6 @@ Public Class ToolBoxPlot
             For Each ddis1 In ddiss
                 Dim nds As New Vallerix.BrileLin.Driver.DataItemSet(ddis1.Name, ddis1.PlotType)
 
-                nds.Polling_Time = ddis1.Polling_Time
                 nds.Time = ddis1.Time
                 nds.Samples = ddis1.Samples
                 nds.SampleRate = ddis1.SampleRate
@@ -360,7 +359,6 @@ Public Class ToolBoxPlot
             ' strings.
             Dim di_set1 As New DataItemSet
             di_set1.Name = di_set.Name
-            di_set1.Polling_Time = di_set.Polling_Time
             di_set1.Time = di_set.Time
             di_set1.Samples = di_set.Samples
             di_set1.SampleRate = di_set.SampleRate
@@ -791,10 +789,10 @@ Public Class ToolBoxPlot
                         'Gatherer
                         Dim tmp_name As String = tbName.Text
                         Dim tmp_PmacAddress = New MemoryPmacAddress(mAddressTypes(cbAddressType.SelectedIndex), nudAddress.Value, nudStartBit.Value, nudCountBits.Value, cbSigned.Checked)
-                        mtmp = New DataGatheringSource(tmp_name, tmp_PmacAddress, nudFactor.Value, tbYUnits.Text, tbXUnits.Text)
+                        mtmp = New DataGatheringSource(tmp_name, tmp_PmacAddress, 0, nudFactor.Value, tbYUnits.Text, tbXUnits.Text)
                     ElseIf mMathOperations(cbOperation.SelectedIndex) > 0 Then
                         'Math
-                        mtmp = New DataMathSource(tbName.Text, mMathOperations(cbOperation.SelectedIndex), cbF1.Text, cbF2.Text, nudFactor.Value, tbYUnits.Text, tbXUnits.Text)
+                        mtmp = New DataMathSource(tbName.Text, mMathOperations(cbOperation.SelectedIndex), cbF1.Text, cbF2.Text, 0, nudFactor.Value, tbYUnits.Text, tbXUnits.Text)
                     Else
                         MsgBox("Can not create or modify source" & vbNewLine & "Address type or Math operation not defined", MsgBoxStyle.Exclamation, Service_Name)
                         Exit Sub
@@ -870,7 +868,7 @@ Public Class ToolBoxPlot
         ' and every other plot type replaces the data through SetData.
         If mToolBoxCharts.ContainsKey(category) Then
             tbc = mToolBoxCharts(category)
-            If TalkDG.DataItemSetSelected.PlotType = PlotTypes.Continuous Then
+            If TalkDG.DataItemSetSelected.PlotType = PlotTypes.CONTINUOUS_MODE Then
                 tbc.ChangeData(category, subCategory, serieslist, plot_name)
             Else
                 tbc.SetData(category, subCategory, serieslist, plot_name)
@@ -879,10 +877,10 @@ Public Class ToolBoxPlot
             ' No chart window exists for this category, for example because the user closed it,
             ' which also sets GatherAbortFlag. In continuous mode no new window is opened, so
             ' closing the chart during a continuous gather keeps it closed.
-            If ToolBoxPlotStatus.GatherAbortFlag And TalkDG.DataItemSetSelected.PlotType = PlotTypes.Continuous Then
+            If ToolBoxPlotStatus.GatherAbortFlag And TalkDG.DataItemSetSelected.PlotType = PlotTypes.CONTINUOUS_MODE Then
                 Exit Sub
             End If
-            tbc = New ToolBoxChart(TalkDG.DataItemSetSelected.PlotType <> PlotTypes.Continuous)
+            tbc = New ToolBoxChart(TalkDG.DataItemSetSelected.PlotType <> PlotTypes.CONTINUOUS_MODE)
             tbc.MdiParent = Me.MdiParent
             tbc.SetData(category, subCategory, serieslist, plot_name)
             mToolBoxCharts.Add(category, tbc)
@@ -1190,12 +1188,12 @@ Public Class ToolBoxPlot
                 If idx > 0 Then
                     'P Variables can be only float
                     mtext = mtext.Remove(0, idx)
-                    pad = TalkCmc.Controller.MemoryMap.P_Variable_DefAddress(Integer.Parse(mtext))
+                    pad = TalkCmc.Controller.MemoryMap.Variable_DefAddress("P" & mtext)
                 End If
                 idx = InStr(mtext, "Q")
                 If idx > 0 Then
                     mtext = mtext.Remove(0, idx)
-                    pad = TalkCmc.Controller.MemoryMap.Q_Variable_DefAddress(Integer.Parse(mtext))
+                    pad = TalkCmc.Controller.MemoryMap.Variable_DefAddress("Q" & mtext)
                 End If
                 idx = InStr(mtext, "M")
                 If idx > 0 Then
@@ -1207,7 +1205,7 @@ Public Class ToolBoxPlot
                     ' A reply containing "*" falls back to the memory map's default address for
                     ' that M number. Any other reply is parsed as an address.
                     If idx > 0 Then
-                        pad = TalkCmc.Controller.MemoryMap.M_Variable_DefAddress(Integer.Parse(mtext))
+                        pad = TalkCmc.Controller.MemoryMap.Variable_DefAddress("M" & mtext)
                     Else
                         pad = MemoryPmacAddress.FromString(added_variable)
                     End If
@@ -1365,7 +1363,7 @@ Public Class ToolBoxPlot
         If Me.InvokeRequired Then
             Me.BeginInvoke(_tps_StateChangedDelegate, New Object() {sender, e})
         Else
-            If tps.State = DataGatheringStates.Stop Then
+            If tps.State = DataGatheringStates.IDLE Then
                 gbPlotSources.Enabled = True
                 gbSources.Enabled = True
                 gbSourceEdition.Enabled = True

@@ -91,7 +91,7 @@ Public Class ToolBoxPlotStatus
         _state = e.State
         ' If the request is still further ahead, keep stepping. Otherwise the request catches up
         ' so no step stays pending.
-        If (_state_desired > _state) And (_state <> DataGatheringStates.Undefined) And (_state <> -1) Then
+        If (_state_desired > _state) And (_state <> DataGatheringStates.IDLE) And (_state <> -1) Then
           _state_change_desired = True
         Else
           _state_desired = _state
@@ -103,28 +103,28 @@ Public Class ToolBoxPlotStatus
 
   Private Shared Sub SetState(ByVal ds As DataGatheringStates, ByVal time As Long, ByVal progress As Integer)
     Select Case ds
-      Case DataGatheringStates.StatusError
+      Case DataGatheringStates.CONTINUOS_MODE
         RefreshControls("Stop", 0, 0)
-      Case DataGatheringStates.Ready
+      Case DataGatheringStates.IDLE
         RefreshControls("Start", 0, 0)
-      Case DataGatheringStates.Starting
+      Case DataGatheringStates.DEFINITION
         RefreshControls("Stop", 0, 0)
         ' A new run starts with both abort flags cleared, so an earlier abort is not carried over.
         _gather_abort = False
         _upload_abort = False
-      Case DataGatheringStates.PreTrigger
+      Case DataGatheringStates.WAIT
         RefreshControls("Stop", 0, 0)
-      Case DataGatheringStates.Gathering 'Gathering
+      Case DataGatheringStates.STARTED 'Gathering
         RefreshControls("Stop", time, progress)
-      Case DataGatheringStates.GatherFinish
+      Case DataGatheringStates.STOPPED
         RefreshControls("Cancel", 0, 0)
-      Case DataGatheringStates.Uploading 'Uploading
+      Case DataGatheringStates.UPLOAD, DataGatheringStates.Uploading 'Uploading
         RefreshControls("Cancel", 0, progress)
-      Case DataGatheringStates.UploadFinish
+      Case DataGatheringStates.UPLOADED
         RefreshControls("Cancel", 0, 0)
       Case Else
-        _state = DataGatheringStates.Undefined
-        SetState(DataGatheringStates.Undefined, 0, 0)
+        _state = DataGatheringStates.IDLE
+        SetState(DataGatheringStates.IDLE, 0, 0)
     End Select
     If (ds <> _state) Then
       For Each tpds As ToolBoxPlotStatus In _instances
@@ -203,19 +203,19 @@ Public Class ToolBoxPlotStatus
 
   Public Sub ChangeStateDesired()
     SyncLock _state_lock
-      ' The desired state steps one ahead in a cycle of seven values, so 6 wraps to 0.
-      Dim nstate As DataGatheringStates = (_state_desired + 1) Mod 7
+      ' The desired state steps one ahead in a cycle of eight values, so 7 wraps to 0.
+      Dim nstate As DataGatheringStates = (_state_desired + 1) Mod 8
 
       ' A request is kept only while it is ahead of the actual state. Once wrapping makes it not
       ' greater, it falls back to the actual state.
       If nstate > _state Then
         ' The panel that starts from Undefined is remembered. Only that panel gets StateChanging
         ' for Starting, and only it triggers the start callback.
-        If _state_desired = DataGatheringStates.Undefined Then
+        If _state_desired = DataGatheringStates.IDLE Then
           _ps = Me
         End If
         _state_desired = nstate
-        nstate = (_state + 1) Mod 7
+        nstate = (_state + 1) Mod 8
         ' The poll thread is asked to move only when the request is exactly one step ahead.
         ' Further clicks queue steps that are resumed as states arrive.
         If nstate = _state_desired Then
@@ -232,7 +232,7 @@ Public Class ToolBoxPlotStatus
       SyncLock _state_lock
         If _state_change_desired Then
           ' The poll thread only ever advances one step past the actual state.
-          SetStateDesired((_state + 1) Mod 7)
+          SetStateDesired((_state + 1) Mod 8)
         End If
       End SyncLock
       ' The lock is released before sleeping, so clicks are not held up by the 50 ms wait.
@@ -246,18 +246,18 @@ Public Class ToolBoxPlotStatus
     _state_change_desired = False
     If (newstate <> _state) Then
       ' Leaving a gather state sets the flag that talkDG_GatherAbort returns to the driver.
-      If _state = DataGatheringStates.PreTrigger Or _state = DataGatheringStates.Gathering Then
+      If _state = DataGatheringStates.WAIT Or _state = DataGatheringStates.STARTED Then
         _gather_abort = True
-      ElseIf _state = DataGatheringStates.GatherFinish Or _state = DataGatheringStates.Uploading Then
+      ElseIf _state = DataGatheringStates.STOPPED Or _state = DataGatheringStates.UPLOAD Or _state = DataGatheringStates.Uploading Then
         _upload_abort = True
-      ElseIf _state = DataGatheringStates.StatusError Then
+      ElseIf _state = DataGatheringStates.CONTINUOS_MODE Then
         _gather_abort = True
       Else
         _gather_abort = False
         _upload_abort = False
       End If
       ' Starting goes only to the panel that asked for it. Other states go to all panels.
-      If newstate = DataGatheringStates.Starting Then
+      If newstate = DataGatheringStates.DEFINITION Then
         If _ps IsNot Nothing Then
           _ps.RaiseStateChanging(newstate)
           _ps = Nothing

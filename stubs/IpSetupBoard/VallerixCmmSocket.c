@@ -27,7 +27,8 @@ static int sendto_board(int ud, const char *msg)
 static int receive(int ud, char *buf, int size, int ms)
 {
     struct pollfd p = {fds[ud], POLLIN, 0};
-    int r = poll(&p, 1, ms);
+    int r;
+    do r = poll(&p, 1, ms); while (r < 0 && errno == EINTR); /* the runtime's signals */
     if (r <= 0) return r < 0 ? -errno : 0;
     r = recv(fds[ud], buf, size - 1, 0);
     if (r < 0) return -errno;

@@ -28,6 +28,11 @@ Public Class HostFixture
         Return DirectCast(parent.Controls.Find(name, True)(0), T)
     End Function
 
+    ''' <summary>Clicks a button whatever its form's focus state.</summary>
+    Public Shared Sub Click(ByVal b As Button)
+        GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, New Object() {EventArgs.Empty})
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Form.Close()
     End Sub

@@ -83,13 +83,34 @@ Public Class IpSetupTests
             board.StandardOutput.ReadLine()
             Dim gui As New Vallerix.Cmm.Support.IpSetup.IpSetupGui
             gui.Show()
-            HostFixture.Find(Of Button)(gui, "Scan").PerformClick()
+            Application.DoEvents()
+            HostFixture.Click(HostFixture.Find(Of Button)(gui, "Scan"))
             Dim grid = HostFixture.Find(Of ListBox)(gui, "grid")
-            Assert.Equal({"00:00:00:00:00:07" & vbTab & "255.0.0.0" & vbTab & "127.0.0.1" & vbTab & "1025"}, grid.Items.Cast(Of String).ToArray())
             Assert.StartsWith("Network successfully scanned", HostFixture.Find(Of Label)(gui, "status").Text)
+            Assert.Equal({"00:00:00:00:00:07" & vbTab & "255.0.0.0" & vbTab & "127.0.0.1" & vbTab & "1025"}, grid.Items.Cast(Of String).ToArray())
+            ' A double click opens the board's dialog; Save sends the new address to that board.
+            Dim saver As New Timer With {.Interval = 100}
+            AddHandler saver.Tick, Sub()
+                                       For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType.Name = "Popup").ToList()
+                                           saver.Stop()
+                                           HostFixture.Find(Of TextBox)(f, "ipaddr").Text = "127.0.0.2"
+                                           HostFixture.Click(HostFixture.Find(Of Button)(f, "Save"))
+                                       Next
+                                   End Sub
+            saver.Start()
+            grid.SelectedIndex = 0
+            GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, New Object() {EventArgs.Empty})
+            Assert.StartsWith("Addresses successfully saved", HostFixture.Find(Of Label)(gui, "status").Text)
+            Assert.Equal("stored 00:00:00:00:00:07 255.0.0.0 127.0.0.2 1025", board.StandardOutput.ReadLine())
+            ' With no board answering the scan lists nothing.
+            board.Kill()
+            board.WaitForExit()
+            Application.DoEvents()
+            HostFixture.Click(HostFixture.Find(Of Button)(gui, "Scan"))
+            Assert.Empty(grid.Items)
             gui.Close()
         Finally
-            board.Kill()
+            If Not board.HasExited Then board.Kill()
         End Try
     End Sub
 End Class
@@ -103,14 +124,23 @@ Public Class CalibrationTests
     End Sub
 
     <Fact>
-    Public Sub OpensWithTheControllerValuesAndAbortsThroughTheServer()
+    Public Sub WarnsWhenNotHomedAndShowsTheControllerVelocities()
         Dim cal = host.Running(Of Vallerix.Cmm.Support.Calibration.Calibration)()
+        Dim cmc = host.Running(Of Vallerix.Cmm.Driver.Devices.Cmc)()
+        Dim warnings As New List(Of String)
+        ' Closes the message box that opening shows while the machine is not homed.
+        Dim closer As New Timer With {.Interval = 100}
+        AddHandler closer.Tick, Sub()
+                                    For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType.Name.Contains("MessageBox")).ToList()
+                                        warnings.Add(f.Text)
+                                        f.Close()
+                                    Next
+                                End Sub
+        closer.Start()
         cal.Service_Tsmi.PerformClick()
+        closer.Stop()
+        Assert.Equal({"Calibration"}, warnings)
         Assert.True(cal.Visible)
-        Dim abort = HostFixture.Find(Of Button)(cal, "btnAbort")
-        abort.Visible = True
-        abort.PerformClick()
-        Assert.False(abort.Visible)
-        Assert.True(HostFixture.Find(Of Button)(cal, "btnCalibrate").Enabled)
+        Assert.Equal(Convert.ToDecimal(cmc.Modes.CNC.PositioningVelocityDesired), HostFixture.Find(Of NumericUpDown)(cal, "txtVelPos").Value)
     End Sub
 End Class

@@ -25,16 +25,16 @@ namespace Meltazo.Calibration.Valrevia.EvvaRel
         /// <returns> a preprocessed clone of testDocument</returns>
         protected override AnalysisTestDocument PreprocessData(AnalysisTestDocument test, string channel)
         {
-            TrendAvgCalcType trendType = TrendAvgCalcType.Average;
+            TrendAvgCalcType trendType = TrendAvgCalcType.RunByRun;
             if (test.TestDoc.Method.TargetInfo.IsBidirectional)
             {
-                trendType = TrendAvgCalcType.Reversal;
+                trendType = TrendAvgCalcType.AveragingAll;
             }
 
             var unit = SettingsManager.Instance.GetDefaultSlopeUnit();
 
             AnalysisTestDocument docClone = test.Clone() as AnalysisTestDocument;
-            docClone.Detrend(channel, DetrendMethod.EndPoint, trendType, unit);
+            docClone.Detrend(channel, DetrendMethod.EndPointFit, trendType, unit);
 
             return docClone;
         }

@@ -369,7 +369,7 @@ namespace Meltazo.Calibration.Valrevia.EvvaRel
             // 0's direction and odd runs take the other. For example, if Runs[0] is rev, runs 1, 3
             // and 5 count as forward.
             Math.DivRem(run, 2, out testDirection);
-            if (((testDirection == 0) && (m_test.TestDoc.Result.Runs[0].ApproachDirection == ApproachDirectionKind.fwd)) || ((testDirection == 1) && (m_test.TestDoc.Result.Runs[0].ApproachDirection == ApproachDirectionKind.rev)))
+            if (((testDirection == 0) && (m_test.TestDoc.Result.Runs[0].ApproachDirection == ApproachDirectionKind.Forward)) || ((testDirection == 1) && (m_test.TestDoc.Result.Runs[0].ApproachDirection == ApproachDirectionKind.Reverse)))
             {
                 if (error > fwdTargetMaxError)
                 {

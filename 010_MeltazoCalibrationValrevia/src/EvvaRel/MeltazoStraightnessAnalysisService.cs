@@ -22,14 +22,14 @@ namespace Meltazo.Calibration.Valrevia.EvvaRel
         {
             // Both the trend calculation and the detrend method use the best-fit line; the slope
             // unit comes from the global settings.
-            TrendAvgCalcType calcType = TrendAvgCalcType.BestFitLine;
+            TrendAvgCalcType calcType = TrendAvgCalcType.RunByRun;
             var unit = SettingsManager.Instance.GetDefaultSlopeUnit();
 
             // Detrending runs on a clone so the caller's test document keeps its raw values.
             AnalysisTestDocument detrendedData = test.Clone() as AnalysisTestDocument;
 
             // Firstly, detrend data
-            detrendedData.Detrend(characteristic, DetrendMethod.BestFitLine, calcType, unit);
+            detrendedData.Detrend(characteristic, DetrendMethod.LeastSquaresFit, calcType, unit);
 
             return detrendedData;
         }

@@ -21,14 +21,14 @@ namespace Meltazo.Calibration.Valrevia.EvvaRel
         /// </summary>
         protected override AnalysisTestDocument PreprocessInput(AnalysisTestDocument test, string channel)
         {
-            TrendAvgCalcType calcType = TrendAvgCalcType.BestFitLine;
+            TrendAvgCalcType calcType = TrendAvgCalcType.RunByRun;
             var unit = SettingsManager.Instance.GetDefaultSlopeUnit();
 
             // Works on a clone so the caller's document is left unchanged by the detrend.
             AnalysisTestDocument detrendedData = test.Clone() as AnalysisTestDocument;
 
             // Firstly, detrend data
-            detrendedData.Detrend(channel, DetrendMethod.BestFitLine, calcType, unit);
+            detrendedData.Detrend(channel, DetrendMethod.LeastSquaresFit, calcType, unit);
 
             return detrendedData;
         }

@@ -17,7 +17,6 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 using Meltazo.Calibration.Valrevia.Infrastructure.Services;
-using Meltazo.Calibration.Valrevia.Model.Axis;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Model.Test;
 using Meltazo.Calibration.UnitService.Interface;

@@ -366,10 +366,10 @@ namespace Meltazo.Calibration.Valrevia.Asme554.Analysis
         private void CalculateBidirectionalRepeatability(int target)
         {
             // The last argument picks the direction: 0 is forward and 1 is backward.
-            double minfwdev, maxfwdev;
-            this.m_util.GetMinMaxDeviations(target, out minfwdev, out maxfwdev, 0);
-            double minbwdev, maxbwdev;
-            this.m_util.GetMinMaxDeviations(target, out minbwdev, out maxbwdev, 1);
+            double minfwdev = 0, maxfwdev = 0;
+            this.m_util.GetMinMaxDeviations(target, ref minfwdev, ref maxfwdev, 0);
+            double minbwdev = 0, maxbwdev = 0;
+            this.m_util.GetMinMaxDeviations(target, ref minbwdev, ref maxbwdev, 1);
             this.m_repeatabilityFw[target] = maxfwdev - minfwdev;
             this.m_repeatabilityBw[target] = maxbwdev - minbwdev;
 
@@ -651,10 +651,10 @@ namespace Meltazo.Calibration.Valrevia.Asme554.Analysis
 
             for (var run = 0; run < this.m_test.TestDoc.Method.TargetInfo.NumberOfRuns; run++)
             {
-                // The single-argument overload is used here, because a one-direction test has no
+                // No direction is given here (all runs), because a one-direction test has no
                 // backward series to select.
                 this.m_statsSeries.Add(
-                    "ForwardRun" + (run + 1).ToString(), new MeasurementCollection(this.m_util.GetMeasurements(run)));
+                    "ForwardRun" + (run + 1).ToString(), new MeasurementCollection(this.m_util.GetMeasurements(run, null)));
             }
             // Forward run
             this.m_statsSeries.Add(
@@ -688,13 +688,13 @@ namespace Meltazo.Calibration.Valrevia.Asme554.Analysis
             {
                 this.m_targets.Add(method.TargetInfo.Targets[i].ToUnit(this.TargetUnit).Quantity);
 
-                double minFwDev, maxFwDev;
+                double minFwDev = 0, maxFwDev = 0;
                 // In a periodic test the repeatability is just the forward spread at each target.
-                this.m_util.GetMinMaxDeviations(i, out minFwDev, out maxFwDev);
+                this.m_util.GetMinMaxDeviations(i, ref minFwDev, ref maxFwDev, null);
                 this.m_repeatabilityFw[i] = maxFwDev - minFwDev;
 
                 // Determine max and min target
-                fwdev = this.m_util.GetMeanDeviation(i);
+                fwdev = this.m_util.GetMeanDeviation(i, null);
                 // Ties keep the first target, because the tests are strict.
                 if (fwdev > max_fw_mean)
                 {
@@ -713,7 +713,7 @@ namespace Meltazo.Calibration.Valrevia.Asme554.Analysis
 
                 // Compute deviation
                 this.m_stdDeviationsFw[i] =
-                    this.m_util.GetStdDeviation(i, this.m_meanDeviationsFw[i]);
+                    this.m_util.GetStdDeviation(i, this.m_meanDeviationsFw[i], null);
 
                 // Compute LDA (part of the compute stats requirement)
                 this.m_linearDispAcc = max_fw_mean - min_fw_mean;

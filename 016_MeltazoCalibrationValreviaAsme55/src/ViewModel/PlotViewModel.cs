@@ -272,13 +272,13 @@ namespace Meltazo.Calibration.Valrevia.Asme554.ViewModel
 
             // The graph switches to the print style only for the export and then switches back, so
             // the on-screen view keeps its normal style.
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.PrintAndExport);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
 
             // Exporting the PNG file for printing
             PngExporter.Export(this.GraphModel.GraphData, path + "\\ASME_554_Plot.png", 1100, 520, OxyColors.White, 96);
 
             // Switching back to show
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Show);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             string inputFileName = path + "\\ASME_554_Print.xml";
             string stylesheet = "ASME_554_Plot.xsl";
@@ -365,7 +365,7 @@ namespace Meltazo.Calibration.Valrevia.Asme554.ViewModel
             {
                 StrokeThickness = 0,
                 MarkerSize = 4,
-                LineStyle = LineStyle.Hidden,
+                LineStyle = LineStyle.None,
                 MarkerStroke = OxyColors.Gray,
                 MarkerType = MarkerType.Circle,
                 MarkerStrokeThickness = 1,
@@ -559,12 +559,12 @@ namespace Meltazo.Calibration.Valrevia.Asme554.ViewModel
                 throw new ArgumentException(m_stringService.GetString("NullTestDocumentMessage"));
             }
 
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.PrintAndExport);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
 
             PngExporter.Export(this.GraphModel.GraphData, Path.GetTempPath() + "ASME_554_Plot.png", 1100, 520, OxyColors.White, 96);
 
             // Switching back to show
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Show);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             string inputFileName = Path.GetTempPath() + "ASME_554_Print.xml";
             string stylesheet = "ASME_554_Plot.xsl";

@@ -632,7 +632,7 @@ namespace Meltazo.Calibration.Valrevia.Asme554.ViewModel
             string reverseTitle = m_stringService.GetSettingsCultureString("ReverseDeviations");
             //only takes into account a unidirection scan so the plot direction needs to
             //be taken from the first run
-            if (!m_test.Method.TargetInfo.IsBidirectional && m_test.Result.Runs.First().ApproachDirection == ApproachDirectionKind.Backward)
+            if (!m_test.Method.TargetInfo.IsBidirectional && m_test.Result.Runs.First().ApproachDirection == ApproachDirectionKind.Reverse)
             {
                 //reversing the titles here because the title is being swapped in the analysis
                 forwardTitle = this.m_stringService.GetSettingsCultureString("ReverseDeviations");

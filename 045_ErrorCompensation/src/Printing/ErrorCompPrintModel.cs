@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Xml.Serialization;
-using Meltazo.Calibration.Valrevia.Infrastructure.Library.Helper;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Print;
 
 namespace ErrorCompensation.Printing

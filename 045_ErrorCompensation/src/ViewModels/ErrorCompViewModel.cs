@@ -37,7 +37,6 @@ using ErrorCompensation.Printing;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph;
 using Meltazo.Calibration.Valrevia.Model.Constants;
 using System.Windows;
-using Meltazo.Calibration.Valrevia.Model.Target;
 
 namespace ErrorCompensation.ViewModels
 {
@@ -168,9 +167,9 @@ namespace ErrorCompensation.ViewModels
 
             this.m_valErrors = new Dictionary<string, bool>();
 
-            this.TargUnit = SettingsManager.Instance.GetLocalTargetUnit(this.m_test.TestDoc as ITestDocument, ref m_targetRes);
+            this.TargUnit = SettingsManager.Instance.GetLocalTargetUnit(this.m_test.TestDoc as ITestDocument, out m_targetRes);
             
-            this.ErrorUnit = SettingsManager.Instance.GetMeasurementUnit(this.m_test.TestDoc.Channels[channel], ref m_measurementRes);
+            this.ErrorUnit = SettingsManager.Instance.GetMeasurementUnit(this.m_test.TestDoc.Channels[channel], out m_measurementRes);
 
             //Default Units for Positioning errors
             if (this.ErrorUnit.ParentDimension.Name == "UT_LENGTH")
@@ -1335,7 +1334,7 @@ namespace ErrorCompensation.ViewModels
             if (changes.SettingsKey.Contains("Unit") || changes.SettingsKey.Contains("Locale"))
             {
                 m_changeInUnits = true;
-                this.TargUnit = SettingsManager.Instance.GetLocalTargetUnit(this.m_test.TestDoc, ref m_targetRes);
+                this.TargUnit = SettingsManager.Instance.GetLocalTargetUnit(this.m_test.TestDoc, out m_targetRes);
                 LblCompensationTable = this.m_stringService.GetSettingsCultureString("LblCompensationTable");
                 LblGraphicsCompensation = this.m_stringService.GetSettingsCultureString("LblGraphicsCompensation");
 

@@ -183,11 +183,11 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.Services
             // goes.
             if (previewOnly)
             {
-                pd.ViewPdf(analysis, PrintLayout.LandScape);
+                pd.ViewPdf(analysis, PrintLayout.Landscape);
             }
             else
             {
-                pd.Print(analysis, PrintLayout.LandScape);
+                pd.Print(analysis, PrintLayout.Landscape);
             }            
         }
 

@@ -321,7 +321,7 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.ViewModels
             // Every export writes the same file name in the temp folder, so each print or preview
             // overwrites the previous image.
             PngExporter.Export(this.GraphModel.GraphData, Path.GetTempPath() + "Analysis.png", 800, 600, OxyColors.White, 96);
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Default);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             var printService = new HtmlPrintService(this.Test, this.Channel.Name, this, this.m_stringService);
             printService.Print(this.Test, this.Channel.Name, this, true);
@@ -340,7 +340,7 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.ViewModels
 
             this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
             PngExporter.Export(this.GraphModel.GraphData, Path.GetTempPath() + "Analysis.png", 800, 600, OxyColors.White, 96);
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Default);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             var printService = new HtmlPrintService(this.Test, this.Channel.Name, this, this.m_stringService);
             printService.Print(this.Test, this.Channel.Name, this, false);
@@ -356,7 +356,7 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.ViewModels
             // Here the image goes into the caller's folder instead of the temp folder, with a
             // backslash separator appended to path.
             PngExporter.Export(this.GraphModel.GraphData, path + "\\Analysis.png", 800, 600, OxyColors.White, 96);
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Default);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             var printService = new HtmlPrintService(this.Test, this.Channel.Name, this, this.m_stringService);
             printService.Print(path);
@@ -526,8 +526,8 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.ViewModels
                 var xFeatureMinVal = runs[runMinFeatureValIdx].NominalTargets[targetMinFeatureValIdx].ToUnit(this.TargetUnit).Quantity;
                 // Each marker sits at the nominal position of the run and target that produced the
                 // edge value, so it lands on the curve where the extreme was measured.
-                markerSubSeries.Points.Add(new DataPoint(xFeatureMaxVal, yMinVal));
-                markerSubSeries.Points.Add(new DataPoint(xFeatureMinVal, yMaxVal));
+                markerSubSeries.Points.Add(new ScatterPoint(xFeatureMaxVal, yMinVal));
+                markerSubSeries.Points.Add(new ScatterPoint(xFeatureMinVal, yMaxVal));
 
                 // Show only forwards or reverse points
                 if (this.CurrentFeature.Name == "FwRep")
@@ -578,15 +578,15 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.ViewModels
                 {
                     if (showOnlyForward || !showOnlyReverse)
                     {
-                        var series1 = new Collection<IDataPoint>();
+                        var series1 = new Collection<DataPoint>();
                         // Forward runs take NumberOfTargets points, but reverse runs below take as
                         // many points as the run has measurements. Either count must not exceed
                         // the run's NominalTargets or the measurement list.
                         this.AddDataPointsToSeries(chanName, testRun, series1, lastXIndex);
 
                         var lineSeries = GraphSeries.GetLineSeries(titleString, graphSpecs, testRun.Number, ApproachDirectionKind.Forward, string.Empty, string.Empty);
-                        lineSeries.Points = series1;
-                        lineSeries.Direction = GraphDirectionSense.Forwards;
+                        lineSeries.Points.AddRange(series1);
+                        lineSeries.Direction = GraphDirectionSense.Forward;
                         this.GraphModel.AddSeries(lineSeries);
                     }
                 }
@@ -596,12 +596,12 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.ViewModels
                 // selected.
                 if ((testRun.ApproachDirection == ApproachDirectionKind.Reverse) && !showOnlyForward | showOnlyReverse)
                 {
-                    var series2 = new Collection<IDataPoint>();
+                    var series2 = new Collection<DataPoint>();
                     // The count comes from the measurements, so a reverse run with fewer readings
                     // than targets still plots without indexing past its data.
                     this.AddDataPointsToSeries(chanName, testRun, series2, testRun.ChannelMeasurements[chanName].Count());
                     var revLineSeries = GraphSeries.GetLineSeries(titleString, graphSpecs, testRun.Number, ApproachDirectionKind.Reverse, string.Empty, string.Empty);
-                    revLineSeries.Points = series2;
+                    revLineSeries.Points.AddRange(series2);
                     revLineSeries.Direction = GraphDirectionSense.Reverse;
                     this.GraphModel.AddSeries(revLineSeries);
                 }
@@ -610,7 +610,7 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.ViewModels
             return graphSpecs;
         }
 
-        private void AddDataPointsToSeries(string chanName, ITestRun testRun, Collection<IDataPoint> dataPoints, int count)
+        private void AddDataPointsToSeries(string chanName, ITestRun testRun, Collection<DataPoint> dataPoints, int count)
         {
             for (int i = 0; i < count; i++)
             {
@@ -646,7 +646,7 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.ViewModels
             this.GraphModel.Reset();
             // This replaces the plot data, so the title comes from the decoded display name, or an
             // empty string when the decoder returns null.
-            this.GraphModel.GraphData = new PlotModel(SettingsManager.Instance.DecodeChannelNamesToIsoStandard(this.Channel.DisplayName) ?? string.Empty);
+            this.GraphModel.GraphData = new PlotModel { Title = SettingsManager.Instance.DecodeChannelNamesToIsoStandard(this.Channel.DisplayName) ?? string.Empty };
             this.SetGraphTitle(this.GraphModel);
 
             // Add an X (bottom) axis for main target deviation.
@@ -691,7 +691,7 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.ViewModels
                 this.GraphModel.AddAnnotation(zeroLine);
             }
 
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Default);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
             this.GraphModel.UpdateGraph(true);
         }
 
@@ -969,7 +969,7 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.ViewModels
 
             this.GraphModel.AddSeries(areaSeries);
             this.GraphModel.AddSeries(graphSeries);
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Default);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
             this.GraphModel.UpdateGraph(true);
         }
 
@@ -983,7 +983,7 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.ViewModels
             this.ContainsEnvironmentInfo = false;
             if (this.Test.Result.EnvironmentalLog.Count > 0)
             {
-                this.TestConditions = TestConditionsViewModel.CreateDefault(this.Test);
+                this.TestConditions = TestConditionsViewModel.CreateDefault(this.Test, this.m_eventAggregator);
 
                 // EnvironmentCondition is derived from TestConditions, so both are raised after
                 // the new conditions are set.

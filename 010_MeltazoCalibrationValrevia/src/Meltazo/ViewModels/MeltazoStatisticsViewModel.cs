@@ -325,7 +325,7 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.ViewModels
             if (Test.Method.TargetInfo.IsBidirectional == false)
             {
                 // First() throws if the test has no runs.
-                if (Test.Result.Runs.First().ApproachDirection == ApproachDirectionKind.NEGATIVE)
+                if (Test.Result.Runs.First().ApproachDirection == ApproachDirectionKind.Reverse)
                 {
                     forwardLbl = m_stringService.GetSettingsCultureString("ReverseDeviations");
                 }

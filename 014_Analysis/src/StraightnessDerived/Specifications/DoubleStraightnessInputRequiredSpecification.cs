@@ -29,10 +29,10 @@ namespace StraightnessDerived.Specifications
                 if ((Inputs[0].ChannelName == "ATB" || Inputs[0].ChannelName == "ATC") &&
                     (Inputs[1].ChannelName == "ATB" || Inputs[1].ChannelName == "ATC"))
                 {
-                    return SpecificationConformance.Pass;
+                    return SpecificationConformance.Satisfied;
                 }
             }
-            return SpecificationConformance.Fail;
+            return SpecificationConformance.Error;
         }
         #endregion
     }

@@ -16,7 +16,6 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Services;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Model.Test;
 using Meltazo.Calibration.Valrevia.Vdi3341.Specifications;
-using Meltazo.Calibration.Valrevia.Vdi3341.View;
 using Meltazo.Calibration.Valrevia.Vdi3341.ViewModel;
 using Meltazo.Calibration.Vdi3341.Analysis;
 

@@ -111,7 +111,7 @@ namespace Analysis.Straightness.Analysis
             {
                 // The trend comes back in the default slope unit from settings, so it is converted
                 // below before it is compared with the other run.
-                mt1 = test1.CalculateTrend(chan1Key, DetrendMethod.TerminalMethod, micronsPerMetre);
+                mt1 = test1.CalculateTrend(chan1Key, DetrendMethod.EndPointFit, micronsPerMetre);
                 // Convert to microns per metre
                 mt1 = mt1.ToUnit(m_micronsPerMetre);
                 t1 = mt1.Quantity;
@@ -129,7 +129,7 @@ namespace Analysis.Straightness.Analysis
             if (!test2.TestDoc.Channels[chan2Key].Trend.HasValue)
             {
                 // Work out trend
-                mt2 = test2.CalculateTrend(chan2Key, DetrendMethod.TerminalMethod, micronsPerMetre);
+                mt2 = test2.CalculateTrend(chan2Key, DetrendMethod.EndPointFit, micronsPerMetre);
                 // CConvert to microns per metre
                 mt2 = mt2.ToUnit(m_micronsPerMetre);
                 t2 = mt2.Quantity;

@@ -594,12 +594,12 @@ namespace Analysis.Straightness.ViewModels
         private void ConvertGraph1AxisLabelToBlack()
         {
             GraphData1.GraphData.DefaultColors = new List<OxyColor>(BrushPalette.OxyColourPalette);
-            GraphData1.GraphData.PlotAreaBackground = null;
-            GraphData1.GraphData.Background = null;
-            GraphData1.GraphData.LegendBackground = null;
-            GraphData1.GraphData.LegendPlacement = OxyPlot.LegendPlacement.Outside;
+            GraphData1.GraphData.PlotAreaBackground = OxyColors.Undefined;
+            GraphData1.GraphData.Background = OxyColors.Undefined;
+            GraphData1.GraphData.Legend().LegendBackground = OxyColors.Undefined;
+            GraphData1.GraphData.Legend().LegendPlacement = OxyPlot.Legends.LegendPlacement.Outside;
             GraphData1.GraphData.TextColor = OxyColors.Black;
-            GraphData1.GraphData.LegendTextColor = OxyColors.Black;
+            GraphData1.GraphData.Legend().LegendTextColor = OxyColors.Black;
             GraphData1.GraphData.PlotAreaBorderColor = OxyColors.Black;
 
             for (int Idx = 0; Idx < GraphData1.GraphData.Axes.Count; Idx++)
@@ -611,12 +611,12 @@ namespace Analysis.Straightness.ViewModels
         private void ConvertGraph2AxisLabelToBlack()
         {
             GraphData2.GraphData.DefaultColors = new List<OxyColor>(BrushPalette.OxyColourPalette);
-            GraphData2.GraphData.PlotAreaBackground = null;
-            GraphData2.GraphData.Background = null;
-            GraphData2.GraphData.LegendBackground = null;
-            GraphData2.GraphData.LegendPlacement = OxyPlot.LegendPlacement.Outside;
+            GraphData2.GraphData.PlotAreaBackground = OxyColors.Undefined;
+            GraphData2.GraphData.Background = OxyColors.Undefined;
+            GraphData2.GraphData.Legend().LegendBackground = OxyColors.Undefined;
+            GraphData2.GraphData.Legend().LegendPlacement = OxyPlot.Legends.LegendPlacement.Outside;
             GraphData2.GraphData.TextColor = OxyColors.Black;
-            GraphData2.GraphData.LegendTextColor = OxyColors.Black;
+            GraphData2.GraphData.Legend().LegendTextColor = OxyColors.Black;
             GraphData2.GraphData.PlotAreaBorderColor = OxyColors.Black;
 
             for (int Idx = 0; Idx < GraphData2.GraphData.Axes.Count; Idx++)
@@ -653,7 +653,7 @@ namespace Analysis.Straightness.ViewModels
                 // GetMeasurementUnit takes the precision by ref, so it can overwrite the shared
                 // m_mearurementPres. Later formatting uses whatever value the last call left
                 // there.
-                printUnit = SettingsManager.Instance.GetMeasurementUnit(channelInfo, ref m_mearurementPres);
+                printUnit = SettingsManager.Instance.GetMeasurementUnit(channelInfo, out m_mearurementPres);
                 if (test.TestDoc.Channels[channelNames[numOfPrintRecords]].Trend != null)
                 {
                     var slopeVal = (Measurement)test.TestDoc.Channels[channelNames[numOfPrintRecords]].Trend;
@@ -761,7 +761,7 @@ namespace Analysis.Straightness.ViewModels
             Test1 = test;
             Channel1 = channel;
             var analysisTestDoc = Test1 as AnalysisTestDocument;
-            TrendAvgCalcType trendAvgCalcType = TrendAvgCalcType.SimpleMean;
+            TrendAvgCalcType trendAvgCalcType = TrendAvgCalcType.RunByRun;
 
             if (analysisTestDoc != null)
             {
@@ -772,19 +772,19 @@ namespace Analysis.Straightness.ViewModels
                 // SimpleMean.
                 if (analysisTestDoc.TestDoc.Method.TargetInfo.IsBidirectional)
                 {
-                    trendAvgCalcType = TrendAvgCalcType.MeanTaught;
+                    trendAvgCalcType = TrendAvgCalcType.AveragingAll;
                 }
 
                 // Detrending must run before the Trend is read, because the next line takes the
                 // removed slope from the channel.
-                analysisTestDoc.Detrend(Channel1, DetrendMethod.ForwardMean, trendAvgCalcType, m_defaultSlopeUnit);
+                analysisTestDoc.Detrend(Channel1, DetrendMethod.LeastSquaresFit, trendAvgCalcType, m_defaultSlopeUnit);
                 // The slope is stored in the display slope unit. m_defaultSlopeUnit is used only
                 // for the detrend calculation.
                 Slope1Value = ((Measurement)analysisTestDoc.TestDoc.Channels[Channel1].Trend).ToUnit(this.SlopeUnit);
 
                 // The unit must be resolved before GraphData1 is built, because building the graph
                 // sets Results1, which formats features in this unit.
-                m_straightnessUnit = SettingsManager.Instance.GetMeasurementUnit(Test1.TestDoc.Channels[Channel1], ref m_mearurementPres);
+                m_straightnessUnit = SettingsManager.Instance.GetMeasurementUnit(Test1.TestDoc.Channels[Channel1], out m_mearurementPres);
 
                 if (m_straightnessUnit != null) FeatureHeading = m_stringService.GetSettingsCultureString("LblValue") + " [" + m_straightnessUnit.Symbol + "]";
                 else FeatureHeading = m_stringService.GetSettingsCultureString("LblValue");
@@ -801,24 +801,24 @@ namespace Analysis.Straightness.ViewModels
         {
             Test2 = test;
             Channel2 = channel;
-            TrendAvgCalcType trendAvgCalcType = TrendAvgCalcType.SimpleMean;
+            TrendAvgCalcType trendAvgCalcType = TrendAvgCalcType.RunByRun;
             var analysisTestDoc = Test2 as AnalysisTestDocument;
 
             if (analysisTestDoc != null)
             {
                 if (analysisTestDoc.TestDoc.Method.TargetInfo.IsBidirectional)
                 {
-                    trendAvgCalcType = TrendAvgCalcType.MeanTaught;
+                    trendAvgCalcType = TrendAvgCalcType.AveragingAll;
                 }
 
                 FileName2 = Test2.TestDoc.Name;
                 Description2 = new TestDescriptionViewModel(Test2.TestDoc, m_eventAggregator);
-                analysisTestDoc.Detrend(Channel2, DetrendMethod.ForwardMean, trendAvgCalcType, m_defaultSlopeUnit);
+                analysisTestDoc.Detrend(Channel2, DetrendMethod.LeastSquaresFit, trendAvgCalcType, m_defaultSlopeUnit);
                 Slope2Value = ((Measurement)analysisTestDoc.TestDoc.Channels[Channel2].Trend).ToUnit(this.SlopeUnit);
 
                 // Same ordering as test 1: m_straightnessUnit2 must be set before
                 // PopulateChannelTripletData sets Results2.
-                m_straightnessUnit2 = SettingsManager.Instance.GetMeasurementUnit(Test2.TestDoc.Channels[Channel2], ref m_mearurementPres);
+                m_straightnessUnit2 = SettingsManager.Instance.GetMeasurementUnit(Test2.TestDoc.Channels[Channel2], out m_mearurementPres);
 
                 if (m_straightnessUnit2 != null) FeatureHeading2 = m_stringService.GetSettingsCultureString("LblValue") + " [" + m_straightnessUnit2.Symbol + "]";
                 else FeatureHeading2 = m_stringService.GetSettingsCultureString("LblValue");
@@ -879,7 +879,7 @@ namespace Analysis.Straightness.ViewModels
                 {
                     // The unit is refreshed before the graph is rebuilt, because the rebuild
                     // pushes new results through the Results1 setter.
-                    m_straightnessUnit = SettingsManager.Instance.GetMeasurementUnit(Test1.TestDoc.Channels[Channel1], ref m_mearurementPres);
+                    m_straightnessUnit = SettingsManager.Instance.GetMeasurementUnit(Test1.TestDoc.Channels[Channel1], out m_mearurementPres);
                     this.GraphData1 = PopulateChannelTripletData(Test1, Channel1, 0);
 
                     if (m_straightnessUnit != null) FeatureHeading = m_stringService.GetSettingsCultureString("LblValue") + " [" + m_straightnessUnit.Symbol + "]";
@@ -893,7 +893,7 @@ namespace Analysis.Straightness.ViewModels
 
                 if (Test2 != null)
                 {
-                    m_straightnessUnit2 = SettingsManager.Instance.GetMeasurementUnit(Test2.TestDoc.Channels[Channel2], ref m_mearurementPres);
+                    m_straightnessUnit2 = SettingsManager.Instance.GetMeasurementUnit(Test2.TestDoc.Channels[Channel2], out m_mearurementPres);
 
                     if (m_straightnessUnit2 != null) FeatureHeading2 = m_stringService.GetSettingsCultureString("LblValue") + " [" + m_straightnessUnit2.Symbol + "]";
                     else FeatureHeading2 = m_stringService.GetSettingsCultureString("LblValue");
@@ -928,8 +928,8 @@ namespace Analysis.Straightness.ViewModels
             // hopefully we got a valid channel name
             ChannelInfo channelInfo = loadedTest.TestDoc.Channels[channelName];
 
-            IUnit printUnit = SettingsManager.Instance.GetMeasurementUnit(channelInfo, ref m_mearurementPres);
-            IUnit measurementUnit = SettingsManager.Instance.GetLocalTargetUnit(loadedTest.TestDoc, ref m_targetPrec);
+            IUnit printUnit = SettingsManager.Instance.GetMeasurementUnit(channelInfo, out m_mearurementPres);
+            IUnit measurementUnit = SettingsManager.Instance.GetLocalTargetUnit(loadedTest.TestDoc, out m_targetPrec);
 
             GraphUnitSpecs _unitSpec = new GraphUnitSpecs(measurementUnit.Symbol, m_targetPrec, printUnit.Symbol, m_mearurementPres);
 
@@ -949,7 +949,7 @@ namespace Analysis.Straightness.ViewModels
 
             // create bidirectional graph
             graphVm.Reset();
-            graphVm.GraphData = new PlotModel(SettingsManager.Instance.DecodeChannelNamesToIsoStandard(channelInfo.DisplayName) ?? "");
+            graphVm.GraphData = new PlotModel { Title = SettingsManager.Instance.DecodeChannelNamesToIsoStandard(channelInfo.DisplayName) ?? "" };
             graphVm.AddXAxis(m_stringService.GetSettingsCultureString("AxisPosition"), measurementUnit.Symbol, "X", AxisPosition.Bottom);
             graphVm.AddYAxis("Error", printUnit.Symbol, "BidirPlot");
 
@@ -998,8 +998,8 @@ namespace Analysis.Straightness.ViewModels
             ChannelInfo channelInfo = null;
             channelInfo = loadedTest.TestDoc.Channels[channelName];
 
-            IUnit printUnit = SettingsManager.Instance.GetMeasurementUnit(channelInfo, ref m_mearurementPres);
-            IUnit measurementUnit = SettingsManager.Instance.GetLocalTargetUnit(loadedTest.TestDoc, ref m_targetPrec);
+            IUnit printUnit = SettingsManager.Instance.GetMeasurementUnit(channelInfo, out m_mearurementPres);
+            IUnit measurementUnit = SettingsManager.Instance.GetLocalTargetUnit(loadedTest.TestDoc, out m_targetPrec);
 
             GraphUnitSpecs _unitSpec = new GraphUnitSpecs(measurementUnit.Symbol, m_targetPrec, printUnit.Symbol, m_mearurementPres);
 
@@ -1063,18 +1063,18 @@ namespace Analysis.Straightness.ViewModels
                 m_testNotesValue = ModuleTestNoteProvider.GetTestComments(Test1.TestDoc);
                 // The plot is exported in monochrome for print and then switched back to colour
                 // for the screen.
-                this.GraphData1.SwitchStyle(GraphControlViewModel.Styles.MonoChrome);
+                this.GraphData1.SwitchStyle(GraphControlViewModel.Styles.BWMode);
                 PngExporter.Export(this.GraphData1.GraphData, Path.GetTempPath() + @"StraightnessPlot_Test1.png", 1100, 380, OxyColors.White, 96);
-                this.GraphData1.SwitchStyle(GraphControlViewModel.Styles.Color);
+                this.GraphData1.SwitchStyle(GraphControlViewModel.Styles.Black);
             }
 
             if (Test2 != null && Test2.TestDoc.Method.TargetInfo.NumberOfRuns > 0)
             {
                 // The report notes are taken from the comments of a loaded test.
                 m_testNotesValue = ModuleTestNoteProvider.GetTestComments(Test1.TestDoc);
-                GraphData2.SwitchStyle(GraphControlViewModel.Styles.MonoChrome);
+                GraphData2.SwitchStyle(GraphControlViewModel.Styles.BWMode);
                 PngExporter.Export(this.GraphData2.GraphData, Path.GetTempPath() + @"StraightnessPlot_Test2.png", 1100, 380, OxyColors.White, 96);
-                GraphData2.SwitchStyle(GraphControlViewModel.Styles.Color);
+                GraphData2.SwitchStyle(GraphControlViewModel.Styles.Black);
             }
 
             AddTestsChannelNameAnalysisResults(analysisTests, channelNames, analysisResults);

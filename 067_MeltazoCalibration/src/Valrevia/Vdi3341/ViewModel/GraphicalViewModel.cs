@@ -16,7 +16,6 @@ namespace Meltazo.Calibration.Valrevia.Vdi3341.ViewModel
     using Meltazo.Calibration.Valrevia.Model.Analysis;
     using Meltazo.Calibration.Valrevia.Model.Interface;
     using Meltazo.Calibration.Valrevia.Model.Library;
-    using Meltazo.Calibration.Valrevia.Model.Results;
     using Meltazo.Calibration.Valrevia.Vdi3341.Printing;
     using Meltazo.Calibration.UnitService.Interface;
     using Microsoft.Practices.Prism.Commands;
