@@ -24,10 +24,10 @@ namespace Meltazo.Calibration.Analysis.Iso10360 {
             if (this.Inputs != null && this.Inputs.Count == 1 && this.Inputs[0].Test.Channels[this.Inputs[0].ChannelName].Name.Equals("ISO-10360 data"))
             {
 
-                return SpecificationConformance.ACCEPTED;
+                return SpecificationConformance.Satisfied;
             }
 
-            return SpecificationConformance.REJECTED;
+            return SpecificationConformance.Error;
         }
 
         #endregion

@@ -406,7 +406,7 @@ namespace Meltazo.Calibration.Analysis.Iso10360
             GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
             PngExporter.Export(GraphModel.GraphData, path + "\\ISO10360_1_2000Plot.png", 1100, 480,
                 OxyColors.White, 96);
-            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Dark);
+            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
             m_testNotesValue = GetTestComments(m_testDoc);
 
             string xmlFileName = path + "\\ISO10360_Graph_Print.xml";
@@ -712,14 +712,14 @@ namespace Meltazo.Calibration.Analysis.Iso10360
         private void ConvertGraphAxisLabelToBlack()
         {
             GraphModel.GraphData.DefaultColors = new List<OxyColor>(BrushPalette.OxyColourPalette);
-            GraphModel.GraphData.PlotAreaBackground = null;
+            GraphModel.GraphData.PlotAreaBackground = OxyColors.Undefined;
 
-            GraphModel.GraphData.Background = null;
-            GraphModel.GraphData.LegendBackground = null;
-            GraphModel.GraphData.LegendPlacement = LegendPlacement.Outside;
+            GraphModel.GraphData.Background = OxyColors.Undefined;
+            GraphModel.GraphData.Legend().LegendBackground = OxyColors.Undefined;
+            GraphModel.GraphData.Legend().LegendPlacement = OxyPlot.Legends.LegendPlacement.Outside;
 
             GraphModel.GraphData.TextColor = OxyColors.Black;
-            GraphModel.GraphData.LegendTextColor = OxyColors.Black;
+            GraphModel.GraphData.Legend().LegendTextColor = OxyColors.Black;
             GraphModel.GraphData.PlotAreaBorderColor = OxyColors.Black;
 
             // Set all axis' TicklineColors so the axis labels show properly when printed :
@@ -905,10 +905,10 @@ namespace Meltazo.Calibration.Analysis.Iso10360
                 seriesTitle = m_stringService.GetSettingsCultureString("LblRuns")+" " + splitTitle[1] + " " + splitTitle[2];
 
                 MarkerType markerType = MarkerType.Square;
-                if (testRun.ApproachDirection == ApproachDirectionKind.Minus)
+                if (testRun.ApproachDirection == ApproachDirectionKind.Reverse)
                 { markerType = MarkerType.Circle; }
 
-                Collection<IDataPoint> points = new Collection<IDataPoint>();
+                Collection<OxyPlot.Series.ScatterPoint> points = new Collection<OxyPlot.Series.ScatterPoint>();
                 var channelReadings = testRun.ChannelMeasurements[this.m_channelName];
 
                 int j = 1;
@@ -936,7 +936,7 @@ namespace Meltazo.Calibration.Analysis.Iso10360
                         {
                             m_maxPermissibleError = new Measurement(Math.Abs(tempReading.Quantity), m_currentErrorUnit);
                         }
-                        points.Add(new DataPoint(xTarg, tempReading.Quantity));
+                        points.Add(new OxyPlot.Series.ScatterPoint(xTarg, tempReading.Quantity));
                     }
                     j++;
                     jj++;
@@ -948,9 +948,9 @@ namespace Meltazo.Calibration.Analysis.Iso10360
                       MarkerStroke = BrushPalette.OxyColourPalette[testRun.Number],
                       MarkerFill = BrushPalette.OxyColourPalette[testRun.Number],
                       MarkerType = markerType,
-                      Points = points
                     };
 
+                tempLonsbroughScatterSeries.Points.AddRange(points);
                 GraphModel.AddSeries(tempLonsbroughScatterSeries);
             }
 
@@ -1023,7 +1023,7 @@ namespace Meltazo.Calibration.Analysis.Iso10360
             // Hack required to ensure PNG image comes out nice with black axis lines :
             GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
             PngExporter.Export(GraphModel.GraphData, Path.GetTempPath() + "ISO10360_1_2000Plot.png", 1100, 480, OxyColors.White, 96);
-            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Dark);
+            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
             m_testNotesValue = GetTestComments(m_testDoc);
 
 

@@ -204,10 +204,10 @@ Public Class LEDsSettings
 
 #Region "Events"
 
-    Private Sub Controller_CommunicationOpened(ByVal sender As Driver.Devices.Cmc, ByVal e As Driver.Devices.CommunicationOpenedEventArgs)
+    Private Sub Controller_CommunicationOpened(ByVal sender As Driver.Devices.Cmc, ByVal e As Vallerix.Services.CommunicationOpenedEventArgs)
         ' The window is offered only when the controller reports an AV board and is not of the WPC
         ' family; otherwise it is hidden along with its toolbar and menu entries.
-        If e.AVBoardDetected And (Not TalkCmc.IsWPCFamily) Then
+        If sender.AVBoardDetected And (Not TalkCmc.IsWPCFamily) Then
             tsb.Visible = True
             tsmi.Visible = True
             tsmiSettings.Visible = True

@@ -73,11 +73,11 @@ Partial Public Class PH10
     Private _ControllerCommunicationOpen As Boolean
     Private _PH10Callback_RefreshStatusDelegate As New PH10Callback_RefreshStatusDelegate(AddressOf PH10Callback_RefreshStatus)
 
-    Private Sub Controller_CommunicationOpened(ByVal sender As Object, ByVal e As CommunicationOpenedEventArgs)
+    Private Sub Controller_CommunicationOpened(ByVal sender As Object, ByVal e As Vallerix.Services.CommunicationOpenedEventArgs)
 
 
         ' This relies on CpuType ordering. Controllers below Talk100 hide this service entirely.
-        If e.CpuType < Driver.Devices.CpuType.Talk100 Then
+        If e.CpuType < Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
             Me.Hide()
             Me.tsb.Visible = False
             Me.tsmi.Visible = False
@@ -323,7 +323,7 @@ Partial Public Class PH10
                 ' Converts degrees to a track bar step: "52.4" gives 6.99, rounded to 7.
                 ' Math.Round rounds halves to even, so "3.8" gives 0.5 and then 0. The result is
                 ' clamped because tbA.Value throws outside Minimum..Maximum.
-                Apos = Math.Round(Val(Apos) / 7.5)
+                Apos = System.Math.Round(Val(Apos) / 7.5)
 
                 If CDbl(Apos) < tbA.Minimum Then Apos = tbA.Minimum
 
@@ -337,7 +337,7 @@ Partial Public Class PH10
 
                 Me.tActualPositionB.Text = Bpos
 
-                Bpos = Math.Round(Val(Bpos) / 7.5)
+                Bpos = System.Math.Round(Val(Bpos) / 7.5)
 
                 If CDbl(Bpos) < tbB.Minimum Then Bpos = tbB.Minimum
 

@@ -524,7 +524,7 @@ Public Class Scan
         Next
     End Sub
 
-    Private Sub talkCmc_CommunicationOpened(ByVal sender As Cmc, ByVal e As CommunicationOpenedEventArgs)
+    Private Sub talkCmc_CommunicationOpened(ByVal sender As Cmc, ByVal e As Vallerix.Services.CommunicationOpenedEventArgs)
         ' Names are registered again because a closed connection cleared them all.
         For Each cont As IWizzardContent In wContents.Values
             Dim names() As String = cont.GetVisibleConditionVariableNames

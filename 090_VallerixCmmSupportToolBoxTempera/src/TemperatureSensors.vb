@@ -64,7 +64,7 @@ Partial Public Class TemperatureSensors
 
   Public Overrides Sub Service_OnDispatchThread()
     ' Controllers older than Dcm4T get a message instead of readings.
-    If TalkCmc.Controller.CpuType >= Vallerix.Cmm.Driver.HardwareTypes.Dcm4T Then
+    If TalkCmc.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
       ' Every row ends with two line breaks in all three labels so that they line up side by
       ' side.
       Dim valuesNumbers As String = "Number     (ID)" + vbCrLf + vbCrLf
@@ -121,9 +121,9 @@ Partial Public Class TemperatureSensors
     AddHandler TalkCmc.CommunicationClosed, AddressOf Controller_CommunicationClosed
   End Sub
 
-  Private Sub Controller_CommunicationOpened(ByVal sender As Cmc, ByVal e As CommunicationOpenedEventArgs)
+  Private Sub Controller_CommunicationOpened(ByVal sender As Cmc, ByVal e As Vallerix.Services.CommunicationOpenedEventArgs)
     ' hide the toolbox if the DCM3 is active
-    If e.CpuType < Vallerix.Cmm.Driver.Devices.Hardware.Types.Dcm4T Then
+    If e.CpuType < Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
       Hide()
       EnableControls(False)
     Else
@@ -170,14 +170,14 @@ Partial Public Class TemperatureSensors
         Exit Sub
       End If
 
-      If (e.State = Vallerix.BrileLin.Driver.DataGatheringStates.Start) Then
+      If (e.State = Vallerix.BrileLin.Driver.DataGatheringStates.DEFINITION) Then
 
         ' The set is reused across runs by name and only created the first time. Either way it
         ' is then selected.
         If Vallerix.BrileLin.Driver.DataItemSet.Exists(dis_name) Then
           TalkDG.DataItemSetSelectedName = dis_name
         Else
-          Vallerix.BrileLin.Driver.DataItemSet.Create(dis_name, Vallerix.BrileLin.Driver.PlotTypes.Distribution)
+          Vallerix.BrileLin.Driver.DataItemSet.Create(dis_name, Vallerix.BrileLin.Driver.PlotTypes.CONTINUOUS_MODE)
           TalkDG.DataItemSetSelectedName = dis_name
         End If
 
@@ -197,19 +197,19 @@ Partial Public Class TemperatureSensors
             ' Each sensor is bound to the P variable at its position plus 1131: the first sensor
             ' reads 1131, the third 1133. The order of TBus.Values therefore decides which
             ' address each curve reads.
-            dis.AddDataGatheringSource(new_text_id, TalkCmc.Controller.MemoryMap.P_Variable_DefAddress(i + 1131), 1, "Temperature [°C]", "Time [ms]")
+            dis.AddDataGatheringSource(new_text_id, TalkCmc.Controller.MemoryMap.Variable_DefAddress("P" & (i + 1131)), 1, "Temperature [°C]", "Time [ms]")
             ' Plot item numbers are 1-based, one ahead of the address offset.
             Vallerix.BrileLin.Driver.DataItemSet.AddItem(dis_name, new_text_id, i + 1, True, False, Color.Empty)
             i += 1
           Next
         End If
 
-        dis.PlotType = Vallerix.BrileLin.Driver.PlotTypes.Distribution
+        dis.PlotType = Vallerix.BrileLin.Driver.PlotTypes.CONTINUOUS_MODE
         ' CInt rounds the Double setting to the nearest integer, so 1024.6 gives 1025.
         dis.Samples = CInt(ServiceSettings.Default.PlotSamples)
         ' This is the time in ms per sample. 1024 samples at 30000 ms cover about 8.5 hours of
         ' logging.
-        dis.Polling_Time = ServiceSettings.Default.PlotPollingTime
+        dis.SampleRate = ServiceSettings.Default.PlotPollingTime
       End If
     Catch exp As Exception
       Throw exp

@@ -20,7 +20,7 @@ using Xunit;
 
 namespace AnalysisCore.Tests
 {
-    public class AnalysisCoreTests
+    public class AnalysisCoreTests : IDisposable
     {
         private static readonly string Base = AppDomain.CurrentDomain.BaseDirectory;
         private readonly XmlUnitService m_units;
@@ -37,6 +37,11 @@ namespace AnalysisCore.Tests
             SettingsManager.Instance.UnitService = m_units;
             Directory.CreateDirectory(m_dir);
             PersistenceModuleSettings.Instance.Settings.RootFolderPath = m_dir;
+        }
+
+        public void Dispose()
+        {
+            Directory.Delete(m_dir, true);
         }
 
         private FileTestRepository Repository()

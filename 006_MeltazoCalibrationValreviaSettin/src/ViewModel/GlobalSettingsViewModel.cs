@@ -13,7 +13,6 @@ using Microsoft.Practices.Prism.PubSubEvents;
 using Microsoft.Practices.Unity;
 
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
-using Meltazo.Calibration.Valrevia.Infrastructure.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.Services;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;

@@ -1,5 +1,6 @@
 using Microsoft.Practices.Prism.Mvvm;
 using Meltazo.Calibration.Valrevia.Infrastructure;
+using Constants = Meltazo.Calibration.Valrevia.Infrastructure.Constants;
 
 namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
 {

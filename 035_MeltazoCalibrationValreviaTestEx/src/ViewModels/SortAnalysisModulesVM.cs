@@ -5,7 +5,7 @@ using Microsoft.Practices.Unity;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using Meltazo.Calibration.Valrevia.Infrastructure.Services;
-using Meltazo.Calibration.Valrevia.UserControls;
+//using Meltazo.Calibration.Valrevia.UserControls;
 using Meltazo.Calibration.UnitService.Interface;
 using System;
 using System.Collections.Generic;

@@ -1,4 +1,4 @@
-namespace ErrorCompensation.ViewModels
+namespace ErrorCompensation.Compensation
 {
   /// <summary>
   /// Incremental values are relative to the neighbouring point, and Absolute values are relative to

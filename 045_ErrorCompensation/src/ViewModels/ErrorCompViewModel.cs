@@ -1246,7 +1246,7 @@ namespace ErrorCompensation.ViewModels
         /// </summary>
         private int GetFirstRunDirection()
         {
-            if (this.m_test.TestDoc.Result.Runs[0].ApproachDirection == ApproachDirectionKind.ApproachUp)
+            if (this.m_test.TestDoc.Result.Runs[0].ApproachDirection == ApproachDirectionKind.Forward)
                 return 0;
             return 1;
         }
@@ -1551,9 +1551,9 @@ namespace ErrorCompensation.ViewModels
 
             // The graph is exported in monochrome for print and then switched back, so the
             // on-screen view keeps its colours.
-            this.GraphData.SwitchStyle(GraphControlViewModel.Styles.Monochrome);
+            this.GraphData.SwitchStyle(GraphControlViewModel.Styles.BWMode);
             PngExporter.Export(this.GraphData.GraphData, Path.GetTempPath() + "ErrorCompensataion_Stats_Print.png", 1100, 650, OxyColors.White, 96);
-            this.GraphData.SwitchStyle(GraphControlViewModel.Styles.Colour);
+            this.GraphData.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             string inputXmlPath = Path.GetTempPath() + "\\ErrorCompensataion_Stats_Print.xml";
             string outputHTMLFile = string.IsNullOrEmpty(this.OutputFileName)
@@ -1775,7 +1775,7 @@ namespace ErrorCompensation.ViewModels
                 var forward = true;
                 if (this.m_test.TestDoc.Method.TargetInfo.IsBidirectional)
                 {
-                    forward = run.ApproachDirection == ApproachDirectionKind.ApproachUp;
+                    forward = run.ApproachDirection == ApproachDirectionKind.Forward;
                 }
 
                 var rawColor = new OxyColor

@@ -16,7 +16,7 @@ using OxyPlot.Axes;
 using OxyPlot.Series;
 using Meltazo.Calibration.Valrevia.Infrastructure.Constants;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
-using Meltazo.Calibration.Valrevia.Infrastructure.Events;
+using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph;

@@ -295,7 +295,7 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617
             if (ChannelLibrary.IsStraightnessChannel(channelName))
             {
                 processedTest = m_test.Clone() as AnalysisTestDocument;
-                processedTest.Detrend(channelName, DetrendMethod.EvaulationSection, TrendAvgCalcType.PeakValleySlope, SettingsManager.Instance.GetDefaultSlopeUnit());
+                processedTest.Detrend(channelName, DetrendMethod.EndPointFit, TrendAvgCalcType.RunByRun, SettingsManager.Instance.GetDefaultSlopeUnit());
             }
             else
             {
@@ -335,7 +335,7 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617
                 // The DataContext is set before the view is added to the container, so it binds to
                 // the new plot model right away.
                 m_vdiPlotView.DataContext = m_vdiPlotModel;
-                _= m_vdi2617MainView.AddView(m_vdiPlotView, this.m_stringService.GetString("GraphPlotTitle"));
+                m_vdi2617MainView.AddView(m_vdiPlotView, this.m_stringService.GetString("GraphPlotTitle"));
             }
         }
 

@@ -405,11 +405,11 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617
 
                 // The template tab is always added. The plot and statistics views are null for
                 // unidirectional tests, so they are added only when the test is bidirectional.
-                _= this.m_vdi2617TemplateMainView.AddView(this.m_templateView, this.m_stringService.GetString("TemplateAnalysis"));
+                this.m_vdi2617TemplateMainView.AddView(this.m_templateView, this.m_stringService.GetString("TemplateAnalysis"));
                 if (this.m_test.TestDoc.Method.TargetInfo.IsBidirectional)
                 {
-                    _=this.m_vdi2617TemplateMainView.AddView(this.m_vdiLinearPlotView, this.m_stringService.GetString("GraphPlotTitle"));
-                    _=this.m_vdi2617TemplateMainView.AddView(this.m_vdiLinearStatsView, this.m_stringService.GetString("StatisticsTableTitle"));
+                    this.m_vdi2617TemplateMainView.AddView(this.m_vdiLinearPlotView, this.m_stringService.GetString("GraphPlotTitle"));
+                    this.m_vdi2617TemplateMainView.AddView(this.m_vdiLinearStatsView, this.m_stringService.GetString("StatisticsTableTitle"));
                 }
             }
         }

@@ -206,13 +206,13 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
             }
 
             //Switch to printable style
-            GraphModel.SwitchStyle(GraphControlViewModel.Styles.PrintedOutput);
+            GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
 
             // Create the png for plot.
             PngExporter.Export(GraphModel.GraphData, path + "\\VDI2617_Plot.png", 1100, 520, OxyColors.White, 96);
 
             //Switch back to default style
-            GraphModel.SwitchStyle(GraphControlViewModel.Styles.ViewOutput);
+            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             //Create files used in print
             string sourcePath = path + "\\VDI2617_Print.xml";
@@ -378,13 +378,13 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
             }
 
             //Switch to printable style
-            GraphModel.SwitchStyle(GraphControlViewModel.Styles.PrintedOutput);
+            GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
 
             // Create the png for plot.
             PngExporter.Export(GraphModel.GraphData, Path.GetTempPath() + "VDI2617_Plot.png", 1100, 520, OxyColors.White, 96);
 
             //Switch back to default style
-            GraphModel.SwitchStyle(GraphControlViewModel.Styles.ViewOutput);
+            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             //Create files used in print
             string sourcePath = Path.GetTempPath() + "\\VDI2617_Print.xml";
@@ -572,7 +572,7 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
             graphSpecs = AddSeriesToGraphModel(graphSpecs, numTargets, bandLines);
 
             // The view style is set before UpdateGraph so the first draw uses on-screen styling.
-            GraphModel.SwitchStyle(GraphControlViewModel.Styles.ViewOutput);
+            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             // Update the graphmodel and also apply target and measurement sizing.
             GraphModel.UpdateGraph(true);

@@ -23,10 +23,9 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
     using Infrastructure.Library.Print;
     using Infrastructure.Library.Services;
     using Infrastructure.Library.ViewModels;
-    using Infrastructure.Models;
     using Infrastructure.Services;
-    using Lonsbrough.Analysis.Vdi2617.Analysis;
-    using Lonsbrough.Analysis.Vdi2617.Printing;
+    using Meltazo.Calibration.Valrevia.Analysis.Vdi2617.Analysis;
+    using Meltazo.Calibration.Valrevia.Analysis.Vdi2617.Printing;
     using Microsoft.Practices.Prism.Commands;
     using Microsoft.Practices.Prism.Mvvm;
     using Microsoft.Practices.Prism.PubSubEvents;
@@ -68,7 +67,7 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
         private double m_apValue = 2.5 * Math.Pow(10, -6);
         private Measurement m_bp;
         private double m_bpValue = 5 * Math.Pow(10, -6);
-        private IView m_busyWindow;
+        private Infrastructure.Interfaces.IView m_busyWindow;
         private bool m_canAnalyse = true;
         private bool m_canFindWorstPos = true;
         private ArrayList m_characteristicValues;
@@ -467,12 +466,12 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
             }
 
             //Prepare graph for printing
-            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Print);
+            GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
 
             // The graph is switched to print style only for the PNG export and switched back right
             // after, so the on-screen graph keeps its normal look.
             PngExporter.Export(GraphModel.GraphData, path + @"\VDI2617_Template.png", 1100, 480, OxyColors.White, 96);
-            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Standard);
+            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             m_testNotesValue = ModuleTestNoteProvider.GetTestComments(m_testDoc.TestDoc);
 
@@ -915,13 +914,13 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
                 seriesTitleString = m_stringService.GetSettingsCultureString("LblRuns") + " " + splitLabel[1] + " " + splitLabel[2];
 
                 MarkerType shapetoUse = MarkerType.Square;
-                if (run.ApproachDirection == ApproachDirectionKind.Positive)
+                if (run.ApproachDirection == ApproachDirectionKind.Forward)
                 {
                     shapetoUse = MarkerType.Circle;
                 }
 
-                Collection<IDataPoint> dataPointsInPosition = new Collection<IDataPoint>();
-                Collection<IDataPoint> dataPointsOutPosition = new Collection<IDataPoint>();
+                Collection<ScatterPoint> dataPointsInPosition = new Collection<ScatterPoint>();
+                Collection<ScatterPoint> dataPointsOutPosition = new Collection<ScatterPoint>();
 
                 for (int pos = 0; pos < numTargets; pos++)
                 {
@@ -944,11 +943,11 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
                         // key must therefore be present, with at least numTargets flags.
                         if (m_templateAnalysis.OutPositionStatuses[run.ToString()][pos])
                         {
-                            dataPointsOutPosition.Add(new DataPoint(pointValueX, pointValueY));
+                            dataPointsOutPosition.Add(new ScatterPoint(pointValueX, pointValueY));
                         }
                         else
                         {
-                            dataPointsInPosition.Add(new DataPoint(pointValueX, pointValueY));
+                            dataPointsInPosition.Add(new ScatterPoint(pointValueX, pointValueY));
                         }
                     }
                 }
@@ -962,7 +961,6 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
                     MarkerStroke = BrushPalette.OxyColourPalette[run.Number],
                     MarkerFill = BrushPalette.OxyColourPalette[run.Number],
                     MarkerType = shapetoUse,
-                    Points = dataPointsInPosition
                 };
 
                 LonsbroughScatterSeries outPosSeries = new LonsbroughScatterSeries(seriesTitleString + " > " + m_stringService.GetString("LblTemplate"), unitSpecs)
@@ -971,8 +969,9 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
                     MarkerStroke = BrushPalette.OxyColourPalette[run.Number],
                     MarkerFill = OxyColors.Transparent,
                     MarkerType = shapetoUse,
-                    Points = dataPointsOutPosition
                 };
+                inPosSeries.Points.AddRange(dataPointsInPosition);
+                outPosSeries.Points.AddRange(dataPointsOutPosition);
 
                 // Add series to the graph
                 if (dataPointsOutPosition.Count > 0)
@@ -1077,12 +1076,12 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
             }
 
             //Prepare graph for printing
-            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Print);
+            GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
 
             // The PNG goes to the temp folder for the print stylesheet. The graph style is
             // restored right after.
             PngExporter.Export(GraphModel.GraphData, Path.GetTempPath() + "VDI2617_Template.png", 1100, 480, OxyColors.White, 96);
-            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Standard);
+            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             m_testNotesValue = ModuleTestNoteProvider.GetTestComments(m_testDoc.TestDoc);
 

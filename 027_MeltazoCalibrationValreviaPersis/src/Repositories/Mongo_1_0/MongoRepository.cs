@@ -88,6 +88,9 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
         /// </summary>
         static MongoRepository()
         {
+            // Guids are stored in the standard binary form; registered before any class map looks
+            // the Guid serializer up.
+            BsonSerializer.RegisterSerializer(new GuidSerializer(GuidRepresentation.Standard));
             // this is the code for setting up the mongodb driver to ignore extra elements in the document when deserializing back into POCO classes
             var pack = new ConventionPack { new IgnoreExtraElementsConvention(true) };
             // Without this convention, any stored field with no matching member on the POCO would
@@ -151,7 +154,6 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
             // Every DateTime is read back as Local kind. The server stores UTC, so timestamps and
             // StartDate reach the analysis model in local time.
             BsonSerializer.RegisterSerializer(new DateTimeSerializer(DateTimeKind.Local));
-            BsonSerializer.RegisterSerializer(new GuidSerializer(GuidRepresentation.Standard));
         }
 
         /// <summary>

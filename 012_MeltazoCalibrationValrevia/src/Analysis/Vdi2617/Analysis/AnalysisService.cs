@@ -131,7 +131,7 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617.Analysis
 			//We work with detrended data, so we detrend a clone, and leave original untouched
             AnalysisTestDocument clonedTest = test.Clone() as AnalysisTestDocument;
 			// Only the clone is detrended, so the caller's test keeps its raw data.
-			clonedTest.Detrend(channel, DetrendMethod.Measured, TrendAvgCalcType.BestFit, SettingsManager.Instance.GetDefaultSlopeUnit());
+			clonedTest.Detrend(channel, DetrendMethod.LeastSquaresFit, TrendAvgCalcType.RunByRun, SettingsManager.Instance.GetDefaultSlopeUnit());
 			
 			return clonedTest;
 		}

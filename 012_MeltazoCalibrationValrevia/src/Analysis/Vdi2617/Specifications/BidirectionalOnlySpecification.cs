@@ -32,12 +32,12 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617.Specifications
 
         public SpecificationConformance IsStatisfied()
         {
-            SpecificationConformance result = SpecificationConformance.FAIL;
+            SpecificationConformance result = SpecificationConformance.Error;
             // A null list, no inputs or more than one input all give FAIL rather than
             // INAPPLICABLE.
             if (Inputs != null && Inputs.Count == 1 && Inputs[0].Test.Method.TargetInfo.IsBidirectional)
             {
-                result = SpecificationConformance.PASS;
+                result = SpecificationConformance.Satisfied;
             }
             return result;
         }

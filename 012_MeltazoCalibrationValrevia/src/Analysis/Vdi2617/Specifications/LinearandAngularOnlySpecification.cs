@@ -33,14 +33,14 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617.Specifications
         {
             // Unlike the bidirectional check, an input this does not cover is reported as
             // INAPPLICABLE, not FAIL.
-            SpecificationConformance result = SpecificationConformance.INAPPLICABLE;
+            SpecificationConformance result = SpecificationConformance.NotApplicable;
             if (Inputs != null && Inputs.Count == 1)
             {
                 // The channel is looked up by the input's channel name, so that name must exist in
                 // the test's channels.
                 if (ChannelLibrary.IsAngularChannel(Inputs[0].Test.Channels[Inputs[0].ChannelName].Name) || ChannelLibrary.IsLinearChannel(Inputs[0].Test.Channels[Inputs[0].ChannelName].Name))
                 {
-                    result = SpecificationConformance.PASS;
+                    result = SpecificationConformance.Satisfied;
                 }
             }
             return result;

@@ -32,7 +32,7 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617.Specifications
 
         public SpecificationConformance IsStatisfied()
         {
-            return SpecificationConformance.PASS;
+            return SpecificationConformance.Satisfied;
         }
     }
 }

@@ -67,13 +67,13 @@ namespace Meltazo.Calibration.Valrevia.Vdi3341.Specifications
       /// <returns>Criteria satisfaction status.</returns>
       public SpecificationConformance IsStatisfied()
       {
-         SpecificationConformance returnValue = SpecificationConformance.INCOMPLETE;
+         SpecificationConformance returnValue = SpecificationConformance.NotApplicable;
 
          // Conformance needs exactly one input whose test method is bidirectional; no inputs,
-         // several inputs or a one-way test all leave the result INCOMPLETE rather than failing.
+         // several inputs or a one-way test all leave the result NotApplicable rather than failing.
          if (Inputs != null && Inputs.Count == 1 && Inputs[0].Test.Method.TargetInfo.IsBidirectional)
          {
-            returnValue = SpecificationConformance.CONFORMANCE;
+            returnValue = SpecificationConformance.Satisfied;
          }
          return returnValue;
       }

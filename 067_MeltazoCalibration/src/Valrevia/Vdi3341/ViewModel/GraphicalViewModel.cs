@@ -265,11 +265,11 @@ namespace Meltazo.Calibration.Valrevia.Vdi3341.ViewModel
 
             // The style is switched to the print style only for the PNG export and then restored,
             // so the on-screen chart looks the same afterwards.
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.PrintPlot);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
             // The image is written at 1100 by 500 pixels on a white background into the given
             // folder, next to the XML layout and HTML output.
             PngExporter.Export(this.GraphModel.GraphData, path + "\\VDI3441_Plot.png", 1100, 500, OxyColors.White);
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Default);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
             string tempLayoutPath = path + "\\VDI3441_Plot_Print.xml";
             string xsltPath = "VDI3441_PlotPrint.xslt";
             string tempHtmlPath = path + "\\VDI3441_Plot_Print.html";
@@ -544,8 +544,8 @@ namespace Meltazo.Calibration.Valrevia.Vdi3341.ViewModel
                 MarkerFill = OxyColors.Red
             };
 
-            markerSeries.Points.Add(new DataPoint(max, posLine));
-            markerSeries.Points.Add(new DataPoint(max, m_vdiPlot.Series["Forward Positional Scatter"][feature.MaxTargetNumber].ToUnit(m_errUnit).Quantity));
+            markerSeries.Points.Add(new ScatterPoint(max, posLine));
+            markerSeries.Points.Add(new ScatterPoint(max, m_vdiPlot.Series["Forward Positional Scatter"][feature.MaxTargetNumber].ToUnit(m_errUnit).Quantity));
 
             LonsbroughAreaSeries negSeries = GraphFactory.CreateAreaSeries(
                featureName, OxyColors.Tomato, OxyColors.Red, "X", featureName, graphSpecs, 40, "AxisPosition");
@@ -557,8 +557,8 @@ namespace Meltazo.Calibration.Valrevia.Vdi3341.ViewModel
 
             this.GraphModel.AddSeries(negSeries);
 
-            markerSeries.Points.Add(new DataPoint(max, negLine));
-            markerSeries.Points.Add(new DataPoint(max, m_vdiPlot.Series["Reverse Positional Scatter"][feature.MaxTargetNumber].ToUnit(m_errUnit).Quantity));
+            markerSeries.Points.Add(new ScatterPoint(max, negLine));
+            markerSeries.Points.Add(new ScatterPoint(max, m_vdiPlot.Series["Reverse Positional Scatter"][feature.MaxTargetNumber].ToUnit(m_errUnit).Quantity));
 
             this.GraphModel.AddSeries(markerSeries);
         }
@@ -682,9 +682,9 @@ namespace Meltazo.Calibration.Valrevia.Vdi3341.ViewModel
             }
 
             // This is the same export as in Print, but all files go to the user's temp folder.
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.PrintPlot);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
             PngExporter.Export(this.GraphModel.GraphData, System.IO.Path.GetTempPath() + "VDI3441_Plot.png", 1100, 500, OxyColors.White);
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Default);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
             string tempLayoutPath = System.IO.Path.GetTempPath() + "\\VDI3441_Plot_Print.xml";
             string xsltPath = "VDI3441_PlotPrint.xslt";
             string tempHtmlPath = System.IO.Path.GetTempPath() + "\\VDI3441_Plot_Print.html";
@@ -992,7 +992,7 @@ namespace Meltazo.Calibration.Valrevia.Vdi3341.ViewModel
             this.ContainsEnvironmentInfo = false;
             if (m_test.Result.EnvironmentalLog.Count > 0)
             {
-                TestConditions = TestConditionsViewModel.CreateDefault(m_test);
+                TestConditions = TestConditionsViewModel.CreateDefault(m_test, m_eventAggregator);
                 OnPropertyChanged(() => TestConditions);
                 OnPropertyChanged(() => EnvironmentCondition);
                 ContainsEnvironmentInfo = true;

@@ -488,12 +488,12 @@ namespace Meltazo.Calibration.Valrevia.Vdi3341.ViewModel
         {
             string targLabel = m_stringService.GetSettingsCultureString("LblTargets");
 
-            MathUtility mathUtil = new MathUtility(this.m_test, this.m_channelName);
+            MathUtility mathUtil = new MathUtility((Meltazo.Calibration.Valrevia.Model.Test.CalibrationTestDocument)this.m_test, this.m_channelName);
             var meanDevSign = (this.m_vdiAnalysis as AnalysisService).MeanDevSign;
             var scatterFactor = (this.m_vdiAnalysis as AnalysisService).ScatterFactor;
 
             var targetData = new List<double>();
-            MethodInfo methodInfo = m_test.Method;
+            ITestMethod methodInfo = m_test.Method;
             TargetInfo targs = methodInfo.TargetInfo;
             // Target positions are converted to the target unit once and shared by the forward,
             // reverse and summary target columns.

@@ -4,7 +4,7 @@ using Microsoft.Practices.Prism.Regions;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using Meltazo.Calibration.Valrevia.Infrastructure.EventHandlers;
-using Meltazo.Calibration.Valrevia.Infrastructure.Events;
+using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using Microsoft.Practices.Prism.Commands;
 using Microsoft.Practices.Prism.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure;

@@ -7,7 +7,7 @@ using Microsoft.Practices.Prism.Commands;
 using Microsoft.Practices.Prism.Events;
 using Microsoft.Practices.Prism.Regions;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
-using Meltazo.Calibration.Valrevia.Infrastructure.Events;
+using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using UILanguageManager;
 using AcquireWPF;
 using Meltazo.Calibration.Valrevia.Infrastructure;

@@ -3,7 +3,7 @@ using System.Windows.Controls;
 using Microsoft.Practices.Prism.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure;
 using Meltazo.Calibration.Valrevia.Infrastructure.EventHandlers;
-using Meltazo.Calibration.Valrevia.Infrastructure.Events;
+using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using WPF_Styles.Extensions;
 

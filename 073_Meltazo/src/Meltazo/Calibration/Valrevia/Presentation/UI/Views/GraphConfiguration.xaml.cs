@@ -4,7 +4,7 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using Microsoft.Practices.ServiceLocation;
-using Meltazo.Calibration.Valrevia.Infrastructure.Events;
+using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using Microsoft.Practices.Prism.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.EventHandlers;
 

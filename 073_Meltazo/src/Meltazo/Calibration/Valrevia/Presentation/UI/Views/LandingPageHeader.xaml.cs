@@ -2,7 +2,7 @@ using Meltazo.Calibration.Valrevia.Infrastructure;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
-using Meltazo.Calibration.Valrevia.Infrastructure.Events;
+using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.EventHandlers;
 
 using Microsoft.Practices.Prism.Events;

@@ -1,1 +1,0 @@
-namespace Meltazo.Calibration.Jalvifen.Migrations { public sealed class Configuration : System.Data.Entity.Migrations.DbMigrationsConfiguration<Meltazo.Calibration.Valrevia.LorveVik.Data.CartoDb> {} }
