@@ -435,7 +435,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer
                 var currentMessage = string.Empty;
                 // Starts at Full, and a spec result replaces it only when it compares greater, so
                 // the worst non-None conformance is kept with its spec name as the message.
-                var worstResult = SpecificationConformance.Full;
+                var worstResult = SpecificationConformance.Satisfied;
 
                 // A module with no specifications stays at Full and is always listed.
                 if (module.Specifications != null)
@@ -447,10 +447,10 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer
                         var result = spec.IsStatisfied();
                         // A single None result ends the check and leaves the module off the
                         // toolbar; the command built here is never added.
-                        if (result == SpecificationConformance.None)
+                        if (result == SpecificationConformance.NotApplicable)
                         {
                             // only one specification must be statisfied.
-                            worstResult = SpecificationConformance.None;
+                            worstResult = SpecificationConformance.NotApplicable;
                             var modRcmd = new ReviewCommand(module.ShortName, module.IconPath)
                             {
                                 SpecificationState = worstResult,
@@ -469,7 +469,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer
                 }
 
                 // Only modules with no None result reach the toolbar and the GUID list.
-                if (worstResult != SpecificationConformance.None)
+                if (worstResult != SpecificationConformance.NotApplicable)
                 {
                     this.ValidModuleGuids.Add(module.Id);
 

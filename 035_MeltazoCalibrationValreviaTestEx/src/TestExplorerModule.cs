@@ -21,6 +21,7 @@ using Meltazo.Calibration.Valrevia.TestExplorer.Properties;
 using Meltazo.Calibration.Valrevia.TestExplorer.Services;
 using Meltazo.Calibration.Valrevia.TestExplorer.ViewModels;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
+using Meltazo.Calibration.Valrevia.Infrastructure.Constants;
 
 namespace Meltazo.Calibration.Valrevia.TestExplorer
 {

@@ -79,9 +79,9 @@ Partial Public Class ToolBoxAxesStatus
         Dim Prod As String = PRODUCT_NAME
         ' The count is clamped at 0 because New String throws on a negative count. For example,
         ' PositionDecimalPlaces = 3 gives "#0.000", so 12.3456 shows as "12.346".
-        formatPosition = "#0." + New String("0"c, Math.Max(0, ServiceSettings.Default.PositionDecimalPlaces))
-        formatVelocity = "#0." + New String("0"c, Math.Max(0, ServiceSettings.Default.VelocityDecimalPlaces))
-        formatFollowingError = "#0." + New String("0"c, Math.Max(0, ServiceSettings.Default.FollowingErrorDecimalPlaces))
+        formatPosition = "#0." + New String("0"c, System.Math.Max(0, ServiceSettings.Default.PositionDecimalPlaces))
+        formatVelocity = "#0." + New String("0"c, System.Math.Max(0, ServiceSettings.Default.VelocityDecimalPlaces))
+        formatFollowingError = "#0." + New String("0"c, System.Math.Max(0, ServiceSettings.Default.FollowingErrorDecimalPlaces))
     End Sub
 
     Private Sub ToolBoxViewAxes_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
@@ -104,9 +104,9 @@ Partial Public Class ToolBoxAxesStatus
     ''' </summary>
     Private Sub ToolBoxViewAxesSettings_PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs)
         ' Update formats immediately in case decimal places settings changed
-        formatPosition = "#0." + New String("0"c, Math.Max(0, ServiceSettings.Default.PositionDecimalPlaces))
-        formatVelocity = "#0." + New String("0"c, Math.Max(0, ServiceSettings.Default.VelocityDecimalPlaces))
-        formatFollowingError = "#0." + New String("0"c, Math.Max(0, ServiceSettings.Default.FollowingErrorDecimalPlaces))
+        formatPosition = "#0." + New String("0"c, System.Math.Max(0, ServiceSettings.Default.PositionDecimalPlaces))
+        formatVelocity = "#0." + New String("0"c, System.Math.Max(0, ServiceSettings.Default.VelocityDecimalPlaces))
+        formatFollowingError = "#0." + New String("0"c, System.Math.Max(0, ServiceSettings.Default.FollowingErrorDecimalPlaces))
     End Sub
 
     Protected Overrides Sub Service_TsmiSettingsOnClick(ByVal sender As Object, ByVal e As System.EventArgs)

@@ -262,69 +262,69 @@ Partial Public Class ToolBoxAxesStatus
             If strCurrentUnitX <> "" Then
                 ' Text is compared first so the name, with a colon appended, is only assigned when
                 ' it differs, which avoids touching the check box on every pass.
-                If LabelApXn.Text <> TalkCmc.Motors(CmcMotors.XAxis).Name + ":" Then
-                    LabelApXn.Text = TalkCmc.Motors(CmcMotors.XAxis).Name + ":"
+                If LabelApXn.Text <> TalkCmc.Motors(CmcMotors.X).Name + ":" Then
+                    LabelApXn.Text = TalkCmc.Motors(CmcMotors.X).Name + ":"
                 End If
             End If
             If strCurrentUnitY <> "" Then
-                If LabelApYn.Text <> TalkCmc.Motors(CmcMotors.YAxis).Name + ":" Then
-                    LabelApYn.Text = TalkCmc.Motors(CmcMotors.YAxis).Name + ":"
+                If LabelApYn.Text <> TalkCmc.Motors(CmcMotors.Y).Name + ":" Then
+                    LabelApYn.Text = TalkCmc.Motors(CmcMotors.Y).Name + ":"
                 End If
             End If
             If strCurrentUnitZ <> "" Then
-                If LabelApZn.Text <> TalkCmc.Motors(CmcMotors.ZAxis).Name + ":" Then
-                    LabelApZn.Text = TalkCmc.Motors(CmcMotors.ZAxis).Name + ":"
+                If LabelApZn.Text <> TalkCmc.Motors(CmcMotors.Z).Name + ":" Then
+                    LabelApZn.Text = TalkCmc.Motors(CmcMotors.Z).Name + ":"
                 End If
             End If
             If strCurrentUnitR <> "" Then
-                If LabelApRn.Text <> TalkCmc.Motors(CmcMotors.SpindleAxis).Name + ":" Then
-                    LabelApRn.Text = TalkCmc.Motors(CmcMotors.SpindleAxis).Name + ":"
+                If LabelApRn.Text <> TalkCmc.Motors(CmcMotors.R).Name + ":" Then
+                    LabelApRn.Text = TalkCmc.Motors(CmcMotors.R).Name + ":"
                 End If
             End If
             If strCurrentUnitD <> "" Then
-                If TalkCmc.Motors.ContainsKey(CmcMotors.GlobalRotationAxis) Then
-                    If LabelApDn.Text <> TalkCmc.Motors(CmcMotors.GlobalRotationAxis).Name + ":" Then
-                        LabelApDn.Text = TalkCmc.Motors(CmcMotors.GlobalRotationAxis).Name + ":"
+                If TalkCmc.Motors.ContainsKey(CmcMotors.D) Then
+                    If LabelApDn.Text <> TalkCmc.Motors(CmcMotors.D).Name + ":" Then
+                        LabelApDn.Text = TalkCmc.Motors(CmcMotors.D).Name + ":"
                     End If
                 End If
                 ' When both the global and the table rotation motor exist, the table rotation name
                 ' wins because it is checked second and overwrites the label. When neither exists,
                 ' the label keeps whatever text it had.
-                If TalkCmc.Motors.ContainsKey(CmcMotors.TableRotationAxis) Then
-                    If LabelApDn.Text <> TalkCmc.Motors(CmcMotors.TableRotationAxis).Name + ":" Then
-                        LabelApDn.Text = TalkCmc.Motors(CmcMotors.TableRotationAxis).Name + ":"
+                If TalkCmc.Motors.ContainsKey(CmcMotors.W) Then
+                    If LabelApDn.Text <> TalkCmc.Motors(CmcMotors.W).Name + ":" Then
+                        LabelApDn.Text = TalkCmc.Motors(CmcMotors.W).Name + ":"
                     End If
                 End If
             End If
             If strCurrentUnitE <> "" Then
-                If TalkCmc.Motors.ContainsKey(CmcMotors.ProbeRotationAxis) Then
-                    If LabelApEn.Text <> TalkCmc.Motors(CmcMotors.ProbeRotationAxis).Name + ":" Then
-                        LabelApEn.Text = TalkCmc.Motors(CmcMotors.ProbeRotationAxis).Name + ":"
+                If TalkCmc.Motors.ContainsKey(CmcMotors.E) Then
+                    If LabelApEn.Text <> TalkCmc.Motors(CmcMotors.E).Name + ":" Then
+                        LabelApEn.Text = TalkCmc.Motors(CmcMotors.E).Name + ":"
                     End If
                 End If
                 ' The same rule applies to E: an inner probe rotation motor's name overrides the
                 ' probe rotation name.
-                If TalkCmc.Motors.ContainsKey(CmcMotors.InnerProbeRotationAxis) Then
-                    If LabelApEn.Text <> TalkCmc.Motors(CmcMotors.InnerProbeRotationAxis).Name + ":" Then
-                        LabelApEn.Text = TalkCmc.Motors(CmcMotors.InnerProbeRotationAxis).Name + ":"
+                If TalkCmc.Motors.ContainsKey(CmcMotors.A) Then
+                    If LabelApEn.Text <> TalkCmc.Motors(CmcMotors.A).Name + ":" Then
+                        LabelApEn.Text = TalkCmc.Motors(CmcMotors.A).Name + ":"
                     End If
                 End If
             End If
             ' This relies on the numeric order of CmcCpuType: only CPU types at or above
             ' FivePlusTwo get M11 and M12 names. The M11 and M12 rows and values above are shown
             ' by unit alone, whatever the CPU type.
-            If TalkCmc.Controller.CpuType >= CmcCpuType.FivePlusTwo Then
+            If TalkCmc.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.TURBO1 Then
                 If strCurrentUnitM11 <> "" Then
-                    If TalkCmc.Motors.ContainsKey(CmcMotors.AdditionalAxis11) Then
-                        If LabelApM11n.Text <> TalkCmc.Motors(CmcMotors.AdditionalAxis11).Name + ":" Then
-                            LabelApM11n.Text = TalkCmc.Motors(CmcMotors.AdditionalAxis11).Name + ":"
+                    If TalkCmc.Motors.ContainsKey(CmcMotors.M11) Then
+                        If LabelApM11n.Text <> TalkCmc.Motors(CmcMotors.M11).Name + ":" Then
+                            LabelApM11n.Text = TalkCmc.Motors(CmcMotors.M11).Name + ":"
                         End If
                     End If
                 End If
                 If strCurrentUnitM12 <> "" Then
-                    If TalkCmc.Motors.ContainsKey(CmcMotors.AdditionalAxis12) Then
-                        If LabelApM12n.Text <> TalkCmc.Motors(CmcMotors.AdditionalAxis12).Name + ":" Then
-                            LabelApM12n.Text = TalkCmc.Motors(CmcMotors.AdditionalAxis12).Name + ":"
+                    If TalkCmc.Motors.ContainsKey(CmcMotors.M12) Then
+                        If LabelApM12n.Text <> TalkCmc.Motors(CmcMotors.M12).Name + ":" Then
+                            LabelApM12n.Text = TalkCmc.Motors(CmcMotors.M12).Name + ":"
                         End If
                     End If
                 End If

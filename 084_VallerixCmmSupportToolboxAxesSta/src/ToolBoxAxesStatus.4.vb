@@ -37,7 +37,7 @@ Partial Public Class ToolBoxAxesStatus
             Exit Sub
         End If
 
-        If e.State = DataGatheringStates.Starting Then
+        If e.State = DataGatheringStates.DEFINITION Then
 
             '[1] create a new dataitemset (tdis) if it does not yet exist
             If DataItemSet.Exists(dis_name) Then
@@ -45,7 +45,7 @@ Partial Public Class ToolBoxAxesStatus
                 TalkDG.DataItemSetSelectedName = dis_name
             Else
                 'create a new ItemSet anfd select it
-                DataItemSet.Create(dis_name, PlotTypes.GraphItems)
+                DataItemSet.Create(dis_name, PlotTypes.FIXED_TIME)
                 TalkDG.DataItemSetSelectedName = dis_name
             End If
 
@@ -91,16 +91,16 @@ Partial Public Class ToolBoxAxesStatus
                     ' the previous motor's checkbox.
                     check = Nothing
                     Select Case motor.Number
-                        Case CmcMotors.Xn
+                        Case CmcMotors.X
                             asu = "mm"
                             check = LabelApXn
-                        Case CmcMotors.Yn
+                        Case CmcMotors.Y
                             asu = "mm"
                             check = LabelApYn
-                        Case CmcMotors.Zn
+                        Case CmcMotors.Z
                             asu = "mm"
                             check = LabelApZn
-                        Case CmcMotors.Rn
+                        Case CmcMotors.R
                             ' The R axis is plotted in revolutions only when the rotary option is
                             ' enabled.
                             If TalkCmc.Options.Rotary.RotEnable Then
@@ -109,24 +109,24 @@ Partial Public Class ToolBoxAxesStatus
                                 asu = "mm"
                             End If
                             check = LabelApRn
-                        Case CmcMotors.D1n
+                        Case CmcMotors.D
                             asu = "deg"
                             check = LabelApDn
-                        Case CmcMotors.E1n
+                        Case CmcMotors.E
                             asu = "deg"
                             check = LabelApEn
-                        Case CmcMotors.D2n
+                        Case CmcMotors.W
                             asu = "deg"
                             ' D2n shares the D checkbox with D1n, so one tick adds or removes both
                             ' motors.
                             check = LabelApDn
-                        Case CmcMotors.E2n
+                        Case CmcMotors.A
                             asu = "deg"
                             check = LabelApEn
-                        Case CmcMotors.M11n
+                        Case CmcMotors.M11
                             asu = "rev"
                             check = LabelApM11n
-                        Case CmcMotors.M12n
+                        Case CmcMotors.M12
                             asu = "rev"
                             check = LabelApM12n
                     End Select
@@ -174,33 +174,33 @@ Partial Public Class ToolBoxAxesStatus
                             dis.AddDataGatheringSource(poes, TalkCmc.Controller.MemoryMap.MotorRegisters.Following_error(motor_index), resolution / (ip08 * 32), "PE [" + asu + "]", "Time [ms]")
 
                             ' - velocity
-                            dis.AddDataMathSource(cvs, DataMathOperations.Diff, cos, Nothing, 0, 1000, "Velocity [" + asu + "/s]", "Time [ms]")
+                            dis.AddDataMathSource(cvs, DataMathOperations.Differentiation, cos, Nothing, 0, 1000, "Velocity [" + asu + "/s]", "Time [ms]", False)
                             ' The 1000 factor relates the ms time axis to the per-second unit in
                             ' the label.
-                            dis.AddDataMathSource(avs, DataMathOperations.Diff, aos, Nothing, 0, 1000, "Velocity [" + asu + "/s]", "Time [ms]")
+                            dis.AddDataMathSource(avs, DataMathOperations.Differentiation, aos, Nothing, 0, 1000, "Velocity [" + asu + "/s]", "Time [ms]", False)
 
                             ' Math sources refer to earlier source names, so the velocities must
                             ' exist before their difference, and acceleration below derives from
                             ' these velocity sources.
-                            dis.AddDataMathSource(voes, DataMathOperations.Sub, cvs, avs, 0, 1, "VE [" + asu + "/s]", "Time [ms]")
+                            dis.AddDataMathSource(voes, DataMathOperations.Subtraction, cvs, avs, 0, 1, "VE [" + asu + "/s]", "Time [ms]", False)
 
                             ' - Acceleration Generate Data Math Source
-                            dis.AddDataMathSource(cacs, DataMathOperations.Diff, cvs, Nothing, 0, 1000, "Acceleration [" + asu + "/s^2]", "Time [ms]")
-                            dis.AddDataMathSource(aacs, DataMathOperations.Diff, avs, Nothing, 0, 1000, "Acceleration [" + asu + "/s^2]", "Time [ms]")
-                            dis.AddDataMathSource(acoes, DataMathOperations.Sub, cacs, aacs, 0, 1, "AE [" + asu + "/s^2]", "Time [ms]")
+                            dis.AddDataMathSource(cacs, DataMathOperations.Differentiation, cvs, Nothing, 0, 1000, "Acceleration [" + asu + "/s^2]", "Time [ms]", False)
+                            dis.AddDataMathSource(aacs, DataMathOperations.Differentiation, avs, Nothing, 0, 1000, "Acceleration [" + asu + "/s^2]", "Time [ms]", False)
+                            dis.AddDataMathSource(acoes, DataMathOperations.Subtraction, cacs, aacs, 0, 1, "AE [" + asu + "/s^2]", "Time [ms]", False)
 
                             ' - DataGridView1 rows.AddItem
-                            DataItemSet.AddItem(dis_name, cos, 1 + ip, 1, 0)
-                            DataItemSet.AddItem(dis_name, aos, 2 + ip, 1, 0)
-                            DataItemSet.AddItem(dis_name, poes, 3 + ip, 1, 0)
+                            DataItemSet.AddItem(dis_name, cos, 1 + ip, 1, 0, Color.Empty)
+                            DataItemSet.AddItem(dis_name, aos, 2 + ip, 1, 0, Color.Empty)
+                            DataItemSet.AddItem(dis_name, poes, 3 + ip, 1, 0, Color.Empty)
 
-                            DataItemSet.AddItem(dis_name, cvs, 4 + ip, 0)
-                            DataItemSet.AddItem(dis_name, avs, 5 + ip, 0)
-                            DataItemSet.AddItem(dis_name, voes, 6 + ip, 0)
+                            DataItemSet.AddItem(dis_name, cvs, 4 + ip, 0, 0, Color.Empty)
+                            DataItemSet.AddItem(dis_name, avs, 5 + ip, 0, 0, Color.Empty)
+                            DataItemSet.AddItem(dis_name, voes, 6 + ip, 0, 0, Color.Empty)
 
-                            DataItemSet.AddItem(dis_name, cacs, 7 + ip, 0)
-                            DataItemSet.AddItem(dis_name, aacs, 8 + ip, 0)
-                            DataItemSet.AddItem(dis_name, acoes, 9 + ip, 0)
+                            DataItemSet.AddItem(dis_name, cacs, 7 + ip, 0, 0, Color.Empty)
+                            DataItemSet.AddItem(dis_name, aacs, 8 + ip, 0, 0, Color.Empty)
+                            DataItemSet.AddItem(dis_name, acoes, 9 + ip, 0, 0, Color.Empty)
                             ' Keeps the next motor's nine rows after this motor's.
                             ip += 9
 
@@ -213,10 +213,10 @@ Partial Public Class ToolBoxAxesStatus
                                 If (motor.Number <> 11 And motor.Number <> 12) Then
                                     'pmac power
                                     motor_index = Val(motor.Number) + 20 'H5B 91
-                                    Dim pma As MemoryPmacAddress = TalkCmc.Controller.MemoryMap.PmacTurboMotorRegisters.H3F_X_Motor_Quadrature_torque_command_value(motor_index)
+                                    Dim pma As MemoryPmacAddress = TalkCmc.Controller.MemoryMap.MotorRegisters.Commanded_quadrature_current(motor_index)
                                     dis.AddDataGatheringSource(cc, New MemoryPmacAddress(pma.AddressType, pma.Address, 8, 16, True), 0.0006103702, "Current [A]", "Time [ms]")
 
-                                    pma = TalkCmc.Controller.MemoryMap.PmacTurboMotorRegisters.H39_X_Motor_actual_quadrature_current(motor_index)
+                                    pma = TalkCmc.Controller.MemoryMap.MotorRegisters.Actual_quadrature_current(motor_index)
                                     dis.AddDataGatheringSource(ac, New MemoryPmacAddress(pma.AddressType, pma.Address, 8, 16, True), 0.0006103702, "Current [A]", "Time [ms]")
 
                                     ' Current rows use the fixed slots 12 and 13 and are not
@@ -228,23 +228,23 @@ Partial Public Class ToolBoxAxesStatus
                                     'non-pmac power
                                     If motor.Number = 11 Then
                                         'M11n EncirclePwmB Channel 0 VA
-                                        Dim pma As New MemoryPmacAddress(PmacAddressTypes.Ext, &H78283)
+                                        Dim pma As New MemoryPmacAddress(PmacAddressTypes.X, &H78283)
                                         dis.AddDataGatheringSource(cc, New MemoryPmacAddress(pma.AddressType, pma.Address, 8, 16, True), 0.00012631525, "Current [A]", "Time [ms]")
 
-                                        pma = New MemoryPmacAddress(PmacAddressTypes.Em, &H61012)
+                                        pma = New MemoryPmacAddress(PmacAddressTypes.Y, &H61012)
                                         dis.AddDataGatheringSource(acA, New MemoryPmacAddress(pma.AddressType, pma.Address, 0, 16, True), 0.00012631525, "Current [A]", "Time [ms]")
 
-                                        pma = New MemoryPmacAddress(PmacAddressTypes.Ext, &H78293)
+                                        pma = New MemoryPmacAddress(PmacAddressTypes.X, &H78293)
                                         dis.AddDataGatheringSource(acB, New MemoryPmacAddress(pma.AddressType, pma.Address, 0, 16, True), 0.00012631525, "Current [A]", "Time [ms]")
                                     Else
                                         'M12n EncirclePwmA Channel 1 VA
-                                        Dim pma As New MemoryPmacAddress(PmacAddressTypes.Ext, &H78287)  'ch1 VA
+                                        Dim pma As New MemoryPmacAddress(PmacAddressTypes.X, &H78287)  'ch1 VA
                                         dis.AddDataGatheringSource(cc, New MemoryPmacAddress(pma.AddressType, pma.Address, 8, 16, True), 0.00012631046, "Current [A]", "Time [ms]")
 
-                                        pma = New MemoryPmacAddress(PmacAddressTypes.Em, &H6101E)
+                                        pma = New MemoryPmacAddress(PmacAddressTypes.Y, &H6101E)
                                         dis.AddDataGatheringSource(acA, New MemoryPmacAddress(pma.AddressType, pma.Address, 0, 16, True), 0.00012631046, "Current [A]", "Time [ms]")
 
-                                        pma = New MemoryPmacAddress(PmacAddressTypes.Ext, &H7828F)
+                                        pma = New MemoryPmacAddress(PmacAddressTypes.X, &H7828F)
                                         dis.AddDataGatheringSource(acB, New MemoryPmacAddress(pma.AddressType, pma.Address, 0, 16, True), 0.00012631046, "Current [A]", "Time [ms]")
                                     End If
 

@@ -980,16 +980,16 @@ namespace Vallerix.Cmm.Support.Toolbox.HT400 {
     /* Communication events handling */
     #region Communication Events
 
-    private void talkCmc_CommunicationClosed(Cmc sender, EventArgs e) {
+    private void talkCmc_CommunicationClosed(object sender, EventArgs e) {
       // Cleared before Close_Communication runs, which affects the check inside it.
       _ControllerCommunicationOpen = false;
       Close_Communication();
     }
 
-    private void talkCmc_CommunicationOpened(Cmc sender, CommunicationOpenedEventArgs e) {
+    private void talkCmc_CommunicationOpened(object sender, Vallerix.Services.CommunicationOpenedEventArgs e) {
       // For older CPU types the window and menu entries are hidden first. If a hand terminal is
       // configured, the next block still makes them visible again.
-      if(e.CpuType < CpuTypes.Model2) {
+      if(e.CpuType < Vallerix.BrileLin.Driver.PmacTypes.TURBO1) {
         this.Hide();
         this.tsb.Visible = false;
         this.tsmi.Visible = false;
@@ -1030,8 +1030,8 @@ namespace Vallerix.Cmm.Support.Toolbox.HT400 {
     private bool IsCommunicationSettingOK() {
       // The terminal's connection type has to match the controller's Ethernet flag. A serial link
       // with Ethernet enabled, or Ethernet with it disabled, is a mismatch.
-      if(TalkCmc.HandTerminal.Communication.CommunicationSetting.ConnectionType == HT400Settings.ConnectionTypes.Serial && TalkCmc.HTCommunicationViaEthernetEnabled ||
-         TalkCmc.HandTerminal.Communication.CommunicationSetting.ConnectionType == HT400Settings.ConnectionTypes.Ethernet && !TalkCmc.HTCommunicationViaEthernetEnabled) {
+      if(TalkCmc.HandTerminal.Communication.CommunicationSetting.Connection.Type == (int)Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.HandTerminal.Connection.Types.Rs232 && TalkCmc.HTCommunicationViaEthernetEnabled ||
+         TalkCmc.HandTerminal.Communication.CommunicationSetting.Connection.Type == (int)Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.HandTerminal.Connection.Types.Ethernet && !TalkCmc.HTCommunicationViaEthernetEnabled) {
         MessageBox.Show("Incorrect setting for hand terminal function key communication detected (Ethernet vs RS232)! Please review page 'General / Options' in the tuning wizard.");
         return false;
       }

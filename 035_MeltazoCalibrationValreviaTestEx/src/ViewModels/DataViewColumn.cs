@@ -8,10 +8,10 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
     /// </summary>
     public class DataViewColumn
     {
-        public DataViewColumn(string name, IList values, int resolution)
+        public DataViewColumn(string name, IEnumerable values, int resolution = 0)
         {
             Name       = name;
-            Values     = values;
+            Values     = values as IList;
             Resolution = resolution;
         }
 

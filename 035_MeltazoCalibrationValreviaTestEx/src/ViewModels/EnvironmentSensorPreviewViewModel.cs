@@ -172,13 +172,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
         /// </summary>
         private OxyColor Convert(System.Windows.Media.Color color)
         {
-            return new OxyColor
-            {
-                A = color.A,
-                R = color.R,
-                G = color.G,
-                B = color.B
-            };
+            return OxyColor.FromArgb(color.A, color.R, color.G, color.B);
         }
 
         /// <summary>
@@ -274,7 +268,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
             GraphModel.Axes.Clear();
             GraphModel.IsLegendVisible = false;
             GraphModel.InvalidatePlot(true);
-            GraphModel.Update(true);
+            GraphModel.InvalidatePlot(true);
 
             IUnit unit = SettingsManager.Instance.GetEnvironmentalChannelUnit(chanName);
 
@@ -283,7 +277,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
             // The axis shows the unit symbol from the settings, the same unit CreateSeries
             // converts the readings to. The padding of 0.2 leaves space above and below the data
             // range.
-            var yAxis = new LinearAxis(AxisPosition.Left, string.Empty) { Unit = unit.Symbol };
+            var yAxis = new LinearAxis { Position = AxisPosition.Left, Title = string.Empty, Unit = unit.Symbol };
             yAxis.MinimumPadding = 0.2;
             yAxis.MaximumPadding = 0.2;
 
@@ -293,8 +287,8 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
             GraphModel.Axes.Add(yAxis);
             GraphModel.DefaultColors = new List<OxyColor>(BrushPalette.OxyColourPalette);
             GraphModel.PlotAreaBorderColor = this.Convert(GraphStyle.GetInstance().StyleItems.DefaultColour);
-            GraphModel.LegendTextColor = this.Convert(GraphStyle.GetInstance().StyleItems.DefaultColour);
-            GraphModel.LegendPlacement = LegendPlacement.Outside;
+            GraphModel.Legend().LegendTextColor = this.Convert(GraphStyle.GetInstance().StyleItems.DefaultColour);
+            GraphModel.Legend().LegendPlacement = OxyPlot.Legends.LegendPlacement.Outside;
             GraphModel.TextColor = this.Convert(GraphStyle.GetInstance().StyleItems.DefaultColour);
             // This runs after both axes are added, so the x-axis and y-axis both get the default
             // style colour for their tick lines.

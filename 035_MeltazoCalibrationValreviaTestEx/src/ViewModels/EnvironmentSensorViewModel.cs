@@ -335,7 +335,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
             // Each print overwrites it.
             OxyPlot.Wpf.PngExporter.Export(GraphModel.GraphData, Path.GetTempPath() + "EnvironmentSensor_GraphPlot.png", 1100, 800, OxyColors.White, 96);
 
-            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Dark);
+            GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             string xmlPath = Path.GetTempPath() + @"\EnvironmentSensor_Print.xml";
             string xsltPath = "EnvironmentSensorPrint.xslt";
@@ -367,7 +367,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 TestDateValue = m_test.Date,
                 AxisName = axisName,
                 CharacteristicName = SensorName,
-                ApplicaitonNameVersion = AssemblyInformationProvider.GetValreviaVersion(),
+                ApplicaitonNameVersion = AssemblyInformationProvider.GetLonsbroughVersion(),
                 PrintDate = DateTime.Now.ToShortDateString(),
                 AnalysisUnit = m_channelUnit.Symbol,
                 SlopeRemoved = slopeRemovedText,
@@ -526,9 +526,10 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 Position = AxisPosition.Bottom
             };
 
-            LinearAxis yAxis = new LinearAxis(AxisPosition.Left,
-              m_stringService.GetSettingsCultureString(m_test.Channels[m_channel.Name].Name))
+            LinearAxis yAxis = new LinearAxis
             {
+                Position = AxisPosition.Left,
+                Title = m_stringService.GetSettingsCultureString(m_test.Channels[m_channel.Name].Name),
                 Unit = outputunit.Symbol,
                 MinimumPadding = 0.2,
                 MaximumPadding = 0.2
@@ -565,14 +566,14 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                     continue;
                 }
 
-                ValreviaLineSeries logSeries = GraphSeries.GetLineSeries(
+                LonsbroughLineSeries logSeries = GraphSeries.GetLineSeries(
                     m_stringService.GetSettingsCultureString(channelName),
                     1,
-                    Model.Constants.ApproachDirectionKind.Positive,
+                    Model.Constants.ApproachDirectionKind.Forward,
                     string.Empty,
                     string.Empty);
 
-                Collection<IDataPoint> points = new Collection<IDataPoint>();
+                Collection<DataPoint> points = new Collection<DataPoint>();
                 foreach (ChannelReading value in m_test.Result.EnvironmentalLog[channelName])
                 {
                     Measurement measurement = value.Value.ValueOf;
@@ -596,7 +597,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                     xAxis.Maximum = DateTimeAxis.ToDouble(max);
                 }
 
-                logSeries.Points = points;
+                logSeries.Points.AddRange(points);
                 GraphModel.AddSeries(logSeries);
             }
         }

@@ -302,7 +302,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
 
         private OxyColor ConvertToDefault(System.Windows.Media.Color color)
         {
-            return new OxyColor { A = color.A, R = color.R, G = color.G, B = color.B };
+            return OxyColor.FromArgb(color.A, color.R, color.G, color.B);
         }
 
         /// <summary>
@@ -409,11 +409,11 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
             materialTemperatureItems = GetMaterialTemperatureStatsDataForPrinting();
 
             // draw the 'print' scheme graph and print this (title doesn't need to feature in it)
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.AlterForPrint);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
             // The image is written to a fixed file name in the temp folder, so each print
             // overwrites the previous image.
             PngExporter.Export(this.GraphModel.GraphData, System.IO.Path.GetTempPath() + "MaterialTemperature_GraphPlot.png", 1100, 800, OxyColors.White, 96);
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.UserDefined);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             var xmlTempPath = Path.GetTempPath() + @"\" + "MaterialTemperature_Print.xml";
             var xslFileName = "MaterialTemperaturePrint.xslt";
@@ -447,7 +447,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
             printData.TestDateValue = m_test.TestDoc.Date;
             printData.AxisName = axisName;
             printData.CharacteristicName = this.SensorName;
-            printData.ApplicaitonNameVersion = AssemblyInformationProvider.GetValreviaVersion();
+            printData.ApplicaitonNameVersion = AssemblyInformationProvider.GetLonsbroughVersion();
             printData.PrintDate = DateTime.Now.ToShortDateString();
             printData.AnalysisUnit = esu.Symbol;
             printData.SlopeRemoved = characteristicName;
@@ -485,11 +485,11 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
             // different.
             if (previewOnly)
             {
-                printDoc.ViewPdf(printData, PrintLayout.MaterialSensors);
+                printDoc.ViewPdf(printData, PrintLayout.Portrait);
             }
             else
             {
-                printDoc.Print(printData, PrintLayout.MaterialSensors);
+                printDoc.Print(printData, PrintLayout.Portrait);
             }
         }
 
@@ -586,7 +586,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
             var unitSymbol = GetCurrentUnitForMeasurement(m_test.TestDoc.Channels[m_channel.Name].Name);
 
             var timex = new DateTimeAxis() { Title = m_stringService.GetSettingsCultureString("LblTime"), Position = AxisPosition.Bottom };
-            var tempy = new LinearAxis(AxisPosition.Left, m_stringService.GetSettingsCultureString("MaterialTemperature")) { Unit = unitSymbol.Symbol };
+            var tempy = new LinearAxis { Position = AxisPosition.Left, Title = m_stringService.GetSettingsCultureString("MaterialTemperature"), Unit = unitSymbol.Symbol };
             timex.AxisTitleDistance = 15;
             tempy.AxisTitleDistance = 15;
 
@@ -625,10 +625,10 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 {
                     if (run.Value.IsSelected)
                     {
-                        ValreviaLineSeries materialTempSeries = null;
-                        var materialTempPoints = new Collection<IDataPoint>();
+                        LonsbroughLineSeries materialTempSeries = null;
+                        var materialTempPoints = new Collection<DataPoint>();
 
-                        materialTempSeries = GraphSeries.GetLineSeries(m_stringService.GetSettingsCultureString(run.Key), 1, ApproachDirectionKind.Bi);
+                        materialTempSeries = GraphSeries.GetLineSeries(m_stringService.GetSettingsCultureString(run.Key), 1, ApproachDirectionKind.Forward);
 
                         foreach (var reading in m_test.TestDoc.Result.EnvironmentalLog[run.Key])
                         {
@@ -654,7 +654,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
 
                         if (materialTempSeries != null)
                         {
-                            materialTempSeries.Points = materialTempPoints;
+                            materialTempSeries.Points.AddRange(materialTempPoints);
                             materialTempSeries.Visible = true;
                             materialTempSeries.Color = BrushPalette.OxyColourPalette[brushIndex];
                             materialTempSeries.MarkerFill = BrushPalette.OxyColourPalette[brushIndex];

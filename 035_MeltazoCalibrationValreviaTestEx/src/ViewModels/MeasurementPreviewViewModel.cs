@@ -236,8 +236,8 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
 
             previewPlot.DefaultColors = new System.Collections.Generic.List<OxyColor>(BrushPalette.OxyColourPalette);
 			previewPlot.PlotAreaBorderColor = Convert(GraphStyle.GetInstance().StyleItems.DefaultColour);
-			previewPlot.LegendTextColor = this.Convert(GraphStyle.GetInstance().StyleItems.DefaultColour);
-			previewPlot.LegendPlacement = LegendPlacement.Outside;
+			previewPlot.Legend().LegendTextColor = this.Convert(GraphStyle.GetInstance().StyleItems.DefaultColour);
+			previewPlot.Legend().LegendPlacement = OxyPlot.Legends.LegendPlacement.Outside;
             previewPlot.TextColor = Convert(GraphStyle.GetInstance().StyleItems.DefaultColour);
 
 			// Tick colour is set after both axes are added so the loop covers the y and the x
@@ -294,7 +294,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
 		/// <returns>OxyColor</returns>
 		private OxyColor Convert(System.Windows.Media.Color color)
         {
-            return new OxyColor { A = color.A, R = color.R, G = color.G, B = color.B };
+            return OxyColor.FromArgb(color.A, color.R, color.G, color.B);
         }
 
         /// <summary>

@@ -345,10 +345,10 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
 
             // The PNG is exported in the monochrome style and the normal style is put back right
             // after. If the export throws, the style is not restored.
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.MonochromeStyle);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
 
             OxyPlot.Wpf.PngExporter.Export(this.GraphModel.GraphData, rawPlotPrintPath + "\\Raw_GraphPlot.png", 1100, 800, OxyColors.White, 96);
-            this.GraphModel.SwitchStyle();
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             string pathToXml = rawPlotPrintPath + "\\Raw_Print.xml";
             string statisticFile = "RawPlot.xslt";
@@ -1049,9 +1049,9 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 throw new ArgumentException(this.m_stringService.GetString("NullTestDocumentMessage"));
             }
 
-            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.MonochromeStyle);
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.White);
             OxyPlot.Wpf.PngExporter.Export(this.GraphModel.GraphData, Path.GetTempPath() + "Raw_GraphPlot.png", 1100, 800, OxyColors.White, 96);
-            this.GraphModel.SwitchStyle();
+            this.GraphModel.SwitchStyle(GraphControlViewModel.Styles.Black);
 
             string pathToXml = Path.GetTempPath() + "\\Raw_Print.xml";
             string statisticFile = "RawPlot.xslt";
@@ -1148,7 +1148,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                     var nameTok = name.Split(' ');
                     name = this.m_stringService.GetSettingsCultureString("LblRuns")
                            + " " + nameTok[1] + " " + nameTok[2];
-                    var values = new List<IDataPoint>();
+                    var values = new List<DataPoint>();
 
                     for (int j = 0; j < nominalCount; j++)
                     {
@@ -1168,7 +1168,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                         scatterSeries.XUnit = targetUnits.Symbol;
                         scatterSeries.PrecisionY = measurementRes;
                         scatterSeries.YUnit = measuredUnit.Symbol;
-                        scatterSeries.Points = values;
+                        scatterSeries.Points.AddRange(values.Select(p => new ScatterPoint(p.X, p.Y)));
                         this.m_plotModel.AddSeries(scatterSeries);
                     }
                     else
@@ -1178,7 +1178,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                         lineSeries.XUnit = targetUnits.Symbol;
                         lineSeries.PrecisionY = measurementRes;
                         lineSeries.YUnit = measuredUnit.Symbol;
-                        lineSeries.Points = values;
+                        lineSeries.Points.AddRange(values);
                         this.m_plotModel.AddSeries(lineSeries);
                     }
                 }
@@ -1458,7 +1458,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 {
                     // A bidirectional test takes the actual targets for each direction from that
                     // direction's runNumber-th run.
-                    actualBwTargets = this.m_test.TestDoc.Result.GetRuns(ApproachDirectionKind.Backward)[runNumber].ActualTargets;
+                    actualBwTargets = this.m_test.TestDoc.Result.GetRuns(ApproachDirectionKind.Reverse)[runNumber].ActualTargets;
                     actualFwTargets = this.m_test.TestDoc.Result.GetRuns(ApproachDirectionKind.Forward)[runNumber].ActualTargets;
                 }
                 else
@@ -1473,9 +1473,9 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                     }
                     else
                     {
-                        if (this.m_test.TestDoc.Result.Runs[0].ApproachDirection == ApproachDirectionKind.Backward)
+                        if (this.m_test.TestDoc.Result.Runs[0].ApproachDirection == ApproachDirectionKind.Reverse)
                         {
-                            actualFwTargets = this.m_test.TestDoc.Result.GetRuns(ApproachDirectionKind.Backward)[runNumber].ActualTargets;
+                            actualFwTargets = this.m_test.TestDoc.Result.GetRuns(ApproachDirectionKind.Reverse)[runNumber].ActualTargets;
                             actualBwTargets = actualFwTargets;
                         }
                         else
@@ -1486,7 +1486,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                     }
                 }
 
-                if (this.m_test.TestDoc.Result.Runs[0].ApproachDirection == ApproachDirectionKind.Backward)
+                if (this.m_test.TestDoc.Result.Runs[0].ApproachDirection == ApproachDirectionKind.Reverse)
                 {
                     reverseRun = this.m_test.TestDoc.Result.Runs[bidirectionRunCount];
                     var targNeg = reverseRun.ChannelMeasurements[this.m_channelName][j];

@@ -34,7 +34,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 // selection without bindings being told.
                 m_isSelected = value;
                 // Only notify of the change if the state is a pass
-                if (SpecificationState == Constants.SpecificationConformance.Pass)
+                if (SpecificationState == Constants.SpecificationConformance.Satisfied)
                 {
                     OnPropertyChanged(() => IsSelected);
                 }

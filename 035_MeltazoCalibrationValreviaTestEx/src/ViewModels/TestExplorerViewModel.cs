@@ -354,7 +354,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                     var error = string.Empty;
                     // The validation result chooses the error or warning icon. Any other result
                     // leaves the icon key empty, so no status icon is shown.
-                    ChannelValidationCode validationResult = ChannelValidator.ValidateChannel(test, ch.Key, ref error);
+                    ChannelValidationCode validationResult = ChannelValidator.ValidateChannel(test, ch.Key, out error);
 
                     // lets find out which image to use for the child, if any..
                     // For example material temperature and environment

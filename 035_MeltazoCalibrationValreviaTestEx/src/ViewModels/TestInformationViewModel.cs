@@ -837,7 +837,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
 
             this.PrintCommand = new DelegateCommand(this.HandlePrintCommand);
             this.ViewPdfCommand = new DelegateCommand(this.HandlePrintPreview);
-            SettingsManager settingsManager = SettingsManager.Instance;
+            var settingsManager = SettingsManager.Instance;
 
             this.SaveCommand = new DelegateCommand(this.HandleSaveCommand, this.IsRequiredToSaveTest);
             // The resolution for the current target unit goes into m_targResolution. The same
@@ -1286,7 +1286,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 // settings changes leave the view as it is.
                 if (obj.SettingsKey.Contains("Units") || obj.SettingsKey.Contains("Locale"))
                 {
-                    SettingsManager settingsManager = SettingsManager.Instance;
+                    var settingsManager = SettingsManager.Instance;
 
                     // Target unit.
                     IUnit targetUnit = settingsManager.GetLocalTargetUnit(this.TestDocument, out this.m_targResolution);

@@ -415,11 +415,11 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
             {
                 // Averaging offsets by channel, otherwise by the selected run; RunNumber is passed
                 // in both cases.
-                offseter.OffsetZeroPoint(ZeroPointOffsetTypes.Channel, inputMeasurement.ToUnit(this.m_test.Method.TargetInfo.TargetUnit).Quantity, this.RunNumber, this.m_channel);
+                offseter.OffsetZeroPoint(ZeroPointOffsetTypes.AverageRuns, inputMeasurement.ToUnit(this.m_test.Method.TargetInfo.TargetUnit).Quantity, this.RunNumber, this.m_channel);
             }
             else
             {
-                offseter.OffsetZeroPoint(ZeroPointOffsetTypes.Run, inputMeasurement.ToUnit(this.m_test.Method.TargetInfo.TargetUnit).Quantity, this.RunNumber, this.m_channel);
+                offseter.OffsetZeroPoint(ZeroPointOffsetTypes.SingleRun, inputMeasurement.ToUnit(this.m_test.Method.TargetInfo.TargetUnit).Quantity, this.RunNumber, this.m_channel);
 }
         }
 
@@ -502,7 +502,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 this.m_maxTargetPos = (this.m_test.Method.TargetInfo.Targets.Count * this.m_test.Method.TargetInfo.NumberOfRuns);
 
                 // different bounds for clockwise/anticlockwise
-                if (this.m_test.Method.TargetInfo.RunSequenceKind == RunSequenceKind.ClockwiseAnticlockWise)
+                if (this.m_test.Method.TargetInfo.IsBidirectional)
                 {
                     this.m_maxTargetPos = 2 * this.m_maxTargetPos;
                 }

@@ -1778,23 +1778,11 @@ namespace ErrorCompensation.ViewModels
                     forward = run.ApproachDirection == ApproachDirectionKind.Forward;
                 }
 
-                var rawColor = new OxyColor
-                {
-                    A = 255,
-                    R = BrushPalette.ColourList[6].R,
-                    G = BrushPalette.ColourList[6].G,
-                    B = BrushPalette.ColourList[6].B
-                };
+                var rawColor = OxyColor.FromArgb(255, BrushPalette.ColourList[6].R, BrushPalette.ColourList[6].G, BrushPalette.ColourList[6].B);
 
                 if (forward)
                 {
-                    rawColor = new OxyColor
-                    {
-                        A = 255,
-                        R = BrushPalette.ColourList[4].R,
-                        G = BrushPalette.ColourList[4].G,
-                        B = BrushPalette.ColourList[4].B
-                    };
+                    rawColor = OxyColor.FromArgb(255, BrushPalette.ColourList[4].R, BrushPalette.ColourList[4].G, BrushPalette.ColourList[4].B);
                 }
 
                 var raw = new LonsbroughLineSeries(

@@ -1,0 +1,40 @@
+using System;
+using System.Linq;
+using Vallerix.Math.Geometry;
+using Vallerix.Math.Geometry.PathPlanning;
+using Xunit;
+
+// The calibration's touch paths are built in the feature's own frame and turned into machine
+// coordinates (TRotation / TRotoTranslation).
+public class CalibrationPathTests
+{
+    [Fact]
+    public void CirclePathTouchesAroundTheCentreInMachineCoordinates()
+    {
+        var circle = new TGeometricCircle { Center = new TLocation(100, 50, 20), Normal = new TDirection(0, 0, 1), Diameter = 20 };
+        var mode = TCircleGeneratorMode.Empty();
+        mode.StartDirection = new TDirection(1, 0, 0);
+        mode.EndDirection = new TDirection(1, 0, 0);
+        mode.ClearanceDistance = 2;
+        mode.CircularSetting.TouchSide = TTouchSide.tsOutside;
+        var tool = TCalibrationTool.Empty();
+        tool.TipRadius = 1;
+
+        var path = TCirclePointsFactory.Generate(circle, mode, tool);
+        var touches = path.Where(p => p.kind == TPointKind.pkPreTouch).ToList();
+
+        Assert.Equal(4, touches.Count);
+        Assert.Equal(111, touches[0].Location.x, 6);
+        Assert.Equal(50, touches[0].Location.y, 6);
+        foreach (var p in touches)
+        {
+            double dx = p.Location.x - 100, dy = p.Location.y - 50;
+            Assert.Equal(11, Math.Sqrt(dx * dx + dy * dy), 6);
+            Assert.Equal(20, p.Location.z, 6);
+            // the touch direction points at the centre
+            Assert.Equal(-dx / 11, p.Direction.i, 6);
+            Assert.Equal(-dy / 11, p.Direction.j, 6);
+        }
+        Assert.Contains(path, p => p.kind == TPointKind.pkPos);
+    }
+}
