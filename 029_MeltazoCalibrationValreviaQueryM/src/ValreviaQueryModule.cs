@@ -8,7 +8,7 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.EventHandlers;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library;
-using Meltazo.Calibration.Valrevia.Infrastructure.Library.DataAccess;
+//using Meltazo.Calibration.Valrevia.Infrastructure.Library.DataAccess;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 using Meltazo.Calibration.Valrevia.Infrastructure.Services;

@@ -53,10 +53,15 @@ namespace Vallerix.Cmm.Server
                 instance.form.RegisterCOMServer(srv, isCOM);
         }
 
+        /// <summary>
+        /// Also called from COMServer's finalizer, which may run after the window is gone (at exit);
+        /// then there is no tab left to remove.
+        /// </summary>
         public static void UnregisterCOMServer(COMServer srv, bool isCOM)
         {
-            if (instance.form != null)
-                instance.form.UnregisterCOMServer(srv, isCOM);
+            FormServer f = instance.form;
+            if (f != null && f.IsHandleCreated && !f.IsDisposed)
+                f.UnregisterCOMServer(srv, isCOM);
         }
     }
 }

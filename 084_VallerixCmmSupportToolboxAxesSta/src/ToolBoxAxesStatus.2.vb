@@ -51,14 +51,14 @@ Partial Public Class ToolBoxAxesStatus
         LabelApXn.Checked = True
     End Sub
     Public Sub GetConfigData()
-        Dim ValuesINI() As Vallerix.Cmm.Support.Wizzard.INIDatas
+        Dim ValuesINI() As Vallerix.Cmm.Support.Toolbox.LEDs.LEDsSettings.INIDatas
         Dim datei As String
         Dim i As Integer
 
 
         Dim Section As String = "Vallerix.Cmm.Support"
         Dim File As String = My.Application.Info.DirectoryPath & "\Vallerix.Cmm.Support.Config.ini"
-        Call Vallerix.Cmm.Support.Wizzard.INIDatas.GetIniValues(ValuesINI, Section, File, datei)
+        Call Vallerix.Cmm.Support.Toolbox.LEDs.LEDsSettings.GetIniValues(ValuesINI, Section, File, datei)
         ' If a name occurs more than once, the last entry wins. A missing PRODUCT_NAME leaves the
         ' field as it was.
         For i = 0 To UBound(ValuesINI)

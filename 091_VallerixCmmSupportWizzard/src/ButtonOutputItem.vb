@@ -87,10 +87,10 @@ Public Class ButtonOutputItem
                         ' Input and output display logic both follow ValueHwLowLevel = 1.
                         bOutput.InvertedLogicInput = IIf(_item.ValueHwLowLevel = 1, True, False)
                         ' The invert box shows only when the item has a non-empty InvertVariable.
-                        If _item.InvertVariable Is Nothing Then
+                        If _item.InvertSwVariable Is Nothing Then
                             cbInvert.Visible = False
                         Else
-                            If _item.InvertVariable = "" Then
+                            If _item.InvertSwVariable = "" Then
                                 cbInvert.Visible = False
                             Else
                                 cbInvert.Visible = True
@@ -167,7 +167,7 @@ Public Class ButtonOutputItem
             If _item Is Nothing Then
                 Return Nothing
             End If
-            Return _item.InvertVariable
+            Return _item.InvertSwVariable
         End Get
     End Property
 

@@ -103,9 +103,9 @@ Public Class LabelInputItem
                         lInput.InvertedLogic = IIf(_item.ValueHwLowLevel = 1, True, False)
                         ' The invert box is shown only when the item names a non-empty
                         ' InvertVariable.
-                        If _item.InvertVariable Is Nothing Then
+                        If _item.InvertSwVariable Is Nothing Then
                             cbInvert.Visible = False
-                        ElseIf _item.InvertVariable = "" Then
+                        ElseIf _item.InvertSwVariable = "" Then
                             cbInvert.Visible = False
                         Else
                             cbInvert.Visible = True
@@ -185,7 +185,7 @@ Public Class LabelInputItem
             If _item Is Nothing Then
                 Return Nothing
             Else
-                Return _item.InvertVariable
+                Return _item.InvertSwVariable
             End If
         End Get
     End Property

@@ -32,9 +32,9 @@ Public Class WizzBrakeSelection
         Dim brakeItem As BrakeItem
         Dim ioItem As IItem
         For Each name As String In ServiceSettings.Default.BrakeNames
-            ioItem = TalkCmc.IOs.IO(name)
+            ioItem = CType(TalkCmc.IOs, IOs).IO(name)
             If Not ioItem Is Nothing Then
-                brakeItem = New BrakeItem(ioItem.NameSignal, ioItem.ValueHwVariable, ioItem.ValueSwVariable, ioItem.InvertVariable)
+                brakeItem = New BrakeItem(ioItem.NameSignal, ioItem.ValueHwVariable, ioItem.ValueSwVariable, ioItem.InvertSwVariable)
                 cbBrakeSelection.Items.Add(brakeItem)
             Else
                 ' An IO that cannot be found still gets an empty entry, so combo indices stay
@@ -64,7 +64,7 @@ Public Class WizzBrakeSelection
         ' Set first, because the change handlers triggered below key their settings by _motor.
         _motor = motor
         Select Case _motor
-            Case Is <= CmcMotors.MotorV, CmcMotors.MotorA, CmcMotors.MotorB
+            Case Is <= CmcMotors.V, CmcMotors.A
                 gbBrake.Enabled = True
             Case Else
                 gbBrake.Enabled = False

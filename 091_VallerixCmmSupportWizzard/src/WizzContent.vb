@@ -110,7 +110,7 @@ Public Class WizzContent
 
         GroupBoxTitle.Text = Me.Title
         ' Baseline for OnDispatch_Thread, so only later changes are reported.
-        advancedUser = TalkCmc.IsAdvancedUser
+        advancedUser = TalkCmc.AdvancedUser
 
     End Sub
 
@@ -243,7 +243,7 @@ Public Class WizzContent
 
     Public Overridable ReadOnly Property VisibleAxisType() As CmcAxisType Implements IWizzardContent.VisibleAxisType
         Get
-            Return CmcAxisType.POSITION
+            Return CmcAxisType.PositionLoop
         End Get
     End Property
 
@@ -268,7 +268,7 @@ Public Class WizzContent
         ' get +30, and every other axis has none.
         If (Me.pAxis > 0 And Me.pAxis <= 4) Then
             Me.vAxis = CType((m + 20), Vallerix.Cmm.Driver.Devices.CmcAxes)
-        ElseIf (Me.pAxis = CmcAxes.pU1Y3Z2S2 Or Me.pAxis = CmcAxes.pU2Y4Z3S5) Then
+        ElseIf (Me.pAxis = CmcAxes.M11 Or Me.pAxis = CmcAxes.M12) Then
             Me.vAxis = CType((m + 30), Vallerix.Cmm.Driver.Devices.CmcAxes)
         Else
             Me.vAxis = CmcAxes.NONE
@@ -284,24 +284,24 @@ Public Class WizzContent
         ' X twin takes precedence. When TwinXEnabled is set, a Y motor never gets a twin even if
         ' TwinYEnabled is also set. Only X1/X2 or Y1/Y2 ever get a partner.
         If (TalkCmc.Options.TwinDrive.TwinXEnabled) Then
-            If (Me.motor = CmcMotors.X1) Then
-                Me.twin_motor = CmcMotors.X2
-                Me.twin_pAxis = CmcAxes.X2
-                Me.twin_vAxis = CmcAxes.V2X
-            ElseIf (Me.motor = CmcMotors.X2) Then
-                Me.twin_motor = CmcMotors.X1
-                Me.twin_pAxis = CmcAxes.X1
-                Me.twin_vAxis = CmcAxes.V1X
+            If (Me.motor = CmcMotors.X) Then
+                Me.twin_motor = CmcMotors.R
+                Me.twin_pAxis = CmcAxes.R
+                Me.twin_vAxis = CmcAxes.VR
+            ElseIf (Me.motor = CmcMotors.R) Then
+                Me.twin_motor = CmcMotors.X
+                Me.twin_pAxis = CmcAxes.X
+                Me.twin_vAxis = CmcAxes.VX
             End If
         ElseIf (TalkCmc.Options.TwinDrive.TwinYEnabled) Then
-            If (Me.motor = CmcMotors.Y1) Then
-                Me.twin_motor = CmcMotors.Y2
-                Me.twin_pAxis = CmcAxes.Y2
-                Me.twin_vAxis = CmcAxes.V2Y
-            ElseIf (Me.motor = CmcMotors.Y2) Then
-                Me.twin_motor = CmcMotors.Y1
-                Me.twin_pAxis = CmcAxes.Y1
-                Me.twin_vAxis = CmcAxes.V1Y
+            If (Me.motor = CmcMotors.Y) Then
+                Me.twin_motor = CmcMotors.R
+                Me.twin_pAxis = CmcAxes.R
+                Me.twin_vAxis = CmcAxes.VR
+            ElseIf (Me.motor = CmcMotors.R) Then
+                Me.twin_motor = CmcMotors.Y
+                Me.twin_pAxis = CmcAxes.Y
+                Me.twin_vAxis = CmcAxes.VY
             End If
         End If
         If (Not wtd Is Nothing) Then
@@ -310,7 +310,7 @@ Public Class WizzContent
 
         Dim visible As Boolean
         If (Me.IsMotorSelectionNeeded) Then
-            If (Me.VisibleAxisType = CmcAxisType.NONE) Then
+            If (Me.VisibleAxisType = CmcAxisType.Unknown) Then
                 visible = True
             Else
                 For Each axis As Axis In TalkCmc.Motors(m).Axes
@@ -520,17 +520,17 @@ Public Class WizzContent
                     If (Not io.ValueSwVariable Is Nothing) Then
                         ' CShort rounds to the nearest whole number and throws OverflowException
                         ' outside -32768 to 32767, so a reply like 1.0 becomes 1.
-                        If (Not io.ValueSwDelegate Is Nothing) Then io.ValueSwDelegate(CShort(ai(i)))
+                        If (Not io.ValueSwDelegate Is Nothing) Then io.ValueSwDelegate.Invoke(CShort(ai(i)))
                         ' The index advances whenever the variable exists, even if no delegate is
                         ' set, so later items stay aligned with the query result.
                         i += 1
                     End If
                     If (Not io.ValueHwVariable Is Nothing) Then
-                        If (Not io.ValueHwDelegate Is Nothing) Then io.ValueHwDelegate(CShort(ai(i)))
+                        If (Not io.ValueHwDelegate Is Nothing) Then io.ValueHwDelegate.Invoke(CShort(ai(i)))
                         i += 1
                     End If
                     If (Not io.InvertVariable Is Nothing) Then
-                        If (Not io.InvertDelegate Is Nothing) Then io.InvertDelegate(CShort(ai(i)))
+                        If (Not io.InvertDelegate Is Nothing) Then io.InvertDelegate.Invoke(CShort(ai(i)))
                         i += 1
                     End If
                 Next
@@ -538,7 +538,7 @@ Public Class WizzContent
 
             OnDispatch_Thread()
 
-        Catch ex As Exception
+        Catch ex As System.Exception
             Dispatch_Thread_Running = False
             Throw ex
         End Try
@@ -603,7 +603,7 @@ Public Class WizzContent
 
     Public Overridable Sub OnDispatch_Thread()
 
-        Dim na As Boolean = Me.TalkCmc.IsAdvancedUser
+        Dim na As Boolean = Me.TalkCmc.AdvancedUser
 
         ' The event is raised only on a change of the advanced user flag, with "P22" and "1" or
         ' "0". Overrides must call this base method to keep that.
@@ -801,7 +801,7 @@ Public Class WizzContent
         Try
             ' The servo power check is skipped for the two special axes. Return inside Try still
             ' runs Finally, so the button and busy flag are reset.
-            If (Not pAxis = CmcAxes.pU1Y3Z2S2 And Not pAxis = CmcAxes.pU2Y4Z3S5) Then
+            If (Not pAxis = CmcAxes.M11 And Not pAxis = CmcAxes.M12) Then
                 If (TalkCmc.IsServoPowerOn = False) Then
                     MsgBox("Servo power is missing... press Servo power ON and try again!", MsgBoxStyle.Information, Wizzard.source & "-Wizard " & Title)
 
@@ -815,7 +815,7 @@ Public Class WizzContent
 
             Me.ButtonStart.Enabled = False
             OnStart()
-        Catch ex As Exception
+        Catch ex As System.Exception
             Throw ex
         Finally
             Me.ButtonStart.Enabled = True
@@ -871,7 +871,7 @@ Public Class WizzContent
                 End If
             Next
         Else
-            TalkCmc.Controller.SendCtrlChar(CtrlChars.CtrlK)
+            TalkCmc.Controller.Send(Chr(CtrlChars.K))
         End If
 
     End Sub
@@ -924,7 +924,7 @@ Public Class WizzContent
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         '''4. servo power must be ON
         If cbEnable.Checked Then
-            If Not pAxis = CmcAxes.pU1Y3Z2S2 And Not pAxis = CmcAxes.pU2Y4Z3S5 Then
+            If Not pAxis = CmcAxes.M11 And Not pAxis = CmcAxes.M12 Then
                 If (TalkCmc.IsServoPowerOn = False) Then
                     MsgBox("Servo power is missing... press Servo power ON", MsgBoxStyle.Information, Wizzard.source & "-Wizard " & Title)
                     Return

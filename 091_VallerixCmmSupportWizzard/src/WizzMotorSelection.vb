@@ -51,7 +51,7 @@ Public Class WizzMotorSelection
             End If
 
             FindNext()
-        Catch ex As Exception
+        Catch ex As System.Exception
         End Try
     End Sub
 
@@ -82,13 +82,13 @@ Public Class WizzMotorSelection
             ' shown at M1, so they are skipped.
             If _combMainAxisNeeded Then
                 Select Case nM
-                    Case CmcMotors.M2 To CmcMotors.M4
-                        nM = CmcMotors.M5
-                    Case CmcMotors.M6
-                        nM = CmcMotors.M7
-                    Case CmcMotors.M8
-                        nM = CmcMotors.M9
-                    Case CmcMotors.M10
+                    Case CmcMotors.Y To CmcMotors.R
+                        nM = CmcMotors.U
+                    Case CmcMotors.V
+                        nM = CmcMotors.W
+                    Case CmcMotors.A
+                        nM = CmcMotors.D
+                    Case CmcMotors.E
                         nM = CmcMotors.M11
                     Case CmcMotors.M12
                         ' M12 keeps its own stop only when M11 cannot be selected; otherwise it is
@@ -96,7 +96,7 @@ Public Class WizzMotorSelection
                         If Not CanSelectMotor(CmcMotors.M11) Then
                             nM = CmcMotors.M12
                         Else
-                            nM = CmcMotors.M13
+                            nM = CmcMotors.PITABLE
                         End If
                 End Select
             End If
@@ -121,14 +121,14 @@ Public Class WizzMotorSelection
             ' Going back always lands on the first motor of a group: M1, M5, M7, M9 or M11.
             If _combMainAxisNeeded Then
                 Select Case nM
-                    Case CmcMotors.M2 To CmcMotors.M4
-                        nM = CmcMotors.M1
-                    Case CmcMotors.M6
-                        nM = CmcMotors.M5
-                    Case CmcMotors.M8
-                        nM = CmcMotors.M7
-                    Case CmcMotors.M10
-                        nM = CmcMotors.M9
+                    Case CmcMotors.Y To CmcMotors.R
+                        nM = CmcMotors.X
+                    Case CmcMotors.V
+                        nM = CmcMotors.U
+                    Case CmcMotors.A
+                        nM = CmcMotors.W
+                    Case CmcMotors.E
+                        nM = CmcMotors.D
                     Case CmcMotors.M12
                         nM = CmcMotors.M11
                 End Select
@@ -153,16 +153,16 @@ Public Class WizzMotorSelection
                     nM += 1
                     If _combMainAxisNeeded Then
                         Select Case nM
-                            Case CmcMotors.M2 To CmcMotors.M4
-                                nM = CmcMotors.M5
-                            Case CmcMotors.M6
-                                nM = CmcMotors.M7
-                            Case CmcMotors.M8
-                                nM = CmcMotors.M9
-                            Case CmcMotors.M10
+                            Case CmcMotors.Y To CmcMotors.R
+                                nM = CmcMotors.U
+                            Case CmcMotors.V
+                                nM = CmcMotors.W
+                            Case CmcMotors.A
+                                nM = CmcMotors.D
+                            Case CmcMotors.E
                                 nM = CmcMotors.M11
                             Case CmcMotors.M12
-                                nM = CmcMotors.M13
+                                nM = CmcMotors.PITABLE
                         End Select
                     End If
                 End If
@@ -179,13 +179,13 @@ Public Class WizzMotorSelection
 
         If _combMainAxisNeeded Then
             Select Case mSelMotor
-                Case CmcMotors.M1 To CmcMotors.M4
+                Case CmcMotors.X To CmcMotors.R
                     LabelDescription.Text = "Primary Axes"
-                Case CmcMotors.M5, CmcMotors.M6
+                Case CmcMotors.U, CmcMotors.V
                     LabelDescription.Text = "Secondary Axes: U, V"
-                Case CmcMotors.M7, CmcMotors.M8
+                Case CmcMotors.W, CmcMotors.A
                     LabelDescription.Text = "Secondary Axes: PHS"
-                Case CmcMotors.M9, CmcMotors.M10
+                Case CmcMotors.D, CmcMotors.E
                     LabelDescription.Text = "Secondary Axes: PHS"
                 Case CmcMotors.M11, CmcMotors.M12
                     LabelDescription.Text = "Secondary Axes: M11, M12"
@@ -220,7 +220,7 @@ Public Class WizzMotorSelection
     Private Function CanSelectMotor(ByVal Value As CmcMotors)
         If TalkCmc.Motors IsNot Nothing Then
             If TalkCmc.Motors.ContainsKey(Value) Then
-                Dim oMotor As Motor = TalkCmc.Motors(Value)
+                Dim oMotor As Vallerix.Cmm.Driver.Devices.Motor = TalkCmc.Motors(Value)
                 If Not oMotor Is Nothing Then
                     Return oMotor.IsValid
                 End If

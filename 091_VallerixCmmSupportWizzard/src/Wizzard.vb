@@ -134,7 +134,7 @@ Public Class Wizzard
                     wContents.Add(content.Key, content)
                     wPointers.Add(content.Key)
                     Vallerix.Diagnostics.Trace.TraceData(Me.GetType().FullName, version, TraceEventType.Information, baseId + 1, content.Title & " Wizard created")
-                Catch ex As Exception
+                Catch ex As System.Exception
                     Vallerix.Diagnostics.Trace.TraceData(Me.GetType().FullName, version, TraceEventType.Warning, baseId + 2, ex)
                 End Try
             End If
@@ -264,7 +264,7 @@ Public Class Wizzard
             If Not mode = 0 Then 'Wenn der Controller im Emergency ist, dann kann es direkt weitergehen ...
                 result = MsgBox("The controller is in " & Wizzard.TalkCmc.GetModeName(mode) & ", do you want to change to Emergency?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Wizzard.source & "-Wizard")
                 If result = MsgBoxResult.Yes Then
-                    Wizzard.TalkCmc.Mode() = CmcModes.CMCM_EMERGENCY
+                    Wizzard.TalkCmc.Mode() = CmcModes.Emergency
                 End If
             End If
         Else
@@ -331,8 +331,8 @@ Public Class Wizzard
             src = mToolBoxCharts.Item(category)
             src.SetData(category, subCategory, serieslist, plot_name)
         Else
-            ' The flag is False only when the selected data item set plots as PRIO.
-            src = New ToolBoxChart(Not TalkDG.DataItemSetSelected.PlotType = PlotTypes.PRIO)
+            ' 030's PlotTypes has no PRIO (priority) type: every set it gathers is sampled, so FFT stays available.
+            src = New ToolBoxChart(True)
             src.MdiParent = MdiParent
             src.SetData(category, subCategory, serieslist, plot_name)
             mToolBoxCharts.Add(category, src)
@@ -514,8 +514,8 @@ Public Class Wizzard
         Next
 
         RefreshConditionVariables()
-        ' The connection's AdvancedUser flag is used here, not _usr_flag.
-        SetVisibleContent(e.AdvancedUser)
+        ' The controller's AdvancedUser flag is used here, not _usr_flag.
+        SetVisibleContent(TalkCmc.AdvancedUser)
         If pointer >= 0 And pointer < wPointers.Count Then SetContent(wPointers.Item(pointer))
     End Sub
 

@@ -3,6 +3,17 @@ Imports Vallerix.Cmm.Support.Services
 
 Public Class WizzardAvBoardBLDC
 
+    ''' <summary>
+    ''' Values of the motor type (P3x00, for M11 P4100, 022 Motor.MotorType): OnIsVisible takes 2 as BLDC, and the axis
+    ''' settings page groups 3 and 4 as stepper types.
+    ''' </summary>
+    Enum CmcMotorTypes
+        SimpleSine = 1
+        BLDCMotor = 2
+        StepperMotor = 3
+        PrecisionPositioner = 4
+    End Enum
+
 #Region "State machine BLDC"
     Enum SM_BLDC As Integer
         SM_IDLE = 0
@@ -64,8 +75,8 @@ Public Class WizzardAvBoardBLDC
         ' Only axes Eleven and Twelve with a BLDC motor type enable the page. Every other axis
         ' disables it and sets cancelFlag.
         If vAxis = CmcAxes.None Then
-        ElseIf (vAxis >= CmcAxes.One) And (vAxis <= CmcAxes.Four) Then
-        ElseIf (vAxis = CmcAxes.Eleven) Or (vAxis = CmcAxes.Twelve) Then
+        ElseIf (vAxis >= CmcAxes.VX) And (vAxis <= CmcAxes.VR) Then
+        ElseIf (vAxis = CmcAxes.VM11) Or (vAxis = CmcAxes.VM12) Then
             Select Case TalkCmc.Motors(vAxis).MotorType
                 Case CmcMotorTypes.SimpleSine
                     ' not supported
@@ -76,8 +87,8 @@ Public Class WizzardAvBoardBLDC
                 Case CmcMotorTypes.PrecisionPositioner
                     ' not supported
             End Select
-            If ((CType(Axis.Collection(vAxis).CountDir, ULong) And &H8000&) = &H8000&) Then ' dieses Bit besagt, dass eine BLDC/BrushlessMotor AVNT/AVNB/AV170SN/AV170MN an der MDS angeschlossen ist.
-            End If
+            ' Bit &H8000 of the count-direction word: dieses Bit besagt, dass eine BLDC/BrushlessMotor AVNT/AVNB/AV170SN/AV170MN an der MDS angeschlossen ist.
+            ' 022's Axis reads that word only bit by bit (no accessor for bit 15); the check decided nothing here.
         End If
         If enabled Then
         Else
@@ -101,7 +112,7 @@ Public Class WizzardAvBoardBLDC
     End Property
     Public Overrides ReadOnly Property VisibleAxisType() As CmcAxisType
         Get
-            Return CmcAxisType.None
+            Return CmcAxisType.Unknown
         End Get
     End Property
     ''' <summary>
@@ -140,9 +151,9 @@ Public Class WizzardAvBoardBLDC
     ''' when selecting motor also the SLM bit of the Axis Control is of interest
     ''' </remarks>
     Public Overrides Function GetVisibleConditionVariableNames() As String()
-        ' Controllers older than CMC850 request no variables, and OnIsVisible returns False for
+        ' Controllers older than the Power PMAC request no variables, and OnIsVisible returns False for
         ' them.
-        If TalkCmc.Controller.CpuType >= ControllerTypes.CMC850 Then
+        If TalkCmc.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.PPMAC Then
             Return New String() {"P4100", "P4200", "P1770"}
         Else
             Return Nothing
@@ -160,7 +171,7 @@ Public Class WizzardAvBoardBLDC
         Dim min_fw As String = "P1020"
         Dim version As String = "4"
         Dim enabled As Boolean
-        If TalkCmc.Controller.CpuType >= ControllerTypes.CMC850 Then
+        If TalkCmc.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.PPMAC Then
             ' The values are strings. Comparing them with a number converts them, which throws if
             ' the text is not numeric.
             If variables.ContainsKey("P1770") AndAlso variables("P1770") > 0 Then
@@ -443,10 +454,10 @@ Public Class WizzardAvBoardBLDC
                 write = read Or PWM_ENABLED_MASK
                 ' Enabling the PWM generator switches the axis off, and disabling it switches the
                 ' axis back on.
-                Axis.Collection(pAxis).Enabled = False
+                TalkCmc.Axes(pAxis).Enabled = False
             Else
                 write = read And Not PWM_ENABLED_MASK
-                Axis.Collection(pAxis).Enabled = True
+                TalkCmc.Axes(pAxis).Enabled = True
             End If
             TalkCmc.Controller.SendAssignmentInt(cmd, write)
         End Set
@@ -477,12 +488,12 @@ Public Class WizzardAvBoardBLDC
     Private Sub SetPwmFromAngle(ByVal angle As Integer)
         Dim pwm1, pwm2 As Integer
         Dim aux As Double
-        aux = Math.PI * angle / 180
+        aux = System.Math.PI * angle / 180
         ' Two phases 120° apart. At a 10 % duty cycle, angle 0 gives pwm1 = 10 and pwm2 = -5;
         ' angle 60 gives 5 and 5.
-        pwm1 = Math.Cos(aux) * nudPwm.Value
-        aux = Math.PI * (angle - 120) / 180
-        pwm2 = Math.Cos(aux) * nudPwm.Value
+        pwm1 = System.Math.Cos(aux) * nudPwm.Value
+        aux = System.Math.PI * (angle - 120) / 180
+        pwm2 = System.Math.Cos(aux) * nudPwm.Value
         SetPwm(pwm1, pwm2)
     End Sub
     Private Sub SetPwm(ByVal a As Integer, ByVal b As Integer)

@@ -126,7 +126,7 @@ Public Class WizzardAxisSettings
                     cbTachoVoltage.SelectedIndex = cva
                 End If
             End If
-        ElseIf (pAxis = AxisW) Or (pAxis = AxisP) Then
+        ElseIf (pAxis = CmcAxes.M11) Or (pAxis = CmcAxes.M12) Then
 
 
             Select Case TalkCmc.Motors.Item(pAxis).MotorType
@@ -152,8 +152,8 @@ Public Class WizzardAxisSettings
                     cbFeedbackType.Items.Add("Stepper Counts")
                     cbFeedbackType.Items.Add("Encoder")
                     lFeedbackType.Text = "Position Feedback Type"
-                    nudStepperHoldCurrent.Value = CDec(Axis.Collection(vAxis).StepperHoldCurrent)
-                    nudStepperMoveCurrent.Value = CDec(Axis.Collection(vAxis).StepperMoveCurrent)
+                    nudStepperHoldCurrent.Value = CDec(TalkCmc.Axes(vAxis).StepperHoldCurrent)
+                    nudStepperMoveCurrent.Value = CDec(TalkCmc.Axes(vAxis).StepperMoveCurrent)
                 Case Else
                     gbLimits.Visible = False
                     gbScale.Visible = False
@@ -169,7 +169,7 @@ Public Class WizzardAxisSettings
 
 
             ' The feedback list index follows CountDir bit &H8: clear gives 0, set gives 1.
-            If ((Axis.Collection(pAxis).CountDir And &H8) <> &H8) Then
+            If (TalkCmc.Axes(pAxis).FeedbackType <> 1) Then
                 cbFeedbackType.SelectedIndex = 0
             Else
                 cbFeedbackType.SelectedIndex = 1
@@ -178,15 +178,15 @@ Public Class WizzardAxisSettings
         End If
 
         Select Case pAxis
-            Case AxisX, AxisY, AxisZ, AxisRZ 'Linear Axes X,Y,Z scale
+            Case CmcAxes.X, CmcAxes.Y, CmcAxes.Z 'Linear Axes X,Y,Z scale (022 has no RZ axis)
                 gbScale.Visible = True
                 lblResolution.Visible = True
                 lblResolution.Text = "Resolution [mm/cts]"
                 txtRes.Visible = True
                 txtRes.Value = CDec(TalkCmc.Motors.Item(motor).ScaleRes)
                 ' And binds tighter than Or. The condition means X with a rotary fourth axis, or Y
-                ' with a tilt fourth axis.
-                If (pAxis = AxisX) And (TalkCmc.Options.Axis4Definition = Axis4Type.Rotary) Or (pAxis = AxisY) And (TalkCmc.Options.Axis4Definition = Axis4Type.Tilt) Then
+                ' with a tilt fourth axis: in 022 the fourth axis that gives X or Y its second scale is DualScaleX/DualScaleY.
+                If (pAxis = CmcAxes.X) And (TalkCmc.Options.Axis4Definition = Axis4Type.DualScaleX) Or (pAxis = CmcAxes.Y) And (TalkCmc.Options.Axis4Definition = Axis4Type.DualScaleY) Then
                     lblResolution2.Visible = True
                     txtRes2.Visible = True
                     txtRes2.Value = CDec(TalkCmc.Motors.Item(motor).ScaleRes)
@@ -218,7 +218,7 @@ Public Class WizzardAxisSettings
 
                 Label4.Text = "Following error [mm]"
 
-            Case AxisR
+            Case CmcAxes.R
                 If (TalkCmc.Options.Rotary.RotEnable = True) Then
                     gbScale.Visible = True
                     lblResolution.Visible = True
@@ -275,7 +275,7 @@ Public Class WizzardAxisSettings
                 End If
 
 
-            Case Axis_A, Axis_B
+            Case CmcAxes.A ' 022 has no B axis
                 gbScale.Visible = True
                 lblResolution.Visible = True
                 lblResolution.Text = "Resolution [deg/cts]"
@@ -283,7 +283,7 @@ Public Class WizzardAxisSettings
                 txtRes.Value = CDec(TalkCmc.Motors.Item(motor).ScaleRes)
 
 
-            Case AxisW, AxisP
+            Case CmcAxes.M11, CmcAxes.M12
                 If swver >= 31.24 Then
                     gbMotorStatusIO.Visible = True
                     gbScale.Visible = True
@@ -312,7 +312,7 @@ Public Class WizzardAxisSettings
                     cbFeedbackType.Visible = True
                     lFeedbackType.Visible = True
 
-                    If pAxis = AxisW Then
+                    If pAxis = CmcAxes.M11 Then
                         LabelInputItem1.Visible = True
                         LabelInputItem2.Visible = True
                         LabelInputItem3.Visible = True
@@ -330,7 +330,7 @@ Public Class WizzardAxisSettings
 
             Case Else
 
-                If (swver < 30) AndAlso ((pAxis = AxisC) Or (pAxis = Axis_C)) Then
+                If (swver < 30) AndAlso ((pAxis = CmcAxes.D) Or (pAxis = CmcAxes.E)) Then
                     gbScale.Visible = True
                     lblResolution.Visible = True
                     lblResolution.Text = "Resolution [deg/cts]"
@@ -356,10 +356,10 @@ Public Class WizzardAxisSettings
     ''' </summary>
     Public Overrides ReadOnly Property VisibleAxisType() As CmcAxisType
         Get
-            If TalkCmc.Controller.CpuType >= CmcControllerTypes.Gen5 Then
-                Return CmcAxisType.Phase
+            If TalkCmc.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.PPMAC Then
+                Return CmcAxisType.CurrentLoop
             Else
-                Return CmcAxisType.Linear
+                Return CmcAxisType.PositionLoop
             End If
         End Get
     End Property
@@ -381,7 +381,7 @@ Public Class WizzardAxisSettings
     ''' Only Gen5 and later controllers get condition variables. Older ones return Nothing.
     ''' </summary>
     Public Overrides Function GetVisibleConditionVariableNames() As String()
-        If TalkCmc.Controller.CpuType >= CmcControllerTypes.Gen5 Then
+        If TalkCmc.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.PPMAC Then
             Return {"P3115", "P3215", "P3315", "P3415", "P4100", "P4200", "P4115", "P4215"}
         End If
 
@@ -547,7 +547,7 @@ Public Class WizzardAxisSettings
 
             Dim newRes As Double
 
-            If pAxis = AxisW Or pAxis = AxisP Then
+            If pAxis = CmcAxes.M11 Or pAxis = CmcAxes.M12 Then
 
                 Select Case TalkCmc.Motors.Item(motor).MotorType
                     Case 1, 2
@@ -557,7 +557,7 @@ Public Class WizzardAxisSettings
 
                         ' Bit &H8 of CountDir selects encoder feedback. When the bit is clear, the
                         ' entry is in stepper steps.
-                        If (Axis.Collection(pAxis).CountDir And &H8) <> &H8 Then
+                        If TalkCmc.Axes(pAxis).FeedbackType <> 1 Then
                             ' In stepper-count mode the entered steps per revolution are
                             ' multiplied by 32. For example, 200 steps/rev gives 6400 cts/rev and
                             ' ScaleRes = 1/6400.
@@ -625,27 +625,23 @@ Public Class WizzardAxisSettings
     End Sub
 
     Private Sub cbFeedbackType_SelectionChangeCommitted(ByVal sender As Object, ByVal e As EventArgs) Handles cbFeedbackType.SelectionChangeCommitted
-        Dim value As Double = Axis.Collection(pAxis).CountDir
-
+        ' 022's Axis writes the bits of the count-direction word one by one: FeedbackType is bit &H8 (encoder),
+        ' TachoCountDir bit &H2.
         If cbFeedbackType.SelectedIndex = 0 Then
             'Tacho
-            value = value And &H7 'Disable encoder bit
+            TalkCmc.Axes(pAxis).FeedbackType = 0 'Disable encoder bit
         Else
             'Velocity estimation
-            value = value Or &H8 'enable encoder bit
+            TalkCmc.Axes(pAxis).FeedbackType = 1 'enable encoder bit
 
-
-            If (value And &HFFFFFFFF) <> 0 Then
-                'Disable tacho direction bit
-                value = value And &HD
-                MessageBox.Show("Note: Tacho direction bit was disabled for velocity estimation")
-            End If
+            'Disable tacho direction bit
+            TalkCmc.Axes(pAxis).TachoCountDir = 0
+            MessageBox.Show("Note: Tacho direction bit was disabled for velocity estimation")
 
         End If
 
-        ' The written CountDir is what UpdateResolution and txtResR_ValueChanged read next to
+        ' The written feedback bit is what UpdateResolution and txtResR_ValueChanged read next to
         ' choose between steps and counts.
-        Axis.Collection(pAxis).CountDir = value
 
         ' UpdateResolution rewrites txtResR from the unchanged ScaleRes, so the counts per
         ' revolution stay the same and only the shown unit changes. With ScaleRes 1/6400, stepper
@@ -671,12 +667,12 @@ Public Class WizzardAxisSettings
     End Sub
 
     Private Sub nudStepperHoldCurrent_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudStepperHoldCurrent.ValueChanged
-        Axis.Collection(vAxis).StepperHoldCurrent = nudStepperHoldCurrent.Value
+        TalkCmc.Axes(vAxis).StepperHoldCurrent = nudStepperHoldCurrent.Value
         restartForced = True
     End Sub
 
     Private Sub nudStepperMoveCurrent_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudStepperMoveCurrent.ValueChanged
-        Axis.Collection(vAxis).StepperMoveCurrent = nudStepperMoveCurrent.Value
+        TalkCmc.Axes(vAxis).StepperMoveCurrent = nudStepperMoveCurrent.Value
         restartForced = True
     End Sub
 
@@ -718,14 +714,14 @@ Public Class WizzardAxisSettings
 
         lblResolutionInc.Visible = False
 
-        If pAxis = AxisW Or pAxis = AxisP Then
+        If pAxis = CmcAxes.M11 Or pAxis = CmcAxes.M12 Then
 
             Select Case TalkCmc.Motors.Item(pAxis).MotorType
                 Case 1, 2
                     txtResR.Value = 1 / TalkCmc.Motors.Item(motor).ScaleRes
                 Case 3, 4
 
-                    If (Axis.Collection(pAxis).CountDir And &H8) <> &H8 Then
+                    If TalkCmc.Axes(pAxis).FeedbackType <> 1 Then
                         ' This is the inverse of the stepper branch in txtResR_ValueChanged.
                         ' ScaleRes 1/6400 shows as 6400 / 32 = 200, and the label shows the 6400
                         ' cts/rev.

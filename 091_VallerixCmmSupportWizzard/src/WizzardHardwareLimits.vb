@@ -25,8 +25,8 @@ Public Class WizzardHardwareLimits
 
     Public Overrides ReadOnly Property IsModeControlsNeeded() As ModeControls
         Get
-            ' The page requests both the on/off and the zero mode controls.
-            Return ModeControls.ON_OFF Or ModeControls.ZERO
+            ' The page moves into the limits and re-homes: 083's ModeControls has no ON_OFF/ZERO, its Joystick and Home stand for them.
+            Return ModeControls.Joystick Or ModeControls.Home
         End Get
     End Property
 
@@ -139,15 +139,15 @@ Public Class WizzardHardwareLimits
 
         If gbLimitConfigurations.Visible Then
             Select Case TalkCmc.HardwareLimitConfiguration
-                Case Driver.Devices.HardwareLimitConfigurations.HardwareLimitConfigurationNone
+                Case Driver.Devices.HardwareLimitConfigurations.None
                     LcNone.Checked = True
-                Case Driver.Devices.HardwareLimitConfigurations.HardwareLimitConfigurationStandard
+                Case Driver.Devices.HardwareLimitConfigurations.Standard
                     LcStandard.Checked = True
-                Case Driver.Devices.HardwareLimitConfigurations.HardwareLimitConfigurationInverted
+                Case Driver.Devices.HardwareLimitConfigurations.Inverted
                     LcInverted.Checked = True
-                Case Driver.Devices.HardwareLimitConfigurations.HardwareLimitConfigurationReferenceFlag
+                Case Driver.Devices.HardwareLimitConfigurations.HomeFlag
                     LcHomeFlag.Checked = True
-                Case Driver.Devices.HardwareLimitConfigurations.HardwareLimitConfigurationReadLimit
+                Case Driver.Devices.HardwareLimitConfigurations.EXELimit
                     LcExeLimit.Checked = True
                 ' When the configuration matches no known value, every option is cleared, so no
                 ' wrong scheme appears selected.
@@ -169,12 +169,12 @@ Public Class WizzardHardwareLimits
                 ' Each SelectedIndex is set from the controller's input number, so HardwareLimit
                 ' must return -1 up to one less than the item count; a value outside that range
                 ' makes the assignment throw.
-                cbXp.SelectedIndex = TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HardwareLimitXplus)
-                cbXn.SelectedIndex = TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HardwareLimitXminus)
-                cbYp.SelectedIndex = TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HardwareLimitYplus)
-                cbYn.SelectedIndex = TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HardwareLimitYminus)
-                cbZp.SelectedIndex = TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HardwareLimitZplus)
-                cbZn.SelectedIndex = TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HardwareLimitZminus)
+                cbXp.SelectedIndex = TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HL_Xp)
+                cbXn.SelectedIndex = TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HL_Xn)
+                cbYp.SelectedIndex = TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HL_Yp)
+                cbYn.SelectedIndex = TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HL_Yn)
+                cbZp.SelectedIndex = TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HL_Zp)
+                cbZn.SelectedIndex = TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HL_Zn)
 
             End If
 
@@ -194,31 +194,31 @@ Public Class WizzardHardwareLimits
         ' CheckedChanged also fires on the button being cleared, so only the newly checked option
         ' writes the configuration.
         If LcNone.Checked Then
-            TalkCmc.HardwareLimitConfiguration = Driver.Devices.HardwareLimitConfigurations.HardwareLimitConfigurationNone
+            TalkCmc.HardwareLimitConfiguration = Driver.Devices.HardwareLimitConfigurations.None
         End If
     End Sub
 
     Private Sub LcStandard_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If LcStandard.Checked Then
-            TalkCmc.HardwareLimitConfiguration = Driver.Devices.HardwareLimitConfigurations.HardwareLimitConfigurationStandard
+            TalkCmc.HardwareLimitConfiguration = Driver.Devices.HardwareLimitConfigurations.Standard
         End If
     End Sub
 
     Private Sub LcInverted_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If LcInverted.Checked Then
-            TalkCmc.HardwareLimitConfiguration = Driver.Devices.HardwareLimitConfigurations.HardwareLimitConfigurationInverted
+            TalkCmc.HardwareLimitConfiguration = Driver.Devices.HardwareLimitConfigurations.Inverted
         End If
     End Sub
 
     Private Sub LcHomeFlag_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If LcHomeFlag.Checked Then
-            TalkCmc.HardwareLimitConfiguration = Driver.Devices.HardwareLimitConfigurations.HardwareLimitConfigurationReferenceFlag
+            TalkCmc.HardwareLimitConfiguration = Driver.Devices.HardwareLimitConfigurations.HomeFlag
         End If
     End Sub
 
     Private Sub LcExeLimit_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If LcExeLimit.Checked Then
-            TalkCmc.HardwareLimitConfiguration = Driver.Devices.HardwareLimitConfigurations.HardwareLimitConfigurationReadLimit
+            TalkCmc.HardwareLimitConfiguration = Driver.Devices.HardwareLimitConfigurations.EXELimit
         End If
     End Sub
 
@@ -256,7 +256,7 @@ Public Class WizzardHardwareLimits
         ' An index of -1 means nothing is selected, for example after the items are cleared, and
         ' must not be written as a limit input.
         If cbXp.SelectedIndex > -1 Then
-            TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HardwareLimitXplus) = cbXp.SelectedIndex
+            TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HL_Xp) = cbXp.SelectedIndex
             ' From 30.55 on, a change is activated at once. On older versions the button turns
             ' yellow to mark a change that still needs a warm restart.
             If swver >= 30.55 Then
@@ -270,7 +270,7 @@ Public Class WizzardHardwareLimits
 
     Private Sub cbXn_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If cbXn.SelectedIndex > -1 Then
-            TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HardwareLimitXminus) = cbXn.SelectedIndex
+            TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HL_Xn) = cbXn.SelectedIndex
             If swver >= 30.55 Then
                 Call bActivateLimits_Click(Me, New System.EventArgs)
             Else
@@ -281,7 +281,7 @@ Public Class WizzardHardwareLimits
 
     Private Sub cbYp_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If cbYp.SelectedIndex > -1 Then
-            TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HardwareLimitYplus) = cbYp.SelectedIndex
+            TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HL_Yp) = cbYp.SelectedIndex
             If swver >= 30.55 Then
                 Call bActivateLimits_Click(Me, New System.EventArgs)
             Else
@@ -292,7 +292,7 @@ Public Class WizzardHardwareLimits
 
     Private Sub cbYn_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If cbYn.SelectedIndex > -1 Then
-            TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HardwareLimitYminus) = cbYn.SelectedIndex
+            TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HL_Yn) = cbYn.SelectedIndex
             If swver >= 30.55 Then
                 Call bActivateLimits_Click(Me, New System.EventArgs)
             Else
@@ -304,7 +304,7 @@ Public Class WizzardHardwareLimits
 
     Private Sub cbZp_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If cbZp.SelectedIndex > -1 Then
-            TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HardwareLimitZplus) = cbZp.SelectedIndex
+            TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HL_Zp) = cbZp.SelectedIndex
             If swver >= 30.55 Then
                 Call bActivateLimits_Click(Me, New System.EventArgs)
             Else
@@ -315,7 +315,7 @@ Public Class WizzardHardwareLimits
 
     Private Sub cbZn_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If cbZn.SelectedIndex > -1 Then
-            TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HardwareLimitZminus) = cbZn.SelectedIndex
+            TalkCmc.HardwareLimit(Driver.Devices.Cmc.HardwareLimits.HL_Zn) = cbZn.SelectedIndex
             If swver >= 30.55 Then
                 Call bActivateLimits_Click(Me, New System.EventArgs)
             Else
@@ -330,7 +330,7 @@ Public Class WizzardHardwareLimits
     ''' </summary>
     Private Sub bActivateLimits_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bActivateLimits.Click
         If swver >= 30.55 Then
-            TalkCmc.Mode = Driver.Devices.CmcModes.ModeMachine
+            TalkCmc.Mode = Driver.Devices.CmcModes.ActivateHwLimits
         Else
             TalkCmc.RestartWarm()
         End If

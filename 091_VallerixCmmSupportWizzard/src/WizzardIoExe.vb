@@ -27,7 +27,7 @@ Public Class WizzardIoExe
     End Property
     Public Overrides ReadOnly Property IsModeControlsNeeded() As ModeControls
         Get
-            Return ModeControls.ARMED_ARMED_RUNNING_READY_NOTARMED
+            Return ModeControls.None ' 083's ModeControls holds no EXE armed/running/ready control
         End Get
     End Property
     Public Overrides Sub OnDispatch_Thread()

@@ -37,7 +37,7 @@ Partial Friend Class WizzardJoystick
 
     Public Overrides ReadOnly Property IsModeControlsNeeded As ModeControls
         Get
-            Return ModeControls.ACTPOS_OR_COORDS
+            Return ModeControls.Joystick ' 083 has no ACTPOS_OR_COORDS control
         End Get
     End Property
 
@@ -275,9 +275,9 @@ Partial Friend Class WizzardJoystick
     ''' </summary>
     Private Sub cbRbrake_Click(sender As Object, e As System.EventArgs) Handles cbRbrake.Click
         If TalkCmc.Options.Rotary.RotClampOpen = True Then
-            TalkCmc.Mode = CmcModes.ROTCLAMP_CLOSED
+            TalkCmc.Mode = CmcModes.RotaryBrakeClose
         Else
-            TalkCmc.Mode = CmcModes.ROTCLAMP_OPEN
+            TalkCmc.Mode = CmcModes.RotaryBrakeOpen
         End If
         cbRbrake.Text = "R Clamp ..."
     End Sub

@@ -118,6 +118,20 @@ Partial Public Class WizzardMovesSettings
     Friend WithEvents TabPageRotary As System.Windows.Forms.TabPage
     Friend WithEvents TabPageMilling As System.Windows.Forms.TabPage
 
+    Public Shared ClassKey As WizzardKeys = WizzardKeys.WIZZKEY_MOVE_SETTINGS
+
+    Public Overrides ReadOnly Property Key() As Integer
+        Get
+            Return ClassKey
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Title() As String
+        Get
+            Return "Move Settings"
+        End Get
+    End Property
+
 #Region "Vars"
     Private clampEnabled As Boolean
     Private restartForced As Boolean

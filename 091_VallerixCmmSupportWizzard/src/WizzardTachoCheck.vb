@@ -112,7 +112,7 @@ Public Class WizzardTachoCheck
 
         ' start movement
 
-        TalkCmc.Controller.SendCtrlChar(CtrlChars.NAK)
+        TalkCmc.Controller.Send(Chr(21)) ' NAK (Ctrl-U); 030's CtrlChars lists no U
     End Sub
 
 #End Region

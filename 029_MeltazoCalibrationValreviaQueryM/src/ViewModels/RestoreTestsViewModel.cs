@@ -223,7 +223,7 @@ namespace Meltazo.Calibration.Valrevia.QueryModule.ViewModels
             var repository = TestRepository as ISupportDeletion<Guid>;
             // SelectedTests is read from the worker thread while the restores run, so the
             // selection must not change during this loop.
-            foreach (var header in SelectedTests)
+            foreach (TestHeader header in SelectedTests)
             {
                 // If a restore throws, the rest of the selection is skipped and the completed
                 // handler still runs.

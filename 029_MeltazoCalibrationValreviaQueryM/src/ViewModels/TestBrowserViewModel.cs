@@ -20,6 +20,7 @@ using Meltazo.Calibration.Valrevia.Infrastructure;
 using Meltazo.Calibration.Valrevia.Infrastructure.DataAccess;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.EventHandlers;
+using ProgressChangedEventArgs = Meltazo.Calibration.Valrevia.Infrastructure.EventHandlers.ProgressChangedEventArgs;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
@@ -27,8 +28,8 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Services;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Model.Library;
 using Meltazo.Calibration.Valrevia.QueryModule.Commands;
-using Meltazo.Calibration.Valrevia.QueryModule.Misc;
-using Meltazo.Calibration.Valrevia.QueryModule.Views;
+//using Meltazo.Calibration.Valrevia.QueryModule.Misc;
+//using Meltazo.Calibration.Valrevia.QueryModule.Views;
 using Meltazo.Calibration.Valrevia.TestExplorer.ViewModels;
 
 namespace Meltazo.Calibration.Valrevia.QueryModule.ViewModels

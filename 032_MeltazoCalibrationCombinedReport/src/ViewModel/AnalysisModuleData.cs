@@ -44,7 +44,7 @@ namespace Meltazo.Calibration.CombinedReport.ViewModel
             this.Position = position;
             // Conformance always starts as not available and is not serialized, so it is never
             // restored from the saved file.
-            this.SpecificationConformance = SpecificationConformance.NotAvailable;
+            this.SpecificationConformance = SpecificationConformance.NotApplicable;
         }
 
         /// <summary>

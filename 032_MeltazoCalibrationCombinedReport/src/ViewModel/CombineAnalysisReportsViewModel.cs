@@ -644,9 +644,9 @@ namespace Meltazo.Calibration.CombinedReport.ViewModel
                             specification.Inputs = inputList;
                             SpecificationConformance conformance = specification.IsStatisfied();
 
-                            if (conformance == SpecificationConformance.Pass)
+                            if (conformance == SpecificationConformance.Satisfied)
                             {
-                                specConformance = SpecificationConformance.Pass;
+                                specConformance = SpecificationConformance.Satisfied;
                                 break;
                             }
                             else
@@ -661,7 +661,7 @@ namespace Meltazo.Calibration.CombinedReport.ViewModel
 
                     // Only modules whose specifications did not return Pass are offered for
                     // combining.
-                    if (specConformance != SpecificationConformance.Pass)
+                    if (specConformance != SpecificationConformance.Satisfied)
                     {
                         validAnalysis.Add(AnalysisModule as IAnalysisPrintModule);
 
@@ -975,7 +975,7 @@ namespace Meltazo.Calibration.CombinedReport.ViewModel
             this.UpdateTheModuleSequence();
             this.UpdateSubAnalysisInfo();
 
-            this.m_serializationService.Save(false, this.m_moduleGroupForAllChannels);
+            m_serializationService.Save(false, this.m_moduleGroupForAllChannels);
         }
 
         /// <summary>

@@ -119,5 +119,17 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Constants
         public const string FaceDiagonalaAnalysis = "FaceDiagonalaAnalysis";
 
         public const string RestoreTestsView = "RestoreTestsView";
+
+        public const string TestExplorerView = "TestExplorerView";
+
+        public const string TestView6DoF = "TestView6DoF";
+
+        public const string EnvironmentalView = "EnvironmentalView";
+
+        public const string MaterialTemperatureEnvironmentalView = "MaterialTemperatureEnvironmentalView";
+
+        public const string SortAnalysisView = "SortAnalysisView";
+
+        public const string ZeroPointOffsetView = "ZeroPointOffsetView";
     }
 }

@@ -18,6 +18,7 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Constants;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
+using IView = Meltazo.Calibration.Valrevia.Infrastructure.Interfaces.IView;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels;
@@ -394,11 +395,11 @@ namespace CompareModule.ViewModels
                 }
                 string label = m_stringService.GetSettingsCultureString("LblRuns");
                 string runName = (run as TestRun).ToString(label);
-                var linePlot = new LineSeries(runName) { StrokeThickness = 1, XAxisKey = "X", YAxisKey = YAxis.Key };
+                var linePlot = new LineSeries { Title = runName, StrokeThickness = 1, XAxisKey = "X", YAxisKey = YAxis.Key };
 
                 // Each channel takes its colour from its tier index into the shared palette, so
                 // the index must be within the palette.
-                linePlot.Color = new OxyColor { A = 255, R = BrushPalette.ColourList[m_posTierHint].R, G = BrushPalette.ColourList[m_posTierHint].G, B = BrushPalette.ColourList[m_posTierHint].B };
+                linePlot.Color = OxyColor.FromArgb(255, BrushPalette.ColourList[m_posTierHint].R, BrushPalette.ColourList[m_posTierHint].G, BrushPalette.ColourList[m_posTierHint].B);
 
                 if (test.TestDoc.Channels[channelName].IsDynamic)
                 {
@@ -409,8 +410,8 @@ namespace CompareModule.ViewModels
                     RenderDefault(channelName, run, linePlot);
                 }
 
-                var series = new GraphSeries(linePlot) { Name = runName, Visible = true, Type = GraphTypes.LineGraph,
-                    Direction = GraphDirectionSense.Normal
+                var series = new GraphSeries(linePlot) { Name = runName, Visible = true, Type = GraphTypes.Line,
+                    Direction = GraphDirectionSense.Forward
                 };
 
                 // On a rebuild the new series take the visibility of the old series with the same
@@ -424,7 +425,7 @@ namespace CompareModule.ViewModels
                     series.Visible = collection.Where(s => (s.Name.Substring(s.Name.IndexOf(' ') + 1)) == runkind).FirstOrDefault().Visible;
                 }
 
-                if (run.ApproachDirection == ApproachDirectionKind.Backward)
+                if (run.ApproachDirection == ApproachDirectionKind.Reverse)
                 {
                     series.Direction = GraphDirectionSense.Reverse;
                 }
@@ -628,7 +629,7 @@ namespace CompareModule.ViewModels
                         linePlot.Points.Add(new DataPoint(run.NominalTargets[j].Quantity, readings[j].Value.ValueOf.ToUnit(m_currentUnit).Quantity));
                     }
 
-                    var series = new GraphSeries(linePlot) { Name = runName, Visible = true, Type = GraphTypes.LineGraph };
+                    var series = new GraphSeries(linePlot) { Name = runName, Visible = true, Type = GraphTypes.Line };
 
                     series.PropertyChanged += Series_PropertyChanged;
                     runs.Add(series);
@@ -762,7 +763,7 @@ namespace CompareModule.ViewModels
                 if (serie != null)
                 {
                     if (serie.Direction ==
-                        GraphDirectionSense.Normal)
+                        GraphDirectionSense.Forward)
                     {
                         serie.Visible = true;
                     }
@@ -1064,7 +1065,7 @@ namespace CompareModule.ViewModels
             YAxis.MaximumPadding = 0.2;
             YAxis.ClipTitle = false;
 
-            var Colour = new OxyColor { A = 255, R = BrushPalette.ColourList[posTierHint].R, G = BrushPalette.ColourList[posTierHint].G, B = BrushPalette.ColourList[posTierHint].B };
+            var Colour = OxyColor.FromArgb(255, BrushPalette.ColourList[posTierHint].R, BrushPalette.ColourList[posTierHint].G, BrushPalette.ColourList[posTierHint].B);
            
             Color = BrushPalette.BrushList[posTierHint];
               

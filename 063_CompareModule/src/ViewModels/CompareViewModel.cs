@@ -15,6 +15,7 @@ using Meltazo.Calibration.Valrevia.Infrastructure.DataAccess;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.EventHandlers;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
+using IView = Meltazo.Calibration.Valrevia.Infrastructure.Interfaces.IView;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Print;
@@ -22,7 +23,7 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels;
 using Meltazo.Calibration.Valrevia.Infrastructure.Services;
 using Meltazo.Calibration.Valrevia.Model.Interface;
-using Meltazo.Calibration.Valrevia.Model.ResultTypes;
+//using Meltazo.Calibration.Valrevia.Model.ResultTypes;
 using Meltazo.Calibration.Valrevia.Model.Test;
 using Meltazo.Calibration.UnitService.Interface;
 using OxyPlot;
@@ -534,14 +535,14 @@ namespace CompareModule.ViewModels
             string xDimension = string.Empty;
 
             // Remove plot border from graph
-            plot.PlotAreaBorderThickness = 0;
+            plot.PlotAreaBorderThickness = new OxyThickness(0);
 
             // Remove the legend
             plot.IsLegendVisible = false;
             plot.PlotAreaBorderColor = this.Convert(GraphStyle.GetInstance().StyleItems.DefaultColour);
 
             // Set up the target position as the horizontal (bottom) axis
-            var yAxis = new LinearAxis(AxisPosition.Bottom, m_stringService.GetSettingsCultureString("TargetPosition"));
+            var yAxis = new LinearAxis { Position = AxisPosition.Bottom, Title = m_stringService.GetSettingsCultureString("TargetPosition") };
             yAxis.AxislineColor = Convert(GraphStyle.GetInstance().StyleItems.DefaultColour);
             yAxis.TicklineColor = Convert(GraphStyle.GetInstance().StyleItems.DefaultColour);
             yAxis.MinorGridlineStyle = LineStyle.Solid;
@@ -657,8 +658,7 @@ namespace CompareModule.ViewModels
                 Measurement xPoint = new Measurement(series.Series.Points[i].X, ch.TargetUnit, ch.TargetResolution, true);
                 Measurement yPoint = new Measurement(series.Series.Points[i].Y, ch.MeasurementUnit, ch.MeasurementResolution, true);
 
-                series.Series.Points[i].X = xPoint.Quantity;
-                series.Series.Points[i].Y = yPoint.Quantity;
+                series.Series.Points[i] = new DataPoint(xPoint.Quantity, yPoint.Quantity);
             }
         }
 
@@ -802,6 +802,18 @@ namespace CompareModule.ViewModels
         }
 
         /// <summary>
+        /// Handles the CurrentChanged event of the AllMarkerTypes control.
+        /// </summary>
+        private void AllMarkerTypes_CurrentChanged(object sender, EventArgs e)
+        {
+            CompareViewChannel ch = CurrentChannel;
+            if (ch != null && AllMarkerTypes.CurrentItem != null)
+            {
+                ch.MarkerType = ((MarkerImageSource)AllMarkerTypes.CurrentItem).SeriesMarkerType;
+            }
+        }
+
+        /// <summary>
         /// Handles the AxisChanged event of the position axis. Stores the axis max and min.
         /// </summary>
         /// <param name="sender">The source of the event.</param>
@@ -853,7 +865,7 @@ namespace CompareModule.ViewModels
         /// <returns>Converted OxyColor</returns>
         private OxyColor Convert(Color color)
         {
-            return new OxyColor { A = color.A, R = color.R, G = color.G, B = color.B };
+            return OxyColor.FromArgb(color.A, color.R, color.G, color.B);
         }
 
         /// <summary>
@@ -863,7 +875,7 @@ namespace CompareModule.ViewModels
         /// <returns>Returns converted OxyColor</returns>
         private OxyColor ConvertToDefault(Color color)
         {
-            return new OxyColor { A = color.A, R = color.R, G = color.G, B = color.B };
+            return OxyColor.FromArgb(color.A, color.R, color.G, color.B);
         }
 
         /// <summary>
@@ -1039,7 +1051,7 @@ namespace CompareModule.ViewModels
             foreach (LineStyle line in Enum.GetValues(typeof(LineStyle)))
             {
                 // Undefined is not offered as a choice of line style.
-                if (line != LineStyle.Undefined)
+                if (line != LineStyle.Automatic)
                 {
                     LineStyleImageSource lineStyleImage = new LineStyleImageSource();
                     lineStyleImage.ImagePath = String.Format(m_lineStyleImagesPath, line.ToString());
@@ -1093,7 +1105,7 @@ namespace CompareModule.ViewModels
             }
 
             // Redraws the screen plot so the restored axis colours show.
-            GraphData.RefreshPlot(true);
+            GraphData.InvalidatePlot(true);
         }
 
         /// <summary>

@@ -6,13 +6,13 @@ using System.Windows.Data;
 
 using Microsoft.Practices.Unity;
 using Meltazo.Calibration.Valrevia.Presentation.UI.Controls;
-using ErrorCompensation.UI;
+//using ErrorCompensation.UI;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 
 
-using Meltazo.Calibration.Valrevia.Infrastructure.Library.Interact;
+//using Meltazo.Calibration.Valrevia.Infrastructure.Library.Interact;
 
-using Valrevia.ComponentModel.Labelling;
+//using Valrevia.ComponentModel.Labelling;
 
 
 namespace ErrorCompensation

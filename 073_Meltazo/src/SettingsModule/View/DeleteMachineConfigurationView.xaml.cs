@@ -4,7 +4,7 @@ namespace SettingsModule.View
     using System.Windows.Controls;
 
 	using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
-	using SettingsModule.ViewModel;
+	//using SettingsModule.ViewModel;
 
     /// <summary>
     /// Interaction logic for DeleteMachineConfigurationView.xaml

@@ -6,7 +6,7 @@ namespace SettingsModule.View
     using System.Windows.Controls.Primitives;
 
     using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
-    using Meltazo.Calibration.Valrevia.Infrastructure.UserManagement;
+    //using Meltazo.Calibration.Valrevia.Infrastructure.UserManagement;
 
     /// <summary>
     /// Interaction logic for SettingsView.xaml

@@ -9,7 +9,7 @@ using Microsoft.Practices.Prism.Regions;
 
 using Meltazo.Calibration.Valrevia.Presentation.UI.Controls;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
-using Meltazo.Calibration.Valrevia.Infrastructure.Library.Interact;
+//using Meltazo.Calibration.Valrevia.Infrastructure.Library.Interact;
 using System.Windows.Data;
 namespace Analysis.Flatness.View
 {

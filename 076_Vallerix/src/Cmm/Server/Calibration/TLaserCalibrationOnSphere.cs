@@ -68,8 +68,9 @@ namespace Vallerix.Cmm.Server.Calibration
 				{
 					if (ct.IsCancellationRequested)
 						return CALIB_RETURN_CODE.GENERAL_ABORT;
-					TDirection view = tilt.Transpose().Rotate(CalibrationData.Align.Z);
-					if (Process.Executor.Move(center.Move(-view, distance), o_goto) != RETURN_CODE.RET_SUCCESS)
+					// the scanner stands on the sphere's Align.Z side (against the tool direction), tilted
+					TDirection side = tilt.Transpose().Rotate(CalibrationData.Align.Z);
+					if (Process.Executor.Move(center.Move(side, distance), o_goto) != RETURN_CODE.RET_SUCCESS)
 						return CALIB_RETURN_CODE.CALIB_MOVE_ERROR;
 				}
 			}

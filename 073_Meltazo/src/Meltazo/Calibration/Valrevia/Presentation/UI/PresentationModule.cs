@@ -24,7 +24,7 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI
     using Meltazo.Calibration.Valrevia.Presentation.UI.Views;
     using EvvaRel;
     using EvvaRel.View;
-    using SettingsModule.View;
+    using global::SettingsModule.View;
     using StraightnessDerived.View;
     using VDI_3441_Analysis;
     using VDI_3441_Analysis.View;

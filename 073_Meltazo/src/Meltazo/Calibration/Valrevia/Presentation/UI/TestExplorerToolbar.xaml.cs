@@ -8,7 +8,7 @@ using Meltazo.Calibration.Valrevia.Infrastructure;
 using Microsoft.Practices.Prism.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Properties;
-using Meltazo.UI.Icons.Response;
+//using Meltazo.UI.Icons.Response;
 
 namespace Meltazo.Calibration.Valrevia.Presentation.UI
 {

@@ -1,6 +1,7 @@
 using System.Windows;
 using System.Windows.Controls;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
+using IView = Meltazo.Calibration.Valrevia.Infrastructure.Interfaces.IView;
 using System.Windows.Input;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph;
 using OxyPlot;

@@ -5,14 +5,14 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.EventHandlers;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
-using Meltazo.Calibration.Valrevia.Infrastructure.Libraries;
+//using Meltazo.Calibration.Valrevia.Infrastructure.Libraries;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Properties;
 using Microsoft.Practices.Prism.Events;
 using Microsoft.Practices.Prism.Regions;
-using Meltazo.UI.Icons.Response;
+//using Meltazo.UI.Icons.Response;
 using Meltazo.Calibration.Valrevia.Infrastructure;
 using Meltazo.Calibration.Valrevia.Presentation.UI.Controls;
-using Meltazo_Metrology.UiController;
+//using Meltazo_Metrology.UiController;
 using System.Windows.Interactivity;
 
 namespace Meltazo.Calibration.Valrevia.Presentation.UI.Views

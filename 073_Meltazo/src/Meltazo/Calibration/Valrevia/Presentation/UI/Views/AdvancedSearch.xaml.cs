@@ -3,7 +3,7 @@ using System.Windows.Controls;
 using Meltazo.Calibration.Valrevia.Infrastructure;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
-using Meltazo.Calibration.Valrevia.Presentation.UI.BusinessLogic;
+//using Meltazo.Calibration.Valrevia.Presentation.UI.BusinessLogic;
 
 
 namespace Meltazo.Calibration.Valrevia.Presentation.UI.Views

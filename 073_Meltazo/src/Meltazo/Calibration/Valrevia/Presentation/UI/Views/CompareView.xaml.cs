@@ -2,17 +2,18 @@ using System.Windows;
 using System.Windows.Controls;
 using Meltazo.Calibration.Valrevia.Infrastructure.EventHandlers;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
-using AcquireWPF;
-using CompareModule.Views;
+using IView = Meltazo.Calibration.Valrevia.Infrastructure.Interfaces.IView;
+//using AcquireWPF;
+//using CompareModule.Views;
 using OxyPlot;
 using OxyPlot.Wpf;
-using UILanguageManager;
+//using UILanguageManager;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
-using Meltazo.Calibration.Valrevia.Infrastructure.Properties;
+//using Meltazo.Calibration.Valrevia.Infrastructure.Properties;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Properties;
 using System.Windows.Interactivity;
 using Meltazo.Calibration.Valrevia.Infrastructure;
-using Meltazo.Calibration.Valrevia.Infrastructure.Library.CalibrationModelSimplification.Entities;
+//using Meltazo.Calibration.Valrevia.Infrastructure.Library.CalibrationModelSimplification.Entities;
 
 namespace Meltazo.Calibration.Valrevia.Presentation.UI.Views
 {

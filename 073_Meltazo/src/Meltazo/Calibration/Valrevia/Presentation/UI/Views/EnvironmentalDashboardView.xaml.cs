@@ -4,7 +4,7 @@ using Meltazo.Calibration.Valrevia.Infrastructure.EventHandlers;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using Microsoft.Practices.Prism.Events;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
-using Meltazo.Calibration.Valrevia.Infrastructure.Properties;
+//using Meltazo.Calibration.Valrevia.Infrastructure.Properties;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Properties;
 using Meltazo.Calibration.Valrevia.Infrastructure;
 using System.Windows.Interactivity;

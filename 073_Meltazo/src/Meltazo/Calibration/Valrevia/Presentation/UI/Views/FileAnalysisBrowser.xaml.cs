@@ -2,14 +2,14 @@ using System.Windows;
 using System.Windows.Controls;
 using Meltazo.Calibration.Valrevia.Infrastructure.EventHandlers;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
-using Meltazo.Calibration.Valrevia.Presentation.UI.BusinessLogic;
+//using Meltazo.Calibration.Valrevia.Presentation.UI.BusinessLogic;
 using Microsoft.Practices.Prism.Commands;
 using Microsoft.Practices.Prism.Events;
 using Microsoft.Practices.Prism.Regions;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
-using UILanguageManager;
-using AcquireWPF;
+//using UILanguageManager;
+//using AcquireWPF;
 using Meltazo.Calibration.Valrevia.Infrastructure;
 
 namespace Meltazo.Calibration.Valrevia.Presentation.UI.Views

@@ -8,11 +8,11 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using Microsoft.Practices.Prism.Commands;
 using Microsoft.Practices.Prism.Events;
 using Microsoft.Practices.Prism.Regions;
-using Meltazo.Calibration.Valrevia.Presentation.UI.Regions;
+//using Meltazo.Calibration.Valrevia.Presentation.UI.Regions;
 using Meltazo.UI.Icons;
-using Meltazo.UI.Icons.Response;
-using UILanguageManager;
-using Meltazo_Metrology.UiController;
+//using Meltazo.UI.Icons.Response;
+//using UILanguageManager;
+//using Meltazo_Metrology.UiController;
 
 namespace Meltazo.Calibration.Valrevia.Presentation.UI.Views
 {

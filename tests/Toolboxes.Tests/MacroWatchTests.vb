@@ -1,0 +1,99 @@
+Imports Vallerix.Cmm.Support.Toolbox.MacroDefinitions
+Imports Vallerix.Cmm.Support.Toolbox.Watch
+Imports Vallerix.Cmm.Support.Toolbox.PropertyViewer
+
+<Collection("host")>
+Public Class MacroWatchTests
+    Private ReadOnly host As HostFixture
+
+    Public Sub New(ByVal host As HostFixture)
+        Me.host = host
+    End Sub
+
+    ''' <summary>Runs the action while a timer closes the message boxes it shows; returns how many.</summary>
+    Private Shared Function ClosingMessageBoxes(ByVal action As Action) As Integer
+        Dim closed As Integer
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                   If f.GetType().Name.Contains("MessageBox") Then f.Close() : closed += 1
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            action()
+        Finally
+            t.Stop()
+        End Try
+        Return closed
+    End Function
+
+    Private Shared Function LoadMacros(ByVal text As String) As MacroDefinitions
+        Dim macros = HostFixture.Running(Of MacroDefinitions)()
+        Dim file = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(file, text)
+        HostFixture.Call_(macros, "LoadMacroFile", file)
+        Return macros
+    End Function
+
+    <Fact>
+    Public Sub MacroFileKeepsOnlyValidLines()
+        Dim macros = LoadMacros("Probe1 = p12 ; comment" & vbCrLf & "Bad = X12" & vbCrLf & "Long = P123456" & vbCrLf & "NoVar" & vbCrLf & "Twice,P12a" & vbCrLf & "Home=M100")
+        Assert.Equal("P12", macros.Macros("probe1 (p12)").Variable)
+        Assert.Equal("M100", macros.Macros("home (m100)").Variable)
+        Assert.False(macros.Macros.Keys.Any(Function(k) k.StartsWith("bad") OrElse k.StartsWith("long") OrElse k.StartsWith("twice") OrElse k.StartsWith("novar")))
+        Assert.Contains("Probe1 (P12)", CType(HostFixture.Field(macros, "loadFile_macrostrings"), List(Of String)))
+        ' A missing file is reported, not thrown.
+        Assert.Equal(1, ClosingMessageBoxes(Sub() HostFixture.Call_(macros, "LoadMacroFile", "/nonexistent.tbl")))
+    End Sub
+
+    <Fact>
+    Public Sub WatchAddsMacroPollsControllerSavesAndOpensWatchFiles()
+        LoadMacros("Speed = P1")
+        Dim watch = HostFixture.Running(Of ToolBoxViewWatch)()
+        watch.Service_Tsmi.PerformClick()
+        Assert.True(watch.Visible)
+        Dim tbAdd = CType(watch.Controls.Find("tbAdd", True)(0), TextBox)
+        Dim grid = CType(watch.Controls.Find("ListBoxViewWatch", True)(0), DataGridView)
+        ' The Watch looked the macro list up when the services were loaded.
+        Assert.Same(HostFixture.Running(Of MacroDefinitions)().MacroStringCollection, tbAdd.AutoCompleteCustomSource)
+        tbAdd.Text = "Speed (P1)"
+        CType(watch.Controls.Find("bAdd", True)(0), Button).PerformClick()
+        tbAdd.Text = "I10"
+        CType(watch.Controls.Find("bAdd", True)(0), Button).PerformClick()
+        Dim list = CType(grid.DataSource, DataItemList)
+        Assert.Equal(New String() {"P1", "I10"}, list.Select(Function(d) d.Variable).ToArray())
+        Assert.Equal("Speed (P1)", list(0).Name)
+        Assert.True(list.DataModified)
+        ' The dispatch thread asks the (OffLine) controller for every variable.
+        watch.Service_OnDispatchThread()
+        Assert.All(list, Sub(d) Assert.False(String.IsNullOrEmpty(d.Value)))
+        Dim file = IO.Path.GetTempFileName() & ".pswatch"
+        HostFixture.Call_(watch, "SaveFile", file)
+        Assert.False(list.DataModified)
+        HostFixture.Call_(watch, "CloseFile")
+        HostFixture.Call_(watch, "OpenFile", file)
+        list = CType(grid.DataSource, DataItemList)
+        Assert.Equal("Speed (P1)", list(0).Macro)
+        Assert.Equal("I10", list(1).Variable)
+        ' A malformed watch file is reported and keeps the list; a .WTB imports name=variable lines.
+        Dim bad = IO.Path.GetTempFileName() & ".pswatch"
+        IO.File.WriteAllText(bad, "<ArrayOfDataItem><DataItem>")
+        Assert.Equal(1, ClosingMessageBoxes(Sub() HostFixture.Call_(watch, "OpenFile", bad)))
+        Assert.Equal(2, CType(grid.DataSource, DataItemList).Count)
+        Dim wtb = IO.Path.GetTempFileName() & ".WTB"
+        IO.File.WriteAllText(wtb, "X=m12;x pos" & vbCrLf & "no pair" & vbCrLf & "m13=m13")
+        HostFixture.Call_(watch, "OpenFile", wtb)
+        list = CType(grid.DataSource, DataItemList)
+        Assert.Equal(New String() {"X (m12)", "m13"}, list.Select(Function(d) d.Name).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub SettingsItemShowsTheToolboxSettingsInTheViewer()
+        Dim watch = HostFixture.Running(Of ToolBoxViewWatch)()
+        watch.Service_TsmiSettings.PerformClick()
+        Dim viewer = HostFixture.Running(Of ToolBoxPropertyViewer)()
+        Assert.True(viewer.Visible)
+        Assert.Same(watch.Service_Settings, viewer.SelectedObject)
+    End Sub
+End Class
