@@ -17,6 +17,14 @@ Public Class RepContent
 
     Protected pDataCollection As List(Of Object)
 
+    Protected Shared source As String = Report.source
+
+    ''' <summary>
+    ''' Names of the gathered items of the last CreateDataItemSetMoves/CreateDataItemSetTunning:
+    ''' commanded and actual position, commanded and actual velocity, and M84 (move-phase marks).
+    ''' </summary>
+    Protected dicp, diap, dicv, diav, dim84 As String
+
     Public Event NextContent(ByVal sender As IReportContent, ByRef e As EventArgs) Implements IReportContent.NextContent
     Public Event NextMotor(ByVal sender As IReportContent, ByRef e As EventArgs) Implements IReportContent.NextMotor
     Public Event BackMotor(ByVal sender As IReportContent, ByRef e As EventArgs) Implements IReportContent.BackMotor
@@ -60,6 +68,38 @@ Public Class RepContent
             ' After the page is shown, so that its buttons can be clicked.
             If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf DoJobs)) Else DoJobs()
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Makes the data item set setName the gathered one: the selected axis's commanded and actual
+    ''' position and velocity and M84, named after prefix. Position registers count 1/(Ix08*32) and
+    ''' velocity registers 1/(Ix09*32) of a count; scale is the length of a count in unit.
+    ''' </summary>
+    Protected Sub CreateDataItemSetMoves(ByVal setName As String, ByVal prefix As String, ByVal unit As String, ByVal scale As Double, ByVal ip08 As Integer, ByVal iv08 As Integer)
+        Dim regs As BrileLin.Driver.IMotorRegisters = TalkCmc.Controller.MemoryMap.MotorRegisters
+        Dim m As Short = CShort(pAxis)
+        Dim pf As Double = scale / (System.Math.Max(ip08, 1) * 32)
+        Dim vf As Double = scale / (System.Math.Max(iv08, 1) * 32)
+        dicp = prefix & " cmd pos"
+        diap = prefix & " act pos"
+        dicv = prefix & " cmd vel"
+        diav = prefix & " act vel"
+        dim84 = prefix & " M84"
+        Dim items As BrileLin.Driver.DataItemSet = BrileLin.Driver.DataItemSet.Create(setName)
+        items.Add(dicp, regs.Present_desired_position(m), 0, pf, unit, "ms", 0, True, False, Color.Blue)
+        items.Add(diap, regs.Present_actual_position(m), 0, pf, unit, "ms", 1, True, False, Color.Red)
+        items.Add(dicv, regs.Present_desired_velocity(m), 0, vf, unit, "ms", 2, True, False, Color.Green)
+        items.Add(diav, regs.Present_actual_velocity(m), 0, vf, unit, "ms", 3, True, False, Color.Orange)
+        items.Add(dim84, TalkCmc.Controller.MemoryMap("M84"), 0, 1, "", "ms", 4, True, False, Color.Gray)
+        TalkDG.DataItemSetSelected = items
+    End Sub
+
+    ''' <summary>
+    ''' The set of a tuning run: as CreateDataItemSetMoves, velocities scaled like positions (the
+    ''' caller gives Ix08 only).
+    ''' </summary>
+    Protected Sub CreateDataItemSetTunning(ByVal setName As String, ByVal prefix As String, ByVal unit As String, ByVal scale As Double, ByVal ip08 As Integer)
+        CreateDataItemSetMoves(setName, prefix, unit, scale, ip08, ip08)
     End Sub
 
     Private Sub DoJobs()

@@ -309,7 +309,7 @@ Partial Public Class Report
 
     Private Sub wNavigationBar_CloseClick() Handles wNavigationBar.CloseClick
         If Not wActual Is Nothing Then
-            wActual.Unload()
+            wActual.Unload(False)
         End If
         Me.Hide()
     End Sub
@@ -331,7 +331,7 @@ Partial Public Class Report
         ' form is hidden.
         If pointer + 1 > wPointers.Count - 1 Then
             If Not wActual Is Nothing Then
-                wActual.Unload()
+                wActual.Unload(False)
             End If
             Me.Hide()
         Else
@@ -374,9 +374,9 @@ Partial Public Class Report
             wToolBoxChart = mToolBoxCharts(category)
             wToolBoxChart.SetData(category, subCategory, serieslist, plot_name)
         Else
-            ' The polar check is made only when the window is created. Later data for the same
-            ' category keeps this setting.
-            wToolBoxChart = New ToolBoxChart(Not (TalkDg.DataItemSetSelected.PlotType = PlotTypes.Polar))
+            ' 030's PlotTypes has no Polar type: every set it gathers is sampled, so FFT stays
+            ' available.
+            wToolBoxChart = New ToolBoxChart(True)
             wToolBoxChart.MdiParent = Me.MdiParent
             wToolBoxChart.SetData(category, subCategory, serieslist, plot_name)
             ' The entry is removed again in DataChart_FormClosed only when the chart's Text equals

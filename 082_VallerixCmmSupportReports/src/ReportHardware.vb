@@ -123,6 +123,6 @@ Public Class ReportHardware
         Exit Sub
     End Sub
     Private Sub ChangeEmergencyMode()
-        TalkCmc.Mode = Driver.Devices.CmcModes.Special
+        TalkCmc.Mode = Driver.Devices.CmcModes.Emergency
     End Sub
 End Class

@@ -37,7 +37,7 @@ Public Class ReportHardwareData
         Get
             ' The setting is read on every get, so a changed value shows at the next display
             ' without a new query.
-            Return "#0." & New String(CChar("0"), Math.Max(0, ServiceSettings.Default.DecimalPlacesPowerSupply))
+            Return "#0." & New String(CChar("0"), System.Math.Max(0, ServiceSettings.Default.DecimalPlacesPowerSupply))
         End Get
     End Property
 
@@ -46,7 +46,7 @@ Public Class ReportHardwareData
     ''' </summary>
     Private ReadOnly Property FormatTemperature() As String
         Get
-            Return "#0." & New String(CChar("0"), Math.Max(0, ServiceSettings.Default.DecimalPlacesTemperature))
+            Return "#0." & New String(CChar("0"), System.Math.Max(0, ServiceSettings.Default.DecimalPlacesTemperature))
         End Get
     End Property
 
@@ -55,7 +55,7 @@ Public Class ReportHardwareData
     ''' </summary>
     Private ReadOnly Property FormatFrequency() As String
         Get
-            Return "#0." & New String(CChar("0"), Math.Max(0, ServiceSettings.Default.DecimalPlacesFrequency))
+            Return "#0." & New String(CChar("0"), System.Math.Max(0, ServiceSettings.Default.DecimalPlacesFrequency))
         End Get
     End Property
 

@@ -81,6 +81,6 @@ Public Class ReportMachine
         Exit Sub
     End Sub
     Private Sub ChangeEmergencyMode()
-        TalkCmc.Mode = Cmm.Driver.Devices.CmcModes.Special
+        TalkCmc.Mode = Cmm.Driver.Devices.CmcModes.Emergency
     End Sub
 End Class

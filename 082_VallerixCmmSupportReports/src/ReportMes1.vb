@@ -47,7 +47,7 @@ Public Class ReportMes1
 
         ' VB evaluates And before Or, so this reads as (C with the rotary option enabled) or W or
         ' D. Any of these is handled as a rotary axis.
-        If pAxis = CmcAxes.C And TalkCmc.Options.Rotary.RotEnable Or pAxis = CmcAxes.W Or pAxis = CmcAxes.D Then
+        If pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable Or pAxis = CmcAxes.W Or pAxis = CmcAxes.D Then
             Me.rotaryFlag = True
         Else
             Me.rotaryFlag = False
@@ -183,7 +183,7 @@ Public Class ReportMes1
         If Me.rotaryFlag Then
 
             ' Among rotary axes only C is plotted in revolutions; W and D are plotted in degrees.
-            If pAxis = CmcAxes.C Then
+            If pAxis = CmcAxes.R Then
                 plotUnit = "rev"
             Else
                 plotUnit = "deg"
@@ -195,7 +195,7 @@ Public Class ReportMes1
             plotUnit = "mm"
         End If
 
-        TalkCmc.Controller.SendCtrlChar(CtrlChars.SOH)
+        TalkCmc.Controller.Send(Chr(CtrlChars.A))
 
         Dim plot_annot As String = Nothing
 
@@ -247,7 +247,7 @@ Public Class ReportMes1
             Case Me.TabPageRamp.Name
                 ' A rotary-enabled C axis leaves here before any parameter or trajectory is sent,
                 ' so nothing is gathered or stored for it.
-                If pAxis = CmcAxes.C And TalkCmc.Options.Rotary.RotEnable Then
+                If pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable Then
                     Exit Sub
                 Else
                     'Calculate max and min move acceleration and velocity
@@ -286,18 +286,18 @@ Public Class ReportMes1
 
                     ' For example, tempVel = 100 and ValiScale = 0.001 give 100 / 1 = 100 for
                     ' Ixx16. The acceleration is divided by a further factor of 1000.
-                    Axis.Collection(motor).Ixx16MaximumProgramVelocity = velScaled10_11
-                    Axis.Collection(motor).Ixx17MaximumProgramAcceleration = acc10_11
+                    TalkCmc.Axes(motor).Ixx16MaximumProgramVelocity = velScaled10_11
+                    TalkCmc.Axes(motor).Ixx17MaximumProgramAcceleration = acc10_11
 
                     ' The values are read back from the axis, and these read-back values are what
                     ' the twin motor receives.
-                    velScaled10_11 = Axis.Collection(motor).Ixx16MaximumProgramVelocity
-                    acc10_11 = Axis.Collection(motor).Ixx17MaximumProgramAcceleration
+                    velScaled10_11 = TalkCmc.Axes(motor).Ixx16MaximumProgramVelocity
+                    acc10_11 = TalkCmc.Axes(motor).Ixx17MaximumProgramAcceleration
 
 
                     If twin_motor <> CmcMotors.None AndAlso wtd.TwinDriveEnabled Then
-                        Axis.Collection(twin_motor).Ixx16MaximumProgramVelocity = velScaled10_11
-                        Axis.Collection(twin_motor).Ixx17MaximumProgramAcceleration = acc10_11
+                        TalkCmc.Axes(twin_motor).Ixx16MaximumProgramVelocity = velScaled10_11
+                        TalkCmc.Axes(twin_motor).Ixx17MaximumProgramAcceleration = acc10_11
                     End If
 
 
@@ -313,7 +313,7 @@ Public Class ReportMes1
                             ' increase maximum velocity and programm acceleration for this move only
                             If mes1Vel_Linear_10Percent > tempVel Then
                                 velScaled10_11 = mes1Vel_Linear_10Percent / (ValiScale * 1000)
-                                Axis.Collection(motor).Ixx16MaximumProgramVelocity = velScaled10_11
+                                TalkCmc.Axes(motor).Ixx16MaximumProgramVelocity = velScaled10_11
                                 tempVel = mes1Vel_Linear_10Percent
                             End If
                             ' After 'Yes', moveVel stays at the desired velocity, and Ixx16 is
@@ -350,7 +350,7 @@ Public Class ReportMes1
                         vr = MsgBox("The calculated move distance by the velocity and acceleration set in report settings is greater than the moves distance range. Do you want to move and increase the moves distance range?" + vbCrLf + "Move distance = " & Dp & "[" & plotUnit & "]" + vbCrLf + vbCrLf + "'Cancel' to abort move.", _
                                                     MsgBoxStyle.Question + MsgBoxStyle.OkCancel, Report.source + "-Report " + Title)
                         If vr = MsgBoxResult.Ok Then
-                            If pAxis = CmcAxes.C And TalkCmc.Options.Rotary.RotEnable Then
+                            If pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable Then
                                 ServiceSettings.Default.DistanceRangeRotary = Dp
                             Else
                                 ServiceSettings.Default.DistanceRangeLinear = Dp
@@ -767,7 +767,7 @@ Public Class ReportMes1
 
 
 
-            If pAxis = CmcAxes.C And TalkCmc.Options.Rotary.RotEnable Then
+            If pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable Then
                 pData.DistanceRotary = Dp
                 pData.VelocityRotary = moveVel
                 pData.AccelerationRotary = pe
@@ -817,7 +817,7 @@ Public Class ReportMes1
                     pData.PosMinPc1Z = xB
                     pData.PosMaxNc1Z = xC
                     pData.PosMinNc1Z = xD
-                Case CmcAxes.C
+                Case CmcAxes.R
                     pData.CsvR = chartPosData
                     pData.VelImageR = vImage
                     pData.VelMaxPc1R = vA

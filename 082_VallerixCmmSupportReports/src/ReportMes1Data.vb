@@ -16,7 +16,7 @@ Public Class ReportMes1Data
       Dim digits As Integer = ServiceSettings.Default.DecimalPlacesTimeResponse
       ' The "#0" part always keeps at least one integer digit, so 0.25 formats as "0.25" rather
       ' than ".25".
-      Return "#0." & New String("0"c, Math.Max(0, digits))
+      Return "#0." & New String("0"c, System.Math.Max(0, digits))
     End Get
   End Property
   ''' <summary>

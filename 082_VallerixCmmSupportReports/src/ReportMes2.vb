@@ -28,7 +28,7 @@ Public Class ReportMes2
         ReadValues()
         ' R4 counts as rotary only with the rotary option enabled. R9 and R10 always count as
         ' rotary. The flag decides only the unit name in OnStart.
-        If (Me.pAxis = TalkCmc.AxisR4 And TalkCmc.Options.Rotary.RotEnable = True) Or Me.pAxis = TalkCmc.AxisR9 Or Me.pAxis = TalkCmc.AxisR10 Then
+        If (Me.pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable = True) Or Me.pAxis = CmcAxes.D Or Me.pAxis = CmcAxes.E Then
             rotaryFlag = True
         Else
             rotaryFlag = False
@@ -119,7 +119,7 @@ Public Class ReportMes2
         ratio = TalkCmc.Motors.Item(motor).ScaleRes
         If Me.rotaryFlag = True Then
             ' Rotary R4 is measured in revolutions and R9/R10 in degrees. Linear axes are in mm.
-            If Me.pAxis = TalkCmc.AxisR4 Then
+            If Me.pAxis = CmcAxes.R Then
                 axisName = "rev"
             Else
                 axisName = "deg"
@@ -128,7 +128,7 @@ Public Class ReportMes2
             axisName = "mm"
         End If
 
-        TalkCmc.Controller.SendCtrlChar(CtrlChars.Clear)
+        TalkCmc.Controller.Send(Chr(CtrlChars.X))
         Dim postname As String = Nothing
 
         Dim brakeRelease, brakeClose As String
@@ -183,7 +183,7 @@ Public Class ReportMes2
 
                 ' An R4 axis with the rotary option ends the start here, before any move or
                 ' download. R9 and R10 take the linear branch and use the linear distance range.
-                If (Me.pAxis = TalkCmc.AxisR4 And TalkCmc.Options.Rotary.RotEnable = True) Then 'rotary
+                If (Me.pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable = True) Then 'rotary
                     Exit Sub
                 Else 'linear
                     ixx6max = TalkCmc.Modes.CNC.MeasuringVelocityMaximum
@@ -217,15 +217,15 @@ Public Class ReportMes2
 
                     ' The limits are written and then read back, so the twin receives the values
                     ' as the main axis stored them, not the computed ones.
-                    Axis.Collection(Me.motor).Ixx16MaximumProgramVelocity = ixx16maxrev
-                    Axis.Collection(Me.motor).Ixx17MaximumProgramAcceleration = ixx17maxrev
-                    ixx16maxrev = Axis.Collection(Me.motor).Ixx16MaximumProgramVelocity
-                    ixx17maxrev = Axis.Collection(Me.motor).Ixx17MaximumProgramAcceleration
+                    TalkCmc.Axes(Me.motor).Ixx16MaximumProgramVelocity = ixx16maxrev
+                    TalkCmc.Axes(Me.motor).Ixx17MaximumProgramAcceleration = ixx17maxrev
+                    ixx16maxrev = TalkCmc.Axes(Me.motor).Ixx16MaximumProgramVelocity
+                    ixx17maxrev = TalkCmc.Axes(Me.motor).Ixx17MaximumProgramAcceleration
 
                     If twin_motor Then
                         If wtd.TwinDriveEnabled = True Then
-                            Axis.Collection(twin_motor).Ixx16MaximumProgramVelocity = ixx16maxrev
-                            Axis.Collection(twin_motor).Ixx17MaximumProgramAcceleration = ixx17maxrev
+                            TalkCmc.Axes(twin_motor).Ixx16MaximumProgramVelocity = ixx16maxrev
+                            TalkCmc.Axes(twin_motor).Ixx17MaximumProgramAcceleration = ixx17maxrev
                         End If
                     End If
 
@@ -244,7 +244,7 @@ Public Class ReportMes2
                         If resp = MsgBoxResult.Yes Then
                             If httrapvel > ixx16max Then
                                 ixx16maxrev = httrapvel / (ratio * 1000)
-                                Axis.Collection(Me.motor).Ixx16MaximumProgramVelocity = ixx16maxrev
+                                TalkCmc.Axes(Me.motor).Ixx16MaximumProgramVelocity = ixx16maxrev
                                 ixx16max = httrapvel
                             End If
                             ixx6max = httrapvel
@@ -284,7 +284,7 @@ Public Class ReportMes2
                                   MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, source & "-Report " & Me.Title)
 
                         If resp = MsgBoxResult.Ok Then
-                            If Me.pAxis = TalkCmc.AxisR4 And TalkCmc.Options.Rotary.RotEnable = True Then 'rotary
+                            If Me.pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable = True Then 'rotary
                                 ServiceSettings.Default.DistanceRangeRotary = finalposition
                             Else
                                 ServiceSettings.Default.DistanceRangeLinear = finalposition
@@ -304,7 +304,7 @@ Public Class ReportMes2
                     ' BrakeDelay.
                     time_pvt = (2 * accdectime + 2 * racctime + vmaxtime) * 1000 * 2 + 2 * wbs.BrakeDelay
 
-                    pvtreportfile = New StreamReader(New IO.MemoryStream(My.Resources.Report_Pos_PVT))
+                    pvtreportfile = New StreamReader(New System.IO.MemoryStream(My.Resources.Report_Pos_PVT))
                     pvtfile = New MemoryStream
                     pvtfilewriter = New StreamWriter(pvtfile)
                     While pvtreportfile.EndOfStream = False
@@ -368,17 +368,17 @@ Public Class ReportMes2
                 ReDim twin_param(max)
                 For i As Integer = 1 To max
                     ' A Send of "#i->" returns motor i's current definition.
-                    twin_param(i) = TalkCmc.Controller.Send("&" & c_program_motors_define & "#" & (i) & "->")
+                    twin_param(i) = TalkCmc.Controller.Send("&" & cs & "#" & (i) & "->")
                 Next
-                TalkCmc.Controller.Send("&" & c_program_motors_define & "UNDEFINE")
-                TalkCmc.Controller.Send("&" & c_program_motors_define & "A")
+                TalkCmc.Controller.Send("&" & cs & "UNDEFINE")
+                TalkCmc.Controller.Send("&" & cs & "A")
                 ' The motor is defined as X with scale 1/ratio, so program positions are in axis
                 ' units. Example: ratio 2000 gives 0.0005.
-                TalkCmc.Controller.Send("&" & c_program_motors_define & "#" _
+                TalkCmc.Controller.Send("&" & cs & "#" _
                                         & CStr(pAxis) & "->" & TalkCmc.Controller.DoubleToString(1 / ratio) & "X")
                 If twin_motor Then
                     If wtd.TwinDriveEnabled = True Then
-                        TalkCmc.Controller.Send("&" & c_program_motors_define & "#" _
+                        TalkCmc.Controller.Send("&" & cs & "#" _
                                     & CStr(twin_pAxis) & "->" & TalkCmc.Controller.DoubleToString(1 / ratio) & "X")
                     End If
                 End If
@@ -395,7 +395,7 @@ Public Class ReportMes2
         ' disable PLC 11, which is enabled again after recording.
         If swver >= 30 Then 'controller software version 3.0 or higher
             Select Case pAxis
-                Case TalkCmc.AxisR9, TalkCmc.AxisR10
+                Case CmcAxes.D, CmcAxes.E
                     TalkCmc.Controller.Send("P981=0enableplc23")
                     System.Threading.Thread.Sleep(3000) 'wait 3 seconds
                 Case Else
@@ -418,7 +418,7 @@ Public Class ReportMes2
         End If
 
         ' Feed override of the motor definition coordinate system is set to 100 %.
-        TalkCmc.Controller.Send("&" & c_program_motors_define & "%100")
+        TalkCmc.Controller.Send("&" & cs & "%100")
 
         TalkCmc.Controller.SendAssignment("M603", 1)
 
@@ -434,9 +434,9 @@ Public Class ReportMes2
                 If swver >= 30 Then 'controller software version 3.0 or higher
                     ' From version 3.0 the program is started with "ABR900". Older controllers use
                     ' "B900R GAT".
-                    TalkDG.Gather(AddressOf talkDG_GatherDataCallBack, "&" & c_program_motors_define & "ABR900", "P899", "1", "0", "3", AddressOf talkDG_GatherAbort)
+                    TalkDG.Gather(AddressOf talkDG_GatherDataCallBack, "&" & cs & "ABR900", "P899", "1", "0", "3", AddressOf talkDG_GatherAbort)
                 Else
-                    TalkDG.Gather(AddressOf talkDG_GatherDataCallBack, "&" & c_program_motors_define & "B900R GAT", "P899", "1", "0", "3", AddressOf talkDG_GatherAbort)
+                    TalkDG.Gather(AddressOf talkDG_GatherDataCallBack, "&" & cs & "B900R GAT", "P899", "1", "0", "3", AddressOf talkDG_GatherAbort)
                 End If
 
         End Select
@@ -459,9 +459,9 @@ Public Class ReportMes2
         ' point either way.
         If abr_multiple Then
             If max > 0 Then
-                TalkCmc.Controller.Send("&" & c_program_motors_define & "UNDEFINE")
+                TalkCmc.Controller.Send("&" & cs & "UNDEFINE")
                 For i As Integer = 1 To max
-                    TalkCmc.Controller.Send("&" & c_program_motors_define & "#" _
+                    TalkCmc.Controller.Send("&" & cs & "#" _
                                     & CStr(i) & "->" & twin_param(i))
                 Next
             End If
@@ -679,7 +679,7 @@ Public Class ReportMes2
 
             Next
 
-            If pAxis = TalkCmc.AxisR4 And TalkCmc.Options.Rotary.RotEnable = True Then 'rotary
+            If pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable = True Then 'rotary
                 pData.DistanceRotary = finalposition
                 pData.VelocityRotary = finalvelocity
                 pData.AccelerationRotary = finalacceleration
@@ -693,7 +693,7 @@ Public Class ReportMes2
             ' fields. For other axes the charts and CSV data are built but not kept.
             Select Case pAxis
 
-                Case TalkCmc.AxisX1
+                Case CmcAxes.X
 
                     pData.CsvX = csvdata
                     'plot velocity data AxisX
@@ -710,7 +710,7 @@ Public Class ReportMes2
                     pData.PosMaxNc1X = pc1max
                     pData.PosMinNc1X = pc1min
 
-                Case TalkCmc.AxisX2
+                Case CmcAxes.Y
 
                     pData.CsvY = csvdata
                     'plot velocity data AxisY
@@ -727,7 +727,7 @@ Public Class ReportMes2
                     pData.PosMaxNc1Y = pc1max
                     pData.PosMinNc1Y = pc1min
 
-                Case TalkCmc.AxisX3
+                Case CmcAxes.Z
 
                     pData.CsvZ = csvdata
                     'plot velocity data AxisZ
@@ -744,7 +744,7 @@ Public Class ReportMes2
                     pData.PosMaxNc1Z = pc1max
                     pData.PosMinNc1Z = pc1min
 
-                Case TalkCmc.AxisR4
+                Case CmcAxes.R
 
                     pData.CsvR = csvdata
                     'plot velocity data AxisR
@@ -772,7 +772,7 @@ Public Class ReportMes2
             If TalkCmc.SoftwareVersion >= 30 Then
                 ' Axes up to R4 close both the velocity and the position loop, including the twin
                 ' when one is enabled. Axes above R4 close only the position loop.
-                If Me.pAxis <= TalkCmc.AxisR4 Then
+                If Me.pAxis <= CmcAxes.R Then
                     TalkCmc.Controller.Send("#" & CStr(vAxis) & "J/#" & CStr(pAxis) & "J/")
                     If Not wtd Is Nothing Then
                         If Not twin_pAxis = Nothing And wtd.TwinDriveEnabled = True Then

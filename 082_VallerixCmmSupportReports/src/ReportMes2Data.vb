@@ -19,7 +19,7 @@ Public Class ReportMes2Data
             ' Math.Max keeps a negative setting from reaching New String, which throws for a
             ' negative count. A setting of 0 or below gives "#0.", so values format with no
             ' decimal digits.
-            Return "#0." & New String("0", Math.Max(0, ServiceSettings.Default.DecimalPlacesTimeResponse))
+            Return "#0." & New String("0", System.Math.Max(0, ServiceSettings.Default.DecimalPlacesTimeResponse))
         End Get
     End Property
 

@@ -35,7 +35,7 @@ Partial Public Class ReportPos1
         ' rotaryFlag is true for R only with the rotary option, and always for Ap and At. It only
         ' selects the unit text.
         If ((Me.pAxis = CmcAxes.R) And (TalkCmc.Options.Rotary.RotEnable)) _
-        Or (Me.pAxis = CmcAxes.Ap) Or (Me.pAxis = CmcAxes.At) Then
+        Or (Me.pAxis = CmcAxes.D) Or (Me.pAxis = CmcAxes.E) Then
             Me.rotaryFlag = True
         Else
             Me.rotaryFlag = False
@@ -155,7 +155,7 @@ Partial Public Class ReportPos1
             v_unit = "mm"
         End If
 
-        TalkCmc.Controller.SendCtrlChar(CtrlChars.BeginText)
+        TalkCmc.Controller.Send(Chr(CtrlChars.B))
         Dim v As Double
         Dim d As Double
         Dim f_no As Single
@@ -258,16 +258,16 @@ Partial Public Class ReportPos1
                 'Set max vel and acc
                 velocity_aps = vel_max / (resConvFactor * 1000)         'user unit/ms to user unit/s 
                 acceleration_aps = acc_max / (resConvFactor * 1000000)  'user unit/ms/ms to user unit/s/s
-                Axis.Collection(Me.motor).Ixx16MaximumProgramVelocity = velocity_aps
-                Axis.Collection(Me.motor).Ixx17MaximumProgramAcceleration = acceleration_aps
+                TalkCmc.Axes(Me.motor).Ixx16MaximumProgramVelocity = velocity_aps
+                TalkCmc.Axes(Me.motor).Ixx17MaximumProgramAcceleration = acceleration_aps
                 ' The main axis value is read back so that the twin receives the same value the
                 ' main axis holds, not the local result.
-                velocity_aps = Axis.Collection(Me.motor).Ixx16MaximumProgramVelocity
-                acceleration_aps = Axis.Collection(Me.motor).Ixx17MaximumProgramAcceleration
+                velocity_aps = TalkCmc.Axes(Me.motor).Ixx16MaximumProgramVelocity
+                acceleration_aps = TalkCmc.Axes(Me.motor).Ixx17MaximumProgramAcceleration
                 'Setting twin max vel and acc
                 If (Me.twin_motor <> 0) AndAlso (wtd.TwinDriveEnabled = True) Then
-                    Axis.Collection(Me.twin_motor).Ixx16MaximumProgramVelocity = velocity_aps
-                    Axis.Collection(Me.twin_motor).Ixx17MaximumProgramAcceleration = acceleration_aps
+                    TalkCmc.Axes(Me.twin_motor).Ixx16MaximumProgramVelocity = velocity_aps
+                    TalkCmc.Axes(Me.twin_motor).Ixx17MaximumProgramAcceleration = acceleration_aps
                 End If
 
                 velocity_global = velocity_value
@@ -284,7 +284,7 @@ Partial Public Class ReportPos1
                         If velocity_value > vel_max Then
                             'I change here just vel because acc is fine
                             velocity_aps = velocity_value / (resConvFactor * 1000)
-                            Axis.Collection(Me.motor).Ixx16MaximumProgramVelocity = velocity_aps
+                            TalkCmc.Axes(Me.motor).Ixx16MaximumProgramVelocity = velocity_aps
                             'With new pos trajectory, here tww values changed therefore is why acc_max is needed. With this you can be aware to dont change acc_max value
                             vel_max = velocity_value 'increase vel_max to this value
                         End If
@@ -333,8 +333,8 @@ Partial Public Class ReportPos1
                 ' doubled, plus two brake delays. With the numbers above: (0.4+0.1+0.5)·1000·2 =
                 ' 2000, plus 2·BrakeDelay. It stays 0 when no tab case runs.
                 f_no = ((2 * traj_dist_move) + (2 * traj_t2) + traj_t1) * 1000 * 2 + (2 * wbs.BrakeDelay)
-                Dim PVTprog As New StreamReader(New IO.MemoryStream(My.Resources.Report_Pos_PVT))
-                Dim myData As New IO.MemoryStream
+                Dim PVTprog As New StreamReader(New System.IO.MemoryStream(My.Resources.Report_Pos_PVT))
+                Dim myData As New System.IO.MemoryStream
 
                 Dim myStrm As New StreamWriter(myData)
                 Dim line As String
@@ -394,17 +394,17 @@ Partial Public Class ReportPos1
             If (thrmax > 0) Then
                 ReDim dipv1n(thrmax)
                 For th As Integer = 1 To thrmax
-                    dipv1n(th) = TalkCmc.Controller.Send("&" & Functions.blockname & "#" & th & "->")
+                    dipv1n(th) = TalkCmc.Controller.Send("&" & cs & "#" & th & "->")
                 Next th
-                TalkCmc.Controller.Send("&" & Functions.blockname & "UNDEFINE")
-                TalkCmc.Controller.Send("&" & Functions.blockname & "A")
+                TalkCmc.Controller.Send("&" & cs & "UNDEFINE")
+                TalkCmc.Controller.Send("&" & cs & "A")
 
 
                 ' Only the tested axis, and the twin when enabled, is mapped to X, with scale
                 ' 1/resConvFactor. Example: resConvFactor 0.001 gives 1000X.
-                TalkCmc.Controller.Send("&" & Functions.blockname & "#" & Me.pAxis & "->" & TalkCmc.Controller.DoubleToString(1.0 / resConvFactor) & "X")
+                TalkCmc.Controller.Send("&" & cs & "#" & Me.pAxis & "->" & TalkCmc.Controller.DoubleToString(1.0 / resConvFactor) & "X")
                 If (Me.twin_motor <> 0) AndAlso (wtd.TwinDriveEnabled = True) Then
-                    TalkCmc.Controller.Send("&" & Functions.blockname & "#" & Me.twin_pAxis & "->" & TalkCmc.Controller.DoubleToString(1.0 / resConvFactor) & "X")
+                    TalkCmc.Controller.Send("&" & cs & "#" & Me.twin_pAxis & "->" & TalkCmc.Controller.DoubleToString(1.0 / resConvFactor) & "X")
                 End If
             End If
         End If
@@ -415,7 +415,7 @@ Partial Public Class ReportPos1
 
         If (swver >= 30) Then
             Select Case Me.pAxis
-                Case CmcAxes.Ap, CmcAxes.At
+                Case CmcAxes.D, CmcAxes.E
                     TalkCmc.Controller.Send("P981=0enableplc23")
                     System.Threading.Thread.Sleep(3000)
                 Case Else
@@ -431,7 +431,7 @@ Partial Public Class ReportPos1
                 TalkCmc.Controller.Send("#" & CInt(Me.twin_pAxis) & "J/")
             End If
         End If
-        TalkCmc.Controller.Send("&" & Functions.blockname & "%100")
+        TalkCmc.Controller.Send("&" & cs & "%100")
         ' M603 is 1 only during the gather. It is cleared right after the wait.
         TalkCmc.Controller.SendAssignment("M603", 1.0)
         ' These are cleared so that the wait loop below ends only on a result from this gather,
@@ -442,9 +442,9 @@ Partial Public Class ReportPos1
         Select Case Me.TabControlTrajectory.SelectedTab.Name
             Case TabPageRamp.Name
                 If (swver >= 30) Then
-                    TalkDG.Gather(AddressOf talkDG_GatherDataCallBack, "&" & Functions.blockname & "ABR900", "P899", "1", "0", "3", AddressOf talkDG_GatherAbort)
+                    TalkDG.Gather(AddressOf talkDG_GatherDataCallBack, "&" & cs & "ABR900", "P899", "1", "0", "3", AddressOf talkDG_GatherAbort)
                 Else
-                    TalkDG.Gather(AddressOf talkDG_GatherDataCallBack, "&" & Functions.blockname & "B900R GAT", "P899", "1", "0", "3", AddressOf talkDG_GatherAbort)
+                    TalkDG.Gather(AddressOf talkDG_GatherDataCallBack, "&" & cs & "B900R GAT", "P899", "1", "0", "3", AddressOf talkDG_GatherAbort)
                 End If
         End Select
 
@@ -462,9 +462,9 @@ Partial Public Class ReportPos1
             If (thrmax > 0) Then
                 ' This restores the definitions saved above. It runs only under the same
                 ' programLoaded and thrmax conditions as the save.
-                TalkCmc.Controller.Send("&" & Functions.blockname & "UNDEFINE")
+                TalkCmc.Controller.Send("&" & cs & "UNDEFINE")
                 For th As Integer = 1 To thrmax
-                    TalkCmc.Controller.Send("&" & Functions.blockname & "#" & th & "->" & dipv1n(th))
+                    TalkCmc.Controller.Send("&" & cs & "#" & th & "->" & dipv1n(th))
                 Next th
             End If
         End If

@@ -99,7 +99,7 @@ Public Class ReportPos1Data
         Get
             ' The leading "#0" keeps at least one digit before the separator, so 0.5 formats
             ' as "0.5" and not ".5".
-            Return "#0." & New String("0"c, Math.Max(0, ServiceSettings.Default.DecimalPlacesTimeResponse))
+            Return "#0." & New String("0"c, System.Math.Max(0, ServiceSettings.Default.DecimalPlacesTimeResponse))
         End Get
     End Property
 

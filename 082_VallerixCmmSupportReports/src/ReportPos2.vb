@@ -44,7 +44,7 @@ Partial Public Class ReportPos2
         ReadValues()
         ' ROT counts as rotary only with the rotary option enabled; A1 and B1 always do. The flag
         ' picks "rev", "deg" or "mm" in OnStart.
-        If (pAxis = CmcAxes.ROT And TalkCmc.Options.Rotary.RotEnable) Or pAxis = CmcAxes.A1 Or pAxis = CmcAxes.B1 Then
+        If (pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable) Or pAxis = CmcAxes.D Or pAxis = CmcAxes.E Then
             rotaryFlag = True
         Else
             rotaryFlag = False
@@ -134,7 +134,7 @@ Partial Public Class ReportPos2
         Dim sc As Double = TalkCmc.Motors.Item(motor).ScaleRes
         Dim unit As String
         If rotaryFlag Then
-            If pAxis = CmcAxes.ROT Then
+            If pAxis = CmcAxes.R Then
                 unit = "rev"
             Else
                 unit = "deg"
@@ -142,7 +142,7 @@ Partial Public Class ReportPos2
         Else
             unit = "mm"
         End If
-        TalkCmc.Controller.SendCtrlChar(CtrlChars.Esc)
+        TalkCmc.Controller.Send(Chr(27))
         Dim mtext As String = Nothing
         Dim chartTitle As String = Title & " " & TalkCmc.Motors.Item(pAxis).Name & " Axis"
         brakeClose = ""
@@ -226,7 +226,7 @@ Partial Public Class ReportPos2
                 ' ROT uses the rotary option limits only when the rotary option is enabled. A1 and
                 ' B1 take the linear CNC limits and the linear settings, though their unit is
                 ' "deg".
-                If pAxis = CmcAxes.ROT And TalkCmc.Options.Rotary.RotEnable Then
+                If pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable Then
                     velmm = TalkCmc.Options.Rotary.CNCPositioningVelocityMaximum
                     accmm = TalkCmc.Options.Rotary.CNCPositioningAccelerationMaximum
 
@@ -266,7 +266,7 @@ Partial Public Class ReportPos2
                 ' Converts units/s and units/s² into per-ms and per-ms² scaled by ScaleRes.
                 ' Example: sc = 0.0001 and mavel = 500 give spm = 500 / 0.1 = 5000.
                 msp = maa / (sc * 1000000)
-                With Axis.Collection.Item(motor)
+                With TalkCmc.Axes.Item(motor)
                     .Ixx16MaximumProgramVelocity = spm
                     .Ixx17MaximumProgramAcceleration = msp
 
@@ -279,7 +279,7 @@ Partial Public Class ReportPos2
 
                 If twin_motor <> 0 Then
                     If wtd.TwinDriveEnabled Then
-                        With Axis.Collection.Item(twin_motor)
+                        With TalkCmc.Axes.Item(twin_motor)
                             .Ixx16MaximumProgramVelocity = spm
                             .Ixx17MaximumProgramAcceleration = msp
                         End With
@@ -304,7 +304,7 @@ Partial Public Class ReportPos2
                         ' limit.
                         If myVelM > mavel Then 'Set program velocity if intended velocity is greater than the current maximum
                             spm = myVelM / (sc * 1000)
-                            With Axis.Collection.Item(motor)
+                            With TalkCmc.Axes.Item(motor)
                                 .Ixx16MaximumProgramVelocity = spm
                                 mavel = myVelM
                             End With
@@ -347,7 +347,7 @@ Partial Public Class ReportPos2
                                MsgBoxStyle.OkCancel + MsgBoxStyle.Question, _
                                Report.source + "-Report " + Title)
                     If response = MsgBoxResult.Ok Then
-                        If pAxis = CmcAxes.ROT And TalkCmc.Options.Rotary.RotEnable Then
+                        If pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable Then
                             ServiceSettings.Default.DistanceRangeRotary = plimitramplength
                         Else
                             ServiceSettings.Default.DistanceRangeLinear = plimitramplength
@@ -458,7 +458,7 @@ Partial Public Class ReportPos2
         ' test and re-enable it after the gather.
         If swver >= 30 Then
             Select Case pAxis
-                Case CmcAxes.A1, CmcAxes.B1
+                Case CmcAxes.D, CmcAxes.E
                     TalkCmc.Controller.Send("P981=0enableplc23")
                     Thread.Sleep(3000)
 
@@ -703,7 +703,7 @@ Partial Public Class ReportPos2
             Next point
 
 
-            If pAxis = CmcAxes.ROT And TalkCmc.Options.Rotary.RotEnable Then
+            If pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable Then
                 Me.pData.DistanceRotary = plimitramplength
                 Me.pData.VelocityRotary = myVel
                 Me.pData.AccelerationRotary = mayacc
@@ -754,7 +754,7 @@ Partial Public Class ReportPos2
                     Me.pData.PosMinPc1Z = axisporp2
                     Me.pData.PosMaxNc1Z = axisp_orp
                     Me.pData.PosMinNc1Z = axisp_orp2
-                Case CmcAxes.ROT
+                Case CmcAxes.R
                     Me.pData.CsvR = mycsv
                     Me.pData.VelImageR = velocityImage
                     Me.pData.VelMaxPc1R = axispor
@@ -777,7 +777,7 @@ Partial Public Class ReportPos2
     Protected Overrides Sub OnMotorEnabledChanged(ByVal enabled As Boolean)
         If enabled Then
             If TalkCmc.SoftwareVersion >= 30 Then
-                If pAxis <= CmcAxes.ROT Then
+                If pAxis <= CmcAxes.R Then
                     TalkCmc.Controller.Send("#" & CInt(vAxis) & "J/#" & CInt(pAxis) & "J/")
                     If wtd IsNot Nothing Then
                         If twin_pAxis <> 0 And wtd.TwinDriveEnabled Then

@@ -21,7 +21,7 @@ Public Class ReportPos2Data
             ' "#0" keeps at least one integer digit, so 0.25 prints as "0.25" and not ".25". There
             ' is no comma in the pattern, so no group separators enter the string that is turned
             ' back into a Double.
-            Return "#0." & New String("0", Math.Max(0, ServiceSettings.Default.DecimalPlacesTimeResponse))
+            Return "#0." & New String("0", System.Math.Max(0, ServiceSettings.Default.DecimalPlacesTimeResponse))
         End Get
     End Property
 

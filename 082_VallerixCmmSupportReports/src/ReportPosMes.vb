@@ -43,7 +43,7 @@ Public Class ReportPosMes
         ReadValues()
         ' In VB, And binds tighter than Or, so this reads (A And rotary option) Or B1 Or B2. And
         ' does not short-circuit, so RotEnable is read for every axis.
-        If pAxis = CmcAxes.A And talkCmc.Options.Rotary.RotEnable Or pAxis = CmcAxes.B1 Or pAxis = CmcAxes.B2 Then
+        If pAxis = CmcAxes.A And talkCmc.Options.Rotary.RotEnable Or pAxis = CmcAxes.D Or pAxis = CmcAxes.E Then
             rotaryFlag = True
         Else
             rotaryFlag = False
@@ -191,7 +191,7 @@ Public Class ReportPosMes
         Else
             units = "mm"
         End If
-        talkCmc.Controller.SendCtrlChar(CtrlChars.Xoff) 'Stop data echo from controller
+        talkCmc.Controller.Send(Chr(CtrlChars.S)) 'Stop data echo from controller
         Dim ln As String = Nothing
 
         dAxis = Title() & " " & talkCmc.Motors(pAxis).Name & " Axis"
@@ -305,19 +305,19 @@ Public Class ReportPosMes
                 fJMAX = max_acc / (scaleRes * 1000000)
                 ' The device limits are written before the override questions, so choosing Cancel
                 ' below still leaves these values written.
-                Axis.Collection(motor).Ixx16MaximumProgramVelocity = v1Jerk 'Change device value
-                Axis.Collection(motor).Ixx17MaximumProgramAcceleration = fJMAX
+                TalkCmc.Axes(motor).Ixx16MaximumProgramVelocity = v1Jerk 'Change device value
+                TalkCmc.Axes(motor).Ixx17MaximumProgramAcceleration = fJMAX
                 ' The values are read back so the twin below receives exactly what the device
                 ' property holds.
-                v1Jerk = Axis.Collection(motor).Ixx16MaximumProgramVelocity
-                fJMAX = Axis.Collection(motor).Ixx17MaximumProgramAcceleration
+                v1Jerk = TalkCmc.Axes(motor).Ixx16MaximumProgramVelocity
+                fJMAX = TalkCmc.Axes(motor).Ixx17MaximumProgramAcceleration
 
                 ' The twin motor receives the same program limits as the selected motor when twin
                 ' drive is enabled.
                 If twin_motor <> 0 Then
                     If wtd.TwinDriveEnabled = True Then
-                        Axis.Collection(twin_motor).Ixx16MaximumProgramVelocity = v1Jerk
-                        Axis.Collection(twin_motor).Ixx17MaximumProgramAcceleration = fJMAX
+                        TalkCmc.Axes(twin_motor).Ixx16MaximumProgramVelocity = v1Jerk
+                        TalkCmc.Axes(twin_motor).Ixx17MaximumProgramAcceleration = fJMAX
                     End If
                 End If
 
@@ -333,7 +333,7 @@ Public Class ReportPosMes
                     If btn = MsgBoxResult.Yes Then
                         If vp > max_vel Then
                             v1Jerk = vp / (scaleRes * 1000)
-                            Axis.Collection(motor).Ixx16MaximumProgramVelocity = v1Jerk
+                            TalkCmc.Axes(motor).Ixx16MaximumProgramVelocity = v1Jerk
                             max_vel = vp
                         End If
                         pv = vp
@@ -357,7 +357,7 @@ Public Class ReportPosMes
                     If btn = MsgBoxResult.Yes Then
                         If vm > max_vel Then
                             v1Jerk = vm / (scaleRes * 1000)
-                            Axis.Collection(motor).Ixx16MaximumProgramVelocity = v1Jerk
+                            TalkCmc.Axes(motor).Ixx16MaximumProgramVelocity = v1Jerk
                             max_vel = vm
                         End If
                         vmmax = vm
@@ -382,7 +382,7 @@ Public Class ReportPosMes
                     If btn = MsgBoxResult.Yes Then
                         If ap > max_acc Then
                             fJMAX = ap / (scaleRes * 1000000)
-                            Axis.Collection(motor).Ixx17MaximumProgramAcceleration = fJMAX
+                            TalkCmc.Axes(motor).Ixx17MaximumProgramAcceleration = fJMAX
                             max_acc = ap
                         End If
                         appmax = ap
@@ -404,7 +404,7 @@ Public Class ReportPosMes
                     If btn = MsgBoxResult.Yes Then
                         If am > max_acc Then
                             fJMAX = am / (scaleRes * 1000000)
-                            Axis.Collection(motor).Ixx17MaximumProgramAcceleration = fJMAX
+                            TalkCmc.Axes(motor).Ixx17MaximumProgramAcceleration = fJMAX
                             max_acc = am
                         End If
                         ampmax = am
@@ -426,10 +426,10 @@ Public Class ReportPosMes
                     amax_VelMin = 2 * vmax_VelMin / pep
                     pep = 2 * vmax_VelMin / amax_VelMin
                     pap = 1.5 * pep * vmax_VelMin
-                    If pap >= Math.Abs(pdist) Then
+                    If pap >= System.Math.Abs(pdist) Then
                         pbt = 0
                     Else
-                        pbt = (Math.Abs(pdist) - pap) / vmax_VelMin
+                        pbt = (System.Math.Abs(pdist) - pap) / vmax_VelMin
                     End If
 
                     nep = 2 * vmax_VelMax / am
@@ -437,10 +437,10 @@ Public Class ReportPosMes
                     amax_VelMax = 2 * vmax_VelMax / nep
                     nep = 2 * vmax_VelMax / amax_VelMax
                     nam = 1.5 * nep * vmax_VelMax
-                    If nam >= Math.Abs(ndist) Then
+                    If nam >= System.Math.Abs(ndist) Then
                         nbt = 0
                     Else
-                        nbt = (Math.Abs(ndist) - nam) / vmax_VelMax
+                        nbt = (System.Math.Abs(ndist) - nam) / vmax_VelMax
                     End If
 
                     ' plot_time is in milliseconds, with the brake delay added twice. With pep =
@@ -626,7 +626,7 @@ Public Class ReportPosMes
         ' Older versions disable PLC 11 here and re-enable it after gathering.
         If swver >= 30 Then
             Select Case pAxis
-                Case CmcAxes.B1, CmcAxes.B2
+                Case CmcAxes.D, CmcAxes.E
                     talkCmc.Controller.Send("P981=0enableplc23") 'Start position meas. program
                     System.Threading.Thread.Sleep(3000)
 

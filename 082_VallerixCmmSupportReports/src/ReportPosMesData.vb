@@ -145,7 +145,7 @@ Public Class ReportPosMesData
             ' ArgumentOutOfRangeException for a negative count. With the setting at 3 the
             ' result is "#0.000". The "0" before the point keeps at least one integer digit,
             ' so 0.5 is written as "0.500" and not ".500".
-            Return "#0." & New String("0"c, Math.Max(0, ServiceSettings.Default.DecimalPlacesTimeResponse))
+            Return "#0." & New String("0"c, System.Math.Max(0, ServiceSettings.Default.DecimalPlacesTimeResponse))
         End Get
     End Property
 

@@ -53,9 +53,9 @@ Public Class ReportPosStep
         ReadValues()
 
         ' if NC with rotary table then Axis(4) (and 9 and 10 motors)  
-        If (pAxis = CmcAxes.Rot And TalkCmc.Options.Rotary.RotEnable) _
-            Or pAxis = CmcAxes.RotPH2 _
-            Or pAxis = CmcAxes.RotPH3 Then
+        If (pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable) _
+            Or pAxis = CmcAxes.D _
+            Or pAxis = CmcAxes.E Then
 
             ' rotaryFlag selects rev or deg as unit in OnStart; Rot counts only when the rotary
             ' option is enabled.
@@ -171,7 +171,7 @@ Public Class ReportPosStep
 
         Dim disUnit As String
         If rotaryFlag Then
-            If pAxis = CmcAxes.Rot Then
+            If pAxis = CmcAxes.R Then
                 disUnit = "rev"
             Else
                 disUnit = "deg"
@@ -184,7 +184,7 @@ Public Class ReportPosStep
 
         ' prepare tune ...
 
-        TalkCmc.Controller.SendCtrlChar(CtrlChars.SOH)
+        TalkCmc.Controller.Send(Chr(CtrlChars.A))
         Dim x As String = Nothing
         Dim sv As String
         sv = String.Concat(Title, " ", TalkCmc.Motors(pAxis).Name, " Axis")
@@ -216,7 +216,7 @@ Public Class ReportPosStep
         Dim ipCNCPositioningAccelerationMaximum As Double
 
         If rotaryFlag Then
-            If motor = CmcMotors.RotPH2 Or motor = CmcMotors.RotPH3 Then
+            If motor = CmcMotors.D Or motor = CmcMotors.E Then
                 ipCNCPositioningVelocityMaximum = TalkCmc.Options.PHS.CNCPositioningVelocityMaximum
                 ipCNCPositioningAccelerationMaximum = TalkCmc.Options.PHS.CNCPositioningAccelerationMaximum
             Else
@@ -236,7 +236,7 @@ Public Class ReportPosStep
 
             ' An enabled rotary table leaves here, after SOH was sent but before any limit,
             ' program or gather is set.
-            If (pAxis = CmcAxes.Rot And TalkCmc.Options.Rotary.RotEnable) Then
+            If (pAxis = CmcAxes.R And TalkCmc.Options.Rotary.RotEnable) Then
                 Return
             End If
 
@@ -252,17 +252,17 @@ Public Class ReportPosStep
             ' Equals 1 / scale_res; scale_res 0.0001 gives 10000.
             Dim iInc As Double = factor / (scale_res * 1000000)
 
-            Axis.Collection(motor).Ixx16MaximumProgramVelocity = dMaxVel
-            Axis.Collection(motor).Ixx17MaximumProgramAcceleration = iInc
+            TalkCmc.Axes(motor).Ixx16MaximumProgramVelocity = dMaxVel
+            TalkCmc.Axes(motor).Ixx17MaximumProgramAcceleration = iInc
             ' Read back after writing so the twin motor receives the values as stored on the
             ' primary motor.
-            dMaxVel = Axis.Collection(motor).Ixx16MaximumProgramVelocity 'Maximum Program Velocity X15
-            iInc = Axis.Collection(motor).Ixx17MaximumProgramAcceleration
+            dMaxVel = TalkCmc.Axes(motor).Ixx16MaximumProgramVelocity 'Maximum Program Velocity X15
+            iInc = TalkCmc.Axes(motor).Ixx17MaximumProgramAcceleration
 
             If Not twin_motor = CmcMotors.None Then
                 If wtd.TwinDriveEnabled Then
-                    Axis.Collection(twin_motor).Ixx16MaximumProgramVelocity = dMaxVel
-                    Axis.Collection(twin_motor).Ixx17MaximumProgramAcceleration = iInc
+                    TalkCmc.Axes(twin_motor).Ixx16MaximumProgramVelocity = dMaxVel
+                    TalkCmc.Axes(twin_motor).Ixx17MaximumProgramAcceleration = iInc
                 End If
             End If
 
@@ -343,21 +343,21 @@ Public Class ReportPosStep
                 ReDim axar_mlc(iAxes)
                 For i As Integer = 1 To iAxes
 
-                    axar_mlc(i) = TalkCmc.Controller.Send(("&" & TalkCmc.GroupMLC & "#" & i.ToString & "->"))
+                    axar_mlc(i) = TalkCmc.Controller.Send(("&" & cs & "#" & i.ToString & "->"))
 
                 Next
 
-                TalkCmc.Controller.Send("&" & TalkCmc.GroupMLC & "UNDEFINE")
-                TalkCmc.Controller.Send("&" & TalkCmc.GroupMLC & "A")
+                TalkCmc.Controller.Send("&" & cs & "UNDEFINE")
+                TalkCmc.Controller.Send("&" & cs & "A")
 
                 ' Example: scale_res 0.0001 maps the axis as 10000X.
-                TalkCmc.Controller.Send("&" & TalkCmc.GroupMLC & "#" & CInt(pAxis).ToString() & "->" & TalkCmc.Controller.DoubleToString(1 / scale_res) & "X")
+                TalkCmc.Controller.Send("&" & cs & "#" & CInt(pAxis).ToString() & "->" & TalkCmc.Controller.DoubleToString(1 / scale_res) & "X")
 
                 If Not twin_motor = CmcMotors.None Then
 
                     If wtd.TwinDriveEnabled Then
 
-                        TalkCmc.Controller.Send("&" & TalkCmc.GroupMLC & "#" & CInt(twin_pAxis).ToString() & "->" & TalkCmc.Controller.DoubleToString(1 / scale_res) & "X")
+                        TalkCmc.Controller.Send("&" & cs & "#" & CInt(twin_pAxis).ToString() & "->" & TalkCmc.Controller.DoubleToString(1 / scale_res) & "X")
 
                     End If
                 End If
@@ -381,7 +381,7 @@ Public Class ReportPosStep
 
             Select Case pAxis
 
-                Case CmcAxes.RotPH2, CmcAxes.RotPH3
+                Case CmcAxes.D, CmcAxes.E
 
                     TalkCmc.Controller.Send("P981=0enableplc23")
 
@@ -414,7 +414,7 @@ Public Class ReportPosStep
             End If
         End If
 
-        TalkCmc.Controller.Send("&" & TalkCmc.GroupMLC & "%100")
+        TalkCmc.Controller.Send("&" & cs & "%100")
 
         ' [04 Mar 10] in Calibrate it is also possible to avoid the usage
         ' of a slave CPU by setting M603 (=> C080036AH) accordingly to 00000001H
@@ -432,10 +432,10 @@ Public Class ReportPosStep
 
                 If swver >= 30 Then
 
-                    TalkDG.Gather(AddressOf talkDG_GatherDataCallBack, "&" & TalkCmc.GroupMLC & "ABR900", "P885", "1", "0", "3", AddressOf talkDG_GatherAbort)
+                    TalkDG.Gather(AddressOf talkDG_GatherDataCallBack, "&" & cs & "ABR900", "P885", "1", "0", "3", AddressOf talkDG_GatherAbort)
 
                 Else
-                    TalkDG.Gather(AddressOf talkDG_GatherDataCallBack, "&" & TalkCmc.GroupMLC & "B900R GAT", "P885", "1", "0", "3", AddressOf talkDG_GatherAbort)
+                    TalkDG.Gather(AddressOf talkDG_GatherDataCallBack, "&" & cs & "B900R GAT", "P885", "1", "0", "3", AddressOf talkDG_GatherAbort)
                 End If
 
         End Select
@@ -461,11 +461,11 @@ Public Class ReportPosStep
 
             If iAxes > 0 Then
 
-                TalkCmc.Controller.Send("&" & TalkCmc.GroupMLC & "UNDEFINE")
+                TalkCmc.Controller.Send("&" & cs & "UNDEFINE")
 
                 For i As Integer = 1 To iAxes
 
-                    TalkCmc.Controller.Send("&" & TalkCmc.GroupMLC & "#" & i.ToString & "->" & axar_mlc(i))
+                    TalkCmc.Controller.Send("&" & cs & "#" & i.ToString & "->" & axar_mlc(i))
 
                 Next
 
@@ -792,7 +792,7 @@ Public Class ReportPosStep
             Dim csv As New CsvData(rep2.LineChart.GetStringCsv())
 
             ' Bit &H4 of CountDir gives the encoder direction and bit &H2 the tacho direction.
-            Dim encDir As Double = Axis.Collection(pAxis).CountDir
+            Dim encDir As Double = TalkCmc.Axes(pAxis).EncCountDir * &H4 + TalkCmc.Axes(pAxis).TachoCountDir * &H2 ' 022 reads the word's bits one by one
             Dim EncDirText As String
             If (encDir And &H4) = &H4 Then
                 EncDirText = "CCW"
@@ -867,7 +867,7 @@ Public Class ReportPosStep
                     pData.TachoDirectionZ = TachoDirText
                     pData.EncoderDirectionZ = EncDirText
 
-                Case CmcAxes.Rot
+                Case CmcAxes.R
 
                     pData.CsvR = csv
                     pData.RiseTimeImageR = riseImage
@@ -959,7 +959,7 @@ Public Class ReportPosStep
 
             If TalkCmc.SoftwareVersion >= 30 Then
 
-                If (pAxis <= CmcAxes.Rot) Then
+                If (pAxis <= CmcAxes.R) Then
 
                     TalkCmc.Controller.Send("#" & CInt(vAxis).ToString & "J/#" & CInt(pAxis).ToString & "J/")
                     If Not wtd Is Nothing Then
@@ -1006,21 +1006,21 @@ Public Class ReportPosStep
         Dim ip64 As Double
         Dim ip65 As Double
 
-        ip30 = Axis.Collection(pAxis).ProportionalGain
+        ip30 = TalkCmc.Axes(pAxis).ProportionalGain
 
-        ip31 = Axis.Collection(pAxis).DerivativeGain
+        ip31 = TalkCmc.Axes(pAxis).DerivativeGain
 
-        ip32 = Axis.Collection(pAxis).VelocityFF
+        ip32 = TalkCmc.Axes(pAxis).VelocityFF
 
-        ip33 = Axis.Collection(pAxis).IntegralGain
+        ip33 = TalkCmc.Axes(pAxis).IntegralGain
 
-        ip34 = Axis.Collection(pAxis).IntegralMode
+        ip34 = TalkCmc.Axes(pAxis).IntegralMode
 
-        ip35 = Axis.Collection(pAxis).AccelerationFF
+        ip35 = TalkCmc.Axes(pAxis).AccelerationFF
 
-        ip64 = Axis.Collection(pAxis).Ixx64DeadbandGainFactor
+        ip64 = TalkCmc.Axes(pAxis).Ixx64DeadbandGainFactor
 
-        ip65 = Axis.Collection(pAxis).Ixx65DeadbandSize
+        ip65 = TalkCmc.Axes(pAxis).Ixx65DeadbandSize
 
         ' iv  Velocity Loop Parameters
 
@@ -1030,17 +1030,17 @@ Public Class ReportPosStep
         Dim iv_P61 As Double
         Dim iv_P62 As Double
 
-        iv_P30 = Axis.Collection(vAxis).ProportionalGain
+        iv_P30 = TalkCmc.Axes(vAxis).ProportionalGain
 
-        iv_P33 = Axis.Collection(vAxis).IntegralGain
+        iv_P33 = TalkCmc.Axes(vAxis).IntegralGain
 
-        iv_P31 = Axis.Collection(vAxis).DerivativeGain
-
-        ' Current Loop Constants   
-        iv_P61 = Axis.Collection(vAxis).Ixx61CurrentLoopIntegralGain
+        iv_P31 = TalkCmc.Axes(vAxis).DerivativeGain
 
         ' Current Loop Constants   
-        iv_P62 = Axis.Collection(vAxis).Ixx62CurrentLoopForwardPathProportionalGain
+        iv_P61 = TalkCmc.Axes(vAxis).Ixx61CurrentLoopIntegralGain
+
+        ' Current Loop Constants   
+        iv_P62 = TalkCmc.Axes(vAxis).Ixx62CurrentLoopForwardPathProportionalGain
 
         Select Case pAxis
 
@@ -1095,7 +1095,7 @@ Public Class ReportPosStep
                 pData.Iv61Z = iv_P61
                 pData.Iv62Z = iv_P62
 
-            Case CmcAxes.Rot
+            Case CmcAxes.R
 
                 pData.Ip30R = ip30
                 pData.Ip31R = ip31

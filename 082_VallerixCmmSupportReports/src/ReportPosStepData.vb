@@ -123,7 +123,7 @@ Public Class ReportPosStepData
             ' Built on every read, so a change to DecimalPlacesTimeResponse also applies to values
             ' already stored. A negative setting is clamped to zero. With 3 places the format is
             ' "#0.000", and 1.23456 reads back as 1.235.
-            Return "#0." & New String("0"c, Math.Max(0, ServiceSettings.Default.DecimalPlacesTimeResponse))
+            Return "#0." & New String("0"c, System.Math.Max(0, ServiceSettings.Default.DecimalPlacesTimeResponse))
         End Get
     End Property
 

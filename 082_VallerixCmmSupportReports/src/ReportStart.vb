@@ -96,7 +96,7 @@ Public Class ReportStart
         For Each VarKey As String In Me.GetVisibleConditionVariableNames()
             ' Every condition variable is read from the controller on each dispatch tick, and its
             ' current reply is passed on.
-            Me.Dispatch_VisibleConditionVariableValueChanged(Me, VarKey, GDevice.TalkCmc.Send(VarKey))
+            Me.Dispatch_VisibleConditionVariableValueChanged(Me, VarKey, TalkCmc.Controller.Send(VarKey))
         Next
 
     End Sub

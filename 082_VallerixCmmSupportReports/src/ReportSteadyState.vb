@@ -42,7 +42,7 @@ Public Class ReportSteadyState
         ReadValues()
         ' A counts as rotary only while the rotary option is enabled. IPA and IPC always count as
         ' rotary.
-        If (pAxis = Devices.CmcAxes.A And TalkCmc.Options.Rotary.RotEnable) Or pAxis = Devices.CmcAxes.IPA Or pAxis = Devices.CmcAxes.IPC Then
+        If (pAxis = Devices.CmcAxes.A And TalkCmc.Options.Rotary.RotEnable) Or pAxis = Devices.CmcAxes.D Or pAxis = Devices.CmcAxes.E Then
             rotaryFlag = True
         Else
             rotaryFlag = False
@@ -189,7 +189,7 @@ Public Class ReportSteadyState
         TalkDG.DataItemSetSelected.Samples = ServiceSettings.Default.PlotSamples
         TalkDG.DataItemSetSelected.Time = time
 
-        TalkCmc.Mode = Devices.CmcModes.Servo
+        TalkCmc.Mode = Devices.CmcModes.ServoPower
 
 
         ' Both are cleared before gathering so that a plot name left over from a previous run
@@ -207,8 +207,8 @@ Public Class ReportSteadyState
 
         ' Runs on both completion and cancel, so the axis always leaves servo mode after the
         ' gather.
-        TalkCmc.Mode = Devices.CmcModes.HoldOLTorque
-        TalkCmc.Mode = Devices.CmcModes.OpenLoop
+        ' 022's CmcModes has no HoldOLTorque/OpenLoop: Emergency is the mode the report leaves axes in.
+        TalkCmc.Mode = Devices.CmcModes.Emergency
 
 
         ' Stays Nothing when the run was cancelled. In that case the axis keeps its earlier
@@ -354,7 +354,7 @@ Public Class ReportSteadyStateData
         Get
             ' Negative settings are clamped to 0 because New String rejects a negative count. With
             ' 3 places the result is "#0.000".
-            Return "#0." + New String("0"c, Math.Max(0, ServiceSettings.Default.DecimalPlacesTimeResponse))
+            Return "#0." + New String("0"c, System.Math.Max(0, ServiceSettings.Default.DecimalPlacesTimeResponse))
         End Get
     End Property
 

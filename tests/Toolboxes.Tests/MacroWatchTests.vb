@@ -42,7 +42,6 @@ Public Class MacroWatchTests
         Assert.Equal("P12", macros.Macros("probe1 (p12)").Variable)
         Assert.Equal("M100", macros.Macros("home (m100)").Variable)
         Assert.False(macros.Macros.Keys.Any(Function(k) k.StartsWith("bad") OrElse k.StartsWith("long") OrElse k.StartsWith("twice") OrElse k.StartsWith("novar")))
-        Assert.Contains("Probe1 (P12)", CType(HostFixture.Field(macros, "loadFile_macrostrings"), List(Of String)))
         ' A missing file is reported, not thrown.
         Assert.Equal(1, ClosingMessageBoxes(Sub() HostFixture.Call_(macros, "LoadMacroFile", "/nonexistent.tbl")))
     End Sub

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
-using Meltazo.Calibration.Valrevia.Infrastructure.Library.Exceptions;
+//using Meltazo.Calibration.Valrevia.Infrastructure.Library.Exceptions;
 using Meltazo.Calibration.Valrevia.Infrastructure.Services;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 using Microsoft.Practices.Unity.Utility;

@@ -1,7 +1,7 @@
 using System;
-using Meltazo.Calibration.Valrevia.Infrastructure.Library.Exceptions;
+//using Meltazo.Calibration.Valrevia.Infrastructure.Library.Exceptions;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
-using Meltazo.Calibration.Valrevia.Infrastructure.Library.Resources;
+//using Meltazo.Calibration.Valrevia.Infrastructure.Library.Resources;
 using System.Globalization;
 
 

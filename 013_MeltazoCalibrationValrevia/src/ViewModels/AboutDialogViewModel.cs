@@ -12,7 +12,7 @@ using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 using Meltazo.Calibration.Valrevia.Infrastructure.Services;
-using Meltazo.Calibration.Valrevia.Presentation.Globalization;
+//using Meltazo.Calibration.Valrevia.Presentation.Globalization;
 
 namespace Meltazo.Calibration.Valrevia.ViewModels
 {

@@ -24,7 +24,7 @@ using Meltazo.Calibration.Valrevia.Infrastructure.EventHandlers;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Events;
-using Meltazo.Calibration.Valrevia.Infrastructure.Library.Extensions;
+//using Meltazo.Calibration.Valrevia.Infrastructure.Library.Extensions;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels;
 using Meltazo.Calibration.Valrevia.Infrastructure.Services;
@@ -38,7 +38,7 @@ using Meltazo.Calibration.Valrevia.TestExplorer;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph;
 using Microsoft.Practices.Prism.Mvvm;
 using Meltazo.Calibration.UnitService.Interface;
-using Meltazo.Calibration.Valrevia.Properties;
+//using Meltazo.Calibration.Valrevia.Properties;
 
 namespace Meltazo.Calibration.Valrevia.ViewModels
 {
@@ -65,7 +65,7 @@ namespace Meltazo.Calibration.Valrevia.ViewModels
 
         private readonly IModalDialogService m_modalDialogService;
 
-        private readonly LonsbroughQueryModule m_queryModule;
+        private readonly ValreviaQueryModule m_queryModule;
 
         private readonly LonsbroughSettingsModule m_settingsModule;
 
@@ -215,7 +215,7 @@ namespace Meltazo.Calibration.Valrevia.ViewModels
             m_settingsModule = new LonsbroughSettingsModule(m_container);
 
             // create instance of query module
-            m_queryModule = new LonsbroughQueryModule(m_container);
+            m_queryModule = new ValreviaQueryModule(m_container);
 
             // compare module instance
             m_compareModule = new ComparisonModule(m_container);

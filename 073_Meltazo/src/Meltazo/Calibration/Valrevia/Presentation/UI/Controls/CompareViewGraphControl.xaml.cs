@@ -41,7 +41,7 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Controls {
 
     private void ConvertGraphToDefaultStyle() {
       graphPlot.Model.IsLegendVisible = true;
-      graphPlot.Model.LegendPlacement = LegendPlacement.Outside;
+      graphPlot.Model.Legend().LegendPlacement = OxyPlot.Legends.LegendPlacement.Outside;
       for (int i = 0; i < graphPlot.Model.Axes.Count; i++) {
         graphPlot.Model.Axes[i].TextColor = OxyColors.Black;
         graphPlot.Model.Axes[i].TitleColor = OxyColors.Black;
@@ -68,7 +68,7 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Controls {
     }
     
     private OxyColor ConvertToDefault(System.Windows.Media.Color color) {
-      return new OxyColor {A = color.A, R = color.R, G = color.G, B = color.B};
+      return OxyColor.FromArgb(color.A, color.R, color.G, color.B);
     }
 
     /// <summary>

@@ -63,8 +63,8 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Controls
 		private void ConvertGraphToOnyxBWmode()
 		{
 			graphPlot.Model.PlotAreaBorderColor = this.ConvertToDefault(GraphStyle.GetInstance().StyleItems.DefaultColour);
-			graphPlot.Model.LegendTextColor = this.ConvertToDefault(GraphStyle.GetInstance().StyleItems.DefaultColour);
-			graphPlot.Model.LegendPlacement = OxyPlot.LegendPlacement.Outside;
+			graphPlot.Model.Legend().LegendTextColor = this.ConvertToDefault(GraphStyle.GetInstance().StyleItems.DefaultColour);
+			graphPlot.Model.Legend().LegendPlacement = OxyPlot.Legends.LegendPlacement.Outside;
 			graphPlot.Model.TextColor = this.ConvertToDefault(GraphStyle.GetInstance().StyleItems.DefaultColour);
 
 			for (int i = 0; i < graphPlot.Model.Axes.Count; i++)
@@ -80,12 +80,12 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Controls
 		/// </summary>
 		private void ConvertGraphToBWmode()
 		{
-			graphPlot.Model.PlotAreaBackground = null;
-			graphPlot.Model.Background = null;
-			graphPlot.Model.LegendBackground = null;
-			graphPlot.Model.LegendPlacement = OxyPlot.LegendPlacement.Outside;
+			graphPlot.Model.PlotAreaBackground = OxyColors.Undefined;
+			graphPlot.Model.Background = OxyColors.Undefined;
+			graphPlot.Model.Legend().LegendBackground = OxyColors.Undefined;
+			graphPlot.Model.Legend().LegendPlacement = OxyPlot.Legends.LegendPlacement.Outside;
 			graphPlot.Model.TextColor = OxyColors.Black;
-			graphPlot.Model.LegendTextColor = OxyColors.Black;
+			graphPlot.Model.Legend().LegendTextColor = OxyColors.Black;
 			graphPlot.Model.PlotAreaBorderColor = OxyColors.Black;
 
 			for (int i = 0; i < graphPlot.Model.Axes.Count; i++)
@@ -100,8 +100,8 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Controls
 			// replaced after a copy.
 			graphPlot.Model.DefaultColors = new List<OxyPlot.OxyColor>(BrushPalette.OxyColourPalette);
 			graphPlot.Model.PlotAreaBorderColor = this.ConvertToDefault(GraphStyle.GetInstance().StyleItems.DefaultColour);
-			graphPlot.Model.LegendTextColor = this.ConvertToDefault(GraphStyle.GetInstance().StyleItems.DefaultColour); ;
-			graphPlot.Model.LegendPlacement = OxyPlot.LegendPlacement.Outside;
+			graphPlot.Model.Legend().LegendTextColor = this.ConvertToDefault(GraphStyle.GetInstance().StyleItems.DefaultColour); ;
+			graphPlot.Model.Legend().LegendPlacement = OxyPlot.Legends.LegendPlacement.Outside;
 			graphPlot.Model.TextColor = this.ConvertToDefault(GraphStyle.GetInstance().StyleItems.DefaultColour); ;
 
 			for (int i = 0; i < graphPlot.Model.Axes.Count; i++)
@@ -117,13 +117,7 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Controls
 		/// </summary>
 		private OxyPlot.OxyColor ConvertToDefault(System.Windows.Media.Color color)
 		{
-			OxyPlot.OxyColor oxyColor = new OxyPlot.OxyColor();
-			oxyColor.A = color.A;
-			oxyColor.R = color.R;
-			oxyColor.G = color.G;
-			oxyColor.B = color.B;
-
-			return oxyColor;
+			return OxyPlot.OxyColor.FromArgb(color.A, color.R, color.G, color.B);
 
 		}
 
@@ -133,12 +127,12 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Controls
 		private void ConvertGraphToDefaultStyle()
 		{
 			graphPlot.Model.DefaultColors = new List<OxyColor>(BrushPalette.OxyColourPalette);
-			graphPlot.Model.PlotAreaBackground = null;
-			graphPlot.Model.Background = null;
-			graphPlot.Model.LegendBackground = null;
-			graphPlot.Model.LegendPlacement = OxyPlot.LegendPlacement.Outside;
+			graphPlot.Model.PlotAreaBackground = OxyColors.Undefined;
+			graphPlot.Model.Background = OxyColors.Undefined;
+			graphPlot.Model.Legend().LegendBackground = OxyColors.Undefined;
+			graphPlot.Model.Legend().LegendPlacement = OxyPlot.Legends.LegendPlacement.Outside;
 			graphPlot.Model.TextColor = OxyColors.Black;
-			graphPlot.Model.LegendTextColor = OxyColors.Black;
+			graphPlot.Model.Legend().LegendTextColor = OxyColors.Black;
 			graphPlot.Model.PlotAreaBorderColor = OxyColors.Black;
 
 			for (int i = 0; i < graphPlot.Model.Axes.Count; i++)

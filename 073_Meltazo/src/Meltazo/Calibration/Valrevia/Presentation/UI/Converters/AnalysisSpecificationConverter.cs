@@ -23,9 +23,9 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Converters
 
             switch (analysisType)
             {
-                case SpecificationConformance.Fail:
+                case SpecificationConformance.Error:
                     return "/Lonsbrough.Presentation.UI;component/Images/error.png";
-                case SpecificationConformance.Locked:
+                case SpecificationConformance.Unlicenced:
                     return "/Lonsbrough.Presentation.UI;component/Images/lock.png";
                 case SpecificationConformance.Warning:
                     return "/Lonsbrough.Presentation.UI;component/Images/warningicon.png";
