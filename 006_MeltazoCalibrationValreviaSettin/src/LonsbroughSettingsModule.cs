@@ -39,7 +39,7 @@ namespace Meltazo.Calibration.Valrevia.SettingsModule
     /// <summary>
     /// Shows the settings view.
     /// </summary>
-    public void ShowSettingsView(bool firstShowing)
+    public void ShowSettingsView(bool firstShowing = false)
     {
       // Open file dialog service filter
       m_openDlgService.Filter = "Images | *.jpg; *.png; *.gif"; // add graphics to open file dialog service so filter can be changed

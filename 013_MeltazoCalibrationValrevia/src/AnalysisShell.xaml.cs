@@ -55,7 +55,7 @@ namespace Meltazo.Calibration.Valrevia
             // the container can find them.
             m_container.RegisterInstance<Meltazo.Calibration.Valrevia.Infrastructure.Interfaces.IBusyWindowIndicator>(busyIndicatorWindow);
 
-            ViewModels.AnalysisShellViewModel viewModel = new Lonsbrough.ViewModels.AnalysisShellViewModel(m_container);
+            ViewModels.AnalysisShellViewModel viewModel = new Valrevia.ViewModels.AnalysisShellViewModel(m_container);
             // Polling starts before DataContext is set, so bindings attach to a view model that is
             // already checking for updates.
             viewModel.StartPollingForSoftwareUpdate();

@@ -10,24 +10,6 @@ Public Class MacroWatchTests
         Me.host = host
     End Sub
 
-    ''' <summary>Runs the action while a timer closes the message boxes it shows; returns how many.</summary>
-    Private Shared Function ClosingMessageBoxes(ByVal action As Action) As Integer
-        Dim closed As Integer
-        Dim t As New Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                                   If f.GetType().Name.Contains("MessageBox") Then f.Close() : closed += 1
-                               Next
-                           End Sub
-        t.Start()
-        Try
-            action()
-        Finally
-            t.Stop()
-        End Try
-        Return closed
-    End Function
-
     Private Shared Function LoadMacros(ByVal text As String) As MacroDefinitions
         Dim macros = HostFixture.Running(Of MacroDefinitions)()
         Dim file = IO.Path.GetTempFileName()
@@ -43,7 +25,7 @@ Public Class MacroWatchTests
         Assert.Equal("M100", macros.Macros("home (m100)").Variable)
         Assert.False(macros.Macros.Keys.Any(Function(k) k.StartsWith("bad") OrElse k.StartsWith("long") OrElse k.StartsWith("twice") OrElse k.StartsWith("novar")))
         ' A missing file is reported, not thrown.
-        Assert.Equal(1, ClosingMessageBoxes(Sub() HostFixture.Call_(macros, "LoadMacroFile", "/nonexistent.tbl")))
+        Assert.Equal(1, HostFixture.ClosingMessageBoxes(Sub() HostFixture.Call_(macros, "LoadMacroFile", "/nonexistent.tbl")))
     End Sub
 
     <Fact>
@@ -78,7 +60,7 @@ Public Class MacroWatchTests
         ' A malformed watch file is reported and keeps the list; a .WTB imports name=variable lines.
         Dim bad = IO.Path.GetTempFileName() & ".pswatch"
         IO.File.WriteAllText(bad, "<ArrayOfDataItem><DataItem>")
-        Assert.Equal(1, ClosingMessageBoxes(Sub() HostFixture.Call_(watch, "OpenFile", bad)))
+        Assert.Equal(1, HostFixture.ClosingMessageBoxes(Sub() HostFixture.Call_(watch, "OpenFile", bad)))
         Assert.Equal(2, CType(grid.DataSource, DataItemList).Count)
         Dim wtb = IO.Path.GetTempFileName() & ".WTB"
         IO.File.WriteAllText(wtb, "X=m12;x pos" & vbCrLf & "no pair" & vbCrLf & "m13=m13")

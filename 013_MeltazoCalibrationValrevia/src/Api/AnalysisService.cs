@@ -130,13 +130,13 @@ namespace Meltazo.Calibration.Valrevia.Api
       inputs.Add(input);
 
       // Every specification of the module sees the same single-input list. Any result other than
-      // NotApplicable or Inconclusive aborts the analysis, and the spec name becomes the exception
+      // Satisfied or Warning aborts the analysis, and the spec name becomes the exception
       // message.
-      foreach (Lonsbrough.Infrastructure.Interfaces.IAnalysisSpecification spec in selectedAnalysisModule.Specifications)
+      foreach (Valrevia.Infrastructure.Interfaces.IAnalysisSpecification spec in selectedAnalysisModule.Specifications)
       {
         spec.Inputs = inputs;
         SpecificationConformance conformance = spec.IsStatisfied();
-        if (conformance != SpecificationConformance.NotApplicable && conformance != SpecificationConformance.Inconclusive)
+        if (conformance != SpecificationConformance.Satisfied && conformance != SpecificationConformance.Warning)
         {
           throw new ArgumentException(spec.Name);
         }

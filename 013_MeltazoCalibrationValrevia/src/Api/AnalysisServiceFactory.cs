@@ -80,7 +80,7 @@ namespace Meltazo.Calibration.Valrevia.Api
         // Prefers the named repository registration; if it is missing or fails to resolve, the
         // catch falls back to the default ITestRepository.
         testRepository = LonsbroughBootstrapper.Container.Resolve<ITestRepository>(
-            "Meltazo.Calibration.Lonsbrough.Persistence.Repositories.Mongo_1_0.MongoRepository");
+            "Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0.MongoRepository");
       }
       catch
       {
@@ -88,7 +88,7 @@ namespace Meltazo.Calibration.Valrevia.Api
         testRepository = LonsbroughBootstrapper.Container.Resolve<ITestRepository>();
       }
       IUnitService unitService = LonsbroughBootstrapper.Container.Resolve<IUnitService>();
-      return new Meltazo.Calibration.Lonsbrough.Api.ErrorCompensationService(
+      return new Meltazo.Calibration.Valrevia.Api.ErrorCompensationService(
           testRepository, unitService, LonsbroughBootstrapper.Container);
     }
 

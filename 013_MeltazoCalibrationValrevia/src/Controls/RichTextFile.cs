@@ -3,6 +3,7 @@ namespace Meltazo.Calibration.Valrevia.Controls
     using System.Reflection;
     using System.Windows;
     using System.Windows.Controls;
+    using System.Windows.Documents;
     using System.Diagnostics.CodeAnalysis;
     using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
     using System.IO;

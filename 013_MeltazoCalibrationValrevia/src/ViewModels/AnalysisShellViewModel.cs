@@ -38,7 +38,7 @@ using Meltazo.Calibration.Valrevia.TestExplorer;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Graph;
 using Microsoft.Practices.Prism.Mvvm;
 using Meltazo.Calibration.UnitService.Interface;
-//using Meltazo.Calibration.Valrevia.Properties;
+using Meltazo.Calibration.Valrevia.Properties;
 
 namespace Meltazo.Calibration.Valrevia.ViewModels
 {
@@ -1114,7 +1114,7 @@ namespace Meltazo.Calibration.Valrevia.ViewModels
                 // the refresh below.
                 var view = lastView.ToString();
 
-                if (view == "Meltazo.Calibration.Lonsbrough.Presentation.UI.Views.TestBrowserView" &&
+                if (view == "Meltazo.Calibration.Valrevia.Presentation.UI.Views.TestBrowserView" &&
                     e.RequireRefresh)
                 {
                     // go back to populate browser if we are passed a test that has a refresh indicator
