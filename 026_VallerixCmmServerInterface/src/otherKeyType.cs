@@ -90,11 +90,13 @@ namespace Vallerix.Cmm.Server.Interface
 		sk,
 		Data,
 		// Keywords that the commands check for by these names.
-		KeywordAt, noneType, FEATURE_EXTRACT, FEATURE, ROI, TYPE_OF_REPORT,
+		noneType, FEATURE_EXTRACT, FEATURE, ROI, TYPE_OF_REPORT,
 		CALC_TOOL_ANGLES, CALC_TOOL_ALIGNMENT, CALC_STYLUS_ALIGNMENT,
 		// Calibrate and Qualify read "Sphere.Diameter(...)": the feature keyword, then these. Both
 		// double the value they read under the ...Diameter names, so those names read "Radius".
 		FeatureType = featureType.Sphere, GeometryElementTypeSphereDiameter = Radius, GeometryElementTypeSphereRadius = Diameter,
-		Sphere_Diameter = Radius, Bore_Diameter = Diameter, Sphere_Center = Center
+		Sphere_Diameter = Radius, Bore_Diameter = Diameter, Sphere_Center = Center,
+		// The parser marks each word of a property path (SetProp, Create*) with INITARGS, 64: PropertyName.
+		KeywordAt = PropertyName
 	};
 }

@@ -46,7 +46,7 @@ Public Class WizardTests
     Public Sub WizardShowsHomePageReadsAndWritesTheController()
         Dim wizard = host.Running(Of Vallerix.Cmm.Support.Wizzard.Wizzard)()
         Dim cmc = host.Running(Of Cmc)()
-        If wizard Is Nothing Then wizard = New Vallerix.Cmm.Support.Wizzard.Wizzard()
+        Assert.NotNull(wizard)
         cmc.Controller.SendAssignment("P284", 123)
         wizard.Service_Tsmi.PerformClick()
         Assert.True(wizard.Visible)
