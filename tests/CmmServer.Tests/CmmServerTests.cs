@@ -109,6 +109,11 @@ public class CmmServerTests
                 Done(c.Send("00007 EnumJoints()"), "00007");
                 Done(c.Send("00008 EnumModules()"), "00008");
                 Assert.Contains("tool does not exist in catalogue", Error(c.Send("00009 DeleteTool(\"T1\")")));
+                // Create*: each word of a property path is a key (the parser's KeywordAt)
+                Done(c.Send("00010 CreateJoint(Type(\"Kjoint.Joint\"), Name(\"J1\"))"), "00010");
+                Done(c.Send("00011 CreateModule(Type(\"Kmodule.Module\"), Name(\"M1\"), Joints(\"J1\"))"), "00011");
+                Done(c.Send("00012 CreateTool(Type(\"Ktool.Meas.Tool\"), Name(\"T1\"), Modules(\"M1\"))"), "00012");
+                Assert.Contains("00013 # \"T1\"", c.Send("00013 EnumTools()"));
             }
         }
     }
@@ -126,6 +131,9 @@ public class CmmServerTests
                 Assert.Contains(c.Send("00002 EnumAllProp(Tool())"), l => l.StartsWith("00002 # \"Tool.PtMeasPar.Speed"));
                 Assert.Contains("00003 # \"Tool.PtMeasPar.Retract\", \"Number\"", c.Send("00003 EnumProp(Tool.PtMeasPar())"));
                 Assert.Contains("00004 # Tool.PtMeasPar.Speed(100.000000)", c.Send("00004 GetProp(Tool.PtMeasPar.Speed())"));
+                Done(c.Send("00006 SetProp(Tool.PtMeasPar.Speed(20))"), "00006");
+                Assert.Contains("00007 # Tool.PtMeasPar.Speed(20.000000)", c.Send("00007 GetProp(Tool.PtMeasPar.Speed())"));
+                Assert.StartsWith("! Error(3, 0509,", Error(c.Send("00008 SetProp(Tool.PtMeasPar.Speed())")));
             }
         }
     }

@@ -43,18 +43,66 @@ Public Class WizardTests
     End Sub
 
     <Fact>
-    Public Sub WizardShowsHomePageReadsAndWritesTheController()
+    Public Sub WizardNavigatesAndHomePageReadsAndWritesTheController()
         Dim wizard = host.Running(Of Vallerix.Cmm.Support.Wizzard.Wizzard)()
         Dim cmc = host.Running(Of Cmc)()
         Assert.NotNull(wizard)
-        cmc.Controller.SendAssignment("P284", 123)
         wizard.Service_Tsmi.PerformClick()
         Assert.True(wizard.Visible)
+        Assert.Equal(Keys.F5, wizard.Service_Tsmi.ShortcutKeys)
+        ' Start page, then Next and Back through the navigation bar.
+        Assert.EndsWith("[Start]", wizard.Text)
+        Dim bar = HostFixture.Find(Of Vallerix.Cmm.Support.Wizzard.WizzNavigationBar)(wizard, "wNavigationBar")
+        bar.cmdNext.PerformClick()
+        Assert.DoesNotContain("[Start]", wizard.Text)
+        Assert.Contains(" - [", wizard.Text)
+        Assert.True(bar.cmdBack.Enabled)
+        bar.cmdBack.PerformClick()
+        Assert.EndsWith("[Start]", wizard.Text)
+        ' The home settings page reads its values when shown and writes a changed one back.
+        cmc.Controller.SendAssignment("P284", 123)
+        cmc.Controller.SendAssignment("P703", 4.5)
         wizard.SetContent(Vallerix.Cmm.Support.Wizzard.Wizzard.WizzardKeys.WIZZKEY_HOME_SETTINGS)
-        Assert.Contains("Home Settings", wizard.Text)
+        Assert.EndsWith("[Home Settings]", wizard.Text)
         Dim acc = HostFixture.Find(Of NumericUpDown)(wizard, "txtAcc")
         Assert.Equal(123D, acc.Value)
+        Assert.Equal(4.5D, HostFixture.Find(Of NumericUpDown)(wizard, "nudPostMoveX").Value)
         acc.Value = 77
         Assert.Equal(77.0, cmc.Controller.SendQuery("P284"))
+        HostFixture.Find(Of NumericUpDown)(wizard, "nudPostMoveX").Value = 6
+        Assert.Equal(6.0, cmc.Controller.SendQuery("P703"))
     End Sub
+
+    <Fact>
+    Public Sub ReportWritesTheMeasuredValuesIntoTheHtmlTemplate()
+        Dim report = host.Running(Of Vallerix.Cmm.Support.Reports.Report)()
+        Assert.NotNull(report)
+        report.Service_Tsmi.PerformClick()
+        Assert.Equal(Keys.F6, report.Service_Tsmi.ShortcutKeys)
+        ' The controller page reads the versions from the controller.
+        report.SetContent(Vallerix.Cmm.Support.Reports.ReportController.ClassKey)
+        Application.DoEvents()
+        Dim page = report.Controls.Find("wPanelContent", True)(0).Controls.OfType(Of Vallerix.Cmm.Support.Reports.ReportController)().Single()
+        page.OnDoJob()
+        Assert.Contains("CPU: ", HostFixture.Find(Of Label)(page, "ldata").Text)
+        ' The finish page fills the shipped template with the collected data.
+        report.SetContent(Vallerix.Cmm.Support.Reports.ReportFinish.ClassKey)
+        Assert.Equal("probe", report.Text & "|" & report.Visible & "|" & String.Join(",", report.Controls.Find("wPanelContent", True)(0).Controls.OfType(Of Control).Select(Function(c) c.GetType.Name)))
+        Dim finish = report.Controls.Find("wPanelContent", True)(0).Controls.OfType(Of Vallerix.Cmm.Support.Reports.ReportFinish)().Single()
+        Dim dir = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "WizardTestsReport")
+        System.IO.Directory.CreateDirectory(dir)
+        Dim buffer = GetType(Vallerix.Cmm.Support.Reports.ReportFinish).GetField("tbuffer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim template = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(GetType(WizardTests).Assembly.Location), "Reports", "Default2040", "Report.htm")
+        buffer.SetValue(finish, System.IO.File.ReadAllText(template))
+        finish.FindReplace(dir)
+        Dim html = CStr(buffer.GetValue(finish))
+        Dim cpu = cmc().SoftwareVersionNios.ToString()
+        Assert.Contains("<tr><td>CPU<td>" & cpu & vbLf, html)
+        Assert.Contains("<tr><td>CreationDate<td>" & Now.Year, html)
+        Assert.DoesNotContain("ReportControllerData.", html)
+    End Sub
+
+    Private Function cmc() As Cmc
+        Return host.Running(Of Cmc)()
+    End Function
 End Class

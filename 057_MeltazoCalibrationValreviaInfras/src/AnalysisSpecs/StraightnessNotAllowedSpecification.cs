@@ -7,7 +7,7 @@ using System.Collections.Generic;
 namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
 {
     /// <summary>
-    /// Passes a single input only when its selected channel is named "ATB" or "ATC".
+    /// A single input fails when its selected channel is named "ATB" or "ATC" (straightness).
     /// </summary>
     public class StraightnessNotAllowedSpecification : IAnalysisSpecification
     {
@@ -31,7 +31,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
             {
                 // The channel is looked up by the input's ChannelName, so that name must exist in
                 // the test's channels.
-                if (Inputs[0].Test.Channels[Inputs[0].ChannelName].Name != "ATB" && Inputs[0].Test.Channels[Inputs[0].ChannelName].Name != "ATC")
+                if (Inputs[0].Test.Channels[Inputs[0].ChannelName].Name == "ATB" || Inputs[0].Test.Channels[Inputs[0].ChannelName].Name == "ATC")
                 {
                     conformance = SpecificationConformance.Error;
                 }

@@ -7,7 +7,7 @@ using System.Collections.Generic;
 namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
 {
     /// <summary>
-    /// Mirror of StraightnessNotAllowedSpecification: a single input fails when its channel is
+    /// Mirror of StraightnessNotAllowedSpecification: a single input passes only when its channel is
     /// "ATB" or "ATC".
     /// </summary>
     public class StraightnessOnlySpecification : IAnalysisSpecification
@@ -42,7 +42,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
             {
                 // Channel names are compared exactly, so case or spacing differences count as
                 // other channels.
-                if (Inputs[0].Test.Channels[Inputs[0].ChannelName].Name == "ATB" || Inputs[0].Test.Channels[Inputs[0].ChannelName].Name == "ATC")
+                if (Inputs[0].Test.Channels[Inputs[0].ChannelName].Name != "ATB" && Inputs[0].Test.Channels[Inputs[0].ChannelName].Name != "ATC")
                 {
                     conformance = SpecificationConformance.Error;
                 }
