@@ -104,8 +104,8 @@ namespace Vallerix.Cmm.Server.Interface
         public override int CheckArguments(int argCount, double[] argDoubles, Tuple<int, Type>[] argKeywords, int argSize,
                                            string[] argStrings, argItemType[] argTypes)
         {
-            // Every argument list is accepted and nothing is stored.
-            return 0;
+            // Reads what getCommandStringT writes, "P100(5), P101(7)": Create*'s property form.
+            return new CreateToolCommand(0, props).CheckArguments(argCount, argDoubles, argKeywords, argSize, argStrings, argTypes);
         }
         #endregion
     }

@@ -54,13 +54,24 @@ namespace Vallerix.Cmm.Server.Interface {
 		    }
 
 		/// <summary>
-		/// Every argument list is accepted. Props is not filled here; it comes from the constructor
-		/// or the setter.
+		/// Reads what getCommandStringT writes: keys joined by dots, properties by commas.
 		/// </summary>
 		public override int CheckArguments(int argCount, double[] argDoubles,
 		                                   Tuple<int,Type>[] argKeywords, int argSize,
 				 						   String[] argStrings,
 										   argItemType[] argTypes) {
+				OneProperty prop = new OneProperty(new List<String>());
+				for (int i = 0; i < argCount; i++) {
+						if (argTypes[i] == argItemType.ARGKEYWORD) {
+								prop.Keys.Add(argStrings[i]);
+						} else if (argTypes[i] == argItemType.ARGCOMMA) {
+								this.props.Add(prop);
+								prop = new OneProperty(new List<String>());
+						} else if (argTypes[i] != argItemType.ARGDOT) {
+								return (int)parserCmdErrorId.BAD_ARGUMENTS;
+						}
+				}
+				this.props.Add(prop);
 				return 0;
 		}
 

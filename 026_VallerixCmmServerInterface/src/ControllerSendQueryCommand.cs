@@ -55,14 +55,13 @@ namespace Vallerix.Cmm.Server.Interface {
 		    }
 
 		/// <summary>
-		/// Every argument list is accepted. Props is not filled here; it comes from the constructor
-		/// or the setter.
+		/// Reads what getCommandStringT writes for properties without data, GetProp's form "P100()".
 		/// </summary>
 		public override int CheckArguments(int argCount, double[] argDoubles,
 		                                   Tuple<int,Type>[] argKeywords, int argSize,
 				 						   String[] argStrings,
 										   argItemType[] argTypes) {
-				return 0;
+				return new GetPropCommand(0, this.props).CheckArguments(argCount, argDoubles, argKeywords, argSize, argStrings, argTypes);
 		}
 
     } // END ControllerSendQueryCommand

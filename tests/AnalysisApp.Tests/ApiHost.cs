@@ -50,11 +50,13 @@ namespace AnalysisApp.Tests
             return container;
         }
 
+        internal static IUnityContainer Container { get; private set; }
+
         internal static AnalysisService Create(string testFolder)
         {
             Directory.SetCurrentDirectory(Base);
             PersistenceModuleSettings.Instance.Settings.RootFolderPath = testFolder;
-            var container = ConfiguredContainer();
+            var container = Container = ConfiguredContainer();
             var databases = new DatabaseConfigurationService();
             databases.Load(true);
             container.RegisterInstance<IDatabaseConfigurationService>(databases);
@@ -84,6 +86,15 @@ namespace AnalysisApp.Tests
             }
 
             return new AnalysisService(container.Resolve<ITestRepositoryProvider>(), modules, container.Resolve<IStringService>());
+        }
+
+        /// <summary>Opens the sample linear test (channel ATA, runs 0 1 2 / 2.5 1.5 0.5 / 0.2 1.2 2.2 / 2.7 1.7 0.7 µm) through the file repository.</summary>
+        internal static Meltazo.Calibration.Valrevia.Model.Test.AnalysisTestDocument Sample(string folder)
+        {
+            string file = Path.Combine(folder, "Sample.rtl");
+            File.Copy(Path.Combine(Base, "Data", "Sample.rtl"), file, true);
+            var repo = new FileTestRepository(Container.Resolve<IUnitService>(), new LocalisedResourceService());
+            return (Meltazo.Calibration.Valrevia.Model.Test.AnalysisTestDocument)repo.OpenTest(file, null);
         }
     }
 }

@@ -5,7 +5,9 @@ using Meltazo.Calibration.Valrevia.Api;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Persistence;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
-using Meltazo.Calibration.UnitService;
+using Meltazo.Calibration.UnitService.Interface;
+using Meltazo.Calibration.Valrevia.Infrastructure.DataAccess;
+using Microsoft.Practices.Unity;
 using Xunit;
 
 namespace AnalysisApp.Tests
@@ -29,10 +31,7 @@ namespace AnalysisApp.Tests
 
         private ITestDocument Sample()
         {
-            string file = Path.Combine(m_dir, "Sample.rtl");
-            File.Copy(Path.Combine(ApiHost.Base, "Data", "Sample.rtl"), file, true);
-            var repo = new FileTestRepository(new XmlUnitService(new CurrentLocaleSettings()), new LocalisedResourceService());
-            return ((Meltazo.Calibration.Valrevia.Model.Test.AnalysisTestDocument)repo.OpenTest(file, null)).TestDoc;
+            return ApiHost.Sample(m_dir).TestDoc;
         }
 
         [Fact]
@@ -58,6 +57,17 @@ namespace AnalysisApp.Tests
             Assert.Throws<ArgumentException>(() => m_api.Analyse("No such analysis", test, test.Channels.Keys.First(), "micrometres"));
             Assert.Throws<ArgumentException>(() => m_api.Analyse(AnalysisService.Iso230Part2, test, "NoChannel", "micrometres"));
             Assert.Throws<ArgumentException>(() => m_api.Analyse(AnalysisService.Iso230Part2, (ITestDocument)null, "ATA", "micrometres"));
+        }
+    
+        [Fact]
+        public void CompensationServiceComputesBacklash()
+        {
+            var c = ApiHost.Container;
+            var service = new ErrorCompensationService(c.Resolve<ITestRepository>(), c.Resolve<IUnitService>(), c);
+            var test = Sample();
+            // Mean reverse (9.6 / 6) minus mean forward (6.6 / 6) reading of the sample test.
+            Assert.Equal(0.5, service.ComputeBacklash(test, test.Channels.Keys.First(), 0.001, "micrometres"), 6);
+            Assert.Throws<ArgumentException>(() => service.ComputeBacklash(null, "ATA", 0.001, "micrometres"));
         }
     }
 }

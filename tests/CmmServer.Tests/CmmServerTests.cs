@@ -147,8 +147,12 @@ public class CmmServerTests
             using (var c = s.Connect())
             {
                 Done(c.Send("00001 StartSession()"), "00001");
-                Done(c.Send("00002 ControllerSend(\"P100=5\")"), "00002");
-                Done(c.Send("00003 ControllerSendAssignment(\"P101\", 7)"), "00003");
+                // each reaches the OffLine controller: a value set by one is read back by the query
+                Done(c.Send("00002 ControllerSendAssignment(P101(7))"), "00002");
+                Assert.Contains("00003 # 7.000000", c.Send("00003 ControllerSendQuery(P101())"));
+                Done(c.Send("00004 ControllerSend(P101=5)"), "00004");
+                Assert.Contains("00005 # 5.000000", c.Send("00005 ControllerSendQuery(P101())"));
+                Assert.StartsWith("! Error(3, 0502,", Error(c.Send("00006 ControllerSend(\"P101=5\")")));
             }
         }
     }

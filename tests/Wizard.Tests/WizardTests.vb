@@ -79,30 +79,36 @@ Public Class WizardTests
         Assert.NotNull(report)
         report.Service_Tsmi.PerformClick()
         Assert.Equal(Keys.F6, report.Service_Tsmi.ShortcutKeys)
+        ' Step by step: the start page's Automatic option is cleared.
+        HostFixture.Find(Of CheckBox)(report, "cbAutomatic").Checked = False
         ' The controller page reads the versions from the controller.
         report.SetContent(Vallerix.Cmm.Support.Reports.ReportController.ClassKey)
         Application.DoEvents()
-        Dim page = report.Controls.Find("wPanelContent", True)(0).Controls.OfType(Of Vallerix.Cmm.Support.Reports.ReportController)().Single()
+        Dim page = Shown(report, "ReportController")
         page.OnDoJob()
         Assert.Contains("CPU: ", HostFixture.Find(Of Label)(page, "ldata").Text)
         ' The finish page fills the shipped template with the collected data.
         report.SetContent(Vallerix.Cmm.Support.Reports.ReportFinish.ClassKey)
-        Assert.Equal("probe", report.Text & "|" & report.Visible & "|" & String.Join(",", report.Controls.Find("wPanelContent", True)(0).Controls.OfType(Of Control).Select(Function(c) c.GetType.Name)))
-        Dim finish = report.Controls.Find("wPanelContent", True)(0).Controls.OfType(Of Vallerix.Cmm.Support.Reports.ReportFinish)().Single()
+        Dim finish = Shown(report, "ReportFinish")
         Dim dir = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "WizardTestsReport")
         System.IO.Directory.CreateDirectory(dir)
-        Dim buffer = GetType(Vallerix.Cmm.Support.Reports.ReportFinish).GetField("tbuffer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim buffer = finish.GetType.GetField("tbuffer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         Dim template = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(GetType(WizardTests).Assembly.Location), "Reports", "Default2040", "Report.htm")
+        ' A measured curve (CsvData) goes to its own .csv file.
+        Dim steady As New Vallerix.Cmm.Support.Reports.ReportSteadyStateData With {.CsvX = New Vallerix.Cmm.Support.Reports.CsvData("t;x" & vbLf & "0;1")}
+        finish.DataCollection.Add(steady)
         buffer.SetValue(finish, System.IO.File.ReadAllText(template))
         finish.FindReplace(dir)
         Dim html = CStr(buffer.GetValue(finish))
-        Dim cpu = cmc().SoftwareVersionNios.ToString()
-        Assert.Contains("<tr><td>CPU<td>" & cpu & vbLf, html)
-        Assert.Contains("<tr><td>CreationDate<td>" & Now.Year, html)
+        Assert.Contains("<tr><td>CPU<td>" & host.Running(Of Cmc)().SoftwareVersionNios.ToString() & vbLf, html)
+        Assert.DoesNotContain("ReportFinishData.", html)
+        Assert.Equal("t;x" & vbLf & "0;1", System.IO.File.ReadAllText(System.IO.Path.Combine(dir, "Vallerix.Cmm.Support.Reports.ReportSteadyStateData.CsvX.csv")))
+        Assert.Contains("<img src=""Vallerix.Cmm.Support.Reports.ReportSteadyStateData.ImgX.png"">", html)
         Assert.DoesNotContain("ReportControllerData.", html)
     End Sub
 
-    Private Function cmc() As Cmc
-        Return host.Running(Of Cmc)()
+    ''' <summary>The page the report shows (late bound).</summary>
+    Private Shared Function Shown(ByVal report As Form, ByVal type As String) As Object
+        Return report.Controls.Find("wPanelContent", True)(0).Controls.Cast(Of Control).Single(Function(c) c.GetType.Name = type)
     End Function
 End Class

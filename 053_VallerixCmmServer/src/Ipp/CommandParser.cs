@@ -761,6 +761,9 @@ namespace Vallerix.Cmm.Server.Ipp
                 case "CreateTool":
                 case "CreateModule":
                 case "CreateJoint":
+                case "ControllerSend":
+                case "ControllerSendQuery":
+                case "ControllerSendAssignment":
                     string[] arg = s.Split('(', '.', ')');
                     if (arg[0] == "Configuration")
                     {

@@ -25,8 +25,8 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
 
         public SpecificationConformance IsStatisfied()
         {
-            // Any sequence kind other than ISO10360 gives Error.
-            if (Inputs[0].Test.Method.TargetInfo.TargetSequenceKind == TargetSequenceKind.ISO10360)
+            // An ISO 10360 target sequence gives Error (the other standards do not analyse it).
+            if (Inputs[0].Test.Method.TargetInfo.TargetSequenceKind != TargetSequenceKind.ISO10360)
             {
                 return SpecificationConformance.Satisfied;
             }

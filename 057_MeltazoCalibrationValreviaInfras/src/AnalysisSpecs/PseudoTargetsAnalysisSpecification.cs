@@ -7,7 +7,7 @@ using System.Collections.Generic;
 namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
 {
     /// <summary>
-    /// Rejects a single input whose targets contain no pseudo targets.
+    /// Rejects a single input whose targets contain pseudo targets.
     /// </summary>
     public class PseudoTargetsAnalysisSpecification : IAnalysisSpecification
     {
@@ -29,9 +29,9 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs
             // specification not applied for > 1 inputs
             if (Inputs != null && Inputs.Count == 1)
             {
-                // Only an explicit false fails; the check reads the first input's method target
+                // Only an explicit true fails; the check reads the first input's method target
                 // info.
-                if (Inputs[0].Test.Method.TargetInfo.ContainsPseudoTargets == false)
+                if (Inputs[0].Test.Method.TargetInfo.ContainsPseudoTargets == true)
                 {
                     conformance = SpecificationConformance.Error;
                 }

@@ -1,0 +1,89 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using CompareModule.Services;
+using Meltazo.Calibration.CombinedReport.Services;
+using Meltazo.Calibration.CombinedReport.ViewModel;
+using Meltazo.Calibration.UnitService.Interface;
+using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
+using Meltazo.Calibration.Valrevia.Model.Constants;
+using Meltazo.Calibration.Valrevia.TestExplorer.ViewModels;
+using Microsoft.Practices.Prism.PubSubEvents;
+using Microsoft.Practices.Unity;
+using Xunit;
+
+namespace AnalysisApp.Tests
+{
+    /// <summary>
+    /// Job 4, the parts that load under Mono (the other view models hold WPF collection views, and are
+    /// followed through the code only): test explorer navigation, a compare-view operation and the
+    /// combined report's module order.
+    /// </summary>
+    public class ViewModelTests : IDisposable
+    {
+        private readonly string m_dir = Path.Combine(Path.GetTempPath(), "AnalysisApp.Tests", Guid.NewGuid().ToString("N"));
+
+        public ViewModelTests()
+        {
+            Directory.CreateDirectory(m_dir);
+            ApiHost.Create(m_dir);
+        }
+
+        public void Dispose()
+        {
+            Directory.Delete(m_dir, true);
+        }
+
+        [Fact]
+        public void TestExplorerListsTheChannelsAndReportsTheSelectedOne()
+        {
+            var test = ApiHost.Sample(m_dir).TestDoc;
+            var explorer = new TestExplorerViewModel(test, new EventAggregator(), new LocalisedResourceService());
+            var selected = new List<string>();
+            explorer.PropertyChanged += (s, e) => selected.Add(e.PropertyName);
+
+            Assert.Equal(new[] { "Measurements", "Information" }, explorer.FirstGeneration.Select(n => n.DataKey).Take(2));
+            explorer.SelectNode("ATA");
+            explorer.SelectNode("Information");
+            Assert.Equal(new[] { "ATA", "Information" }, selected);
+        }
+
+        [Fact]
+        public void CompareSlopeRemovalTakesTheEndPointTrendOut()
+        {
+            var test = ApiHost.Sample(m_dir);
+            var operation = new SlopeRemovalOperation(DetrendMethod.EndPointFit, TrendAvgCalcType.RunByRun, ApiHost.Container.Resolve<IUnitService>().FindUnit("micrometresPerMetre", "UT_ANGLE"));
+            operation.Apply(test, "ATA");
+
+            // Every run of the sample rises 1 µm per 100 mm target: nothing but the offset is left.
+            foreach (var run in test.TestDoc.Result.Runs)
+            {
+                var values = run.ChannelMeasurements["ATA"].Select(r => r.Value.ValueOf.Quantity).ToList();
+                Assert.All(values, v => Assert.Equal(values[0], v, 9));
+            }
+        }
+
+        [Fact]
+        public void CombinedReportOrderIsSavedAndLoaded()
+        {
+            var service = new XmlSortModuleGroupInfoSerializationService();
+            var group = new PrintableModulesGroup
+            {
+                ChannelName = "ATA",
+                Modules = new List<AnalysisModuleData>
+                {
+                    new AnalysisModuleData(new List<ChildrenData> { new ChildrenData { Name = "Plot", IsSelected = true } }, "VDI 2617", 0),
+                    new AnalysisModuleData(new List<ChildrenData>(), "ISO 230-2", 1),
+                }
+            };
+
+            service.Save(true, new List<PrintableModulesGroup> { group });
+            var loaded = service.Load(true).Single();
+
+            Assert.Equal(new[] { "VDI 2617", "ISO 230-2" }, loaded.Modules.Select(m => m.ModuleName));
+            Assert.Equal(new[] { 0, 1 }, loaded.Modules.Select(m => m.Position));
+            Assert.True(loaded.Modules[0].Children.Single().IsSelected);
+        }
+    }
+}
