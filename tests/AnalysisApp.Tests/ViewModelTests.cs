@@ -8,6 +8,7 @@ using Meltazo.Calibration.CombinedReport.ViewModel;
 using Meltazo.Calibration.UnitService.Interface;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 using Meltazo.Calibration.Valrevia.Model.Constants;
+using Meltazo.Calibration.Valrevia.Persistence;
 using Meltazo.Calibration.Valrevia.TestExplorer.ViewModels;
 using Microsoft.Practices.Prism.PubSubEvents;
 using Microsoft.Practices.Unity;
@@ -47,6 +48,22 @@ namespace AnalysisApp.Tests
             explorer.SelectNode("ATA");
             explorer.SelectNode("Information");
             Assert.Equal(new[] { "ATA", "Information" }, selected);
+        }
+
+        [Fact]
+        public void TestInformationNotesAreSavedToTheTestFile()
+        {
+            var test = ApiHost.Sample(m_dir);
+            var info = new TestInformationViewModel(test, ApiHost.Container);
+            Assert.False(((System.Windows.Input.ICommand)info.SaveCommand).CanExecute(null));
+
+            info.TestNotesValue = "Checked after repair";
+            Assert.True(((System.Windows.Input.ICommand)info.SaveCommand).CanExecute(null));
+            info.SaveCommand.Execute();
+
+            Assert.False(((System.Windows.Input.ICommand)info.SaveCommand).CanExecute(null));
+            var reloaded = new FileTestRepository(ApiHost.Container.Resolve<IUnitService>(), new LocalisedResourceService()).OpenTest(test.TestDoc.Uri.LocalPath, null);
+            Assert.Equal("Checked after repair", reloaded.TestDoc.Comments["TestNotes"]);
         }
 
         [Fact]

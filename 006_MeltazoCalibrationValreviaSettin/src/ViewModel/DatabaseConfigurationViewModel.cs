@@ -363,7 +363,7 @@ namespace Meltazo.Calibration.Valrevia.SettingsModule.ViewModel
           // Repository types from the Persistence.Repositories namespace are always offered;
           // HaresnapePlugin or Persistence types are offered only when they are the only
           // repository registered.
-          if (testRepository.ToString().Contains("Meltazo.Calibration.Lonsbrough.Persistence.Repositories") || (m_testRepositorySet.Count() == 1 && (testRepository.ToString().Contains("Meltazo.Calibration.Lonsbrough.HaresnapePlugin") || (testRepository.ToString().Contains("Meltazo.Calibration.Lonsbrough.Persistence")))))
+          if (testRepository.ToString().Contains("Meltazo.Calibration.Valrevia.Persistence.Repositories") || (m_testRepositorySet.Count() == 1 && (testRepository.ToString().Contains("Meltazo.Calibration.Valrevia.HaresnapePlugin") || (testRepository.ToString().Contains("Meltazo.Calibration.Valrevia.Persistence")))))
           {
             m_availableDatabaseTypes.Add(testRepository.ToString());
           }

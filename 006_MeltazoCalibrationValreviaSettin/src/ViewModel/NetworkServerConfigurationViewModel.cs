@@ -231,7 +231,7 @@ namespace Meltazo.Calibration.Valrevia.SettingsModule.ViewModel
             // rather than the item that was selected.
             if (string.IsNullOrEmpty(DatabaseType))
             {
-                DatabaseType = "Meltazo.Calibration.Lonsbrough.Persistence.Repositories.Mongo_1_0.MongoRepository";
+                DatabaseType = "Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0.MongoRepository";
             }
             else
             {

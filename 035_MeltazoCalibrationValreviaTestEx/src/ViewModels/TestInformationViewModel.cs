@@ -1216,14 +1216,14 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 // flags stay set and Save stays enabled for another attempt.
                 this.m_testRepo.Update(null, this.m_test);
                 
-                // check if this.m_testRepo type is name equal Meltazo.Calibration.Lonsbrough.Persistence.Repositories.Mongo_1_0.MongoRepository or
+                // check if this.m_testRepo type is name equal Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0.MongoRepository or
                 // it's containing string mongo (case insensitive check). If so it doesn't support machine rename.
                 string repoType = this.m_testRepo.ToString();
                 // The machine-name notice is shown only when the repository's type name is neither
                 // the listed Mongo type nor contains "mongo" in any case. Repositories with
                 // "mongo" in their name therefore never show the notice, though the new name is
                 // still written to the document above.
-                if (this.m_machineNameChanged && repoType != "Meltazo.Calibration.Lonsbrough.Persistence.Repositories.Mongo_1_0.MongoRepository" && !repoType.ToLower().Contains("mongo"))
+                if (this.m_machineNameChanged && repoType != "Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0.MongoRepository" && !repoType.ToLower().Contains("mongo"))
                 {
                     this.MachineNameInfo = this.m_stringService.GetString("MachineNameChangedInformation");
                 }

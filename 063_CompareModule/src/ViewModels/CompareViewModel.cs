@@ -115,12 +115,12 @@ namespace CompareModule.ViewModels
         /// <summary>
         /// The path of line style images.
         /// </summary>
-        private string m_lineStyleImagesPath = "/Lonsbrough.Presentation.UI;component/Images/LineStyles/{0}.png";
+        private string m_lineStyleImagesPath = "/Meltazo.Calibration.Valrevia.Presentation.UI;component/Images/LineStyles/{0}.png";
 
         /// <summary>
         /// The path of marker images.
         /// </summary>
-        private string m_markerStyleImagesPath = "/Lonsbrough.Presentation.UI;component/Images/MarkerStyles/{0}.png";
+        private string m_markerStyleImagesPath = "/Meltazo.Calibration.Valrevia.Presentation.UI;component/Images/MarkerStyles/{0}.png";
 
         /// <summary>
         /// The m_target unit

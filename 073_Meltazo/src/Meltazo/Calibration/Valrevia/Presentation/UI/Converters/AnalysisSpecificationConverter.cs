@@ -24,11 +24,11 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Converters
             switch (analysisType)
             {
                 case SpecificationConformance.Error:
-                    return "/Lonsbrough.Presentation.UI;component/Images/error.png";
+                    return "/Meltazo.Calibration.Valrevia.Presentation.UI;component/Images/error.png";
                 case SpecificationConformance.Unlicenced:
-                    return "/Lonsbrough.Presentation.UI;component/Images/lock.png";
+                    return "/Meltazo.Calibration.Valrevia.Presentation.UI;component/Images/lock.png";
                 case SpecificationConformance.Warning:
-                    return "/Lonsbrough.Presentation.UI;component/Images/warningicon.png";
+                    return "/Meltazo.Calibration.Valrevia.Presentation.UI;component/Images/warningicon.png";
                 // Any other conformance value, such as a passing one, gets an empty path so no
                 // image is shown.
                 default:
