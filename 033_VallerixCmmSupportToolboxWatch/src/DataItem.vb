@@ -47,7 +47,7 @@ End Class
 ''' The watch list; DataModified is set when items are added or removed and cleared after open/save.
 ''' </summary>
 Public Class DataItemList
-    Inherits ObjectModel.Collection(Of DataItem)
+    Inherits BindingList(Of DataItem)
 
     Public DataModified As Boolean
 

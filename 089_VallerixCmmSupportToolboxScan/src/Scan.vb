@@ -310,7 +310,7 @@ Public Class Scan
             chart.SetData(category, subCategory, serieslist, plot_name)
         Else
             ' The argument is True unless the selected data item set has plot type CMovement.
-            chart = New ToolBoxChart(talkDG.DataItemSetSelected.PlotType <> Vallerix.BrileLin.Driver.PlotTypes.CMovement)
+            chart = New ToolBoxChart(talkDG.DataItemSetSelected.PlotType <> Vallerix.BrileLin.Driver.PlotTypes.CONTINUOUS_MODE)
             chart.MdiParent = Me.MdiParent
             chart.SetData(category, subCategory, serieslist, plot_name)
             mToolBoxCharts.Add(category, chart)
@@ -461,7 +461,7 @@ Public Class Scan
         MyBase.Service_TsmiOnClick(sender, e)
 
         ' Opening the service always starts on the analog probe page.
-        SetContent(ScanAnalogProbe.ClassKey)
+        SetContent(ScanProbe.ClassKey)
 
         ' Warns when the DPRAM buffer flag and the fast queue flag disagree. OK keeps the current
         ' DPRAMBufferEnabled value, sends SOH and restarts the session; Cancel leaves the
@@ -472,7 +472,7 @@ Public Class Scan
                 ' MessageBox returns a DialogResult. DialogResult.OK and MsgBoxResult.Ok share the
                 ' value 1, so this case matches.
                 Case MsgBoxResult.Ok
-                    talkCmc.Controller.SendCtrlChar(Vallerix.BrileLin.Driver.CtrlChars.SOH)
+                    talkCmc.Controller.Send(Chr(Vallerix.BrileLin.Driver.CtrlChars.A))
                     talkCmc.DPRAMBufferEnabled = True
                     CmcServer.i_EndSession()
                     CmcServer.i_StartSession()
@@ -482,7 +482,7 @@ Public Class Scan
             Select Case MessageBox.Show("Controller seems to have DPRAM buffer disabled!" & vbNewLine & _
                                         "Do you want to use this setting?", "DPRAM Warning", MessageBoxButtons.OKCancel)
                 Case MsgBoxResult.Ok
-                    talkCmc.Controller.SendCtrlChar(Vallerix.BrileLin.Driver.CtrlChars.SOH)
+                    talkCmc.Controller.Send(Chr(Vallerix.BrileLin.Driver.CtrlChars.A))
                     talkCmc.DPRAMBufferEnabled = False
                     CmcServer.i_EndSession()
                     CmcServer.i_StartSession()
@@ -541,7 +541,7 @@ Public Class Scan
 
         RefreshConditionVariables()
         ' This rebuild uses the level from the connection event, which does not update _usr_flag.
-        SetVisibleContent(e.AdvancedUser)
+        SetVisibleContent(sender.AdvancedUser)
 
         ' The current page is loaded again so it works against the new connection.
         If pointer >= 0 And pointer < wPointers.Count Then
@@ -550,7 +550,7 @@ Public Class Scan
 
         ' Relies on the CpuTypes ordering. Older CPUs hide the window together with its toolbar
         ' button and menu items.
-        If e.CpuType < CpuTypes.CpuIA386EX Then
+        If e.CpuType < Vallerix.BrileLin.Driver.PmacTypes.PMAC1 Then
             Me.Hide()
             tsb.Visible = False
             tsmi.Visible = False

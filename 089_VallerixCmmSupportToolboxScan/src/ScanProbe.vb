@@ -5,7 +5,7 @@ Imports Vallerix.Cmm.Support.Services
 Public Class ScanProbe
     Inherits Vallerix.Cmm.Support.Wizzard.WizzContent
 
-    Public Shared ClassKey As ScanKeys = ScanKeys.SCANKEY_PROBE
+    Public Shared ClassKey As Scan.ScanKeys = Scan.ScanKeys.SCANKEY_PROBE
 
     Public Sub New()
 
@@ -95,14 +95,14 @@ Public Class ScanProbe
 
 
     Private Sub bHomeProbe_Click(sender As Object, e As EventArgs) Handles bHomeProbe.Click
-        TalkCmc.Mode = CmcModes.CMC_MODE_PROBEHOME '18
+        TalkCmc.Mode = CmcModes.HomeProbe '18
     End Sub
 
     Private Sub bLoadCalibrationMatrix_Click(sender As Object, e As EventArgs) Handles bLoadCalibrationMatrix.Click
         ' Writing first makes the controller mode act on the values now shown; the fields are then
         ' refreshed from the stored options.
         WriteValues()
-        TalkCmc.Mode = CmcModes.CMC_MODE_FIX075 '=59
+        TalkCmc.Mode = CmcModes.CalibrationMatrix '=59
         ReadValues()
     End Sub
 

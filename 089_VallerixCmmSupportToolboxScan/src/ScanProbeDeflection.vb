@@ -36,14 +36,14 @@ Public Class ScanProbeDeflection
             Return _deflection
         End Get
         Set(ByVal value As Double)
-            _deflection = Math.Max(value, 0)
+            _deflection = System.Math.Max(value, 0)
 
             lDeflection.Text = String.Format("{0:F4}", _deflection)
 
             Dim p As Integer = CInt(_deflection * 100 / _deflectionMax)
             ' ProgressBar.Value throws above its Maximum of 100; the zero floor keeps p from going
             ' negative.
-            p = Math.Min(p, 100)
+            p = System.Math.Min(p, 100)
             pbDeflection.Value = p
         End Set
     End Property
