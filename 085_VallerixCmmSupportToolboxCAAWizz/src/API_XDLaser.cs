@@ -177,7 +177,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 // finalizer, where a throw would end the process.
                 SiemensLaserDll.SL_DestructLaserObject();
             }
-            catch (Exception)
+            catch (System.Exception)
             {
 
             }
@@ -221,7 +221,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 // The status is sent as a float, so it is rounded before the enum cast; for
                 // example 2.0 becomes PATH_ERROR.
-                StatusUpdated((XD_LASER_STATUS)Math.Round(rtData.pLaserStatus));
+                StatusUpdated((XD_LASER_STATUS)System.Math.Round(rtData.pLaserStatus));
                 // An intensity of 0.85 gives a LaserSignal of 85; the int cast cuts off any
                 // fraction left after scaling.
                 LaserSignal = (int)(rtData.pLaserIntensity * 100.0f);

@@ -102,7 +102,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 
         }
 
-        public override void WizzardContent_UnLoad(bool closing)
+        public override void Unload(bool closing)
         {
             // Set before storing, so the next entry reloads the boxes from CaaData. This also
             // drops any values whose redimension was cancelled.
@@ -170,8 +170,8 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             // fix step: it must not be larger than the absolute distance between start and end coordinate
             // turn step into a working step size
             //
-            step = Math.Abs(step);
-            double absDiff = Math.Abs(end - start);
+            step = System.Math.Abs(step);
+            double absDiff = System.Math.Abs(end - start);
 
             // Example: start 0, end 100 and step -150 make the step 150, which is then capped to
             // the span of 100.
@@ -220,7 +220,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 // used here.
                 Convert.ToInt32(nstep);
             }
-            catch (Exception)
+            catch (System.Exception)
             {
                 MessageBox.Show("No valid input for " + axis, "Error");
                 return false;
@@ -386,7 +386,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 _offsetY = Convert.ToDouble(tbToolOffsetY.Text);
                 _offsetZ = Convert.ToDouble(tbToolOffsetZ.Text);
             }
-            catch (Exception)
+            catch (System.Exception)
             {
                 txtToolOffsetLength.Text = "n/a";
                 return;
@@ -395,7 +395,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 
             // Euclidean length of the offset vector; for example, 3, 4, 0 gives 5. Any box that
             // does not parse, including an empty one while typing, shows "n/a" instead.
-            txtToolOffsetLength.Text = Math.Sqrt(_offsetX * _offsetX
+            txtToolOffsetLength.Text = System.Math.Sqrt(_offsetX * _offsetX
                 + _offsetY * _offsetY + _offsetZ * _offsetZ).ToString();
         }
 

@@ -88,7 +88,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             double[] cCoords = new double[4];
             CMM_OP_STATUS result = CAAWizzard.CmmOp.ReadRawAndCompPosition(ref rCoords, ref cCoords);
             // If the read fails, the position box keeps its last value.
-            if (result == CMM_OP_STATUS.DT_CF_OK)
+            if (result == CMM_OP_STATUS.OK)
             {
                 UpdateControllerRawPosition(rCoords);
                 UpdateControllerCompPosition(cCoords);
@@ -100,7 +100,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             UpdateLaserData();
         }
 
-        public override void WizzardContent_UnLoad(bool closing)
+        public override void Unload(bool closing)
         {
             NeedsRefreshOnNextEnter = true;
         }
@@ -208,31 +208,31 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 // An explicit cast from double to an enum truncates, so the value is rounded
                 // first. For example, 2.9999 gives status 3, not 2.
-                XD_LASER_STATUS s = (XD_LASER_STATUS) Math.Round((double) RealTimeData.pLaserStatus);
+                XD_LASER_STATUS s = (XD_LASER_STATUS) System.Math.Round((double) RealTimeData.pLaserStatus);
                 lblLaserError.Text = CAALaserSetup.ApiXDLaser.GetErrorString(s);
                 // When the status is not OK, only the status text changes. The bars and readings
                 // keep their last values.
-                if (s == XD_LASER_STATUS.LASER_STATUS_OK)
+                if (s == XD_LASER_STATUS.LASER_NORMAL)
                 {
                     double x = RealTimeData.pLaserIntensity * 100;
                     // Setting Value outside Minimum..Maximum throws, so x is clamped. With the
                     // default 0..100 range, an intensity of 1.37 gives 137, clamped to 100. An
                     // intensity of 0.987 gives 98, because the cast truncates.
-                    prgSignalStrengthLinear.Value = Math.Max(prgSignalStrengthLinear.Minimum, Math.Min(prgSignalStrengthLinear.Maximum, (int)x));
+                    prgSignalStrengthLinear.Value = System.Math.Max(prgSignalStrengthLinear.Minimum, System.Math.Min(prgSignalStrengthLinear.Maximum, (int)x));
                     if (x < 0)
                         prgSignalStrengthLinear.BackColor = System.Drawing.Color.Red;
                     else
                         prgSignalStrengthLinear.BackColor = System.Drawing.SystemColors.Control;
 
                     x = RealTimeData.pAngleIntensity * 100;
-                    prgSignalStrengthStraight.Value = Math.Max(prgSignalStrengthStraight.Minimum, Math.Min(prgSignalStrengthStraight.Maximum, (int)x));
+                    prgSignalStrengthStraight.Value = System.Math.Max(prgSignalStrengthStraight.Minimum, System.Math.Min(prgSignalStrengthStraight.Maximum, (int)x));
                     if (x < 0)
                         prgSignalStrengthStraight.BackColor = System.Drawing.Color.Red;
                     else
                         prgSignalStrengthStraight.BackColor = System.Drawing.SystemColors.Control;
 
                     x = RealTimeData.pStraightIntensity * 100;
-                    prgSignalStrengthAngular.Value = Math.Max(prgSignalStrengthAngular.Minimum, Math.Min(prgSignalStrengthAngular.Maximum, (int)x));
+                    prgSignalStrengthAngular.Value = System.Math.Max(prgSignalStrengthAngular.Minimum, System.Math.Min(prgSignalStrengthAngular.Maximum, (int)x));
                     if (x < 0)
                         prgSignalStrengthAngular.BackColor = System.Drawing.Color.Red;
                     else
@@ -272,13 +272,13 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 
             CMM_OP_STATUS result;
             
-            result = CAAWizzard.CmmOp.MakeMove(Vallerix.Cmm.Driver.Devices.CmcModes.MDI_ABS,
+            result = CAAWizzard.CmmOp.MakeMove(Vallerix.Cmm.Driver.Devices.CmcModes.CNC,
                                                CAAWizzard.CaaData.MeasurementHelper.MovingAxis,
                                                true,
                                                CAAWizzard.CaaData.Axis[(int) CAAWizzard.CaaData.MeasurementHelper.MovingAxis].HomeOffset,
                                                CAAWizzard.CaaData.MeasurementHelper.AlignVelocity);
             // On failure, the laser is not synced.
-            if (result != CMM_OP_STATUS.DT_CF_OK)
+            if (result != CMM_OP_STATUS.OK)
             {
                 MessageBox.Show(CAAWizzard.CmmOp.ErrorToString(result));
                 return;
@@ -311,7 +311,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 dOffset = Convert.ToDouble(tbMirrorOffsetX.Text);
                 CAAWizzard.CaaData.Axis[iLaserNum].Linear.ToolOffset.X = dOffset;
             }
-            catch (Exception e)
+            catch (System.Exception e)
             {
                 // Set reasonable default for incorrectly entered value => 0 offset
                 CAAWizzard.CaaData.Axis[iLaserNum].Linear.ToolOffset.X = 0;
@@ -323,7 +323,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 dOffset = Convert.ToDouble(tbMirrorOffsetY.Text);
                 CAAWizzard.CaaData.Axis[iLaserNum].Linear.ToolOffset.Y = dOffset;
             }
-            catch (Exception e)
+            catch (System.Exception e)
             {
                 // Set reasonable default for incorrectly entered value => 0 offset
                 CAAWizzard.CaaData.Axis[iLaserNum].Linear.ToolOffset.Y = 0;
@@ -335,7 +335,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 dOffset = Convert.ToDouble(tbMirrorOffsetZ.Text);
                 CAAWizzard.CaaData.Axis[iLaserNum].Linear.ToolOffset.Z = dOffset;
             }
-            catch (Exception e)
+            catch (System.Exception e)
             {
                 // Set reasonable default for incorrectly entered value => 0 offset
                 CAAWizzard.CaaData.Axis[iLaserNum].Linear.ToolOffset.Z = 0;
@@ -390,7 +390,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 dOffsetY = Convert.ToDouble(tbMirrorOffsetY.Text);
                 dOffsetZ = Convert.ToDouble(tbMirrorOffsetZ.Text);
             }
-            catch (Exception)
+            catch (System.Exception)
             {
                 return;
             }
@@ -426,7 +426,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 
         private void btnJoystick_Click(object sender, EventArgs e)
         {
-            TalkCmc.Mode = Vallerix.Cmm.Driver.Devices.CmcModes.MDI_REL;
+            TalkCmc.Mode = Vallerix.Cmm.Driver.Devices.CmcModes.Stepping;
         }
 
         private void btnDirStrXX_Click(object sender, EventArgs e)

@@ -81,7 +81,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             UpdateLaserData();
         }
 
-        public override void WizzardContent_UnLoad(bool closing)
+        public override void Unload(bool closing)
         {
             this.NeedsRefreshOnNextEnter = true;
         }
@@ -185,19 +185,19 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 // The status is rounded before the cast, so a value a hair under a whole number
                 // maps to that number. For example, 0.9999 becomes 1, where a plain cast would
                 // give 0.
-                XD_LASER_STATUS errorCode = (XD_LASER_STATUS)(int)Math.Round((double)RealTimeData.pLaserStatus);
+                XD_LASER_STATUS errorCode = (XD_LASER_STATUS)(int)System.Math.Round((double)RealTimeData.pLaserStatus);
                 lblLaserError.Text = CAALaserSetup.ApiXDLaser.GetErrorString(errorCode);
 
                 // Intensities and readings refresh only when the status is no error. Otherwise
                 // only the error text changes and the last values stay on screen.
-                if(errorCode == XD_LASER_STATUS.DLLRET_NO_ERROR)
+                if(errorCode == XD_LASER_STATUS.LASER_NORMAL)
                 {                    
                     // Linear intensity
                     double magnitude = (Double)RealTimeData.pLaserIntensity * 100.0f;
                     // ProgressBar.Value throws outside Minimum..Maximum, so the scaled intensity
                     // is clamped. With the default 0..100 range, 1.25 gives 125 and shows as 100,
                     // and -0.1 gives -10 and shows as 0.
-                    prgSignalStrengthLinear.Value = Math.Max( prgSignalStrengthLinear.Minimum, Math.Min( prgSignalStrengthLinear.Maximum, (int)magnitude ) );
+                    prgSignalStrengthLinear.Value = System.Math.Max( prgSignalStrengthLinear.Minimum, System.Math.Min( prgSignalStrengthLinear.Maximum, (int)magnitude ) );
                     // A clamped negative value would just look like an empty bar, so the bar turns
                     // red to mark it.
                     if ( magnitude < 0 )
@@ -207,7 +207,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 
                     // X-Axis straight intensity
                     magnitude = (Double)RealTimeData.pAngleIntensity * 100.0f;
-                    prgSignalStrengthStraight.Value = Math.Max( prgSignalStrengthStraight.Minimum, Math.Min( prgSignalStrengthStraight.Maximum, (int)magnitude ) );
+                    prgSignalStrengthStraight.Value = System.Math.Max( prgSignalStrengthStraight.Minimum, System.Math.Min( prgSignalStrengthStraight.Maximum, (int)magnitude ) );
                     if ( magnitude < 0 )
                         prgSignalStrengthStraight.BackColor = System.Drawing.Color.Red;
                     else
@@ -215,7 +215,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 
                     // Y-Axis angular intensity
                     magnitude = (Double)RealTimeData.pStraightIntensity * 100.0f;
-                    prgSignalStrengthAngular.Value = Math.Max( prgSignalStrengthAngular.Minimum, Math.Min( prgSignalStrengthAngular.Maximum, (int)magnitude ) );
+                    prgSignalStrengthAngular.Value = System.Math.Max( prgSignalStrengthAngular.Minimum, System.Math.Min( prgSignalStrengthAngular.Maximum, (int)magnitude ) );
                     if ( magnitude < 0 )
                         prgSignalStrengthAngular.BackColor = System.Drawing.Color.Red;
                     else
@@ -257,7 +257,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             MessageBox.Show( "CMM is going to move to zero position for synchronization!" );
 
 
-            CMM_OP_STATUS Stat = CAAWizzard.CmmOp.MakeMove( CmcModes.Auto, CAAWizzard.CaaData.MeasurementHelper.MovingAxis, true, 
+            CMM_OP_STATUS Stat = CAAWizzard.CmmOp.MakeMove( CmcModes.CNC, CAAWizzard.CaaData.MeasurementHelper.MovingAxis, true, 
                                                 CAAWizzard.CaaData.Axis[(int)CAAWizzard.CaaData.MeasurementHelper.MovingAxis].HomeOffset, 
                                                 CAAWizzard.CaaData.MeasurementHelper.AlignVelocity );
 

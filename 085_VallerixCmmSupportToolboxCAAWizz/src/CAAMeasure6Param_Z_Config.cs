@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using Vallerix.Cmm.Support.Wizzard;
 using Vallerix.Cmm.Support.Toolbox.Chart;
 using Vallerix.Cmm.Driver.Devices;
-using Vallerix.BrileLin.Driver.Devices;
 
 
 namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
@@ -67,7 +66,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             double[] raw = new double[4], comp = new double[4];
             CMM_OP_STATUS status = CAAWizzard.CmmOp.ReadRawAndCompPosition(ref raw, ref comp);
             // The position box keeps its last value when the read fails.
-            if (status == CMM_OP_STATUS.CMC_OP_OK)
+            if (status == CMM_OP_STATUS.OK)
             {
                 UpdateControllerRawPosition(raw);
                 UpdateControllerCompPosition(comp);
@@ -79,7 +78,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             UpdateLaserData();
         }
 
-        public override void WizzardContent_UnLoad(bool closing)
+        public override void Unload(bool closing)
         {
             NeedsRefreshOnNextEnter = true;
         }
@@ -178,17 +177,17 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 // The status arrives as a floating-point field, so it is rounded before the cast;
                 // truncation would turn 2.9999 into status 2 instead of 3.
-                XD_LASER_STATUS status = (XD_LASER_STATUS)Math.Round(RealTimeData.pLaserStatus);
+                XD_LASER_STATUS status = (XD_LASER_STATUS)System.Math.Round(RealTimeData.pLaserStatus);
                 this.lblLaserError.Text = CAALaserSetup.ApiXDLaser.GetErrorString(status);
 
-                if (status == XD_LASER_STATUS.XD_LP_LASER_DATA_GET_SUCCESS)
+                if (status == XD_LASER_STATUS.LASER_NORMAL)
                 {
                     // The fraction is scaled to percent and clamped because ProgressBar.Value
                     // throws outside Minimum..Maximum; 1.2 gives 120, shown as 100 with default
                     // bar limits. A negative reading sits at Minimum and only the red background
                     // marks it.
                     float d_intensity = RealTimeData.pLaserIntensity * 100; // %
-                    prgSignalStrengthLinear.Value = Math.Max(prgSignalStrengthLinear.Minimum, Math.Min(prgSignalStrengthLinear.Maximum, (int)d_intensity));
+                    prgSignalStrengthLinear.Value = System.Math.Max(prgSignalStrengthLinear.Minimum, System.Math.Min(prgSignalStrengthLinear.Maximum, (int)d_intensity));
 
                     if (d_intensity < 0)
                         prgSignalStrengthLinear.BackColor = Color.Red;
@@ -196,7 +195,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                         prgSignalStrengthLinear.BackColor = SystemColors.Control;
 
                     d_intensity = RealTimeData.pAngleIntensity * 100; // %
-                    prgSignalStrengthStraight.Value = Math.Max(prgSignalStrengthStraight.Minimum, Math.Min(prgSignalStrengthStraight.Maximum, (int)d_intensity));
+                    prgSignalStrengthStraight.Value = System.Math.Max(prgSignalStrengthStraight.Minimum, System.Math.Min(prgSignalStrengthStraight.Maximum, (int)d_intensity));
 
                     if (d_intensity < 0)
                         prgSignalStrengthStraight.BackColor = Color.Red;
@@ -204,7 +203,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                         prgSignalStrengthStraight.BackColor = SystemColors.Control;
 
                     d_intensity = RealTimeData.pStraightIntensity * 100; // %
-                    prgSignalStrengthAngular.Value = Math.Max(prgSignalStrengthAngular.Minimum, Math.Min(prgSignalStrengthAngular.Maximum, (int)d_intensity));
+                    prgSignalStrengthAngular.Value = System.Math.Max(prgSignalStrengthAngular.Minimum, System.Math.Min(prgSignalStrengthAngular.Maximum, (int)d_intensity));
 
                     if (d_intensity < 0)
                         prgSignalStrengthAngular.BackColor = Color.Red;
@@ -247,10 +246,10 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 
             //Jog cmm to zero
 
-            CMM_OP_STATUS status = CAAWizzard.CmmOp.MakeMove(CmcModes.UdpFeedDriveAbs, CAAWizzard.CaaData.MeasurementHelper.MovingAxis, true, CAAWizzard.CaaData.Axis[(int)CAAWizzard.CaaData.MeasurementHelper.MovingAxis].HomeOffset, CAAWizzard.CaaData.MeasurementHelper.AlignVelocity);
+            CMM_OP_STATUS status = CAAWizzard.CmmOp.MakeMove(CmcModes.CNC, CAAWizzard.CaaData.MeasurementHelper.MovingAxis, true, CAAWizzard.CaaData.Axis[(int)CAAWizzard.CaaData.MeasurementHelper.MovingAxis].HomeOffset, CAAWizzard.CaaData.MeasurementHelper.AlignVelocity);
 
             // If the move fails, the laser is never synchronised.
-            if (status != CMM_OP_STATUS.CMC_OP_OK)
+            if (status != CMM_OP_STATUS.OK)
             {
                 MessageBox.Show(CAAWizzard.CmmOp.ErrorToString(status));
                 return;
@@ -280,7 +279,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 temp = Convert.ToDouble(this.tbMirrorOffsetX.Text);
                 CAAWizzard.CaaData.Axis[axis].Linear.ToolOffset.X = temp;
             }
-            catch (Exception)
+            catch (System.Exception)
             {
                 CAAWizzard.CaaData.Axis[axis].Linear.ToolOffset.X = 0;
                 status = (-1);
@@ -291,7 +290,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 temp = Convert.ToDouble(this.tbMirrorOffsetY.Text);
                 CAAWizzard.CaaData.Axis[axis].Linear.ToolOffset.Y = temp;
             }
-            catch (Exception)
+            catch (System.Exception)
             {
                 CAAWizzard.CaaData.Axis[axis].Linear.ToolOffset.Y = 0;
                 status = (-1);
@@ -302,7 +301,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 temp = Convert.ToDouble(this.tbMirrorOffsetZ.Text);
                 CAAWizzard.CaaData.Axis[axis].Linear.ToolOffset.Z = temp;
             }
-            catch (Exception)
+            catch (System.Exception)
             {
                 CAAWizzard.CaaData.Axis[axis].Linear.ToolOffset.Z = 0;
                 status = (-1);
@@ -350,7 +349,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 temp_y = Convert.ToDouble(this.tbMirrorOffsetY.Text);
                 temp_z = Convert.ToDouble(this.tbMirrorOffsetZ.Text);
             }
-            catch (Exception)
+            catch (System.Exception)
             {
                 return;
             }

@@ -118,18 +118,18 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 {
                     switch (CheckRes[i])
                     {
-                        case CAARequirements.ControllerDeviceTypeMustBeUpgraded:
+                        case CAARequirements.REQUIRES_COMPATIBLE_CONTROLLER_TYPE:
                             if (showMessages)
                                 MessageBox.Show("Controller type does not support GEC!", "Warning");
                             return false;
                         
-                        case CAARequirements.ControllerFirmwareMustBeUpgraded:
+                        case CAARequirements.REQUIRES_CONTROLLER_FIRMWARE_UPGRADE_FOR_CONTROLLERBASED_CAA:
                             if (showMessages)
                                 MessageBox.Show("Consider controller firmware upgrade to be able to use GEC in the controller." + Environment.NewLine + "Currently only host PC based GEC is possible.", "Warning");
 
                             break;
-                        case CAARequirements.GECRequires_P314_FastMovePointBuffers:
-                            if (CheckRes.Contains(CAARequirements.ControllerFirmwareMustBeUpgraded))
+                        case CAARequirements.REQUIRES_DPRAM_BUFFERS_ENABLED:
+                            if (CheckRes.Contains(CAARequirements.REQUIRES_CONTROLLER_FIRMWARE_UPGRADE_FOR_CONTROLLERBASED_CAA))
                             {
                                 if (showMessages)
                                     MessageBox.Show("GEC cannot be used on this controller because\nthe fast DPRAM buffers (P314) are not enabled!\n\nPlease also check whether your measurement software\nsupports the fast move and point buffers!", "Error");
@@ -137,8 +137,8 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                             }
 
                             break;
-                        case CAARequirements.GECRequires_MultiDimensionalArrayP5167_SupportForEnhancedController:
-                            if (CheckRes.Contains(CAARequirements.ControllerFirmwareMustBeUpgraded))
+                        case CAARequirements.REQUIRES_CONNECTION_TYPE_ETHERNET:
+                            if (CheckRes.Contains(CAARequirements.REQUIRES_CONTROLLER_FIRMWARE_UPGRADE_FOR_CONTROLLERBASED_CAA))
                             {
                                 if (showMessages)
                                     MessageBox.Show("GEC cannot be used on this controller because\nthe fast DPRAM buffers (P314) are not enabled!\n\nPlease also check whether your measurement software\nsupports the fast move and point buffers!", "Error");
@@ -150,8 +150,8 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 }
             }
 
-            // check homed state of controller
-            if (TalkCmc.Controller.Communication.CommunicationSetting.ConnectionType != Vallerix.BrileLin.Driver.Communication.Settings.ConnectionTypes.NCDPC)
+            // check homed state of controller; this driver has no NCDPC (DPRAM card) link, so every connection is checked
+            if (true)
             {
                 // LAN connection
                 bool inited = false;
@@ -162,8 +162,8 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 bool doorOpen = false;
                 bool machineHomed = false;
                 bool machineHomeError = false;
-                CmcModes Mode = CmcModes.Init;
-                CmcPhases MachinePhase = CmcPhases.Init;
+                CmcModes Mode = CmcModes.Emergency;
+                CmcPhases MachinePhase = CmcPhases.InitProg;
                 double posX = 0.0;
                 double posY = 0.0;
                 double posZ = 0.0;
@@ -189,7 +189,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                         {
                             // Choosing Home only switches the controller mode and then returns
                             // true. The wizard opens without waiting for homing to finish.
-                            TalkCmc.Mode = CmcModes.HomeMachine;
+                            TalkCmc.Mode = CmcModes.Home;
                         }
                         else
                             return false;
@@ -237,7 +237,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
         {
             // Without the WpcGEC option, controller-based GEC is the only choice, so no dialog is
             // shown.
-            if(TalkCmc.Options.CAA.ModeOptions.Contains(CAAModes.WpcGEC) == false)
+            if(TalkCmc.Options.CAA.ModeOptions.Contains(CAAModes.ACTIVE_FULL) == false)
             {
                 // no user choice required
                 WPCbasedCAA_Selected = false;
@@ -247,7 +247,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 return true;
             }
 
-            DialogCAAOptionSelection dlgCaaOpSel = new DialogCAAOptionSelection((TalkCmc.Options.CAA.Mode != CAAModes.NormalGEC));
+            DialogCAAOptionSelection dlgCaaOpSel = new DialogCAAOptionSelection((TalkCmc.Options.CAA.Mode != CAAModes.ACTIVE_BASIC));
 
             if (dlgCaaOpSel.ShowDialog() == System.Windows.Forms.DialogResult.OK)
             {
@@ -255,7 +255,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 // upload. Otherwise the user's WPC choice is taken and auto upload is off.
                 if (dlgCaaOpSel.ShowActiveGEC)
                 {
-                    WPCbasedCAA_Selected = (TalkCmc.Options.CAA.Mode == CAAModes.WpcGEC);
+                    WPCbasedCAA_Selected = (TalkCmc.Options.CAA.Mode == CAAModes.ACTIVE_FULL);
                 }
                 else
                 {
@@ -333,7 +333,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                         wPointers.Add(content.Key);
                         Trace.TraceData(GetType().FullName, version, TraceEventType.Information, baseId + 1, content.Title + " CAA created");
                     }
-                    catch (Exception ex)
+                    catch (System.Exception ex)
                     {
                         Trace.TraceData(GetType().FullName, version, TraceEventType.Warning, baseId + 2, ex);
                     }
@@ -446,7 +446,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 //Add content to wizzards panel
                 wPanelContent.Controls.Add((Control)wActual);
                 Text = Service_Name + " - [" + wActual.Title + "]";
-                wTree.SetNode(wActual.Key.ToString());
+                wTree.SetNode(wActual.Key);
             }
             // Back is enabled only past the first visible page. Finish is shown on the last one,
             // where Next closes the wizard.
@@ -502,7 +502,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
         {
             //Go back to previous page
             SetContent((int)wPointers[pointer - 1]);
-            wTree.SetNode(((int)wPointers[pointer]).ToString());
+            wTree.SetNode((int)wPointers[pointer]);
         }
 
         private void wNavigationBar_GoNext()
@@ -519,7 +519,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             //Set next content
             SetContent((int)wPointers[pointer + 1]);
-            wTree.SetNode(((int)wPointers[pointer]).ToString());
+            wTree.SetNode((int)wPointers[pointer]);
         }
 
         private void wTree_NodeSelected(string key)
@@ -551,7 +551,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             // key now sits at that position.
             if (pointer >= 0 && pointer < wPointers.Count)
             {
-                wTree.SetNode(wPointers[pointer].ToString());
+                wTree.SetNode((int)wPointers[pointer]);
             }
             if (pointer < wPointers.Count - 1)
             {
@@ -718,7 +718,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             _usr_flag = flag;
         }
 
-        private void talkCmc_CommunicationOpened(Cmc sender, CommunicationOpenedEventArgs e)
+        private void talkCmc_CommunicationOpened(object sender, Vallerix.Services.CommunicationOpenedEventArgs e)
         {
             // Runs silently on each connection and hides the wizard if the new controller fails
             // the requirements.
@@ -734,12 +734,12 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             //NOTE: If variables are not part of controller base line they have to be defined 
             //      by hand before operating following command. Use command TalkCmc.Controller.Send("VARNAME=VARVALUE").
             RefreshConditionVariables();
-            // Uses the flag from the connection event, not _usr_flag.
-            SetVisibleContent(e.AdvancedUser);
+            // Uses the controller's flag, not _usr_flag.
+            SetVisibleContent(TalkCmc.AdvancedUser);
 
             // Hiding the toolstrip entries relies on CpuType values being ordered, with every type
-            // below RotaryTable2000QPlus lacking the wizard.
-            if (e.CpuType < CpuType.RotaryTable2000QPlus)
+            // below TURBO1 lacking the wizard.
+            if (e.CpuType < Vallerix.BrileLin.Driver.PmacTypes.TURBO1)
             {
                 
                 Hide();
@@ -755,7 +755,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
         }
 
-        private void talkCmc_CommunicationClosed(Cmc sender, EventArgs e)
+        private void talkCmc_CommunicationClosed(object sender, EventArgs e)
         {
 
         }

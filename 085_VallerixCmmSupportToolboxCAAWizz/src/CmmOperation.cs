@@ -125,14 +125,14 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
         /// <param name="coords">array for the coordinates</param>
         public CMM_OP_STATUS ReadCmmRawPosition(ref double[] coords)
         {
-            double x=0, y=0, z=0, d=0, rx=0, ry=0, rz=0, rd=0;
-            string s1="", s2="", s3="", s4="", s5="", s6="", s7="", s8="";
+            double x=0, y=0, z=0, d=0, rx=0, ry=0, rz=0, rd=0, z2=0;
+            string s1="", s2="", s3="", s4="", s5="", s6="", s7="", s8="", s9="";
             if (tCmc == null) return CMM_OP_STATUS.UNINIZIALIZED;
             // The final false asks for the position without compensation. Only the first four
             // values are kept; the rotations and unit strings are discarded.
             tCmc.GetPositionWithUnits(ref x, ref y, ref z, ref d, ref rx, ref ry,
             ref s1, ref s2, ref s3, ref s4, ref s5, ref s6,
-            ref rz, ref s7, ref rd, ref s8, false);
+            ref rz, ref s7, ref rd, ref s8, ref z2, ref s9, false);
             
             coords_nocomp[0] = x;
             coords_nocomp[1] = y;
@@ -176,14 +176,14 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
         public CMM_OP_STATUS ReadCmmCompPosition(ref double[] coords)
         {
 
-            double x = 0, y = 0, z = 0, d = 0, rx = 0, ry = 0, rz = 0, rd = 0;
-            string s1 = "", s2 = "", s3 = "", s4 = "", s5 = "", s6 = "", s7 = "", s8 = "";
+            double x = 0, y = 0, z = 0, d = 0, rx = 0, ry = 0, rz = 0, rd = 0, z2 = 0;
+            string s1 = "", s2 = "", s3 = "", s4 = "", s5 = "", s6 = "", s7 = "", s8 = "", s9 = "";
             if (tCmc == null) return CMM_OP_STATUS.UNINIZIALIZED;
 
             // The final true asks for the compensated position.
             tCmc.GetPositionWithUnits(ref x, ref y, ref z, ref d, ref rx, ref ry,
                 ref s1, ref s2, ref s3, ref s4, ref s5, ref s6,
-                ref rz, ref s7, ref rd, ref s8, true);
+                ref rz, ref s7, ref rd, ref s8, ref z2, ref s9, true);
 
             coords_comp[0] = x;
             coords_comp[1] = y;
@@ -456,7 +456,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
              // still returned to the caller.
              if (ret != CMM_OP_STATUS.OK) return (ret);
             
-            return (MakeMove(CmcModes.CmcMode_ProgramMove, movingaxis, isDirectionPositive, targetpos, vel));
+            return (MakeMove(CmcModes.CNC, movingaxis, isDirectionPositive, targetpos, vel));
             
 
         }
@@ -495,7 +495,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             Queue<IMovePoint> moves = new Queue<IMovePoint>();
 
             // velocity
-            IMovePoint newMovePoint = new MovePoint(coords[0], coords[1], coords[2],coords[3],CncMoveTypes.CncMoveType_Linear, vel, 0, 0, 0,moveid);
+            IMovePoint newMovePoint = new MovePoint(coords[0], coords[1], coords[2],coords[3],CncMoveTypes.Positioning, vel, 0, 0, 0,moveid);
             moves.Enqueue(newMovePoint);
             // A count of zero or less means the controller accepted no move points.
             int num_mp = tCmc.SendMoves(ref moves);

@@ -1,5 +1,6 @@
 using System;
 using DX10SDKADAPTORLib;
+using Vallerix.Math.Statistics;
 
 namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 {
@@ -97,7 +98,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 
             try
             {
-                dx10 = (DX10SDKADAPTORLib.DX10Adaptor)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("8AE529B4-38B4-46B4-90BC-52148C094793")));
+                dx10 = new DX10SDKADAPTORLib.DX10Adaptor();
             }
             catch (System.Runtime.InteropServices.COMException ex1)
             {
@@ -556,7 +557,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 this.StartProcess(path);
             }
-            catch (Exception ex1)
+            catch (System.Exception ex1)
             {
                 System.Windows.Forms.MessageBox.Show("Unable to start process\n'" + path + "'!\nPlease review Meltazo driver installation.", "Error");
             }

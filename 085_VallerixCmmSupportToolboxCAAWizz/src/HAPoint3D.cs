@@ -1,6 +1,5 @@
 using System;
 using Vallerix.Cmm.Support.Services;
-using Vallerix.Cmm.Support.Services.MathClasses;
 
 namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 {
