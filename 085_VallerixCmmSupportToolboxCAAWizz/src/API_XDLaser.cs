@@ -68,7 +68,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
         {
             // Must run first, because every later call checks the flag it sets.
             CheckDriverAvailability();
-            IP = "192.168.0.181";
+            IP = ServiceSettings.Default.XDLaserIP;
             XD_Status = XD_LASER_STATUS.UNKNOWN_LASERSTATUS;
         }
         /// <summary>

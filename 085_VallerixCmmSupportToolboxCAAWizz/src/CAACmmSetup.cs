@@ -332,7 +332,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             for (int i = 0; i < 3; i++) _offset[i] = 0.0;
 
             // Request the tool offset from the controller
-            _ret = TalkCmc.Controller.CAAGetToolOffset(ref _offset);
+            _ret = TalkCmc.Controller.Communication.Device.CAAGetToolOffset(ref _offset);
             // A zero return is taken as success. Any other return shows zeros rather than leaving
             // older values in the boxes.
             if (_ret == 0)
@@ -366,7 +366,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             CAAWizzard.CaaData.Configuration.DefaultToolOffset[2] = _offsetZ;
 
             // Set the tool offset at the controller
-            TalkCmc.Controller.CAASetToolOffset(_offsetX, _offsetY, _offsetZ);
+            TalkCmc.Controller.Communication.Device.CAASetToolOffset(new double[] { _offsetX, _offsetY, _offsetZ });
         }
 
         private void btnHome_Click(object sender, EventArgs e)

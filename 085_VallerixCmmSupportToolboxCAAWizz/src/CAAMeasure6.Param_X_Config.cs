@@ -395,7 +395,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 return;
             }
 
-            TalkCmc.Controller.CAASetToolOffset(dOffsetX, dOffsetY, dOffsetZ);
+            TalkCmc.Controller.Communication.Device.CAASetToolOffset(new double[] { dOffsetX, dOffsetY, dOffsetZ });
         }
 
         private void pbErrorImage_Click(object sender, EventArgs e)

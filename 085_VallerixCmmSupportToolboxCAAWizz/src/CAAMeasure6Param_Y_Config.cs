@@ -365,7 +365,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 return;
             }
 
-            TalkCmc.Controller.CAASetToolOffset( OffX, OffY, OffZ );
+            TalkCmc.Controller.Communication.Device.CAASetToolOffset(new double[] {  OffX, OffY, OffZ  });
         }
 
         private void pbErrorImage_Click( object sender, EventArgs e )

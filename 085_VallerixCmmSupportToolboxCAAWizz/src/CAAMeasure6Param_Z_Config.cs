@@ -354,7 +354,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 return;
             }
 
-            this.TalkCmc.Controller.CAASetToolOffset(temp_x, temp_y, temp_z);
+            this.TalkCmc.Controller.Communication.Device.CAASetToolOffset(new double[] { temp_x, temp_y, temp_z });
         }
 
         private void pbErrorImage_Click(object sender, EventArgs e)

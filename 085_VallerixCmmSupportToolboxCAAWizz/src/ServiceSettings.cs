@@ -63,5 +63,12 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             get { return (bool)this["CAAEnableExperimentalFeatures"]; }
             set { this["CAAEnableExperimentalFeatures"] = value; }
         }
+
+        [UserScopedSetting, DefaultSettingValue("127.0.0.1"), Category("GEC"), Description("IP address of the API XD laser")]
+        public string XDLaserIP
+        {
+            get { return (string)this["XDLaserIP"]; }
+            set { this["XDLaserIP"] = value; }
+        }
     }
 }

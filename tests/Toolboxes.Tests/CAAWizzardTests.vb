@@ -1,0 +1,18 @@
+Imports Vallerix.Cmm.Support.Toolbox.CAAWizzard
+
+Public Class CAAWizzardTests
+    <Fact>
+    Public Sub StepMovesWalkTheAxisGridAndStopAtItsEnd()
+        Dim axis = Vallerix.Cmm.Support.Toolbox.CAAWizzard.CAAWizzard.CaaData.Axis(0)
+        axis.SetCoordinates(0, 100, 25, 0, False, True)
+        Dim op As New CmmOperation()
+        Dim pos As Double, id As Integer
+        Assert.Equal(CMM_OP_STATUS.OK, op.CalcStep(CAAData.CMMAxis.XAxis, axis.Dimension, 0, 100, 25, True, -1, pos, id))
+        Assert.Equal(Tuple.Create(0.0, 0), Tuple.Create(pos, id))
+        Assert.Equal(CMM_OP_STATUS.OK, op.CalcStep(CAAData.CMMAxis.XAxis, axis.Dimension, 0, 100, 25, True, 3, pos, id))
+        Assert.Equal(Tuple.Create(100.0, 4), Tuple.Create(pos, id))
+        Assert.Equal(CMM_OP_STATUS.REACHED_END_COORDINATE, op.CalcStep(CAAData.CMMAxis.XAxis, axis.Dimension, 0, 100, 25, True, 4, pos, id))
+        Assert.Equal(CMM_OP_STATUS.OK, op.CalcStep(CAAData.CMMAxis.XAxis, axis.Dimension, 0, 100, 25, False, -1, pos, id))
+        Assert.Equal(Tuple.Create(100.0, 4), Tuple.Create(pos, id))
+    End Sub
+End Class
