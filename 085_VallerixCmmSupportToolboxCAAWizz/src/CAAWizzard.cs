@@ -682,6 +682,9 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 
         protected override void Service_OnLoad()
         {
+            // TalkCmc is handed in after construction, so CmmOp is bound again here.
+            Cmc talkCmc = TalkCmc;
+            CmmOp.SetCmc(ref talkCmc);
             TalkCmc.CommunicationOpened += talkCmc_CommunicationOpened;
             TalkCmc.CommunicationClosed += talkCmc_CommunicationClosed;
         }
