@@ -122,9 +122,9 @@ namespace LaserDevices.Tests
             xc.Responses[0x12] = Rcu(0, 0, 2);       // material 2: no response
             xc.Responses[0x13] = Rcu(2560);
             var rh = new byte[20];
-            rh[5] = (byte)Meltazo.Calibration.Sensors.SensorStatus.Override;
-            BitConverter.GetBytes((short)5966).CopyTo(rh, 12); // Sensirion 20.0 C
-            BitConverter.GetBytes((short)1500).CopyTo(rh, 18);
+            rh[5] = 0;                                          // port code 0: the reading is usable
+            BitConverter.GetBytes((short)6096).CopyTo(rh, 12);  // SOt
+            BitConverter.GetBytes((short)1100).CopyTo(rh, 18);  // SOrh
             xc.Responses[0x15] = rh;
             return xc;
         }
@@ -145,9 +145,9 @@ namespace LaserDevices.Tests
             Assert.Equal(101325.0, device.AirPressure.ValueOf, 6);
             Assert.Equal(20.375, device.MaterialTemperature1.ValueOf, 6);
             Assert.False(device.MaterialTemperature2.Valid);
-            // The local humidity sensor's port reports Override; its raw values give the water vapour.
-            double expected = Meltazo.Calibration.Compensation.Edlen.GetPartialPressureOfWaterVapor(SensirionHumiditySensor.CalculateHumidity(1500, 20.0), 20.0);
-            Assert.Equal(expected, device.PartialPressureOfWaterVapor.ValueOf, 6);
+            // The local humidity sensor's raw values give the water vapour, and with the air temperature the humidity.
+            Assert.Equal(913.13, device.PartialPressureOfWaterVapor.ValueOf, 2);
+            Assert.Equal(39.04, device.AirHumidity.ValueOf, 2); // at the air sensor's 20.0 C
 
             var updated = new TaskCompletionSource<double>();
             device.SensorUpdated += (s, e) => { if (e.SensorName == "MaterialTemperature1") updated.TrySetResult(e.Reading.ValueOf); };

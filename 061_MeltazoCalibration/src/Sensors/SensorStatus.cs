@@ -36,13 +36,13 @@ namespace Meltazo.Calibration.Sensors
 		SensorOk = Ok,
 		Nominal = Ok,
 		None = Ok,
+		Override = Ok, // the unit's port code for a usable reading (0)
 
 		// Port and reading states named by the device drivers and the capture program.
 		Unknown = NotSupported + 1,
 		Setup,
 		InitialisingSensor,
 		Uninitialized,
-		Override,
 		OutOfRange,
 		Underrange,
 		NotCalibrated,
