@@ -3,10 +3,10 @@ using System.IO;
 using System.Linq;
 using Analysis.Straightness.Analysis;
 using ErrorCompensation;
-using Meltazo.Calibration;
 using Meltazo.Calibration.UnitService.Interface;
+using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Services;
-using Meltazo.Calibration.Valrevia.Model.Test;
+using Meltazo.Calibration.Valrevia.Model.Constants;
 using Xunit;
 using static AnalysisIso230.Tests.SyntheticTest;
 using static AnalysisModules.Tests.AnalysisTests;
@@ -94,36 +94,26 @@ namespace AnalysisModules.Tests
             Assert.Equal(2, Directory.GetFiles(dir).Length);
         }
 
-        /// <summary>A straightness test with its readings in millimetres, as its targets.</summary>
-        private static AnalysisTestDocument Straightness(double[][] runs)
-        {
-            var test = Create(runs, new double[0][]);
-            test.TestDoc.Channels[Channel].Unit = Millimetres;
-            foreach (var reading in test.TestDoc.Result.Runs.SelectMany(r => r.ChannelMeasurements[Channel]))
-            {
-                reading.Value = new Reading<Measurement>(reading.Value.ValueOf.ToUnit(Millimetres), true);
-            }
-
-            return test;
-        }
-
         [Fact]
         public void SquarenessAndParallelismComeFromTheSlopesOfTwoStraightnessTests()
         {
-            // End-point slopes of the mean runs: (5 - 2) µm / 200 mm = 15 µm/m and -2 µm / 200 mm = -10 µm/m.
-            var first = Straightness(Forward);
-            var second = Straightness(new[] { new[] { 0.0, 0, -1 }, new[] { 0.0, 0, -3 } });
+            // Readings in micrometres over targets in millimetres, as the straightness file reader
+            // gives them. End-point slopes of the mean runs: (5 - 2) µm / 200 mm = 15 µm/m and
+            // -2 µm / 200 mm = -10 µm/m.
+            var first = Create(Forward, new double[0][]);
+            var second = Create(new[] { new[] { 0.0, 0, -1 }, new[] { 0.0, 0, -3 } }, new double[0][]);
             var analysis = new SquarenessAndParallelismAnalysis();
 
             Assert.Equal(-5, analysis.PerformSquarenessAnalysis(first, Channel, second, Channel, Units).Quantity, 6);
             Assert.Equal(25, analysis.PerformParallelismAnalysis(first, Channel, second, Channel, Units).Quantity, 6);
             Assert.Equal(2.5, analysis.PerformRotationalParllelismAnalysis(first, Channel, second, Channel, Units).Quantity, 6);
 
-            // The prism error (arc seconds) corrects the squareness; a stored trend is used as it is.
+            // The prism error (arc seconds) corrects the squareness; the trend that slope removal
+            // stores (run by run: -5 and -15 µm/m, mean -10) is used as it is.
             analysis.PrismError = 1;
-            second.TestDoc.Channels[Channel].Trend = new Measurement(-20, Units.FindUnit("microns_per_metre", "UT_SQUARENESS"));
+            second.Detrend(Channel, DetrendMethod.EndPointFit, TrendAvgCalcType.RunByRun, SettingsManager.Instance.GetDefaultSlopeUnit());
             var squareness = analysis.PerformSquarenessAnalysis(first, Channel, second, Channel, Units);
-            Assert.Equal(4.84813681109536 + 5, squareness.Quantity, 6);
+            Assert.Equal(4.84813681109536 - 5, squareness.Quantity, 6);
             Assert.Equal("microns_per_metre", squareness.Unit.Name);
         }
     }

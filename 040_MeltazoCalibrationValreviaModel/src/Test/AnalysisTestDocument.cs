@@ -137,7 +137,7 @@ namespace Meltazo.Calibration.Valrevia.Model.Test
             }
 
             // return slope
-            return new Measurement(trend.Slope, slopeOutputUnits);
+            return new Measurement(this.SlopeRatio(channelKey, trend.Slope), slopeOutputUnits);
         }
 
         /// <summary>
@@ -237,7 +237,7 @@ namespace Meltazo.Calibration.Valrevia.Model.Test
             }
 
             // Store trend value for option to revert back to original reading stored as an external object.
-            this.TestDoc.Channels[channelKey].Trend = new Measurement(trendSlope, m_defaultSlopeUnit);
+            this.TestDoc.Channels[channelKey].Trend = new Measurement(this.SlopeRatio(channelKey, trendSlope), m_defaultSlopeUnit);
             // Raised only on this path; the property name "detrend" is not a property of this
             // class.
             this.PropertyChanged(this, new PropertyChangedEventArgs("detrend"));
@@ -315,9 +315,18 @@ namespace Meltazo.Calibration.Valrevia.Model.Test
             }
 
             // Store trend value for option to revert back to original reading stored as an external object.
-            this.TestDoc.Channels[channelKey].Trend = new Measurement(trendSlope, m_defaultSlopeUnit);
+            this.TestDoc.Channels[channelKey].Trend = new Measurement(this.SlopeRatio(channelKey, trendSlope), m_defaultSlopeUnit);
 
             return trendSlope;
+        }
+
+        /// <summary>
+        /// The fitted slope is in channel units per target unit (e.g. µm/mm from a straightness
+        /// file); the default slope unit holds it as a plain ratio, 0.005 µm/mm being 5E-06.
+        /// </summary>
+        private double SlopeRatio(string channelKey, double slope)
+        {
+            return this.TestDoc.Channels[channelKey].Unit.Converter.ConvertToPrimary(slope) / this.TestDoc.Method.TargetInfo.TargetUnit.Converter.ConvertToPrimary(1);
         }
         #endregion
     }

@@ -310,11 +310,10 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617.Analysis
 
         private double GetStartForSearch(double xty_m)
 		{
-            //Since trend or default slope is computed in targetTestUnit for this trend exists to be compared, and it have to be
-            //in same unit as the measured data
+            //The trend is kept as a ratio; the search starts from it in channel units per test target unit, as the measured data
             if (m_test.TestDoc.Channels[m_charId].Trend.HasValue)
             {
-                xty_m = m_test.TestDoc.Channels[m_charId].Trend.Value.Quantity;
+                xty_m = m_test.TestDoc.Channels[m_charId].Trend.Value.Quantity * m_test.TestDoc.Method.TargetInfo.TargetUnit.Converter.ConvertToPrimary(1) / m_test.TestDoc.Channels[m_charId].Unit.Converter.ConvertToPrimary(1);
             }
 
             if (m_targetUnit != m_test.TestDoc.Method.TargetInfo.TargetUnit)
