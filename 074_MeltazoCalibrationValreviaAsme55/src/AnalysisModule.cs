@@ -22,7 +22,7 @@ namespace Meltazo.Calibration.Valrevia.Asme554.V2005.Analysis
     /// Analysis module for ASME B5.54, 2005 edition, reusing the ISO 230-2 analysis, plot and
     /// statistics views.
     /// </summary>
-    public class AnalysisModule : ISortableAnalysisModule
+    public class AnalysisModule : ISortableAnalysisModule, IAnalysisPrintModule
     {
         private readonly Dictionary<string, IAnalysisService> m_analysisServices;
 

@@ -167,10 +167,13 @@ namespace AnalysisIso230.Tests
 
         [Theory]
         [MemberData(nameof(Modules))]
-        public void EveryModuleIsNamedAndRefusedWithoutALicence(Type moduleType)
+        public void EveryModuleIsNamedPrintsInTheCombinedReportAndIsRefusedWithoutALicence(Type moduleType)
         {
             var module = (IAnalysisModule)Activator.CreateInstance(moduleType, Container());
             Assert.Matches("^[A-Z].* [0-9]{4}$", module.ShortName.Trim());
+
+            // The combined report takes the modules that are IAnalysisPrintModule.
+            Assert.NotEmpty(((IAnalysisPrintModule)module).GetPrintableReportNames(SyntheticTest.Create()));
 
             var licence = module.Specifications.OfType<InvalidLicenceSpec>().Single();
             Assert.Throws<UnauthorizedAccessException>(() => licence.IsStatisfied());
