@@ -21,8 +21,8 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6
     using ViewModels;
 
     /// <summary>
-    /// Prism module entry point; the analysis host drives it through Analyse with a list of inputs
-    /// rather than the single-test overload, which does nothing.
+    /// Prism module entry point; the analysis host drives it through Analyse with a list of inputs,
+    /// the review toolbar through the single-test overload, which hands its test on as one input.
     /// </summary>
     [Module(ModuleName = "AnalysisModule")]
     public class AnalysisModule
@@ -131,6 +131,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6
             IUnitChangeService unitChangeService,
             string analysisKey)
         {
+            Analyse(new List<AnalysisInput> { new AnalysisInput(test.TestDoc, channelName) }, analysisKey);
         }
 
         /// <summary>Unloads this instance.</summary>

@@ -13,7 +13,10 @@ using Meltazo.Calibration.Valrevia.Iso230.Part2.Printing;
 using Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels;
 using Meltazo.Calibration.Valrevia.Iso230_2_2014;
 using Meltazo.Calibration.Valrevia.Model.Analysis;
+using Meltazo.Calibration.UnitService.Interface;
+using Meltazo.Calibration.Valrevia.Infrastructure.DataAccess;
 using Microsoft.Practices.Prism.PubSubEvents;
+using Microsoft.Practices.Prism.Regions;
 using Microsoft.Practices.Unity;
 using Xunit;
 using Iso230Service = Meltazo.Calibration.Valrevia.Iso230.Part2.Analysis.AnalysisService;
@@ -177,6 +180,40 @@ namespace AnalysisIso230.Tests
 
             var licence = module.Specifications.OfType<InvalidLicenceSpec>().Single();
             Assert.Throws<UnauthorizedAccessException>(() => licence.IsStatisfied());
+        }
+
+        /// <summary>The container's named view (the program's views are WPF controls, which do not load here).</summary>
+        private class View : IView
+        {
+            public object DataContext { get; set; }
+        }
+
+        private class Repositories : ITestRepositoryProvider
+        {
+            public event EventHandler CurrentChanged = delegate { };
+            public ITestRepository Current { get; set; }
+        }
+
+        [Fact]
+        public void Iso230_6_FromTheReviewToolbarOpensTheDiagonalTypeSelection()
+        {
+            var container = Container();
+            var regions = new RegionManager();
+            container.RegisterInstance<IRegionManager>(regions);
+            container.RegisterInstance<IUnitService>(SyntheticTest.Units);
+            container.RegisterInstance<ITestRepositoryProvider>(new Repositories());
+            // No dialog opens on this path.
+            container.RegisterInstance<IOpenFileDialogService>(null);
+            container.RegisterInstance<IModalDialogService>(null);
+            var view = new View();
+            container.RegisterInstance<IView>("ISO230_6_DiagonalTypeSelectionView", view, new ContainerControlledLifetimeManager());
+            var module = new Meltazo.Calibration.Valrevia.Iso230.Part6.AnalysisModule(container);
+
+            // As ReviewController runs the module chosen on the toolbar.
+            module.Analyse(SyntheticTest.Create(), null, SyntheticTest.Channel, null, null);
+
+            Assert.Same(module.DiagonalTypeSelectionViewModel, view.DataContext);
+            Assert.Same(view, regions.Regions["MainRegion"].GetView("DiagonalTypeSelectionVIew"));
         }
     }
 }
