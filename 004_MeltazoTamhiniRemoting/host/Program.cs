@@ -1,35 +1,30 @@
 namespace Meltazo.Tamhini.Remoting.Host
 {
-    using System;
-    using System.ServiceModel.Description;
-    using System.Threading;
+    using System.ServiceProcess;
 
     /// <summary>
-    /// Host of the part-program generation service (the Windows service "PartProgramGenerationService"
-    /// in the installed product): opens a <see cref="RemotingHost"/> with the endpoints of the
-    /// configuration file and serves until Ctrl+C.
+    /// The Windows service "PartProgramGenerationService" of the installed product: opens a <see cref="RemotingHost"/>
+    /// with the endpoints of the configuration file when started and closes it when stopped. Under Mono it runs with
+    /// mono-service.
     /// </summary>
-    internal static class Program
+    internal class Program : ServiceBase
     {
+        private RemotingHost m_host;
+
         private static void Main()
         {
-            using (var stopped = new ManualResetEvent(false))
-            using (var host = new RemotingHost())
-            {
-                Console.CancelKeyPress += (sender, e) =>
-                {
-                    e.Cancel = true;
-                    stopped.Set();
-                };
+            Run(new Program { ServiceName = "PartProgramGenerationService" });
+        }
 
-                host.Open();
-                foreach (ServiceEndpoint endpoint in host.Description.Endpoints)
-                {
-                    Console.WriteLine("PartProgramGenerationService listening on " + endpoint.Address);
-                }
+        protected override void OnStart(string[] args)
+        {
+            m_host = new RemotingHost();
+            m_host.Open();
+        }
 
-                stopped.WaitOne();
-            }
+        protected override void OnStop()
+        {
+            m_host.Dispose();
         }
     }
 }

@@ -67,7 +67,7 @@ namespace PartProgram.Tests
             Assert.Equal("", service.GetInvalidControllersWarning());
             var definition = service.GetControllerDefinition("Fanuc 30i");
             Assert.Equal(new[] { "Fanuc 30i", ".nc", "US-ASCII" }, new[] { definition.ControllerName, definition.FileExtension, definition.PreferredEncoding });
-            Assert.Throws<FaultException<WcfCartoGenerateFault>>(() => service.GetControllerDefinition("Unknown"));
+            Assert.Equal("Controller name not found.", Assert.Throws<FaultException<WcfCartoGenerateFault>>(() => service.GetControllerDefinition("Unknown")).Detail.Message);
 
             string unnamed = Path.Combine(Path.GetTempPath(), "partprog-unnamed.json");
             File.WriteAllText(unnamed, "{ \"FileExtension\": \".x\" }");

@@ -24,9 +24,14 @@ namespace Meltazo.Calibration.Tamhini.IntermediateCode
         public InstructionSetMapper(string controllerName)
         {
             JsonSerializer serializer = JsonSerializer.Create();
-            // An unknown controller gives an empty path, and StreamReader then throws an argument
-            // exception.
-            using (TextReader sr = new StreamReader(ControllerSet.Instance.GetControllerDefinitionFile(controllerName)))
+            // An unknown controller gives an empty path and leaves Current null.
+            string definitionFile = ControllerSet.Instance.GetControllerDefinitionFile(controllerName);
+            if (definitionFile.Length == 0)
+            {
+                return;
+            }
+
+            using (TextReader sr = new StreamReader(definitionFile))
             {
                 // Current stays null if the file holds JSON null; MapInstructionSet then fails its
                 // null check.
