@@ -91,7 +91,7 @@ namespace Vallerix.Geometry
             if (_order.A == AxisRepetition.Yes)
             {
                 sy = Math.Sqrt(m[i,j] * m[i,j] + m[i,k] * m[i,k]);
-                if (sy > 2.2420775429197073E-44)
+                if (sy > 1.9073486328125E-06)
                 {
                     _o1 = Math.Atan2(m[i,j], m[i,k]);
                     _o2 = Math.Atan2(sy, m[i,i]);
@@ -107,7 +107,7 @@ namespace Vallerix.Geometry
             else
             {
                 cy = Math.Sqrt(m[i,i] * m[i,i] + m[j,i] * m[j,i]);
-                if (cy > 2.2420775429197073E-44)
+                if (cy > 1.9073486328125E-06)
                 {
                     _o1 = Math.Atan2(m[k,j], m[k,k]);
                     _o2 = Math.Atan2(-m[k,i], cy);

@@ -29,6 +29,21 @@ namespace VallerixMath.Tests
             Assert.Equal(1.0, Math.Abs(q.X * back.X + q.Y * back.Y + q.Z * back.Z + q.W * back.W), 9);
         }
 
+        [Theory]
+        [InlineData(EulerOrders.XYZs, 10, 90, 25)]
+        [InlineData(EulerOrders.XYZs, 10, -90, 25)]
+        [InlineData(EulerOrders.ZYXs, 15, 90, 35)]
+        public void Euler_FromMatrix_AtGimbalLock_GivesTheSameRotation(EulerOrders order, double a, double b, double c)
+        {
+            Matrix3D m = new Matrix3D();
+            m.SetToRotation(new EulerAngle(a * Math.PI / 180, b * Math.PI / 180, c * Math.PI / 180, order));
+            Matrix3D back = new Matrix3D();
+            back.SetToRotation(new EulerAngle(m, order));
+            for (int i = 0; i < 3; i++)
+                for (int k = 0; k < 3; k++)
+                    Assert.Equal(m[i, k], back[i, k], 9);
+        }
+
         [Fact]
         public void StaticXyz_RotatesAboutX_ThenY_ThenZ()
         {
