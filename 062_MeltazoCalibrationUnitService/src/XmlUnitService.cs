@@ -232,7 +232,7 @@ namespace Meltazo.Calibration.UnitService
             if (!dimension.Units.ContainsKey(unitName))
             {
                 // The unit is looked up among the dimension's own units, not any scale's units.
-                throw new ArgumentException(Resources.Arg_UnitNotFound, "unitsName");
+                throw new ArgumentException(Resources.Arg_UnitNotFound, "unitName");
             }
 
             return dimension.Units[unitName];
