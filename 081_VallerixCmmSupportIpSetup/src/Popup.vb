@@ -15,7 +15,7 @@ Partial Friend Class Popup
     Private Sub bExit_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles bExit.Click
 
 
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
 
     End Sub
     ''' <summary>
@@ -65,7 +65,7 @@ Partial Friend Class Popup
                 status_text = "Addresses successfully saved: ret = " + CStr(ret)
             End If
 
-            Me.Hide()
+            Me.DialogResult = DialogResult.OK
 
             System.Windows.Forms.Cursor.Current = saved_cursor
         End If
