@@ -12,6 +12,7 @@ namespace Capture.Tests
 {
     // Job 4: live status and readout on the XL80 stand-in - reading, datum, sign, signal strength, connection.
     // (The readout view model itself needs the WPF interaction service; it shows these laser-system values.)
+    [Collection("Settings.Default")]
     public class LiveStatusTests
     {
         private static async Task Until(Func<bool> condition)

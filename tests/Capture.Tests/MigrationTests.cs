@@ -11,6 +11,7 @@ using Xunit;
 namespace Capture.Tests
 {
     // Job 6: the versioned Mongo migrations of the MongoMigrate console on the Mongo replacement.
+    [Collection("Settings.Default")]
     public class MigrationTests
     {
         [Fact]

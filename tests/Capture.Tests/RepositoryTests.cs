@@ -11,6 +11,7 @@ using Xunit;
 namespace Capture.Tests
 {
     // Job 2: a captured test saved to the Mongo replacement (errors in GridFS), browsed and loaded again.
+    [Collection("Settings.Default")]
     public class RepositoryTests
     {
         internal static string StartServer()

@@ -8,6 +8,7 @@ using Xunit;
 namespace Capture.Tests
 {
     // Job 1: defining a test - targets from the template, the target sequence per run, trigger settings' validation.
+    [Collection("Settings.Default")]
     public class TestDefinitionTests
     {
         private static TestDocumentService NewService()

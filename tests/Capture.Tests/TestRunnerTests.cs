@@ -17,6 +17,7 @@ using Xunit;
 namespace Capture.Tests
 {
     // Job 2: a test run by the XL80 test runner through the laser system, on the XL80 stand-in instrument.
+    [Collection("Settings.Default")]
     public class TestRunnerTests
     {
         private const int StreamIn = 0x82;
