@@ -32,9 +32,8 @@ namespace Meltazo.Calibration.Jalvifen
 
       container.RegisterType<MonitorXLViewModel>(new ContainerControlledLifetimeManager());
       container.RegisterType<IXCConnector, XC30Connector>(new ContainerControlledLifetimeManager());
-      // ILaserSystem and IXLLaserSystem are mapped separately, and Unity keeps a separate lifetime
-      // manager per mapping, so resolving each interface can give a different XLLaserSystem
-      // instance.
+      // ILaserSystem and IXLLaserSystem are mapped separately; Unity keeps the lifetime on
+      // XLLaserSystem, so both interfaces resolve to the one XLLaserSystem instance.
       container.RegisterType<ILaserSystem, XLLaserSystem>(new ContainerControlledLifetimeManager());
       container.RegisterType<IXLLaserSystem, XLLaserSystem>(new ContainerControlledLifetimeManager());
       // The XL-30 reuses the XL80 test runner factory; only its connectors, selectors and device

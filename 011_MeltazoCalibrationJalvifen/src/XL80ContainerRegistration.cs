@@ -33,8 +33,8 @@ namespace Meltazo.Calibration.Jalvifen
       container.RegisterType<MonitorXLViewModel>(new ContainerControlledLifetimeManager());
       container.RegisterType<IXCConnector, XC80Connector>(new ContainerControlledLifetimeManager());
       container.RegisterType<ILaserSystem, XLLaserSystem>(new ContainerControlledLifetimeManager());
-      // Each interface mapping gets its own singleton lifetime, so ILaserSystem and IXLLaserSystem
-      // may resolve to two separate XLLaserSystem objects.
+      // The lifetime is kept on XLLaserSystem, so ILaserSystem and IXLLaserSystem resolve to the
+      // one XLLaserSystem object.
       container.RegisterType<IXLLaserSystem, XLLaserSystem>(new ContainerControlledLifetimeManager());
       container.RegisterType<ITestRunnerFactory, XL80TestRunnerFactory>(new ContainerControlledLifetimeManager());
       // Selectors are registered without a lifetime manager and are created anew on every resolve.

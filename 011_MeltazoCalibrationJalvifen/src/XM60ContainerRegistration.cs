@@ -50,8 +50,8 @@ namespace Meltazo.Calibration.Jalvifen
       }
 
       container.RegisterType<IXM60Device, XM60Device>(new ContainerControlledLifetimeManager());
-      // IXM60LaserSystem and ILaserSystem are registered separately; each mapping has its own
-      // lifetime manager, so they can resolve to distinct XM60LaserSystem instances.
+      // IXM60LaserSystem and ILaserSystem are registered separately; the lifetime is kept on
+      // XM60LaserSystem, so they resolve to the one XM60LaserSystem instance.
       container.RegisterType<IXM60LaserSystem, XM60LaserSystem>(new ContainerControlledLifetimeManager());
       container.RegisterType<XM60ViewModel>(new ContainerControlledLifetimeManager());
       container.RegisterType<ILaserSystem, XM60LaserSystem>(new ContainerControlledLifetimeManager());

@@ -28,7 +28,15 @@ namespace Microsoft.Practices.Unity
         public IUnityContainer RegisterType(Type from, Type to, string name, LifetimeManager lifetimeManager, params InjectionMember[] injectionMembers)
         {
             var members = (injectionMembers ?? new InjectionMember[0]).Select(m => m.ToUnity()).ToArray();
-            m_inner.RegisterType(from ?? to, to ?? from, name, lifetimeManager == null ? null : (global::Unity.Lifetime.ITypeLifetimeManager)lifetimeManager.ToUnity(), members);
+            var lifetime = lifetimeManager == null ? null : (global::Unity.Lifetime.ITypeLifetimeManager)lifetimeManager.ToUnity();
+            if (from != null && to != null && from != to && lifetime != null)
+            {
+                // As Unity 3: the lifetime is kept on the mapped-to type and 'from' is mapped to it, so every type mapped to 'to' shares its object.
+                m_inner.RegisterType(to, to, name, lifetime, members);
+                m_inner.RegisterType(from, to, name, null);
+            }
+            else
+                m_inner.RegisterType(from ?? to, to ?? from, name, lifetime, members);
             return this;
         }
 

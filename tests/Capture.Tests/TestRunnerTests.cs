@@ -12,6 +12,7 @@ using Meltazo.Calibration.Jalvifen.Models.TestRunner;
 using Meltazo.Calibration.Jalvifen.Models.XL;
 using Meltazo.Calibration.Jalvifen.Services;
 using Microsoft.Practices.Prism.PubSubEvents;
+using Microsoft.Practices.Unity;
 using Xunit;
 
 namespace Capture.Tests
@@ -26,6 +27,7 @@ namespace Capture.Tests
         {
             public readonly UsbTmcInstrument Laser = new UsbTmcInstrument(0x14);
             public readonly DevicePaths Paths = new DevicePaths();
+            public readonly IUnityContainer Container = new UnityContainer();
             public XLLaserSystem System;
             public TestDocument Document;
 
@@ -34,9 +36,15 @@ namespace Capture.Tests
                 Laser.Strings[4] = "2020-01-02";  // calibration date
                 Paths.Attach(XL80DevicePathEnumerator.DriverInterfaceGuid, "xl80");
                 var events = new EventAggregator();
-                var lasers = new XLDeviceService(new XL80Connector(new RealDelay(), Paths, Laser), new XL80DevicePathEnumerator(Paths));
-                var stations = new WeatherStationService(new XC80Connector(new RealTimer(), Paths, new UsbTmcInstrument((ushort)XCProductId.XC80)), new XCDevicePathEnumerator(Paths));
-                System = new XLLaserSystem(lasers, stations, new RealTimer(), events, new XL80TriggerFactory(events), new CompensationPolicyService());
+                Container.RegisterInstance<IDeviceService<IXLDevice>>(new XLDeviceService(new XL80Connector(new RealDelay(), Paths, Laser), new XL80DevicePathEnumerator(Paths)));
+                Container.RegisterInstance<IDeviceService<IXCDevice>>(new WeatherStationService(new XC80Connector(new RealTimer(), Paths, new UsbTmcInstrument((ushort)XCProductId.XC80)), new XCDevicePathEnumerator(Paths)));
+                Container.RegisterInstance<ITimer>(new RealTimer());
+                Container.RegisterInstance<IEventAggregator>(events);
+                Container.RegisterInstance<IXL80TriggerFactory>(new XL80TriggerFactory(events));
+                // The laser system as XL80ContainerRegistration maps it (its RegisterTypes names WPF types, which Mono can't load).
+                Container.RegisterType<ILaserSystem, XLLaserSystem>(new ContainerControlledLifetimeManager());
+                Container.RegisterType<IXLLaserSystem, XLLaserSystem>(new ContainerControlledLifetimeManager());
+                System = (XLLaserSystem)Container.Resolve<IXLLaserSystem>();
                 for (int i = 0; i < 500 && System.ConnectionStatus != ConnectionStatus.Connected; i++) await Task.Delay(10);
 
                 var service = new TestDocumentService(new SoftwareInformationService(), events);
@@ -80,6 +88,13 @@ namespace Capture.Tests
 
             Assert.Equal(rig.Document.TestMethod.TargetSequence, rig.Document.Errors.Select(e => e.Target));
             Assert.All(rig.Document.Errors, e => Assert.False(e.IsMissed));
+        }
+
+        [Fact]
+        public async Task BothLaserInterfacesGetTheOneLaserSystem()
+        {
+            var rig = await new Rig().Start("TimeBased");
+            Assert.Same(rig.System, rig.Container.Resolve<ILaserSystem>());
         }
 
         [Fact]
