@@ -78,6 +78,8 @@ namespace Meltazo.Calibration.Jalvifen.Views
         {
             // restore the ui from fade out mode.
             ClearEffect(m_mainWindow);
+            // The ModifySettingsOtherRegion view is kept by the region manager: let go of it, so the next dialog can show it.
+            exOther.Content = null;
         }
 
         /// <summary>
