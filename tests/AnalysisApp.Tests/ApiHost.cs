@@ -23,7 +23,7 @@ namespace AnalysisApp.Tests
     /// <summary>
     /// The API mode's host part without WPF (the factory's ModalDialogService and the bootstrapper's
     /// view registrations need PresentationFramework, which Mono lacks): the container from the
-    /// program's shipped .config, the modules found beside the program, and the file repository.
+    /// program's shipped .config, and the modules and test repositories found beside the program.
     /// </summary>
     internal static class ApiHost
     {
@@ -60,18 +60,19 @@ namespace AnalysisApp.Tests
             var databases = new DatabaseConfigurationService();
             databases.Load(true);
             container.RegisterInstance<IDatabaseConfigurationService>(databases);
-            // The single repository, unnamed as the bootstrapper's fallback registers it.
-            container.RegisterInstance<ITestRepository>(new FileTestRepository(container.Resolve<IUnitService>(), new LocalisedResourceService()));
 
-            // As the bootstrapper's scan: every analysis module in the DLLs beside the program, by interface name.
+            // As the bootstrapper's scan: every analysis module and test repository in the DLLs beside the program, by interface name.
             foreach (var file in Directory.GetFiles(Base, "*.dll"))
             {
                 Type[] types;
                 try { types = Assembly.LoadFrom(file).GetTypes(); }
                 catch (Exception) { continue; }
-                foreach (var t in types.Where(t => !t.IsInterface && !t.IsAbstract && t.GetInterfaces().Any(i => i.Name == typeof(IAnalysisModule).Name)))
+                foreach (var t in types.Where(t => !t.IsInterface && !t.IsAbstract))
                 {
-                    container.RegisterType(typeof(IAnalysisModule), t, t.FullName, new ContainerControlledLifetimeManager());
+                    if (t.GetInterfaces().Any(i => i.Name == typeof(IAnalysisModule).Name))
+                        container.RegisterType(typeof(IAnalysisModule), t, t.FullName, new ContainerControlledLifetimeManager());
+                    if (t.GetInterfaces().Any(i => i.Name == typeof(ITestRepository).Name))
+                        container.RegisterType(typeof(ITestRepository), t, t.FullName);
                 }
             }
 
@@ -88,13 +89,12 @@ namespace AnalysisApp.Tests
             return new AnalysisService(container.Resolve<ITestRepositoryProvider>(), modules, container.Resolve<IStringService>());
         }
 
-        /// <summary>Opens the sample linear test (channel ATA, runs 0 1 2 / 2.5 1.5 0.5 / 0.2 1.2 2.2 / 2.7 1.7 0.7 µm) through the file repository.</summary>
+        /// <summary>Opens the sample linear test (channel ATA, runs 0 1 2 / 2.5 1.5 0.5 / 0.2 1.2 2.2 / 2.7 1.7 0.7 µm) as `-open file` does: through the current repository.</summary>
         internal static Meltazo.Calibration.Valrevia.Model.Test.AnalysisTestDocument Sample(string folder)
         {
             string file = Path.Combine(folder, "Sample.rtl");
             File.Copy(Path.Combine(Base, "Data", "Sample.rtl"), file, true);
-            var repo = new FileTestRepository(Container.Resolve<IUnitService>(), new LocalisedResourceService());
-            return (Meltazo.Calibration.Valrevia.Model.Test.AnalysisTestDocument)repo.OpenTest(file, null);
+            return (Meltazo.Calibration.Valrevia.Model.Test.AnalysisTestDocument)Container.Resolve<ITestRepositoryProvider>().Current.OpenTest(file, null);
         }
     }
 }

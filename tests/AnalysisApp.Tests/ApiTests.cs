@@ -4,6 +4,7 @@ using System.Linq;
 using Meltazo.Calibration.Valrevia.Api;
 using Meltazo.Calibration.Valrevia.Model.Interface;
 using Meltazo.Calibration.Valrevia.Persistence;
+using Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 using Meltazo.Calibration.UnitService.Interface;
 using Meltazo.Calibration.Valrevia.Infrastructure.DataAccess;
@@ -63,7 +64,8 @@ namespace AnalysisApp.Tests
         public void CompensationServiceComputesBacklash()
         {
             var c = ApiHost.Container;
-            var service = new ErrorCompensationService(c.Resolve<ITestRepository>(), c.Resolve<IUnitService>(), c);
+            // The repository as AnalysisServiceFactory.CreateCompensationService takes it, by name.
+            var service = new ErrorCompensationService(c.Resolve<ITestRepository>(typeof(MongoRepository).FullName), c.Resolve<IUnitService>(), c);
             var test = Sample();
             // Mean reverse (9.6 / 6) minus mean forward (6.6 / 6) reading of the sample test.
             Assert.Equal(0.5, service.ComputeBacklash(test, test.Channels.Keys.First(), 0.001, "micrometres"), 6);

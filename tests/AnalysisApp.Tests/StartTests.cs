@@ -1,10 +1,19 @@
 using System;
+using System.Collections.Generic;
+using System.IO;
 using System.Linq;
+using System.Reflection;
 using Meltazo.Calibration.UnitService.Interface;
 using Meltazo.Calibration.Valrevia;
+using Meltazo.Calibration.Valrevia.Infrastructure.Constants;
 using Meltazo.Calibration.Valrevia.Infrastructure.DataAccess;
+using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
+using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 using Meltazo.Calibration.Valrevia.Infrastructure.Services;
+using Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0;
+using Meltazo.Calibration.Valrevia.Presentation.UI;
+using Meltazo.Calibration.Valrevia.TestExplorer.ViewModels;
 using Microsoft.Practices.Unity;
 using Xunit;
 
@@ -41,6 +50,30 @@ namespace AnalysisApp.Tests
             Assert.False(args.IsAdminMode);
             Assert.Contains("-bogus", args.Args);
             Assert.Equal(string.Empty, new CommandLineArgs().SelectedDatabaseRepository);
+        }
+
+        [Fact]
+        public void FirstStartOpensAFileAndSettingsSelectMongo()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "AnalysisApp.Tests", Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            try
+            {
+                // No stored configuration: `-open file` goes through the default configuration's repository.
+                ApiHost.Create(dir);
+                Assert.Equal(new[] { "ATA" }, ApiHost.Sample(dir).TestDoc.Channels.Keys);
+
+                // The settings view saves the configuration it selects; the repository follows it.
+                var databases = ApiHost.Container.Resolve<IDatabaseConfigurationService>();
+                databases.Current = new TestRepositoryConfig { ShortName = "Lab", DatabaseType = typeof(MongoRepository).FullName };
+                databases.Save(true);
+                Assert.IsType<MongoRepository>(ApiHost.Container.Resolve<ITestRepositoryProvider>().Current);
+            }
+            finally
+            {
+                File.Delete(Path.Combine(ApiHost.Base, DatabaseConfigurationService.ConfigurationPath));
+                Directory.Delete(dir, true);
+            }
         }
 
         [Fact]

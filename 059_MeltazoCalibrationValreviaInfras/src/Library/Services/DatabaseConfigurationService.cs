@@ -59,7 +59,14 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
             m_isUsingLocalFile = isUsingLocalFile;
             DatabaseConfigurationService stored = Load();
             AvailableConfigs = stored.AvailableConfigs ?? new List<TestRepositoryConfig>();
-            Current = stored.Current ?? AvailableConfigs.FirstOrDefault() ?? new TestRepositoryConfig { ShortName = "Local", NetworkAddress = string.Empty };
+            if (AvailableConfigs.Count == 0)
+            {
+                // First start: the local configuration (the Id the settings view and -openfromdb know
+                // it by) on the file repository, so that a file given on the command line opens.
+                AvailableConfigs.Add(new TestRepositoryConfig { Id = new Guid("D2DF443F-2B05-4468-8E10-88D48A133253"), ShortName = "Local", NetworkAddress = string.Empty, DatabaseType = "Meltazo.Calibration.Valrevia.Persistence.FileTestRepository" });
+            }
+
+            Current = stored.Current ?? AvailableConfigs.First();
         }
 
         public DatabaseConfigurationService Load()
