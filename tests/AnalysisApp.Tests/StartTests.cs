@@ -53,6 +53,33 @@ namespace AnalysisApp.Tests
         }
 
         [Fact]
+        public void ViewsAreResolvedUnderTheNamesTheyAreRegisteredBy()
+        {
+            // The registrations name WPF views, which Mono can't load: the names are read from their code.
+            var registered = Strings(typeof(PresentationModule), "RegisterServices", "RegisterMoreServices");
+            Assert.Contains(ViewNames.TestInformationView, registered);
+            Assert.Contains(ViewNames.EnvironmentalDashboardView, registered);
+            Assert.NotEmpty(Strings(typeof(EnvironmentalMaterialTempViewModel), "AddMaterialTemperatureViews").Intersect(registered));
+        }
+
+        /// <summary>The string constants a method loads (ldstr).</summary>
+        private static List<string> Strings(Type type, params string[] methods)
+        {
+            var strings = new List<string>();
+            foreach (var method in methods.Select(m => type.GetMethod(m, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance)))
+            {
+                byte[] il = method.GetMethodBody().GetILAsByteArray();
+                for (int i = 0; i + 4 < il.Length; i++)
+                {
+                    if (il[i] == 0x72 && il[i + 4] == 0x70)
+                        strings.Add(method.Module.ResolveString(BitConverter.ToInt32(il, i + 1)));
+                }
+            }
+
+            return strings;
+        }
+
+        [Fact]
         public void FirstStartOpensAFileAndSettingsSelectMongo()
         {
             string dir = Path.Combine(Path.GetTempPath(), "AnalysisApp.Tests", Guid.NewGuid().ToString("N"));

@@ -283,7 +283,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                     {
                         var dataTable = PopulateDataView(envChannelItem.Name);
 
-                        Meltazo.Calibration.Valrevia.Infrastructure.Interfaces.IView dataGridContainer = m_container.Resolve<Meltazo.Calibration.Valrevia.Infrastructure.Interfaces.IView>("ValreviaDataGridControl");
+                        Meltazo.Calibration.Valrevia.Infrastructure.Interfaces.IView dataGridContainer = m_container.Resolve<Meltazo.Calibration.Valrevia.Infrastructure.Interfaces.IView>("LonsbroughDataGridControl");
                         dataGridContainer.DataContext = dataTable;
                         this.ViewsContainer.AddView(dataGridContainer, m_stringService.GetString(envChannelItem.Name));
                         // Selecting the sensor before the handler is attached means the first plot

@@ -73,7 +73,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Constants
         /// <summary>
         /// Name of the test information view.
         /// </summary>
-        public const string TestInformationView = "Test information";
+        public const string TestInformationView = "TestInformationView";
 
         /// <summary>
         /// Name of the settings view.
@@ -93,7 +93,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Constants
         /// <summary>
         /// Name of the environment analysis Dashboard.
         /// </summary>
-        public const string EnvironmentalDashboardView = "Environmental dashboard view";
+        public const string EnvironmentalDashboardView = "EnvironmentalDashboardView";
 
         /// <summary>
         /// Views are resolved by these exact strings; the displayed ones appear as tab titles.
