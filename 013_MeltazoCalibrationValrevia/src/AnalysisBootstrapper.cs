@@ -4,6 +4,7 @@ using System.Configuration;
 using System.Diagnostics;
 using System.Globalization;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Windows;
 using System.Windows.Interop;
@@ -35,7 +36,7 @@ namespace Meltazo.Calibration.Valrevia
     public class AnalysisBootstrapper : UnityBootstrapper, IDisposable
     {
         private readonly bool m_libraryMode;
-        private readonly string m_testRepositoryRequested;
+        private string m_testRepositoryRequested;
         private static string m_folderPath = "Explore";
         private static string m_product = "Meltazo CARTO - Explore";
         private static string m_globalSettingsPath = "GlobalSettings.xml";
@@ -205,6 +206,7 @@ namespace Meltazo.Calibration.Valrevia
             {
                 // CmdArgs is only read outside library mode, where it is required to be set.
                 logger.IsEnabled = CmdArgs.IsLoggingEnabled;
+                m_testRepositoryRequested = CmdArgs.SelectedDatabaseRepository;
             }
 
             m_logger = logger;
@@ -213,6 +215,9 @@ namespace Meltazo.Calibration.Valrevia
 
             DatabaseConfigurationService databaseService = new DatabaseConfigurationService();
             databaseService.Load(false);
+            // The requested repository (-database NAME) is the configuration of that short name; the
+            // repository provider, made below, takes it.
+            databaseService.Current = databaseService.AvailableConfigs.FirstOrDefault(c => string.Equals(c.ShortName, m_testRepositoryRequested, StringComparison.OrdinalIgnoreCase)) ?? databaseService.Current;
             Container.RegisterInstance<IDatabaseConfigurationService>(databaseService);
             DirectoryInfo fileInfo = new DirectoryInfo(Path.GetDirectoryName(Assembly.GetEntryAssembly().Location));
             IEnumerable<FileInfo> files = fileInfo.EnumerateFiles();

@@ -53,6 +53,31 @@ namespace AnalysisApp.Tests
         }
 
         [Fact]
+        public void DatabaseOptionSelectsTheConfigurationOfThatName()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "AnalysisApp.Tests", Guid.NewGuid().ToString("N"));
+            string shipped = DatabaseConfigurationService.ConfigurationPath;
+            DatabaseConfigurationService.ConfigurationPath = Path.Combine(dir, shipped);
+            try
+            {
+                var stored = new DatabaseConfigurationService();
+                stored.AddConfig(new TestRepositoryConfig { ShortName = "Local" });
+                stored.AddConfig(new TestRepositoryConfig { ShortName = "Lab", DatabaseType = typeof(MongoRepository).FullName });
+                stored.Save();
+
+                var start = new AnalysisBootstrapper { CmdArgs = new CommandLineArgs(new[] { "-database", "lab" }) };
+                // The start goes on past the choice only as far as the test host allows (no entry assembly; no WPF views under Mono).
+                try { start.Run(); } catch (Exception) { }
+                Assert.Equal("Lab", start.Container.Resolve<IDatabaseConfigurationService>().Current.ShortName);
+            }
+            finally
+            {
+                DatabaseConfigurationService.ConfigurationPath = shipped;
+                Directory.Delete(dir, true);
+            }
+        }
+
+        [Fact]
         public void ViewsAreResolvedUnderTheNamesTheyAreRegisteredBy()
         {
             // The registrations name WPF views, which Mono can't load: the names are read from their code.

@@ -650,20 +650,19 @@ namespace Meltazo.Calibration.Valrevia.ViewModels
         {
             foreach (string arg in m_commandLineArgs.Args)
             {
-                if (arg.Contains("/plugin:"))
+                // -plugin GUID, the id as CommandLineArgs parses it.
+                if (arg.Trim().ToLower() == "-plugin")
                 {
-                    string pluginId = arg.Replace("/plugin:", "").Trim();
-                    var id = Guid.Empty;
+                    var id = m_commandLineArgs.SelectedPluginGuid;
                     // A malformed plugin id leaves Guid.Empty, which is still passed to
                     // LaunchPlugin.
-                    Guid.TryParse(pluginId, out id);
 
                     m_regionMgr = m_container.Resolve<IRegionManager>();
 
                     // need to launch the query module
                     // we are setting not to autoload tests because we may be loading a specified test from the cl args
                     m_queryModule.ShowTestsBrowser(false, false);
-                    // The first /plugin: argument wins. Any later ones are ignored.
+                    // The first -plugin argument wins. Any later ones are ignored.
                     return m_queryModule.LaunchPlugin(id);
                 }
             }
