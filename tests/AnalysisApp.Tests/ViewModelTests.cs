@@ -9,6 +9,8 @@ using Meltazo.Calibration.UnitService.Interface;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 using Meltazo.Calibration.Valrevia.Model.Constants;
 using Meltazo.Calibration.Valrevia.Persistence;
+using Meltazo.Calibration.Valrevia.Model.Test;
+using Meltazo.Calibration.Valrevia.TestExplorer.Services;
 using Meltazo.Calibration.Valrevia.TestExplorer.ViewModels;
 using Microsoft.Practices.Prism.PubSubEvents;
 using Microsoft.Practices.Unity;
@@ -64,6 +66,23 @@ namespace AnalysisApp.Tests
             Assert.False(((System.Windows.Input.ICommand)info.SaveCommand).CanExecute(null));
             var reloaded = new FileTestRepository(ApiHost.Container.Resolve<IUnitService>(), new LocalisedResourceService()).OpenTest(test.TestDoc.Uri.LocalPath, null);
             Assert.Equal("Checked after repair", reloaded.TestDoc.Comments["TestNotes"]);
+        }
+
+        [Fact]
+        public void PrintsFindTheirStylesheetsAndThePreviewReachesAPdf()
+        {
+            // Each print loads its layout by name from the program folder.
+            foreach (var name in new[] { "testInfo.xsl", "RawPlot.xslt", "RawStatistics.xslt", "EnvironmentSensorPrint.xslt", "MaterialTemperaturePrint.xslt", "CompareView.xsl", "EnvironmentCondition_Print.xslt" })
+                Assert.True(File.Exists(Path.Combine(ApiHost.Base, name)), name);
+
+            var test = ApiHost.Sample(m_dir);
+            PdfPrintService.VirtualMode = true;
+            // The information view's preview button (its view model holds WPF collection views): the print service it calls.
+            var doc = (CalibrationTestDocument)test.TestDoc;
+            new TestInformationPrintService(ApiHost.Container, doc, new LocalisedResourceService()).PrintDoc(doc, true);
+
+            string pdf = Directory.GetFiles(Path.GetTempPath() + "Lonsbrough", test.TestDoc.Name + "*.pdf").OrderBy(File.GetLastWriteTime).Last();
+            Assert.Contains("Mill 1", File.ReadAllText(pdf));
         }
 
         [Fact]
