@@ -44,8 +44,10 @@ namespace AnalysisApp.Tests
             {
                 SettingsManager.IsUsingLocalFile = true;
                 new SettingsManager(container.Resolve<IXmlSerializationService>());
-                SettingsManager.Instance.UnitService = container.Resolve<IUnitService>();
             }
+
+            // As AnalysisServiceFactory.Create: the settings convert with this container's units.
+            SettingsManager.Instance.UnitService = container.Resolve<IUnitService>();
 
             return container;
         }
