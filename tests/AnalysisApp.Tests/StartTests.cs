@@ -1,10 +1,19 @@
 using System;
+using System.Collections.Generic;
+using System.IO;
 using System.Linq;
+using System.Reflection;
 using Meltazo.Calibration.UnitService.Interface;
 using Meltazo.Calibration.Valrevia;
+using Meltazo.Calibration.Valrevia.Infrastructure.Constants;
 using Meltazo.Calibration.Valrevia.Infrastructure.DataAccess;
+using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
+using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 using Meltazo.Calibration.Valrevia.Infrastructure.Services;
+using Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0;
+using Meltazo.Calibration.Valrevia.Presentation.UI;
+using Meltazo.Calibration.Valrevia.TestExplorer.ViewModels;
 using Microsoft.Practices.Unity;
 using Xunit;
 
@@ -41,6 +50,82 @@ namespace AnalysisApp.Tests
             Assert.False(args.IsAdminMode);
             Assert.Contains("-bogus", args.Args);
             Assert.Equal(string.Empty, new CommandLineArgs().SelectedDatabaseRepository);
+        }
+
+        [Fact]
+        public void DatabaseOptionSelectsTheConfigurationOfThatName()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "AnalysisApp.Tests", Guid.NewGuid().ToString("N"));
+            string shipped = DatabaseConfigurationService.ConfigurationPath;
+            DatabaseConfigurationService.ConfigurationPath = Path.Combine(dir, shipped);
+            try
+            {
+                var stored = new DatabaseConfigurationService();
+                stored.AddConfig(new TestRepositoryConfig { ShortName = "Local" });
+                stored.AddConfig(new TestRepositoryConfig { ShortName = "Lab", DatabaseType = typeof(MongoRepository).FullName });
+                stored.Save();
+
+                var start = new AnalysisBootstrapper { CmdArgs = new CommandLineArgs(new[] { "-database", "lab" }) };
+                // The start goes on past the choice only as far as the test host allows (no entry assembly; no WPF views under Mono).
+                try { start.Run(); } catch (Exception) { }
+                Assert.Equal("Lab", start.Container.Resolve<IDatabaseConfigurationService>().Current.ShortName);
+            }
+            finally
+            {
+                DatabaseConfigurationService.ConfigurationPath = shipped;
+                Directory.Delete(dir, true);
+            }
+        }
+
+        [Fact]
+        public void ViewsAreResolvedUnderTheNamesTheyAreRegisteredBy()
+        {
+            // The registrations name WPF views, which Mono can't load: the names are read from their code.
+            var registered = Strings(typeof(PresentationModule), "RegisterServices", "RegisterMoreServices");
+            Assert.Contains(ViewNames.TestInformationView, registered);
+            Assert.Contains(ViewNames.EnvironmentalDashboardView, registered);
+            Assert.NotEmpty(Strings(typeof(EnvironmentalMaterialTempViewModel), "AddMaterialTemperatureViews").Intersect(registered));
+        }
+
+        /// <summary>The string constants a method loads (ldstr).</summary>
+        private static List<string> Strings(Type type, params string[] methods)
+        {
+            var strings = new List<string>();
+            foreach (var method in methods.Select(m => type.GetMethod(m, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance)))
+            {
+                byte[] il = method.GetMethodBody().GetILAsByteArray();
+                for (int i = 0; i + 4 < il.Length; i++)
+                {
+                    if (il[i] == 0x72 && il[i + 4] == 0x70)
+                        strings.Add(method.Module.ResolveString(BitConverter.ToInt32(il, i + 1)));
+                }
+            }
+
+            return strings;
+        }
+
+        [Fact]
+        public void FirstStartOpensAFileAndSettingsSelectMongo()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "AnalysisApp.Tests", Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            try
+            {
+                // No stored configuration: `-open file` goes through the default configuration's repository.
+                ApiHost.Create(dir);
+                Assert.Equal(new[] { "ATA" }, ApiHost.Sample(dir).TestDoc.Channels.Keys);
+
+                // The settings view saves the configuration it selects; the repository follows it.
+                var databases = ApiHost.Container.Resolve<IDatabaseConfigurationService>();
+                databases.Current = new TestRepositoryConfig { ShortName = "Lab", DatabaseType = typeof(MongoRepository).FullName };
+                databases.Save(true);
+                Assert.IsType<MongoRepository>(ApiHost.Container.Resolve<ITestRepositoryProvider>().Current);
+            }
+            finally
+            {
+                File.Delete(Path.Combine(ApiHost.Base, DatabaseConfigurationService.ConfigurationPath));
+                Directory.Delete(dir, true);
+            }
         }
 
         [Fact]
