@@ -19,6 +19,15 @@ public class CmmServerTests
         return r.Single(l => l.Substring(6).StartsWith("! Error(")).Substring(6);
     }
 
+    /// <summary>A started server and a client in session.</summary>
+    static IppClient Session(IppServer s)
+    {
+        s.Srv.i_Server_Start();
+        var c = s.Connect();
+        Done(c.Send("00001 StartSession()"), "00001");
+        return c;
+    }
+
     [Fact]
     public void StartOpensPortStopClosesItAndContextIsSavedAndReloaded()
     {
@@ -135,6 +144,19 @@ public class CmmServerTests
                 Assert.Contains("00007 # Tool.PtMeasPar.Speed(20.000000)", c.Send("00007 GetProp(Tool.PtMeasPar.Speed())"));
                 Assert.StartsWith("! Error(3, 0509,", Error(c.Send("00008 SetProp(Tool.PtMeasPar.Speed())")));
             }
+        }
+    }
+
+    [Fact]
+    public void GetPropEReadsAsGetPropUnderItsEventTag()
+    {
+        using (var s = new IppServer())
+        using (var c = Session(s))
+        {
+            // as GetProp: the undefined tool has no GoToPar (its error comes back under the E tag), RefTool has
+            Assert.StartsWith("! Error(9, 8001,", Error(c.Send("E0002 GetPropE(Tool.GoToPar.Speed())")));
+            Done(c.Send("00003 ChangeTool(\"RefTool\")"), "00003");
+            Assert.Contains("E0004 # Tool.GoToPar.Speed(300.000000)", c.Send("E0004 GetPropE(Tool.GoToPar.Speed())"));
         }
     }
 

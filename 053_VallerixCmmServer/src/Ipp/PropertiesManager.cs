@@ -71,7 +71,8 @@ namespace Vallerix.Cmm.Server.Ipp
                     switch (cmd.getCommandName())
                     {
                         case commandNameType.GetProp:
-                            GetPropCommand getProp = cmd as GetPropCommand;
+                        case commandNameType.GetPropE:
+                            PropertyListCommand getProp = cmd as PropertyListCommand;
                             if (getProp == null)
                             {
                                 er = new ErrorResponse(cmd.getTag(), errorNameType.CustErrGenericError, "ServerIpp.Server.PropertiesManager.GetProp");
@@ -118,8 +119,9 @@ namespace Vallerix.Cmm.Server.Ipp
                                         er = new ErrorResponse(cmd.getTag(), errorNameType.BadArgument, "ServerIpp.Server.PropertiesManager.GetProp");
                                     }
                                 }
+                                // The parts read under the client's tag, so GetPropE's errors carry its E tag.
                                 separateProperties(cmd, ti, t, ti_tag, tool, foundtool, configuration, catalogue,
-                                    (tag, props) => new GetPropCommand(tag, props));
+                                    (tag, props) => new GetPropCommand(tag, props) { Tag = cmd.getTag() });
                             }
                             break;
                         case commandNameType.SetProp:
@@ -317,6 +319,7 @@ namespace Vallerix.Cmm.Server.Ipp
             switch (ti_cmdn)
             {
                 case commandNameType.GetProp:
+                case commandNameType.GetPropE:
                     switch (t.Cmd.getCommandName())
                     {
                         case commandNameType.GetProp:
@@ -674,6 +677,7 @@ namespace Vallerix.Cmm.Server.Ipp
             switch (ti_cmdn)
             {
                 case commandNameType.GetProp:
+                case commandNameType.GetPropE:
                 case commandNameType.SetProp:
                 case commandNameType.EnumAllProp:
                 case commandNameType.EnumProp:
