@@ -128,6 +128,17 @@ public class CmmServerTests
     }
 
     [Fact]
+    public void SetToolMakesTheToolActive()
+    {
+        using (var s = new IppServer())
+        using (var c = Session(s))
+        {
+            Done(c.Send("00002 SetTool(\"RefTool\")"), "00002");
+            Assert.Contains("00003 # Tool.Name(\"RefTool\")", c.Send("00003 GetProp(Tool.Name())"));
+        }
+    }
+
+    [Fact]
     public void Properties()
     {
         using (var s = new IppServer())

@@ -1438,7 +1438,7 @@ namespace Vallerix.Cmm.Server.Ipp
 		                            actTool = resp.getTool();
 	                            }
 						    }
-						    else if (r.getResponseName() != responseNameType.Complete)
+						    else if (r.getResponseName() == responseNameType.Complete)
 						    {
 						        if (r.getResponseName() == responseNameType.DataGetChangeToolAction)
 						        {
