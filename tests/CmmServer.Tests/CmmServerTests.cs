@@ -82,6 +82,19 @@ public class CmmServerTests
     }
 
     [Fact]
+    public void ReportAndDaemonCommandsAreAnswered()
+    {
+        using (var s = new IppServer())
+        using (var c = Session(s))
+        {
+            Done(c.Send("00002 OnPtMeasReport(X(), Y(), Z(), IJK())"), "00002");
+            Done(c.Send("00003 OnScanReport(X(), Y(), Z(), Q())"), "00003");
+            Done(c.Send("E0004 OnMoveReportE(Time(1), X(), Y(), Z())"), "E0004");
+            Done(c.Send("00005 StopDaemon(E0004)"), "00005");
+        }
+    }
+
+    [Fact]
     public void MotionReachesTheOffLineController()
     {
         using (var s = new IppServer())
@@ -136,6 +149,15 @@ public class CmmServerTests
             Done(c.Send("00002 SetTool(\"RefTool\")"), "00002");
             Assert.Contains("00003 # Tool.Name(\"RefTool\")", c.Send("00003 GetProp(Tool.Name())"));
         }
+    }
+
+    [Fact]
+    public void AlignToolReachesTheServerManager()
+    {
+        // no probe head in the context: nothing to align, the command completes
+        using (var s = new IppServer())
+        using (var c = Session(s))
+            Done(c.Send("00002 AlignTool(0, 0, 1, 0)"), "00002");
     }
 
     [Fact]

@@ -531,6 +531,43 @@ namespace Vallerix.Cmm.Server.Ipp
                             else { err = errorNameType.UnsupportedCommand; }
                             break;
                         //-----------------------------------------------------------
+                        // AlignTool
+                        case commandNameType.AlignTool:
+                            if (o_AlignTool != null)
+                            {
+                                o_AlignTool(cmd, i_Response);
+                            }
+                            else { err = errorNameType.UnsupportedCommand; }
+                            break;
+                        //-----------------------------------------------------------
+                        // StopDaemon
+                        case commandNameType.StopDaemon:
+                            if (o_StopDaemon != null)
+                            {
+                                o_StopDaemon(cmd, i_Response);
+                            }
+                            else { err = errorNameType.UnsupportedCommand; }
+                            break;
+                        //-----------------------------------------------------------
+                        // OnMoveReportE
+                        case commandNameType.OnMoveReportE:
+                            if (o_OnMoveReport != null)
+                            {
+                                o_OnMoveReport(cmd, i_Response);
+                            }
+                            else { err = errorNameType.UnsupportedCommand; }
+                            break;
+                        //-----------------------------------------------------------
+                        // OnPtMeasReport, OnScanReport
+                        case commandNameType.OnPtMeasReport:
+                        case commandNameType.OnScanReport:
+                            if (o_OnPtMeasReport != null)
+                            {
+                                o_OnPtMeasReport(cmd, i_Response);
+                            }
+                            else { err = errorNameType.UnsupportedCommand; }
+                            break;
+                        //-----------------------------------------------------------
                         // EnumTools
                         case commandNameType.EnumTools:
                             if (o_EnumTools != null)
@@ -762,6 +799,9 @@ namespace Vallerix.Cmm.Server.Ipp
         public void i_Response(Response r) { respQ.Enqueue(r); }
 
         public event Action<Command, Action<Response>> o_Abort;
+        public event Action<Command, Action<Response>> o_StopDaemon;
+        public event Action<Command, Action<Response>> o_OnMoveReport;
+        public event Action<Command, Action<Response>> o_OnPtMeasReport;
         public event Action<Command, Action<Response>> o_StartSession;
         public event Action<Command, Action<Response>> o_EndSession;
         public event Action<Command, Action<Response>> o_GetMachineClass;
@@ -789,6 +829,7 @@ namespace Vallerix.Cmm.Server.Ipp
         public event Action<Command, Action<Response>> o_ChangeTool;
         public event Action<Command, Action<Response>> o_FindTool;
         public event Action<Command, Action<Response>> o_GetChangeToolAction;
+        public event Action<Command, Action<Response>> o_AlignTool;
         public event Action<Command, Action<Response>> o_EnumTools;
         public event Action<Command, Action<Response>> o_Prop;
         public event Action<Command, Action<Response>> o_Qualify;

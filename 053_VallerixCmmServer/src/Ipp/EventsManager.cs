@@ -55,7 +55,7 @@ namespace Vallerix.Cmm.Server.Ipp
         {
             if (rd != null)
             {
-                rd(new Response(cmd.getTag(), responseNameType.Ack));
+                rd(new Response(cmd.getTag(), responseNameType.Complete));
             }
         }
 

@@ -47,6 +47,9 @@ namespace Vallerix.Cmm.Server.Ipp
 
         // runtime daemon mgt
         event Action< Command, Action<Response> > o_Abort;
+        event Action< Command, Action<Response> > o_StopDaemon;
+        event Action< Command, Action<Response> > o_OnMoveReport;
+        event Action< Command, Action<Response> > o_OnPtMeasReport;
         /// <summary>
         /// Each of these events carries the command and the callback that must receive its
         /// response. With no subscriber, the command gets no reply from here.
@@ -88,6 +91,7 @@ namespace Vallerix.Cmm.Server.Ipp
         event Action< Command, Action<Response> > o_ChangeTool;
         event Action< Command, Action<Response> > o_FindTool;
         event Action< Command, Action<Response> > o_GetChangeToolAction;
+        event Action< Command, Action<Response> > o_AlignTool;
         event Action< Command, Action<Response> > o_EnumTools;
         /// <summary>
         /// Property commands go to the properties manager.

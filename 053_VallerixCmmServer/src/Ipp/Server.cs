@@ -125,6 +125,8 @@ namespace Vallerix.Cmm.Server.Ipp
       sssm.o_EndSession += wpcm.i_EndSession;
       sssm.o_ClearAllErrors += errm.i_ClearAllErrors;
       sssm.o_StopAllDaemons += daem.i_StopAllDaemons;
+      sssm.o_OnPtMeasReport += evtm.i_OnPtMeasReport;
+      sssm.o_OnScanReport += evtm.i_OnPtMeasReport;
       sssm.o_StartSession += csym.i_StartSession;
       sssm.o_EndSession += csym.i_EndSession;
       sssm.o_StartSession += tchg.i_Command;
@@ -160,6 +162,11 @@ namespace Vallerix.Cmm.Server.Ipp
       csym.o_ActualPosition += csym_o_ActualPosition;
       // trigger daemon event
       csym.o_ActualPosition += daem.i_ActualPositionEvt;
+
+      // daemons and report formats
+      cmdm.o_StopDaemon += daem.i_StopDaemon;
+      cmdm.o_OnMoveReport += daem.i_OnMoveReport;
+      cmdm.o_OnPtMeasReport += evtm.i_OnPtMeasReport;
 
       // abort clears all errors
       cmdm.o_Abort += errm.i_Abort;
@@ -264,6 +271,7 @@ namespace Vallerix.Cmm.Server.Ipp
       cmdm.o_GetChangeToolAction += tchg.i_Command;
       tchg.o_SetTool += tool.i_SetTool;
       tchg.o_AlignTool += wpcm.i_AlignTool;
+      cmdm.o_AlignTool += wpcm.i_AlignTool;
       tchg.IsInSession += sssm.ro_IsInSession;
       tchg.IsClearAllErrorsNeeded += errm.ro_IsClearAllErrorsNeeded;
       tchg.o_GetTool += ctlg.i_Command;
