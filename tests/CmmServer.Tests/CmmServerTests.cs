@@ -213,6 +213,17 @@ public class CmmServerTests
     }
 
     [Fact]
+    public void ControllerSendTakesDecimalValues()
+    {
+        using (var s = new IppServer())
+        using (var c = Session(s))
+        {
+            Done(c.Send("00002 ControllerSend(P175=12.5)"), "00002");
+            Assert.Contains("00003 # 12.500000", c.Send("00003 ControllerSendQuery(P175())"));
+        }
+    }
+
+    [Fact]
     public void ProtocolErrors()
     {
         using (var s = new IppServer())

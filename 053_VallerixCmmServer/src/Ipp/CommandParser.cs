@@ -749,7 +749,8 @@ namespace Vallerix.Cmm.Server.Ipp
             #endregion
 
             // These commands accept any word as their keyword, taken up to the first '(', '.' or
-            // ')'. It is stored as text, with otherKeyType and INITARGS as Item1.
+            // ')' (ControllerSend's controller line up to '(', ')' or ',', so "P175=12.5" stays
+            // whole). It is stored as text, with otherKeyType and INITARGS as Item1.
             switch (commandName)
             {
                 // kernelCommands can have any key word as the argument, generic object, or new object identifiers. 
@@ -764,7 +765,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 case "ControllerSend":
                 case "ControllerSendQuery":
                 case "ControllerSendAssignment":
-                    string[] arg = s.Split('(', '.', ')');
+                    string[] arg = commandName == "ControllerSend" ? s.Split('(', ')', ',') : s.Split('(', '.', ')');
                     if (arg[0] == "Configuration")
                     {
                         argKeywords[argCount] =
