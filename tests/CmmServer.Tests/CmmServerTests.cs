@@ -19,6 +19,15 @@ public class CmmServerTests
         return r.Single(l => l.Substring(6).StartsWith("! Error(")).Substring(6);
     }
 
+    /// <summary>A started server and a client in session.</summary>
+    static IppClient Session(IppServer s)
+    {
+        s.Srv.i_Server_Start();
+        var c = s.Connect();
+        Done(c.Send("00001 StartSession()"), "00001");
+        return c;
+    }
+
     [Fact]
     public void StartOpensPortStopClosesItAndContextIsSavedAndReloaded()
     {
@@ -73,6 +82,19 @@ public class CmmServerTests
     }
 
     [Fact]
+    public void ReportAndDaemonCommandsAreAnswered()
+    {
+        using (var s = new IppServer())
+        using (var c = Session(s))
+        {
+            Done(c.Send("00002 OnPtMeasReport(X(), Y(), Z(), IJK())"), "00002");
+            Done(c.Send("00003 OnScanReport(X(), Y(), Z(), Q())"), "00003");
+            Done(c.Send("E0004 OnMoveReportE(Time(1), X(), Y(), Z())"), "E0004");
+            Done(c.Send("00005 StopDaemon(E0004)"), "00005");
+        }
+    }
+
+    [Fact]
     public void MotionReachesTheOffLineController()
     {
         using (var s = new IppServer())
@@ -119,6 +141,26 @@ public class CmmServerTests
     }
 
     [Fact]
+    public void SetToolMakesTheToolActive()
+    {
+        using (var s = new IppServer())
+        using (var c = Session(s))
+        {
+            Done(c.Send("00002 SetTool(\"RefTool\")"), "00002");
+            Assert.Contains("00003 # Tool.Name(\"RefTool\")", c.Send("00003 GetProp(Tool.Name())"));
+        }
+    }
+
+    [Fact]
+    public void AlignToolReachesTheServerManager()
+    {
+        // no probe head in the context: nothing to align, the command completes
+        using (var s = new IppServer())
+        using (var c = Session(s))
+            Done(c.Send("00002 AlignTool(0, 0, 1, 0)"), "00002");
+    }
+
+    [Fact]
     public void Properties()
     {
         using (var s = new IppServer())
@@ -139,6 +181,19 @@ public class CmmServerTests
     }
 
     [Fact]
+    public void GetPropEReadsAsGetPropUnderItsEventTag()
+    {
+        using (var s = new IppServer())
+        using (var c = Session(s))
+        {
+            // as GetProp: the undefined tool has no GoToPar (its error comes back under the E tag), RefTool has
+            Assert.StartsWith("! Error(9, 8001,", Error(c.Send("E0002 GetPropE(Tool.GoToPar.Speed())")));
+            Done(c.Send("00003 ChangeTool(\"RefTool\")"), "00003");
+            Assert.Contains("E0004 # Tool.GoToPar.Speed(300.000000)", c.Send("E0004 GetPropE(Tool.GoToPar.Speed())"));
+        }
+    }
+
+    [Fact]
     public void ControllerPassThrough()
     {
         using (var s = new IppServer())
@@ -154,6 +209,17 @@ public class CmmServerTests
                 Assert.Contains("00005 # 5.000000", c.Send("00005 ControllerSendQuery(P101())"));
                 Assert.StartsWith("! Error(3, 0502,", Error(c.Send("00006 ControllerSend(\"P101=5\")")));
             }
+        }
+    }
+
+    [Fact]
+    public void ControllerSendTakesDecimalValues()
+    {
+        using (var s = new IppServer())
+        using (var c = Session(s))
+        {
+            Done(c.Send("00002 ControllerSend(P175=12.5)"), "00002");
+            Assert.Contains("00003 # 12.500000", c.Send("00003 ControllerSendQuery(P175())"));
         }
     }
 
