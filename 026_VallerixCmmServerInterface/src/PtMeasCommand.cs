@@ -245,7 +245,7 @@ namespace Vallerix.Cmm.Server.Interface
                         return 7 + 54; //Too many arguments
                     }
                     hasX = true;
-                    x = argDoubles[j1+1];
+                    x = argDoubles[j1+2];
                 }
                 else if ((keywordType)argKeywords[j1].Item1 == keywordType.Y)
                 {
@@ -259,7 +259,7 @@ namespace Vallerix.Cmm.Server.Interface
                         return 64; //Too many arguments
                     }
                     hasY = true;
-                    y = argDoubles[j1+1];
+                    y = argDoubles[j1+2];
                 }
                 else if ((keywordType)argKeywords[j1].Item1 == keywordType.Z)
                 {
@@ -273,7 +273,7 @@ namespace Vallerix.Cmm.Server.Interface
                         return 66; //Too many arguments
                     }
                     hasZ = true;
-                    z = argDoubles[j1+1];
+                    z = argDoubles[j1+2];
                 }
                 else if ((keywordType)argKeywords[j1].Item1 == keywordType.IJK)
                 {

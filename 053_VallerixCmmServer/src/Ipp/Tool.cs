@@ -1785,7 +1785,9 @@ namespace Vallerix.Cmm.Server.Ipp
                 case Interface.commandNameType.GoTo:
                     break;
 
+                // The measured point goes back to the client.
                 case Interface.commandNameType.PtMeas:
+                    res = r;
                     break;
 
                 case Interface.commandNameType.DataAcquire:

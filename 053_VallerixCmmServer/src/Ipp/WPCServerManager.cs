@@ -1509,12 +1509,14 @@ namespace Vallerix.Cmm.Server.Ipp
                     i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                     return;
                 
-                // End of move raises only the o_GoTo event. No response goes to the transaction.
+                // End of move (the driver's EOM_OK) raises the o_GoTo event and completes the GoTo
+                // with that tag; a jog-box point (tag 0) has no transaction.
                 case EOM_STATUS.EOM_END:
                     if (o_GoTo != null)
                     {
                         o_GoTo(new GoToEResponse(false, false, false, false, false, false, true, true, true, 0, 0, 0, 0, 0, point.X, point.Y, point.Z));
                     }
+                    i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                     break;
 
                 case EOM_STATUS.EOM_ERROR:
@@ -1602,8 +1604,8 @@ namespace Vallerix.Cmm.Server.Ipp
                     i_Response(new Response(tag, tagIdType.CommandTag, responseNameType.Complete));
                     break;
 
-                // Single-point notifications go only to the o_PtMeas event and are not routed to
-                // the waiting transaction.
+                // The driver's MEAS_OK: the points go to the o_PtMeas event, then, as MEAS_END, to
+                // the measurement with that tag, if one waits (a joystick point has none).
                 case MEAS_STATUS.MEAS_POINT:
                     if (o_PtMeas != null)
                     {
@@ -1616,7 +1618,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                 p.X, p.Y, p.Z));
                         }
                     }
-                    break;
+                    goto case MEAS_STATUS.MEAS_END;
 
                 case MEAS_STATUS.MEAS_ERROR:
                     if (points != null)

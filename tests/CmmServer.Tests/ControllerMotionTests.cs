@@ -1,0 +1,53 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using Xunit;
+
+// The CMM server's motion over I++ on 127.0.0.1, on a copy of the context folder set to the
+// Ethernet link (053_VallerixCmmServer/context-ethernet), with the controller stand-in
+// (stubs/PmacController) behind the socket library stand-in on a free port.
+public class ControllerMotionTests
+{
+    [Fact]
+    public void HomeMoveAndProbeOnTheControllerStandIn()
+    {
+        using (var controller = new PmacController.PmacController(0))
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "cmmeth" + Guid.NewGuid().ToString("N"));
+            string ctx = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(ctx, "053_VallerixCmmServer")))
+                ctx = Path.GetDirectoryName(ctx.TrimEnd(Path.DirectorySeparatorChar));
+            ctx = Path.Combine(ctx, "053_VallerixCmmServer", "context-ethernet");
+            var free = new TcpListener(IPAddress.Loopback, 0);
+            free.Start();
+            int port = ((IPEndPoint)free.LocalEndpoint).Port;
+            free.Stop();
+            Directory.CreateDirectory(dir);
+            File.WriteAllText(Path.Combine(dir, "tcp.xml"), File.ReadAllText(Path.Combine(ctx, "tcp.xml")).Replace("<int>1294</int>", "<int>" + port + "</int>"));
+            File.WriteAllText(Path.Combine(dir, "config.xml"), File.ReadAllText(Path.Combine(ctx, "config.xml")).Replace("<int>1027</int>", "<int>" + controller.Port + "</int>"));
+            using (var s = new IppServer(dir))
+            {
+                s.Srv.i_Server_Start();
+                using (var c = new IppClient(port))
+                {
+                    Assert.Equal("00001 %", c.Send("00001 StartSession()").Last());
+                    // the controller runs no move before its axes are homed; the server reports it
+                    Assert.Contains("00002 ! Error(3, 2500, \"ServerIpp.Server.WPCServerManager.GoTo\"", c.Send("00002 GoTo(X(10), Y(20), Z(-10))")[1]);
+                    Assert.Equal(2, c.Send("00003 ClearAllErrors()").Count);
+                    Assert.Equal(2, c.Send("00004 EnableUser()").Count);
+                    Assert.Equal(2, c.Send("00005 Home()").Count);
+                    Assert.Contains("00006 # IsHomed(1)", c.Send("00006 IsHomed()"));
+                    Assert.Equal(2, c.Send("00007 DisableUser()").Count);
+                    Assert.Contains("00008 # IsUserEnabled(0)", c.Send("00008 IsUserEnabled()"));
+                    Assert.Equal(2, c.Send("00009 GoTo(X(10), Y(20), Z(-10))").Count);
+                    Assert.Contains("00010 # X(10.000000), Y(20.000000), Z(-10.000000)", c.Send("00010 Get(X(), Y(), Z())"));
+                    // the probing move ends in a touch at the point it aims at
+                    Assert.Contains("00011 # IJK(-1.000000000,0.000000000,0.000000000), X(30.000000), Y(20.000000), Z(-10.000000)",
+                        c.Send("00011 PtMeas(X(30), Y(20), Z(-10))"));
+                }
+            }
+        }
+    }
+}
