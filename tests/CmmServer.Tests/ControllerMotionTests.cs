@@ -37,6 +37,9 @@ public class ControllerMotionTests
                     Assert.Contains("00002 ! Error(3, 2500, \"ServerIpp.Server.WPCServerManager.GoTo\"", c.Send("00002 GoTo(X(10), Y(20), Z(-10))")[1]);
                     Assert.Equal(2, c.Send("00003 ClearAllErrors()").Count);
                     Assert.Equal(2, c.Send("00004 EnableUser()").Count);
+                    // the new mode clears the controller's error; Home waits for the server's
+                    // status poll (75 ms) to see that
+                    System.Threading.Thread.Sleep(500);
                     Assert.Equal(2, c.Send("00005 Home()").Count);
                     Assert.Contains("00006 # IsHomed(1)", c.Send("00006 IsHomed()"));
                     Assert.Equal(2, c.Send("00007 DisableUser()").Count);
