@@ -13,7 +13,7 @@ using System.Threading;
 
 namespace PmacController
 {
-    public class PmacController : IDisposable
+    public partial class PmacController : IDisposable
     {
         enum Op { Response = 1, WriteBuffer, Flush, SendMoves, ProbePoints, CaaStatus }
 
@@ -94,6 +94,7 @@ namespace PmacController
 
         int Handle(Op op, byte[] data, MemoryStream reply)
         {
+            Sample(); // the gather samples due before this request
             switch (op)
             {
                 case Op.Response:
@@ -267,6 +268,7 @@ namespace PmacController
                     }
                     continue;
                 }
+                if (GatherCommand(s, ref i, answer)) continue;
                 int start = i;
                 while (i < s.Length && !char.IsWhiteSpace(s[i]) && s[i] != '\0') i++;
                 string word = s.Substring(start, i - start);
