@@ -6,7 +6,8 @@ namespace Vallerix.Cmm.Support.Forms
     /// <summary>
     /// One axis of a LineChart ("X", "Y1" or "Y2"): the data of its series keyed by series name,
     /// its unit and its scale. With AutoScale the scale follows the extrema of the series data (X
-    /// values for "X", Y values otherwise); else Min and Max hold what was set.
+    /// values for "X", Y values otherwise); else Min and Max hold what was set. A scale without
+    /// extent is widened by 1 either side.
     /// </summary>
     public class ChartAxis : Dictionary<string, ChartDataAxis>
     {
@@ -35,26 +36,35 @@ namespace Vallerix.Cmm.Support.Forms
 
         public float Min
         {
-            get
-            {
-                if (!autoScale || Count == 0) return min;
-                float m = float.MaxValue;
-                foreach (ChartDataAxis d in Values) m = System.Math.Min(m, name == "X" ? d.Min.X : d.Min.Y);
-                return m;
-            }
+            get { float lo, hi; Range(out lo, out hi); return lo; }
             set { min = value; OnScaleChanged(); }
         }
 
         public float Max
         {
-            get
-            {
-                if (!autoScale || Count == 0) return max;
-                float m = float.MinValue;
-                foreach (ChartDataAxis d in Values) m = System.Math.Max(m, name == "X" ? d.Max.X : d.Max.Y);
-                return m;
-            }
+            get { float lo, hi; Range(out lo, out hi); return hi; }
             set { max = value; OnScaleChanged(); }
+        }
+
+        /// <summary>
+        /// The scale; one that would have no extent (an axis without series, or series of one
+        /// value) spans 1 either side of its value, as the chart divides by the extent.
+        /// </summary>
+        private void Range(out float lo, out float hi)
+        {
+            lo = min;
+            hi = max;
+            if (autoScale && Count > 0)
+            {
+                lo = float.MaxValue;
+                hi = float.MinValue;
+                foreach (ChartDataAxis d in Values)
+                {
+                    lo = System.Math.Min(lo, name == "X" ? d.Min.X : d.Min.Y);
+                    hi = System.Math.Max(hi, name == "X" ? d.Max.X : d.Max.Y);
+                }
+            }
+            if (lo == hi) { lo -= 1; hi += 1; }
         }
 
         /// <summary>

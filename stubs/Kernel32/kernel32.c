@@ -1,10 +1,12 @@
 /* Stand-in for the Windows kernel32 profile (INI file) functions and Sleep that the support
-   application's VB parts declare (091 INIDatas, 082 Report, 019, 069, 024). Mono resolves
+   application's VB parts declare (091 INIDatas, 082 Report, 019, 069, 024), and the performance
+   counter that 072's Counter (the charts' stopwatch) declares. Mono resolves
    Lib "kernel32" to libkernel32.so beside the program. Backslashes in paths are taken as '/'. */
 #include <stdio.h>
 #include <string.h>
 #include <strings.h>
 #include <ctype.h>
+#include <time.h>
 #include <unistd.h>
 
 static FILE *open_ini(const char *name, const char *mode)
@@ -98,4 +100,19 @@ int GetPrivateProfileStringA(const char *app, const char *key, const char *def, 
 void Sleep(int ms)
 {
     usleep((useconds_t)ms * 1000);
+}
+
+/* The performance counter counts nanoseconds of the monotonic clock. */
+int QueryPerformanceFrequency(long long *frequency)
+{
+    *frequency = 1000000000LL;
+    return 1;
+}
+
+int QueryPerformanceCounter(long long *count)
+{
+    struct timespec t;
+    clock_gettime(CLOCK_MONOTONIC, &t);
+    *count = (long long)t.tv_sec * 1000000000LL + t.tv_nsec;
+    return 1;
 }
