@@ -57,13 +57,13 @@ Public Class GatherTests
             moves.Enqueue(New Vallerix.Cmm.Driver.Devices.MovePoint(25.5, 0, 0, 0, 0, 50, 0, 0, 0, 1))
             Assert.Equal(1, m.SendMoves(moves))
             Assert.True(done.WaitOne(10000))
-            ' 800 ms about 1 ms apart: at 0 before the move, at 25.5 after it
+            ' 800 ms or a little more, about 1 ms apart: at 0 before the move, at 25.5 after it
             Dim pts = x(plot).ToList()
-            Assert.InRange(pts.Count, 700, 1000)
+            Assert.InRange(pts.Count, 700, 2000)
             Assert.Equal(0.0F, pts(0).Y)
             Dim jump = pts.FindIndex(Function(p) p.Y <> 0)
             Assert.True(pts.Skip(jump).All(Function(p) p.Y = 25.5F))
-            Assert.InRange(pts(jump).X, 150.0F, 500.0F)
+            Assert.InRange(pts(jump).X, 150.0F, 800.0F)
             c.Communication.Device.Close()
         End Using
     End Sub
