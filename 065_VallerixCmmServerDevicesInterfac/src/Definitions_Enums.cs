@@ -83,10 +83,12 @@ namespace Vallerix.Cmm.Server.Devices.Interface
     {
         OK = 0,
         SUCCESS = OK, CAL_SUCCESS = OK, CALIB_OK = OK, NO_ERROR = OK,
+        // a calibration routine's own success, which the server publishes as CALIB_DONE
+        cCALIBCalibrateDone = OK,
 
         CALIB_DONE = 1,
         CALIB_FINISH = CALIB_DONE, CAL_CALIBRATION_SUCCESS = CALIB_DONE, COMPLETED = CALIB_DONE,
-        MeasurementComplete = CALIB_DONE, cCALIBCalibrateDone = CALIB_DONE,
+        MeasurementComplete = CALIB_DONE,
 
         CALIB_IN_PROGRESS = 2,
         CALIB_BUSY = CALIB_IN_PROGRESS, CAL_BUSY = CALIB_IN_PROGRESS,

@@ -427,7 +427,8 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Enable the user to issue moves for the current tool
+        /// Enable the user (the operator, joystick mode) or, with false, take the machine for the
+        /// program's moves (CNC mode), as the calibration and test routines call it
         /// </summary>
         /// <returns></returns>
         private RETURN_CODE CmmEnableUser(bool value, bool force)
@@ -444,7 +445,7 @@ namespace Vallerix.Cmm.Server.Devices
             if (m_OpticalEnabled)
             {
                 // Optical tool is connected
-                if (value)
+                if (!value)
                 {
                     res = wpcSetCmmMode(SERVER_CMM_MODE.NORMAL, INTERFACE.CMM_MODES.CM_040_CNC_OPTICAL);
                 }
@@ -456,7 +457,7 @@ namespace Vallerix.Cmm.Server.Devices
             else
             {
                 // no camera
-                if (value)
+                if (!value)
                 {
                     res = wpcSetCmmMode(SERVER_CMM_MODE.NORMAL, INTERFACE.CMM_MODES.CM_002_CNC);
                 }
@@ -474,7 +475,7 @@ namespace Vallerix.Cmm.Server.Devices
              {
                     Stopwatch sw = new Stopwatch();
                     SERVER_CMM_MODE expected_mode = SERVER_CMM_MODE.PASSIVE;
-                    if (value == true)
+                    if (value == false)
                     {
                         expected_mode = SERVER_CMM_MODE.NORMAL;
                     }

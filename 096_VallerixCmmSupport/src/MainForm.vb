@@ -47,6 +47,11 @@ Public Class MainForm
         If controller IsNot Nothing AndAlso connection IsNot Nothing Then
             Dim settings = controller.Communication.CommunicationSetting
             settings.Connection.Type = CInt([Enum].Parse(GetType(Communication.Settings.ConnectionTypes), connection))
+            ' The Ethernet link's address and port (the driver's default address is a fixed one).
+            Dim address As String = ConfigurationManager.AppSettings("ControllerIP")
+            If address IsNot Nothing Then settings.Connection.Ethernet.IP = address
+            Dim port As String = ConfigurationManager.AppSettings("ControllerPort")
+            If port IsNot Nothing Then settings.Connection.Ethernet.Port = CInt(port)
             controller.Communication.CommunicationSetting = settings
         End If
         ServiceUI.CreateServices()
@@ -63,6 +68,9 @@ Public Class MainForm
         If cmc IsNot Nothing Then
             Try
                 cmc.Connect()
+                ' The CMM server's session follows the controller's status (home, moves, touches)
+                ' for the plug-ins that work through it.
+                ServiceUI.CmcServer.i_StartSession()
             Catch ex As System.Exception
                 Trace.TraceError("Controller connection failed: " & ex.Message)
             End Try

@@ -205,6 +205,7 @@ namespace PmacController
             pending.Clear();
         }
 
+        readonly DateTime started = DateTime.UtcNow; // the firmware application runs from the start
         int mode;          // M892 and bits 8-15 of M883 (CmcModes)
         bool homed;        // bit 5 of M883
         readonly double[] pos = new double[4]; // X, Y, Z, R: P175..P178
@@ -308,6 +309,7 @@ namespace PmacController
                     return (Get("M891") == 1 ? 128 : 0) | (homed ? 32 : 0) | (Get("M936") != 0 ? 16 : 0) | 8 | (mode << 8)
                         | (DateTime.UtcNow < movingUntil ? 1 : 0);
                 case "M892": return mode;
+                case "P1064": return (DateTime.UtcNow - started).Ticks / TimeSpan.TicksPerMillisecond / 10; // the firmware application's cycle counter
                 case "P175": return pos[0];
                 case "P176": return pos[1];
                 case "P177": return pos[2];
