@@ -475,7 +475,7 @@ Public Class Axis
                         Case CmcAxes.R
                             str = "I915"
                     End Select
-                Case PmacTypes.PMAC2
+                Case PmacTypes.TURBO1 To PmacTypes.TURBOU
                     Select Case n
                         Case CmcAxes.X
                             str = "I7010"
@@ -559,7 +559,7 @@ Public Class Axis
                         Case CmcAxes.R
                             str = "I915"
                     End Select
-                Case PmacTypes.PMAC2
+                Case PmacTypes.TURBO1 To PmacTypes.TURBOU
                     Select Case n
                         Case CmcAxes.X
                             str = "I7010"
@@ -634,7 +634,7 @@ Public Class Axis
                             Case CmcAxes.R
                                 str = "I915=v"
                         End Select
-                    Case PmacTypes.PMAC2
+                    Case PmacTypes.TURBO1 To PmacTypes.TURBOU
                         Select Case n
                             Case CmcAxes.X
                                 str = "I7010=v"
@@ -715,7 +715,7 @@ Public Class Axis
                         Case CmcAxes.R
                             str = "I915"
                     End Select
-                Case PmacTypes.PMAC2
+                Case PmacTypes.TURBO1 To PmacTypes.TURBOU
                     Select Case n
                         Case CmcAxes.X
                             str = "I7010"
@@ -789,7 +789,7 @@ Public Class Axis
                         Case CmcAxes.R
                             str = "I915"
                     End Select
-                Case PmacTypes.PMAC2
+                Case PmacTypes.TURBO1 To PmacTypes.TURBOU
                     Select Case n
                         Case CmcAxes.X
                             str = "I7010"
@@ -857,7 +857,7 @@ Public Class Axis
                             Case CmcAxes.R
                                 str = "I915=v"
                         End Select
-                    Case PmacTypes.PMAC2
+                    Case PmacTypes.TURBO1 To PmacTypes.TURBOU
                         Select Case n
                             Case CmcAxes.X
                                 str = "I7010=v"
@@ -931,7 +931,7 @@ Public Class Axis
                         Case CmcAxes.R
                             str = "I915"
                     End Select
-                Case PmacTypes.PMAC2
+                Case PmacTypes.TURBO1 To PmacTypes.TURBOU
                     Select Case n
                         Case CmcAxes.X
                             str = "I7010"
@@ -1006,7 +1006,7 @@ Public Class Axis
                         Case CmcAxes.R
                             str = "I915"
                     End Select
-                Case PmacTypes.PMAC2
+                Case PmacTypes.TURBO1 To PmacTypes.TURBOU
                     Select Case n
                         Case CmcAxes.X
                             str = "I7010"
@@ -1075,7 +1075,7 @@ Public Class Axis
                             Case CmcAxes.R
                                 str = "I915=v"
                         End Select
-                    Case PmacTypes.PMAC2
+                    Case PmacTypes.TURBO1 To PmacTypes.TURBOU
                         Select Case n
                             Case CmcAxes.X
                                 str = "I7010=v"
@@ -1144,7 +1144,7 @@ Public Class Axis
             Dim str As String = ""
             Dim val% = 0
             Select Case _controller.CpuType
-                Case PmacTypes.PMAC2
+                Case PmacTypes.TURBO1 To PmacTypes.TURBOU
                     Select Case n
                         Case CmcAxes.M11
                             str = "M1344"
@@ -1172,7 +1172,7 @@ Public Class Axis
             Dim str As String = ""
             Dim val% = 0
             Select Case _controller.CpuType
-                Case PmacTypes.PMAC2
+                Case PmacTypes.TURBO1 To PmacTypes.TURBOU
                     Select Case n
                         Case CmcAxes.M11
                             str = "M1344"
@@ -1196,7 +1196,7 @@ Public Class Axis
                     val = val And 7
                 End If
                 Select Case _controller.CpuType
-                    Case PmacTypes.PMAC2
+                    Case PmacTypes.TURBO1 To PmacTypes.TURBOU
                         Select Case n
                             Case CmcAxes.M11
                                 ' Also mirrors the word to P4102 (P4202 for M12); the getter reads

@@ -386,7 +386,7 @@ Public Class WizzContent
                 ''' read motor status register
                 Dim m As Vallerix.BrileLin.Driver.Motor = TalkCmc.Controller.Motor(Me.pAxis)
                 If (Not m Is Nothing) Then
-                    Dim register As MotorStatusRegister = m.MotorStatusRegister
+                    Dim register As IMotorStatusRegister = m.MotorStatusRegister
                     ' Keeps the enable box in line with the amplifier state read from the
                     ' controller.
                     Me.Motor_AmplifierStatus(register.AmplifierEnabled)
@@ -407,7 +407,7 @@ Public Class WizzContent
                         Dim twin_drive_enabled As Integer = TalkCmc.Controller.SendQueryInt(str_q15)
 
                         If (Not m2 Is Nothing And Not twin_drive_enabled = 1) Then
-                            Dim register2 As MotorStatusRegister = m2.MotorStatusRegister
+                            Dim register2 As IMotorStatusRegister = m2.MotorStatusRegister
                             Me.Motor2_AmplifierStatus(register2.AmplifierEnabled)
                             If (register2.AmplifierEnabled) Then
                                 ok_text += TalkCmc.Motors(Me.motor).Name & "(" & Me.vAxis & "): Amplifier Enabled" & vbCrLf
@@ -449,7 +449,7 @@ Public Class WizzContent
                     ''' read motor status register
                     Dim m2 As Vallerix.BrileLin.Driver.Motor = TalkCmc.Controller.Motor(Me.twin_pAxis)
                     If (Not m2 Is Nothing) Then
-                        Dim register As MotorStatusRegister = m2.MotorStatusRegister
+                        Dim register As IMotorStatusRegister = m2.MotorStatusRegister
                         If (register.AmplifierEnabled) Then
                             ok_text2 += TalkCmc.Motors(Me.twin_pAxis).Name & "(" & Me.twin_pAxis & "): Amplifier Enabled" & vbCrLf
                         End If
@@ -461,7 +461,7 @@ Public Class WizzContent
                         ElseIf (TalkCmc.SoftwareVersion >= 30.0) Then
                             Dim m3 As Vallerix.BrileLin.Driver.Motor = TalkCmc.Controller.Motor(Me.twin_vAxis)
                             If (Not m3 Is Nothing) Then
-                                Dim register2 As MotorStatusRegister = m3.MotorStatusRegister
+                                Dim register2 As IMotorStatusRegister = m3.MotorStatusRegister
                                 If (register2.AmplifierEnabled) Then
                                     ok_text2 += TalkCmc.Motors(Me.twin_pAxis).Name & "(" & Me.twin_vAxis & "): Amplifier Enabled" & vbCrLf
                                 End If
@@ -721,7 +721,7 @@ Public Class WizzContent
             Dim m As Vallerix.BrileLin.Driver.Motor = TalkCmc.Controller.Motor(Me.pAxis)
             If (Not m Is Nothing) Then
                 ''' read motor status register
-                Dim register As MotorStatusRegister = m.MotorStatusRegister
+                Dim register As IMotorStatusRegister = m.MotorStatusRegister
                 If (register.FatalFollowingError) Then
                     Return True
                 ElseIf (register.AmplifierFaultError) Then
@@ -729,7 +729,7 @@ Public Class WizzContent
                 ElseIf (TalkCmc.SoftwareVersion >= 30.0) Then
                     Dim m2 As Vallerix.BrileLin.Driver.Motor = TalkCmc.Controller.Motor(Me.vAxis)
                     If (Not m2 Is Nothing) Then
-                        Dim register2 As MotorStatusRegister = m2.MotorStatusRegister
+                        Dim register2 As IMotorStatusRegister = m2.MotorStatusRegister
                         If (register2.AmplifierFaultError) Then
                             Return True
                         End If
@@ -743,7 +743,7 @@ Public Class WizzContent
                 m = TalkCmc.Controller.Motor(Me.twin_pAxis)
                 If (Not m Is Nothing) Then
                     ''' read motor status register
-                    Dim register As MotorStatusRegister = m.MotorStatusRegister
+                    Dim register As IMotorStatusRegister = m.MotorStatusRegister
                     If (register.FatalFollowingError) Then
                         Return True
                     ElseIf (register.AmplifierFaultError) Then
@@ -751,7 +751,7 @@ Public Class WizzContent
                     ElseIf (TalkCmc.SoftwareVersion >= 30.0) Then
                         Dim m2 As Vallerix.BrileLin.Driver.Motor = TalkCmc.Controller.Motor(Me.twin_vAxis)
                         If (Not m2 Is Nothing) Then
-                            Dim register2 As MotorStatusRegister = m2.MotorStatusRegister
+                            Dim register2 As IMotorStatusRegister = m2.MotorStatusRegister
                             If (register2.AmplifierFaultError) Then
                                 Return True
                             End If
@@ -865,11 +865,14 @@ Public Class WizzContent
                     TalkCmc.Controller.Send("#" & CInt(axis.Number) & "K")
                 End If
             Next
-            For Each axis As Axis In TalkCmc.Motors(twin_motor).Axes
-                If (CInt(axis.Number) <= 32) Then
-                    TalkCmc.Controller.Send("#" & CInt(axis.Number) & "K")
-                End If
-            Next
+            ' A motor without a twin drive has no twin to kill (Motors holds no entry for NONE).
+            If (Not twin_motor = CmcMotors.NONE) Then
+                For Each axis As Axis In TalkCmc.Motors(twin_motor).Axes
+                    If (CInt(axis.Number) <= 32) Then
+                        TalkCmc.Controller.Send("#" & CInt(axis.Number) & "K")
+                    End If
+                Next
+            End If
         Else
             TalkCmc.Controller.Send(Chr(CtrlChars.K))
         End If

@@ -13,7 +13,7 @@ using System.Threading;
 
 namespace PmacController
 {
-    public class PmacController : IDisposable
+    public partial class PmacController : IDisposable
     {
         enum Op { Response = 1, WriteBuffer, Flush, SendMoves, ProbePoints, CaaStatus }
 
@@ -21,6 +21,7 @@ namespace PmacController
         readonly TcpListener listener;
         readonly object state = new object();
         readonly Dictionary<string, double> vars = new Dictionary<string, double>();
+        readonly Dictionary<string, string> definitions = new Dictionary<string, string>();
         public bool Verbose;
 
         public PmacController(int port)
@@ -139,6 +140,7 @@ namespace PmacController
             "P1022=31.45", "P1023=2016.0906", "P1020=4", "P500=1", "I10=698880",
             "P2580=1", "P2480=1", "P133=4096", "P135=2500", "P136=25", "P229=100", "P498=1000",
             "P493=8192", "P495=1000", "P496=25",
+            "I100=1", "I200=1", "I300=1", "I400=1", // the X, Y, Z and R motors are activated
         };
 
         // ---- motion ----
@@ -246,6 +248,7 @@ namespace PmacController
             {
                 char c = char.ToUpperInvariant(s[i]);
                 if (char.IsWhiteSpace(c) || c == '\0') { i++; continue; }
+                if (MotorCommand(s, ref i, answer)) continue;
                 if ("IPQM".IndexOf(c) >= 0 && i + 1 < s.Length && char.IsDigit(s[i + 1]))
                 {
                     i++;
@@ -260,7 +263,16 @@ namespace PmacController
                     }
                     else if (s.Substring(i).StartsWith("->"))
                     {
+                        // a definition (M100->Y:$078005,0,24) is kept; a bare "->" asks for it,
+                        // "*" when the variable was never defined
+                        int at = i += 2;
                         while (i < s.Length && !char.IsWhiteSpace(s[i])) i++;
+                        for (int n = from; n <= to; n++)
+                        {
+                            string name = c + n.ToString(Inv), d;
+                            if (i > at) definitions[name] = s.Substring(at, i - at);
+                            else answer.Append(definitions.TryGetValue(name, out d) ? d : "*").Append('\r');
+                        }
                     }
                     else
                     {
