@@ -95,6 +95,7 @@ namespace PmacController
 
         int Handle(Op op, byte[] data, MemoryStream reply)
         {
+            Sample(); // the gather samples due before this request
             switch (op)
             {
                 case Op.Response:
@@ -280,6 +281,7 @@ namespace PmacController
                     }
                     continue;
                 }
+                if (GatherCommand(s, ref i, answer)) continue;
                 int start = i;
                 while (i < s.Length && !char.IsWhiteSpace(s[i]) && s[i] != '\0') i++;
                 string word = s.Substring(start, i - start);
