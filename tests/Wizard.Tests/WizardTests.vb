@@ -4,16 +4,38 @@ Imports Vallerix.Cmm.Driver.Devices
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' The support application's host with its plug-ins on the OffLine controller, as its start joins
-''' them.
+''' The support application's host with its plug-ins, as its start joins them, on the Ethernet link
+''' to the controller stand-in, started here on the address and port the settings name.
 ''' </summary>
 Public Class HostFixture
     Implements IDisposable
+    Public ReadOnly Controller As New PmacController.PmacController(CInt(Configuration.ConfigurationManager.AppSettings("ControllerPort")))
     Public ReadOnly Form As New Vallerix.Cmm.Support.MainForm
+
+    ''' <summary>The captions of the message boxes the tools showed; each is closed (answered No).</summary>
+    Public ReadOnly Messages As New List(Of String)
+    Private WithEvents closer As New Timer With {.Interval = 100, .Enabled = True}
 
     Public Sub New()
         Form.Show()
         Application.DoEvents()
+    End Sub
+
+    Private Sub closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles closer.Tick
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType.Name.Contains("MessageBox")).ToList()
+            Messages.Add(f.Text)
+            f.Close()
+        Next
+    End Sub
+
+    ''' <summary>Pumps the window messages until the condition holds (at most 30 s).</summary>
+    Public Shared Sub WaitFor(ByVal condition As Func(Of Boolean))
+        Dim sw = Diagnostics.Stopwatch.StartNew()
+        Do Until condition() OrElse sw.ElapsedMilliseconds > 30000
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Assert.True(condition())
     End Sub
 
     Public Function Running(Of T)() As T
@@ -26,6 +48,7 @@ Public Class HostFixture
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Form.Close()
+        Controller.Dispose()
     End Sub
 End Class
 
@@ -105,6 +128,95 @@ Public Class WizardTests
         Assert.Equal("t;x" & vbLf & "0;1", System.IO.File.ReadAllText(System.IO.Path.Combine(dir, "Vallerix.Cmm.Support.Reports.ReportSteadyStateData.CsvX.csv")))
         Assert.Contains("<img src=""Vallerix.Cmm.Support.Reports.ReportSteadyStateData.ImgX.png"">", html)
         Assert.DoesNotContain("ReportControllerData.", html)
+    End Sub
+
+    <Fact>
+    Public Sub HostRunsOnTheEthernetLinkToTheControllerStandIn()
+        Dim cmc = host.Running(Of Cmc)()
+        Assert.True(cmc.IsConnected)
+        Assert.Equal(Vallerix.BrileLin.Driver.Communication.DeviceTypes.Ethernet, cmc.Controller.Communication.Device.Type)
+        Assert.Equal("127.0.0.1", cmc.Controller.Communication.CommunicationSetting.Connection.Ethernet.IP)
+        ' The firmware the stand-in reports, read when the link opened.
+        Assert.Equal(31.45, cmc.SoftwareVersion)
+    End Sub
+
+    <Fact>
+    Public Sub ProbeCalibrationDeterminesTheSphereCentreFromTheTouches()
+        Dim cal = host.Running(Of Vallerix.Cmm.Support.Calibration.Calibration)()
+        Dim homed = cal.GetType.GetField("_IsHomed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        host.Running(Of Cmc)().Mode = CmcModes.Home
+        ' The CMM server's status poll reports the home status to the calibration.
+        HostFixture.WaitFor(Function() CInt(homed.GetValue(cal)) = CInt(Vallerix.Cmm.Server.Devices.Interface.CMM_HOME_STATUS.CHS_HOMED_BY_SENSOR))
+        host.Messages.Clear()
+        cal.Service_Tsmi.PerformClick()
+        HostFixture.Find(Of NumericUpDown)(cal, "txtSphereDiameter").Value = 25
+        HostFixture.Find(Of Button)(cal, "btnCalibrate").PerformClick()
+        Dim sigma = HostFixture.Find(Of TextBox)(cal, "txtSigma")
+        HostFixture.WaitFor(Function() sigma.Text <> "")
+        ' The touches end where they aim: four from the home position (0, 0, 0) locate a sphere
+        ' centred on the Z axis at -133/12; the touch path on it gives the same centre.
+        Assert.Equal(0, CDbl(HostFixture.Find(Of TextBox)(cal, "txtSphereCenterI").Text), 6)
+        Assert.Equal(0, CDbl(HostFixture.Find(Of TextBox)(cal, "txtSphereCenterJ").Text), 6)
+        Assert.Equal(-133 / 12, CDbl(HostFixture.Find(Of TextBox)(cal, "txtSphereCenterK").Text), 6)
+        Assert.Equal(0, CDbl(sigma.Text), 6)
+        Assert.DoesNotContain("Calibration", host.Messages)
+        cal.Hide()
+    End Sub
+
+    <Fact>
+    Public Sub ReportPositionStepGathersAndFinishes()
+        Dim cmc = host.Running(Of Cmc)()
+        ' As the setup wizard's axis and move settings pages write them.
+        cmc.Motors(CmcMotors.X).ScaleRes = 0.0001
+        cmc.Modes.CNC.PositioningVelocityMaximum = 100
+        Dim report = host.Running(Of Vallerix.Cmm.Support.Reports.Report)()
+        report.Service_Settings("PosStepDwellTimeLinear") = 0.0
+        report.Service_Tsmi.PerformClick()
+        HostFixture.Find(Of CheckBox)(report, "cbAutomatic").Checked = False
+        report.SetContent(Vallerix.Cmm.Support.Reports.ReportPosStep.ClassKey)
+        Dim page = Shown(report, "ReportPosStep")
+        page.OnDoJob()
+        ' The step gathered the X axis and keeps its curve and rise-time chart for the report.
+        Dim data = page.GetType.GetField("pData", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(page)
+        Assert.NotNull(data.CsvX)
+        Assert.NotNull(data.RiseTimeImageX)
+        report.Hide()
+    End Sub
+
+    <Fact>
+    Public Sub MoveTableSendsItsMoves()
+        Dim cmc = host.Running(Of Cmc)()
+        cmc.Mode = CmcModes.Home
+        cmc.AdvancedUser = True
+        Dim moves = host.Running(Of Vallerix.Cmm.Support.CNCBuffer.CncMoveTable)()
+        moves.Service_Tsmi.PerformClick()
+        ' Two rows after those of the saved table; the last one is where the machine ends.
+        moves.AddDaten(10, 20, -30, 0)
+        moves.AddDaten(15, 25, -35, 0)
+        HostFixture.Find(Of Button)(moves, "bCNCmode").PerformClick()
+        moves.ButtonStart.PerformClick()
+        ' The run ends by itself once the dispatch thread has sent every row.
+        HostFixture.WaitFor(Function() moves.ButtonTeach.Enabled)
+        Dim x, y, z, r, a, b, tx, ty As Double
+        cmc.GetPosition(x, y, z, r, a, b, tx, ty)
+        Assert.Equal({15.0, 25.0, -35.0}, {x, y, z})
+        ' The saved table is left as it was loaded.
+        Dim table = Vallerix.Cmm.Support.CNCBuffer.CNCMovesData.GetTable()
+        table.Rows.RemoveAt(table.Rows.Count - 1)
+        table.Rows.RemoveAt(table.Rows.Count - 1)
+        moves.Hide()
+    End Sub
+
+    <Fact>
+    Public Sub CaaWizardMovesTheMachine()
+        host.Running(Of Cmc)().Mode = CmcModes.Home
+        Dim op = Vallerix.Cmm.Support.Toolbox.CAAWizzard.CAAWizzard.CmmOp
+        Dim pos(3) As Double
+        ' The wizard's CNC move of one axis (as its laser-sync step moves the axis to its home offset).
+        Assert.Equal(Vallerix.Cmm.Support.Toolbox.CAAWizzard.CMM_OP_STATUS.OK, op.MakeMove(CmcModes.CNC, Vallerix.Cmm.Support.Toolbox.CAAWizzard.CAAData.CMMAxis.YAxis, True, 40, 10))
+        HostFixture.WaitFor(Function() Not op.IsMoving())
+        Assert.Equal(Vallerix.Cmm.Support.Toolbox.CAAWizzard.CMM_OP_STATUS.OK, op.ReadCmmRawPosition(pos))
+        Assert.Equal({0.0, 40.0, 0.0}, pos.Take(3).ToArray())
     End Sub
 
     ''' <summary>The page the report shows (late bound).</summary>
