@@ -150,14 +150,18 @@ Public Class WizardTests
         host.Messages.Clear()
         cal.Service_Tsmi.PerformClick()
         HostFixture.Find(Of NumericUpDown)(cal, "txtSphereDiameter").Value = 25
+        Dim x, y, z, r, a, b, tx, ty As Double
+        host.Running(Of Cmc)().GetPosition(x, y, z, r, a, b, tx, ty)
+        ' Touches of earlier measuring moves (the move table's) are read out of the buffer first.
+        host.Running(Of Cmc)().GetProbePoints(New List(Of IProbePoint))
         HostFixture.Find(Of Button)(cal, "btnCalibrate").PerformClick()
         Dim sigma = HostFixture.Find(Of TextBox)(cal, "txtSigma")
         HostFixture.WaitFor(Function() sigma.Text <> "")
-        ' The touches end where they aim: four from the home position (0, 0, 0) locate a sphere
-        ' centred on the Z axis at -133/12; the touch path on it gives the same centre.
-        Assert.Equal(0, CDbl(HostFixture.Find(Of TextBox)(cal, "txtSphereCenterI").Text), 6)
-        Assert.Equal(0, CDbl(HostFixture.Find(Of TextBox)(cal, "txtSphereCenterJ").Text), 6)
-        Assert.Equal(-133 / 12, CDbl(HostFixture.Find(Of TextBox)(cal, "txtSphereCenterK").Text), 6)
+        ' The touches end where they aim: four from the start position locate a sphere centred
+        ' 133/12 below it; the touch path on that sphere gives the same centre.
+        Assert.Equal(x, CDbl(HostFixture.Find(Of TextBox)(cal, "txtSphereCenterI").Text), 6)
+        Assert.Equal(y, CDbl(HostFixture.Find(Of TextBox)(cal, "txtSphereCenterJ").Text), 6)
+        Assert.Equal(z - 133 / 12, CDbl(HostFixture.Find(Of TextBox)(cal, "txtSphereCenterK").Text), 6)
         Assert.Equal(0, CDbl(sigma.Text), 6)
         Assert.DoesNotContain("Calibration", host.Messages)
         cal.Hide()
