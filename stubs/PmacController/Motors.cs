@@ -24,10 +24,7 @@ namespace PmacController
             char c = s[i];
             if (c < ' ' && !char.IsWhiteSpace(c) && c != '\0')
             {
-                // ^A aborts every program and move, ^K kills every motor; moves here end at once,
-                // so only the killed motors remain of either
-                if (c == '\x0B')
-                    for (int m = 1; m <= 32; m++) killed.Add(m);
+                // ^A aborts every program and move; moves here end at once, so nothing is left
                 i++;
                 return true;
             }
