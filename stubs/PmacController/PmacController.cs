@@ -21,6 +21,7 @@ namespace PmacController
         readonly TcpListener listener;
         readonly object state = new object();
         readonly Dictionary<string, double> vars = new Dictionary<string, double>();
+        readonly Dictionary<string, string> definitions = new Dictionary<string, string>();
         public bool Verbose;
 
         public PmacController(int port)
@@ -140,6 +141,7 @@ namespace PmacController
             "P1022=31.45", "P1023=2016.0906", "P1020=4", "P500=1", "I10=698880",
             "P2580=1", "P2480=1", "P133=4096", "P135=2500", "P136=25", "P229=100", "P498=1000",
             "P493=8192", "P495=1000", "P496=25",
+            "I100=1", "I200=1", "I300=1", "I400=1", // the X, Y, Z and R motors are activated
         };
 
         // ---- motion ----
@@ -206,6 +208,7 @@ namespace PmacController
             pending.Clear();
         }
 
+        readonly DateTime started = DateTime.UtcNow; // the firmware application runs from the start
         int mode;          // M892 and bits 8-15 of M883 (CmcModes)
         bool homed;        // bit 5 of M883
         readonly double[] pos = new double[4]; // X, Y, Z, R: P175..P178
@@ -246,6 +249,7 @@ namespace PmacController
             {
                 char c = char.ToUpperInvariant(s[i]);
                 if (char.IsWhiteSpace(c) || c == '\0') { i++; continue; }
+                if (MotorCommand(s, ref i, answer)) continue;
                 if ("IPQM".IndexOf(c) >= 0 && i + 1 < s.Length && char.IsDigit(s[i + 1]))
                 {
                     i++;
@@ -260,7 +264,16 @@ namespace PmacController
                     }
                     else if (s.Substring(i).StartsWith("->"))
                     {
+                        // a definition (M100->Y:$078005,0,24) is kept; a bare "->" asks for it,
+                        // "*" when the variable was never defined
+                        int at = i += 2;
                         while (i < s.Length && !char.IsWhiteSpace(s[i])) i++;
+                        for (int n = from; n <= to; n++)
+                        {
+                            string name = c + n.ToString(Inv), d;
+                            if (i > at) definitions[name] = s.Substring(at, i - at);
+                            else answer.Append(definitions.TryGetValue(name, out d) ? d : "*").Append('\r');
+                        }
                     }
                     else
                     {
@@ -310,6 +323,7 @@ namespace PmacController
                     return (Get("M891") == 1 ? 128 : 0) | (homed ? 32 : 0) | (Get("M936") != 0 ? 16 : 0) | 8 | (mode << 8)
                         | (DateTime.UtcNow < movingUntil ? 1 : 0);
                 case "M892": return mode;
+                case "P1064": return (DateTime.UtcNow - started).Ticks / TimeSpan.TicksPerMillisecond / 10; // the firmware application's cycle counter
                 case "P175": return pos[0];
                 case "P176": return pos[1];
                 case "P177": return pos[2];
