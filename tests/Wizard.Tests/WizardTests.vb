@@ -17,6 +17,10 @@ Public Class HostFixture
     Private WithEvents closer As New Timer With {.Interval = 100, .Enabled = True}
 
     Public Sub New()
+        ' The tools keep their files (the move table, ...) in the per-user folder: this host's own, apart from the
+        ' other test projects' hosts that run at the same time; the move table holds one row when it loads.
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "config"))
+        System.IO.File.WriteAllText(System.IO.Path.Combine(Application.UserAppDataPath, "CncMoveTable.csv"), "1;7;10;20;30" & vbCrLf)
         Form.Show()
         Application.DoEvents()
     End Sub
