@@ -255,6 +255,15 @@ namespace Vallerix.Cmm.Server.Devices
             i_Start();
         }
 
+        /// <summary>
+        /// Stops what Service_OnLoad started (the session's status poll, the calibration and
+        /// measurement servers' threads), so the host can end.
+        /// </summary>
+        protected override void Service_OnUnload(Dictionary<string, string> configs)
+        {
+            i_Stop();
+        }
+
  
         #region calibrationserver
         /// <summary>
