@@ -1,8 +1,15 @@
 // Stand-in for the PH10 motorised probe head on its Ethernet link (030 PH10Ethernet): listens on
-// 127.0.0.1, sends XON when a client connects and answers each command line (ended by CR, an LF
-// after it is skipped) with "OK" and a CR. The commands that the head does not answer (selftest,
-// latch, display and mode commands) get no reply. Start: PH10Device.exe [port], default 1031.
+// 127.0.0.1, sends XON when a client connects and answers each command line (ended by CR, with LF
+// when the line came with one) from the head's state, as 066 WPC_PH and 069 ProbeHead read it:
+//   "A<angle>", "B<angle>"  set the next A/B angle, answered "V"
+//   "U"                     rotates the head to the set angles, answered with the status
+//   "S"                     status "M" (software mode) + "A<a>B<b>", angles as 0.0, e.g. "MA45.0B-22.5"
+// The head starts at A0.0 B0.0. Selftest, latch and display commands (TT0, TT250, LL, LU, IE, II)
+// get no answer; "P2004" turns factory mode on, in which each line is echoed before its answer,
+// "P" turns it off and is answered "P". Other lines get no answer.
+// Start: PH10Device.exe [port], default 1031.
 using System;
+using System.Globalization;
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
@@ -12,9 +19,11 @@ namespace PH10Device
 {
     public class PH10Device : IDisposable
     {
-        private static readonly string[] Silent = { "TT0", "TT250", "LL", "LU", "IE", "II", "P2004", "P" };
         private readonly TcpListener listener;
         private volatile bool stop;
+        private readonly object state = new object();
+        private double a, b, setA, setB;
+        private bool factory;
 
         public PH10Device(int port)
         {
@@ -44,6 +53,32 @@ namespace PH10Device
             }
         }
 
+        private static string Angle(double v)
+        {
+            return v.ToString("0.0", CultureInfo.InvariantCulture);
+        }
+
+        // The lines to send back for one command line: its echo in factory mode, then the answer.
+        private string[] Answer(string cmd)
+        {
+            lock (state)
+            {
+                string echo = factory ? cmd : null, reply = null;
+                double v;
+                if (cmd == "P2004") factory = true;
+                else if (cmd == "P") { factory = false; reply = "P"; echo = null; }
+                else if (cmd == "S") reply = "MA" + Angle(a) + "B" + Angle(b);
+                else if (cmd == "U") { a = setA; b = setB; reply = "MA" + Angle(a) + "B" + Angle(b); }
+                else if (cmd.Length > 1 && (cmd[0] == 'A' || cmd[0] == 'B')
+                    && double.TryParse(cmd.Substring(1), NumberStyles.Float, CultureInfo.InvariantCulture, out v))
+                {
+                    if (cmd[0] == 'A') setA = v; else setB = v;
+                    reply = "V";
+                }
+                return new[] { echo, reply };
+            }
+        }
+
         private void Serve(TcpClient c)
         {
             using (c)
@@ -62,11 +97,15 @@ namespace PH10Device
                             char ch = (char)buf[i];
                             if (ch == '\n') continue;
                             if (ch != '\r') { line.Append(ch); continue; }
-                            string cmd = line.ToString();
+                            string cmd = line.ToString(), end = i + 1 < n && buf[i + 1] == '\n' ? "\r\n" : "\r";
                             line.Clear();
-                            if (cmd.Length == 0 || Array.IndexOf(Silent, cmd) >= 0) continue;
-                            byte[] reply = Encoding.ASCII.GetBytes("OK\r");
-                            s.Write(reply, 0, reply.Length);
+                            if (cmd.Length == 0) continue;
+                            foreach (string r in Answer(cmd))
+                            {
+                                if (r == null) continue;
+                                byte[] reply = Encoding.ASCII.GetBytes(r + end);
+                                s.Write(reply, 0, reply.Length);
+                            }
                         }
                     }
                 }

@@ -15,8 +15,8 @@ Public Class LinkTests
             Dim r As String = Nothing
             Assert.Equal(-1, p.Send("S", r))
             Assert.True(p.Connect())
-            Assert.Equal(0, p.Send("A10,20", r))
-            Assert.Equal("OK", r)
+            Assert.Equal(0, p.Send("A45", r))
+            Assert.Equal("V", r)
             ' Latch commands get no reply from the head and are not waited for.
             Assert.Equal(0, p.Send("LL", r))
             Assert.Equal("", r)
