@@ -20,6 +20,12 @@ Public Class MainForm
     Private WithEvents cmc As Vallerix.Cmm.Driver.Devices.Cmc
     Private ReadOnly configs As New Dictionary(Of String, String)
 
+    ''' <summary>
+    ''' The driver services' settings (controller, probe head, hand terminal) as each service
+    ''' writes them on unload: one config element a service, named by its service name.
+    ''' </summary>
+    Public Shared ReadOnly ConfigsFile As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "configs.xml")
+
     Public Sub New()
         Text = "Vallerix CMM Support"
         IsMdiContainer = True
@@ -39,6 +45,11 @@ Public Class MainForm
 
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         MyBase.OnLoad(e)
+        If IO.File.Exists(ConfigsFile) Then
+            For Each c As XElement In XElement.Load(ConfigsFile).Elements("config")
+                configs(c.@name) = c.Elements().First().ToString()
+            Next
+        End If
         ' Driver services first (they take the parent id), then the plug-ins, which reach them
         ' through TalkCmc, TalkDG and CmcServer.
         Service.CreateServices(Service.DefaultParentID, configs)
@@ -105,9 +116,14 @@ Public Class MainForm
 
     Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
         dispatchTimer.Stop()
+        ' Ending the session disconnects the controller and the configured probe head and hand
+        ' terminal that starting it connected.
+        If cmc IsNot Nothing Then ServiceUI.CmcServer.i_EndSession()
         For Each s As IService In RunningServices
             s.Service_Unload(configs)
         Next
+        Dim saved = <configs><%= From c In configs Where c.Value IsNot Nothing Select <config name=<%= c.Key %>><%= XElement.Parse(c.Value) %></config> %></configs>
+        saved.Save(ConfigsFile)
         MyBase.OnFormClosed(e)
     End Sub
 
