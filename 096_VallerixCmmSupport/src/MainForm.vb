@@ -133,10 +133,6 @@ Module Program
     <STAThread>
     Sub Main()
         Application.EnableVisualStyles()
-        Try
         Application.Run(New MainForm)
-        Catch ex As System.Exception
-            Console.WriteLine("DBG " & ex.ToString)
-        End Try
     End Sub
 End Module
