@@ -14,8 +14,15 @@ Public Class HostFixture
     ''' <summary>The CNC move table that the move table loads when it is first shown.</summary>
     Public Shared ReadOnly MovesCsv As String = Application.UserAppDataPath & "\" & "CncMoveTable.csv"
 
+    ''' <summary>The probe head stand-in that the host's device configuration names.</summary>
+    Public ReadOnly Head As New PH10Device.PH10Device(0)
+
     Public Sub New()
         IO.File.WriteAllText(MovesCsv, "1;7;10;20;30;;;;;;;;;0.5" & vbCrLf & "x;2;abc;4" & vbCrLf)
+        Dim configs = <configs><config name="Vallerix.BrileLin.Driver.ProbeHead"><ProbeHead><ProbeHead>
+                          <Connection><Type><int>1</int></Type><Ethernet><IP><string>127.0.0.1</string></IP><Port><int><%= Head.Port %></int></Port></Ethernet></Connection>
+                          <IsConfigured><boolean>true</boolean></IsConfigured></ProbeHead></ProbeHead></config></configs>
+        configs.Save(Vallerix.Cmm.Support.MainForm.ConfigsFile)
         Form.Show()
         Application.DoEvents()
     End Sub
@@ -35,6 +42,7 @@ Public Class HostFixture
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Form.Close()
+        Head.Dispose()
     End Sub
 End Class
 
@@ -72,6 +80,15 @@ Public Class HostTests
         moves.Service_Tsmi.PerformClick()
         Assert.True(moves.Visible)
         Assert.True(moves.IsMdiChild)
+    End Sub
+
+    <Fact>
+    Public Sub DeviceConfigurationShowsTheProbeHeadAndTheSessionConnectsIt()
+        Dim head = host.Running(Of Vallerix.BrileLin.Driver.ProbeHead)()
+        Assert.True(head.IsConfigured)
+        Assert.True(head.Communication.Device.IsOpen)
+        Assert.True(host.Running(Of Vallerix.Cmm.Support.ToolBox.PH10.PH10)().Service_Tsmi.Available)
+        Assert.False(host.Running(Of Vallerix.Cmm.Support.Toolbox.HT400.ToolBoxHT400)().Service_Tsmi.Available)
     End Sub
 
     <Fact>
