@@ -1,7 +1,8 @@
 /* Stand-in for the Windows kernel32 profile (INI file) functions and Sleep that the support
    application's VB parts declare (091 INIDatas, 082 Report, 019, 069, 024), and the performance
    counter that 072's Counter (the charts' stopwatch) declares. Mono resolves
-   Lib "kernel32" to libkernel32.so beside the program. Backslashes in paths are taken as '/'. */
+   Lib "kernel32" to libkernel32.so beside the program; Counter's "KERNEL32" and "Kernel32.dll"
+   are mapped to it by 072's App.config (Vallerix.Diagnostics.dll.config). Backslashes in paths are taken as '/'. */
 #include <stdio.h>
 #include <string.h>
 #include <strings.h>

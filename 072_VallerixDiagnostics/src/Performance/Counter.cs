@@ -13,7 +13,7 @@ namespace Vallerix.Diagnostics.Performance
     private long frequency;
     private bool running;
 
-    [DllImport("Kernel32.dll")]
+    [DllImport("KERNEL32")]
     private static extern bool QueryPerformanceCounter(out long lpPerformanceCount);
 
     [DllImport("Kernel32.dll")]
