@@ -377,7 +377,7 @@ Partial Public Class ToolBoxAxesStatus
 
             End If
 
-        Catch EX As Exception
+        Catch EX As System.Exception
             'if an error occured reset the flag and forward error
             m_bProcessingRunning = False
             ' The flag is cleared before rethrowing so that one failed read does not block every
