@@ -20,7 +20,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             Button btnFile = new Button { Text = "Select file...", Location = new Point(16, 120), Size = new Size(120, 26) };
             btnPath.Click += (s, e) => { CAAWizzard.AskForCAAPath(true); RefreshPaths(); };
             btnFile.Click += (s, e) => { CAAWizzard.AskForCAAFile(true, true); RefreshPaths(); };
-            Controls.AddRange(new Control[] { lblPath, btnPath, lblFile, btnFile });
+            GroupBoxTitle.Controls.AddRange(new Control[] { lblPath, btnPath, lblFile, btnFile });
             RefreshPaths();
         }
 
