@@ -394,7 +394,7 @@ Public Class CncMoveTable
     Private Sub DataGridView1_CellValidating(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellValidatingEventArgs) Handles DataGridView1.CellValidating
         ' Only numbers or an empty cell are accepted. Cancelling keeps the focus in the cell
         ' until the value is corrected.
-        If IsNumeric(e.FormattedValue) Or e.FormattedValue = "" Then
+        If IsNumeric(e.FormattedValue) OrElse e.FormattedValue = "" Then
         Else
             e.Cancel = True
         End If

@@ -31,6 +31,20 @@ Public Class CncMoveTableTests
         CNCMovesData.Save()
         Assert.Contains("1;7;10;20;30", IO.File.ReadAllText(HostFixture.MovesCsv))
     End Sub
+
+    ' A number typed into a cell passes the table's validating and is saved to the row when the
+    ' cell is left.
+    <Fact>
+    Public Sub ATypedNumberCommits()
+        Dim moves = host.Running(Of CncMoveTable)()
+        moves.Show()
+        Dim grid = DirectCast(moves.Controls.Find("DataGridView1", True)(0), DataGridView)
+        grid.CurrentCell = grid.Rows(0).Cells("Val05")
+        grid.BeginEdit(False)
+        grid.EditingControl.Text = "12.5"
+        grid.CurrentCell = grid.Rows(0).Cells("Val06")
+        Assert.Equal(12.5, CDbl(CNCMovesData.GetTable().Rows(0)("Val05")))
+    End Sub
 End Class
 
 Public Class LicenceTests
