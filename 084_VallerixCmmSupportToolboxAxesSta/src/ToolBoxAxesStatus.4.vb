@@ -286,7 +286,7 @@ Partial Public Class ToolBoxAxesStatus
 
 #If DEBUG Then
 #Else
-        Catch ex As Exception
+        Catch ex As System.Exception
             Throw ex
         Finally
         End Try
