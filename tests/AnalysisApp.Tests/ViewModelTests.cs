@@ -6,6 +6,7 @@ using CompareModule.Services;
 using Meltazo.Calibration.CombinedReport.Services;
 using Meltazo.Calibration.CombinedReport.ViewModel;
 using Meltazo.Calibration.UnitService.Interface;
+using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
 using Meltazo.Calibration.Valrevia.Model.Constants;
 using Meltazo.Calibration.Valrevia.Persistence;
@@ -89,15 +90,21 @@ namespace AnalysisApp.Tests
         public void CompareSlopeRemovalTakesTheEndPointTrendOut()
         {
             var test = ApiHost.Sample(m_dir);
-            var operation = new SlopeRemovalOperation(DetrendMethod.EndPointFit, TrendAvgCalcType.RunByRun, ApiHost.Container.Resolve<IUnitService>().FindUnit("micrometresPerMetre", "UT_ANGLE"));
+            // As SlopeRemovalService.InvokeDialog builds it: with the current slope unit (µm/m).
+            var operation = new SlopeRemovalOperation(DetrendMethod.EndPointFit, TrendAvgCalcType.RunByRun, SettingsManager.Instance.GetCurrentSlopeUnit());
             operation.Apply(test, "ATA");
 
-            // Every run of the sample rises 1 µm per 100 mm target: nothing but the offset is left.
+            // Every run of the sample rises 1 µm per 100 mm target: nothing but the offset is left,
+            // and the stored trend is 0.01 µm/mm in the unit it carries, 10 µm/m.
             foreach (var run in test.TestDoc.Result.Runs)
             {
                 var values = run.ChannelMeasurements["ATA"].Select(r => r.Value.ValueOf.Quantity).ToList();
                 Assert.All(values, v => Assert.Equal(values[0], v, 9));
             }
+
+            var trend = test.TestDoc.Channels["ATA"].Trend.Value;
+            Assert.Equal("microns_per_metre", trend.Unit.Name);
+            Assert.Equal(10, trend.Quantity, 9);
         }
 
         [Fact]

@@ -137,7 +137,7 @@ namespace Meltazo.Calibration.Valrevia.Model.Test
             }
 
             // return slope
-            return new Measurement(this.SlopeRatio(channelKey, trend.Slope), slopeOutputUnits);
+            return this.SlopeIn(channelKey, trend.Slope, slopeOutputUnits);
         }
 
         /// <summary>
@@ -237,7 +237,7 @@ namespace Meltazo.Calibration.Valrevia.Model.Test
             }
 
             // Store trend value for option to revert back to original reading stored as an external object.
-            this.TestDoc.Channels[channelKey].Trend = new Measurement(this.SlopeRatio(channelKey, trendSlope), m_defaultSlopeUnit);
+            this.TestDoc.Channels[channelKey].Trend = this.SlopeIn(channelKey, trendSlope, m_defaultSlopeUnit);
             // Raised only on this path; the property name "detrend" is not a property of this
             // class.
             this.PropertyChanged(this, new PropertyChangedEventArgs("detrend"));
@@ -315,18 +315,20 @@ namespace Meltazo.Calibration.Valrevia.Model.Test
             }
 
             // Store trend value for option to revert back to original reading stored as an external object.
-            this.TestDoc.Channels[channelKey].Trend = new Measurement(this.SlopeRatio(channelKey, trendSlope), m_defaultSlopeUnit);
+            this.TestDoc.Channels[channelKey].Trend = this.SlopeIn(channelKey, trendSlope, m_defaultSlopeUnit);
 
             return trendSlope;
         }
 
         /// <summary>
         /// The fitted slope is in channel units per target unit (e.g. µm/mm from a straightness
-        /// file); the default slope unit holds it as a plain ratio, 0.005 µm/mm being 5E-06.
+        /// file); as a plain ratio (in/in) 0.005 µm/mm is 5E-06, returned in the slope unit
+        /// given: 5E-06 in/in (the default slope unit) or 5 µm/m.
         /// </summary>
-        private double SlopeRatio(string channelKey, double slope)
+        private Measurement SlopeIn(string channelKey, double slope, IUnit slopeUnit)
         {
-            return this.TestDoc.Channels[channelKey].Unit.Converter.ConvertToPrimary(slope) / this.TestDoc.Method.TargetInfo.TargetUnit.Converter.ConvertToPrimary(1);
+            double ratio = this.TestDoc.Channels[channelKey].Unit.Converter.ConvertToPrimary(slope) / this.TestDoc.Method.TargetInfo.TargetUnit.Converter.ConvertToPrimary(1);
+            return new Measurement(ratio, slopeUnit.ParentDimension.Units["inches_per_inch"]).ToUnit(slopeUnit);
         }
         #endregion
     }
