@@ -3,6 +3,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using Meltazo.Calibration.Valrevia.Infrastructure.Constants;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Interfaces;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.AnalysisSpecs;
@@ -180,6 +181,31 @@ namespace AnalysisIso230.Tests
 
             var licence = module.Specifications.OfType<InvalidLicenceSpec>().Single();
             Assert.Throws<UnauthorizedAccessException>(() => licence.IsStatisfied());
+        }
+
+        [Fact]
+        public void OnALinearTestTheCombinedReportOffersAsme554AndIso230_2BehindTheLicenceCheck()
+        {
+            // 032's combined report dialog (its view model holds WPF collection views, which do not load
+            // here) leaves a module out at a specification answering NotApplicable, else offers it with
+            // its worst answer, the licence check's included: on a linear channel it reaches the licence
+            // check of both, which refuses here. Their first answer, Satisfied, is where the dialog used
+            // to stop and leave them out.
+            var inputs = new List<AnalysisInput> { new AnalysisInput(SyntheticTest.Create().TestDoc, SyntheticTest.Channel) };
+            foreach (var module in new IAnalysisModule[] { new Meltazo.Calibration.Valrevia.Asme554.V2005.Analysis.AnalysisModule(Container()), new Meltazo.Calibration.Valrevia.Iso230.Part2.AnalysisModule(Container()) })
+            {
+                var answers = new List<SpecificationConformance>();
+                Assert.Throws<UnauthorizedAccessException>(() =>
+                {
+                    foreach (var spec in module.Specifications)
+                    {
+                        spec.Inputs = inputs;
+                        answers.Add(spec.IsStatisfied());
+                    }
+                });
+                Assert.DoesNotContain(SpecificationConformance.NotApplicable, answers);
+                Assert.Equal(SpecificationConformance.Satisfied, answers[0]);
+            }
         }
 
         /// <summary>The container's named view (the program's views are WPF controls, which do not load here).</summary>

@@ -631,9 +631,9 @@ namespace Meltazo.Calibration.CombinedReport.ViewModel
 
                 if (AnalysisModule != null)
                 {
-                    // Starts at NotApplicable and stops at the first Pass; otherwise the greatest
+                    // Starts at Satisfied and stops at the first NotApplicable; otherwise the greatest
                     // enum value seen is kept.
-                    SpecificationConformance specConformance = SpecificationConformance.NotApplicable;
+                    SpecificationConformance specConformance = SpecificationConformance.Satisfied;
 
                     if (AnalysisModule.Specifications != null)
                     {
@@ -644,9 +644,9 @@ namespace Meltazo.Calibration.CombinedReport.ViewModel
                             specification.Inputs = inputList;
                             SpecificationConformance conformance = specification.IsStatisfied();
 
-                            if (conformance == SpecificationConformance.Satisfied)
+                            if (conformance == SpecificationConformance.NotApplicable)
                             {
-                                specConformance = SpecificationConformance.Satisfied;
+                                specConformance = SpecificationConformance.NotApplicable;
                                 break;
                             }
                             else
@@ -659,9 +659,9 @@ namespace Meltazo.Calibration.CombinedReport.ViewModel
                         }
                     }
 
-                    // Only modules whose specifications did not return Pass are offered for
+                    // Only modules whose specifications did not return NotApplicable are offered for
                     // combining.
-                    if (specConformance != SpecificationConformance.Satisfied)
+                    if (specConformance != SpecificationConformance.NotApplicable)
                     {
                         validAnalysis.Add(AnalysisModule as IAnalysisPrintModule);
 
