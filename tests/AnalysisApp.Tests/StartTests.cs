@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using Meltazo.Calibration.CombinedReport;
 using Meltazo.Calibration.UnitService.Interface;
 using Meltazo.Calibration.Valrevia;
 using Meltazo.Calibration.Valrevia.Infrastructure.Constants;
@@ -75,6 +76,58 @@ namespace AnalysisApp.Tests
                 DatabaseConfigurationService.ConfigurationPath = shipped;
                 Directory.Delete(dir, true);
             }
+        }
+
+        [Fact]
+        public void OnAnEmptyProfileTheSettingsAreWrittenWhereTheFirstLaunchResetDeletesThem()
+        {
+            // Mono's LocalApplicationData is $XDG_DATA_HOME (else ~/.local/share, HOME read once at start); the
+            // bootstrapper and the combined report keep it in statics, so the start runs in a new domain.
+            string profile = Path.Combine(Path.GetTempPath(), "AnalysisApp.Tests", Guid.NewGuid().ToString("N"));
+            Environment.SetEnvironmentVariable("XDG_DATA_HOME", profile);
+            AppDomain domain = AppDomain.CreateDomain("empty profile", null, AppDomain.CurrentDomain.SetupInformation);
+            try
+            {
+                domain.DoCallBack(StartOnTheProfile);
+                string explore = Path.Combine(profile, "Explore");
+                Assert.Equal(new[] { "CombineReportSortSettings.xml", "DatabaseConfiguration_Beta.xml", "GlobalSettings.xml" }, Directory.GetFiles(explore).Select(Path.GetFileName).OrderBy(f => f, StringComparer.Ordinal));
+
+                domain.DoCallBack(FirstLaunchReset);
+                Assert.Empty(Directory.GetFiles(explore));
+            }
+            finally
+            {
+                AppDomain.Unload(domain);
+                Environment.SetEnvironmentVariable("XDG_DATA_HOME", null);
+                if (Directory.Exists(profile))
+                    Directory.Delete(profile, true);
+            }
+        }
+
+        /// <summary>The start's steps that write to the profile (the scan's PresentationModule registers WPF views, which Mono can't load).</summary>
+        private static void StartOnTheProfile()
+        {
+            // As the bootstrapper's scan: the database configurations, then the settings.
+            var databases = new DatabaseConfigurationService();
+            databases.Load(false);
+            new SettingsManager(new XmlSerializationService());
+
+            // As the shell resolves the commands; the services the plug-in keeps are not used by its constructor.
+            var container = new UnityContainer();
+            container.RegisterInstance<IStringService>(new LocalisedResourceService());
+            container.RegisterInstance<IBusyWindowIndicator>(null);
+            container.RegisterInstance<ITestRepositoryProvider>(null);
+            container.RegisterInstance(typeof(IAnalysisPrintModule), "TestExplorerModule", null, new ContainerControlledLifetimeManager());
+            container.RegisterInstance<IModalDialogService>(null);
+            new CombinedReportPlugin(container);
+
+            // The settings view saves the configurations it shows.
+            databases.Save();
+        }
+
+        private static void FirstLaunchReset()
+        {
+            typeof(AnalysisBootstrapper).GetMethod("DeleteTheExistingGlobalSettingsFile", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(new AnalysisBootstrapper(), null);
         }
 
         [Fact]

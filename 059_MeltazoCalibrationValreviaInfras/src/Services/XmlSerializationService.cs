@@ -7,19 +7,20 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Services
 
     /// <summary>
     /// Reads and writes the global settings (GlobalSettings.xml) and the analysis order
-    /// (SortSettings.xml), either beside the program or in the common application data folder.
+    /// (SortSettings.xml), either beside the program or in the per-user folder
+    /// &lt;LocalApplicationData&gt;\Explore, whose files the bootstrapper's first-launch reset deletes.
     /// </summary>
     public class XmlSerializationService : IXmlSerializationService, IXmlSortAnalysisSerializationService
     {
         /// <summary>
         /// Gets the full name of a settings file: beside the program when a local file is used,
-        /// else in the common application data folder.
+        /// else in &lt;LocalApplicationData&gt;\Explore.
         /// </summary>
         public static string GetSettingsFile(bool isUsingLocalFile, string fileName)
         {
             string folder = isUsingLocalFile
                 ? AppDomain.CurrentDomain.BaseDirectory
-                : Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData), "Meltazo", "Valrevia");
+                : Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData), "Explore");
             return Path.Combine(folder, fileName);
         }
 
@@ -47,7 +48,11 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Services
         {
             if (!File.Exists(path))
             {
-                return new T();
+                // A missing file is written with the defaults (its folder made), as 032's sort
+                // settings service does, so the folder is there for the other settings files.
+                T defaults = new T();
+                Write(path, defaults);
+                return defaults;
             }
 
             using (var stream = File.OpenRead(path))

@@ -10,12 +10,13 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
 {
     /// <summary>
     /// Holds the test repository (database) configurations and the current one, kept in
-    /// DatabaseConfiguration.xml in the settings folder.
+    /// DatabaseConfiguration_Beta.xml (the name the bootstrapper's first-launch reset deletes) in
+    /// the settings folder.
     /// </summary>
     public class DatabaseConfigurationService : IDatabaseConfigurationService, ISupportSaveLoad
     {
         /// <summary>The file name of the stored configurations.</summary>
-        public static string ConfigurationPath = "DatabaseConfiguration.xml";
+        public static string ConfigurationPath = "DatabaseConfiguration_Beta.xml";
 
         private bool m_isUsingLocalFile;
 
