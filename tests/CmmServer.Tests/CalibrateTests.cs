@@ -1,0 +1,71 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using System.Xml.Linq;
+using Xunit;
+
+// Calibrate over I++ on the controller stand-in (context-ethernet): the trigger calibration's
+// touches reach the sphere fit (SphereBestFit beside the server).
+public class CalibrateTests
+{
+    [Fact]
+    public void CalibrateAfterHomeFitsTheSphereWhenTheToolHasAProbeDirection()
+    {
+        using (var controller = new PmacController.PmacController(0))
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "cmmcal" + Guid.NewGuid().ToString("N"));
+            string ctx = AppDomain.CurrentDomain.BaseDirectory;
+            while (!Directory.Exists(Path.Combine(ctx, "053_VallerixCmmServer")))
+                ctx = Path.GetDirectoryName(ctx.TrimEnd(Path.DirectorySeparatorChar));
+            ctx = Path.Combine(ctx, "053_VallerixCmmServer", "context-ethernet");
+            var free = new TcpListener(IPAddress.Loopback, 0);
+            free.Start();
+            int port = ((IPEndPoint)free.LocalEndpoint).Port;
+            free.Stop();
+            Directory.CreateDirectory(dir);
+            File.WriteAllText(Path.Combine(dir, "tcp.xml"), File.ReadAllText(Path.Combine(ctx, "tcp.xml")).Replace("<int>1294</int>", "<int>" + port + "</int>"));
+            File.WriteAllText(Path.Combine(dir, "config.xml"), File.ReadAllText(Path.Combine(ctx, "config.xml")).Replace("<int>1027</int>", "<int>" + controller.Port + "</int>"));
+            // the server writes its tool catalogue (with the built-in tools a session lists) into
+            // the context as tools.xml; RefTool is given the probe direction (0, 0, -1) there as
+            // its Alignment.Primary
+            using (var s = new IppServer(dir))
+            {
+                s.Srv.i_Server_Start();
+                using (var c = new IppClient(port))
+                {
+                    c.Send("00001 StartSession()");
+                    c.Send("00002 EnumTools()");
+                }
+                s.Srv.i_Server_Unload();
+            }
+            string toolsFile = Path.Combine(dir, "tools.xml");
+            XDocument tools = XDocument.Parse(File.ReadAllText(toolsFile));
+            XElement refTool = tools.Descendants("Tool").Single(t => t.Element("Name").Value == "RefTool");
+            refTool.Element("Alignment").Element("Primary").Descendants("double").Last().Value = "-1";
+            File.WriteAllText(toolsFile, tools.ToString());
+            using (var s = new IppServer(dir))
+            {
+                s.Srv.i_Server_Start();
+                using (var c = new IppClient(port))
+                {
+                    Assert.Equal("00001 %", c.Send("00001 StartSession()").Last());
+                    Assert.Equal(2, c.Send("00002 ClearAllErrors()").Count);
+                    Assert.Equal(2, c.Send("00003 EnableUser()").Count);
+                    System.Threading.Thread.Sleep(500);
+                    Assert.Equal("00004 %", c.Send("00004 Home()").Last());
+                    Assert.Equal(2, c.Send("00005 GoTo(X(100), Y(100), Z(-50))").Count);
+                    // the session's tool has no probe direction: the four touches coincide and
+                    // the fit finds no sphere
+                    Assert.Contains("00006 ! Error(3, 8006, \"ServerIpp.Server.WPCServerManager.Calibrate\", \"Error during calibration\")",
+                        c.Send("00006 Calibrate(Sphere.Diameter(25))"));
+                    Assert.Equal(2, c.Send("00007 SetTool(\"RefTool\")").Count);
+                    Assert.Equal(2, c.Send("00008 GoTo(X(100), Y(100), Z(-50))").Count);
+                    Assert.Contains("00009 # Sigma(0.000000), Sphere.Center(100.000000, 100.000000, -61.083333)",
+                        c.Send("00009 Calibrate(Sphere.Diameter(25))"));
+                }
+            }
+        }
+    }
+}
