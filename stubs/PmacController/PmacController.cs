@@ -96,6 +96,15 @@ namespace PmacController
         int Handle(Op op, byte[] data, MemoryStream reply)
         {
             Sample(); // the gather samples due before this request
+            if (homing <= DateTime.UtcNow)
+            {
+                // the axes have found their references: they stand at the home position, and
+                // the moves sent meanwhile run
+                homing = null;
+                homed = true;
+                Array.Clear(pos, 0, pos.Length);
+                Run();
+            }
             switch (op)
             {
                 case Op.Response:
@@ -156,6 +165,9 @@ namespace PmacController
         // (bit 0 of M883) for this long, so that a status poll sees each move.
         const int MoveTime = 200;
         DateTime movingUntil;
+        // Homing (entered with home mode) runs this long, as a move, whatever the mode meanwhile.
+        const int HomeTime = 300;
+        DateTime? homing; // when the running homing ends
 
         static Point ReadRecord(byte[] b, int at)
         {
@@ -176,7 +188,7 @@ namespace PmacController
         /// surface normal against the direction of approach.</summary>
         void Run()
         {
-            if (mode != 2) return;
+            if (mode != 2 || homing != null) return; // the moves wait while the axes are homing
             if (!homed && pending.Count > 0)
             {
                 Set("M936", 32); // ErrorInitCmm: the axes have no reference, the moves are dropped
@@ -219,6 +231,7 @@ namespace PmacController
             foreach (string a in Firmware) Execute(a);
             mode = 0;
             homed = false;
+            homing = null;
             pending.Clear();
             touches.Clear();
         }
@@ -361,9 +374,9 @@ namespace PmacController
             Run();
             if (m == 3)
             {
-                // homing: every axis finds its reference at once and stands at the home position
-                homed = true;
-                Array.Clear(pos, 0, pos.Length);
+                // homing starts: the axes lose their reference until they have found it again
+                homed = false;
+                homing = movingUntil = DateTime.UtcNow.AddMilliseconds(HomeTime);
             }
         }
 

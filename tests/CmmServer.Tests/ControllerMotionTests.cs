@@ -49,6 +49,17 @@ public class ControllerMotionTests
                     // the probing move ends in a touch at the point it aims at
                     Assert.Contains("00011 # IJK(-1.000000000,0.000000000,0.000000000), X(30.000000), Y(20.000000), Z(-10.000000)",
                         c.Send("00011 PtMeas(X(30), Y(20), Z(-10))"));
+                    // homing again takes its time, as the first one: the axes lose their reference
+                    // until they have found it, and the server sees the homing end
+                    Assert.Equal(2, c.Send("00012 Home()").Count);
+                    // the server takes the position from every fourth status poll (300 ms)
+                    System.Threading.Thread.Sleep(400);
+                    Assert.Contains("00013 # X(0.000000), Y(0.000000), Z(0.000000)", c.Send("00013 Get(X(), Y(), Z())"));
+                    Assert.Equal(2, c.Send("00014 EndSession()").Count);
+                    // and in a new session, on the homed machine
+                    Assert.Equal("00015 %", c.Send("00015 StartSession()").Last());
+                    Assert.Equal(2, c.Send("00016 Home()").Count);
+                    Assert.Contains("00017 # IsHomed(1)", c.Send("00017 IsHomed()"));
                 }
             }
         }

@@ -149,6 +149,11 @@ Public Class WizardTests
         Dim cal = host.Running(Of Vallerix.Cmm.Support.Calibration.Calibration)()
         Dim homed = cal.GetType.GetField("_IsHomed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         host.Running(Of Cmc)().Mode = CmcModes.Home
+        Dim homeFlag As Boolean
+        HostFixture.WaitFor(Function()
+                                host.Running(Of Cmc)().GetStatus(homeFlag:=homeFlag)
+                                Return homeFlag
+                            End Function)
         ' The CMM server's status poll reports the home status to the calibration.
         HostFixture.WaitFor(Function() CInt(homed.GetValue(cal)) = CInt(Vallerix.Cmm.Server.Devices.Interface.CMM_HOME_STATUS.CHS_HOMED_BY_SENSOR))
         host.Messages.Clear()
@@ -219,6 +224,7 @@ Public Class WizardTests
     Public Sub CaaWizardMovesTheMachine()
         host.Running(Of Cmc)().Mode = CmcModes.Home
         Dim op = Vallerix.Cmm.Support.Toolbox.CAAWizzard.CAAWizzard.CmmOp
+        HostFixture.WaitFor(Function() op.IsHomed())
         Dim pos(3) As Double
         ' The wizard's CNC move of one axis (as its laser-sync step moves the axis to its home offset).
         Assert.Equal(Vallerix.Cmm.Support.Toolbox.CAAWizzard.CMM_OP_STATUS.OK, op.MakeMove(CmcModes.CNC, Vallerix.Cmm.Support.Toolbox.CAAWizzard.CAAData.CMMAxis.YAxis, True, 40, 10))
