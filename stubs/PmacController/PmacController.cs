@@ -347,16 +347,22 @@ namespace PmacController
             return Get(name);
         }
 
-        // The requests of M949 that select a mode, and the mode (M892) each selects; requests from 16
-        // up select the mode of the same number (022 Cmc.Mode).
-        static readonly int[,] Modes = { { 1, 0 }, { 2, 1 }, { 5, 2 }, { 6, 3 }, { 14, 4 }, { 15, 5 }, { 9, 9 }, { 10, 10 } };
+        // The requests of M949 that select a mode, and the mode (M892) each selects: those whose mode
+        // the driver waits for, User Stop, and the modes it leaves with a User Stop first (022
+        // Cmc.Mode). Every other request (3, 7, 8, 11, 12, 18, 20, 22, 30, 31, 58, 59, 71, ...) is a
+        // command that leaves the mode as it was.
+        static readonly int[,] Modes =
+        {
+            { 1, 0 }, { 2, 1 }, { 5, 2 }, { 6, 3 }, { 14, 4 }, { 15, 5 }, { 9, 9 }, { 10, 10 }, { 16, 16 },
+            { 17, 17 }, { 19, 19 }, { 21, 21 }, { 23, 23 }, { 40, 40 }, { 41, 41 }, { 42, 42 }, { 45, 45 },
+        };
 
         void Assign(string name, double v)
         {
             Set(name, v);
             if (name == "M949" && v != 0)
             {
-                int request = (int)v, next = request >= 16 ? request : -1;
+                int request = (int)v, next = -1;
                 for (int k = 0; k < Modes.GetLength(0); k++)
                     if (Modes[k, 0] == request) next = Modes[k, 1];
                 if (request == 3) Set("M914", 1);

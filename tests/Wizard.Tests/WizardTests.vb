@@ -233,6 +233,18 @@ Public Class WizardTests
         Assert.Equal({0.0, 40.0, 0.0}, pos.Take(3).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub AlignmentEndLeavesTheControllerInItsMode()
+        Dim cmc = host.Running(Of Cmc)()
+        cmc.Mode = CmcModes.Joystick
+        ' At the end of a probe head alignment (as the session start with a probe head ends one)
+        ' the calibration sends the calibration matrix request, a command that selects no mode.
+        Dim cal = host.Running(Of Vallerix.Cmm.Support.Calibration.Calibration)()
+        cal.GetType.GetMethod("CmcServer_o_AlignStatus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(cal,
+            New Object() {Vallerix.Cmm.Server.Devices.Interface.CMM_ALIGN_STATUS.CAS_FINISHED, CType(0, Vallerix.Cmm.Server.Devices.Interface.PH_ERROR)})
+        Assert.Equal(CmcModes.Joystick, cmc.Mode)
+    End Sub
+
     ''' <summary>The page the report shows (late bound).</summary>
     Private Shared Function Shown(ByVal report As Form, ByVal type As String) As Object
         Return report.Controls.Find("wPanelContent", True)(0).Controls.Cast(Of Control).Single(Function(c) c.GetType.Name = type)
