@@ -1,7 +1,8 @@
 // Motors, coordinate systems and PLCs of the controller stand-in: the on-line commands that the
 // support tools send around their moves (082 report pages, 091 wizard): control characters,
 // &n (coordinate system), #n (motor) with -> (axis definition), ? (status), K (kill) and J/
-// (closed loop), UNDEFINE, A (abort), %n (feed rate), ENABLE/DISABLE PLC n (ENAPLC/DISPLC).
+// (closed loop), a motor list's V/F reports (velocity, following error), UNDEFINE, A (abort),
+// %n (feed rate), ENABLE/DISABLE PLC n (ENAPLC/DISPLC).
 // Motion programs are not kept: B of a program that was never sent is an error, as on the board.
 using System;
 using System.Collections.Generic;
@@ -40,6 +41,24 @@ namespace PmacController
                     if (i < s.Length && char.ToUpperInvariant(s[i]) == 'A' && (i + 1 == s.Length || !char.IsLetter(s[i + 1]) || char.ToUpperInvariant(s[i + 1]) == 'B')) i++;
                     return true;
                 }
+                // a motor list (#1..4,6,9..12) reports each listed motor's velocity (V) or following
+                // error (F), one line in the list's order; the motors stand where their last move
+                // ended at once, so both are 0
+                var motors = new List<int> { n };
+                int to;
+                while (i + 1 < s.Length && (s[i] == ',' || s[i] == '.' && s[i + 1] == '.') && Digits(s, i + (s[i] == ',' ? 1 : 2), out to))
+                {
+                    for (int m = s[i] == ',' ? to : n + 1; m <= to; m++) motors.Add(m);
+                    i += (s[i] == ',' ? 1 : 2) + to.ToString(CultureInfo.InvariantCulture).Length;
+                    n = to;
+                }
+                if (i < s.Length && "VvFf".IndexOf(s[i]) >= 0)
+                {
+                    i++;
+                    answer.Append(string.Join(" ", motors.ConvertAll(m => "0"))).Append('\r');
+                    return true;
+                }
+                n = motors[0];
                 string key = "&" + cs + "#" + n;
                 if (s.Substring(i).StartsWith("->"))
                 {

@@ -245,6 +245,28 @@ Public Class WizardTests
         Assert.Equal(CmcModes.Joystick, cmc.Mode)
     End Sub
 
+    <Fact>
+    Public Sub AxesStatusShowsThePositionVelocityAndFollowingErrorAfterAMove()
+        Dim cmc = host.Running(Of Cmc)()
+        cmc.Mode = CmcModes.Home
+        cmc.Mode = CmcModes.CNC
+        Dim moves As New Queue(Of IMovePoint)
+        moves.Enqueue(New MovePoint(12.5, -3.25, 100, 0, 0, 50, 0, 0, 0, 1))
+        cmc.SendMoves(moves)
+        Dim axes = host.Running(Of Vallerix.Cmm.Support.Toolbox.AxesStatus.ToolBoxAxesStatus)()
+        axes.Service_Tsmi.PerformClick()
+        Dim text = Function(label As String) HostFixture.Find(Of Label)(axes, label).Text
+        ' The window's refresh (its dispatch tick) once the homing has ended and the move has run.
+        HostFixture.WaitFor(Function()
+                                axes.Service_OnDispatchThread()
+                                Return text("LabelApX") = "12.5000"
+                            End Function)
+        Assert.Equal({"12.5000", "-3.2500", "100.0000"}, {text("LabelApX"), text("LabelApY"), text("LabelApZ")})
+        Assert.Equal({"0.0000", "0.0000", "0.0000"}, {text("LabelVx"), text("LabelVy"), text("LabelVz")})
+        Assert.Equal({"0.0000", "0.0000", "0.0000"}, {text("LabelFeX"), text("LabelFeY"), text("LabelFeZ")})
+        axes.Hide()
+    End Sub
+
     ''' <summary>The page the report shows (late bound).</summary>
     Private Shared Function Shown(ByVal report As Form, ByVal type As String) As Object
         Return report.Controls.Find("wPanelContent", True)(0).Controls.Cast(Of Control).Single(Function(c) c.GetType.Name = type)
