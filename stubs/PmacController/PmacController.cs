@@ -96,6 +96,15 @@ namespace PmacController
         int Handle(Op op, byte[] data, MemoryStream reply)
         {
             Sample(); // the gather samples due before this request
+            if (homing <= DateTime.UtcNow)
+            {
+                // the axes have found their references: they stand at the home position, and
+                // the moves sent meanwhile run
+                homing = null;
+                homed = true;
+                Array.Clear(pos, 0, pos.Length);
+                Run();
+            }
             switch (op)
             {
                 case Op.Response:
@@ -156,6 +165,9 @@ namespace PmacController
         // (bit 0 of M883) for this long, so that a status poll sees each move.
         const int MoveTime = 200;
         DateTime movingUntil;
+        // Homing (entered with home mode) runs this long, as a move, whatever the mode meanwhile.
+        const int HomeTime = 300;
+        DateTime? homing; // when the running homing ends
 
         static Point ReadRecord(byte[] b, int at)
         {
@@ -176,7 +188,7 @@ namespace PmacController
         /// surface normal against the direction of approach.</summary>
         void Run()
         {
-            if (mode != 2) return;
+            if (mode != 2 || homing != null) return; // the moves wait while the axes are homing
             if (!homed && pending.Count > 0)
             {
                 Set("M936", 32); // ErrorInitCmm: the axes have no reference, the moves are dropped
@@ -219,6 +231,7 @@ namespace PmacController
             foreach (string a in Firmware) Execute(a);
             mode = 0;
             homed = false;
+            homing = null;
             pending.Clear();
             touches.Clear();
         }
@@ -334,16 +347,22 @@ namespace PmacController
             return Get(name);
         }
 
-        // The requests of M949 that select a mode, and the mode (M892) each selects; requests from 16
-        // up select the mode of the same number (022 Cmc.Mode).
-        static readonly int[,] Modes = { { 1, 0 }, { 2, 1 }, { 5, 2 }, { 6, 3 }, { 14, 4 }, { 15, 5 }, { 9, 9 }, { 10, 10 } };
+        // The requests of M949 that select a mode, and the mode (M892) each selects: those whose mode
+        // the driver waits for, User Stop, and the modes it leaves with a User Stop first (022
+        // Cmc.Mode). Every other request (3, 7, 8, 11, 12, 18, 20, 22, 30, 31, 58, 59, 71, ...) is a
+        // command that leaves the mode as it was.
+        static readonly int[,] Modes =
+        {
+            { 1, 0 }, { 2, 1 }, { 5, 2 }, { 6, 3 }, { 14, 4 }, { 15, 5 }, { 9, 9 }, { 10, 10 }, { 16, 16 },
+            { 17, 17 }, { 19, 19 }, { 21, 21 }, { 23, 23 }, { 40, 40 }, { 41, 41 }, { 42, 42 }, { 45, 45 },
+        };
 
         void Assign(string name, double v)
         {
             Set(name, v);
             if (name == "M949" && v != 0)
             {
-                int request = (int)v, next = request >= 16 ? request : -1;
+                int request = (int)v, next = -1;
                 for (int k = 0; k < Modes.GetLength(0); k++)
                     if (Modes[k, 0] == request) next = Modes[k, 1];
                 if (request == 3) Set("M914", 1);
@@ -361,9 +380,9 @@ namespace PmacController
             Run();
             if (m == 3)
             {
-                // homing: every axis finds its reference at once and stands at the home position
-                homed = true;
-                Array.Clear(pos, 0, pos.Length);
+                // homing starts: the axes lose their reference until they have found it again
+                homed = false;
+                homing = movingUntil = DateTime.UtcNow.AddMilliseconds(HomeTime);
             }
         }
 

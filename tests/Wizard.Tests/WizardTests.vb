@@ -149,6 +149,11 @@ Public Class WizardTests
         Dim cal = host.Running(Of Vallerix.Cmm.Support.Calibration.Calibration)()
         Dim homed = cal.GetType.GetField("_IsHomed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         host.Running(Of Cmc)().Mode = CmcModes.Home
+        Dim homeFlag As Boolean
+        HostFixture.WaitFor(Function()
+                                host.Running(Of Cmc)().GetStatus(homeFlag:=homeFlag)
+                                Return homeFlag
+                            End Function)
         ' The CMM server's status poll reports the home status to the calibration.
         HostFixture.WaitFor(Function() CInt(homed.GetValue(cal)) = CInt(Vallerix.Cmm.Server.Devices.Interface.CMM_HOME_STATUS.CHS_HOMED_BY_SENSOR))
         host.Messages.Clear()
@@ -219,12 +224,47 @@ Public Class WizardTests
     Public Sub CaaWizardMovesTheMachine()
         host.Running(Of Cmc)().Mode = CmcModes.Home
         Dim op = Vallerix.Cmm.Support.Toolbox.CAAWizzard.CAAWizzard.CmmOp
+        HostFixture.WaitFor(Function() op.IsHomed())
         Dim pos(3) As Double
         ' The wizard's CNC move of one axis (as its laser-sync step moves the axis to its home offset).
         Assert.Equal(Vallerix.Cmm.Support.Toolbox.CAAWizzard.CMM_OP_STATUS.OK, op.MakeMove(CmcModes.CNC, Vallerix.Cmm.Support.Toolbox.CAAWizzard.CAAData.CMMAxis.YAxis, True, 40, 10))
         HostFixture.WaitFor(Function() Not op.IsMoving())
         Assert.Equal(Vallerix.Cmm.Support.Toolbox.CAAWizzard.CMM_OP_STATUS.OK, op.ReadCmmRawPosition(pos))
         Assert.Equal({0.0, 40.0, 0.0}, pos.Take(3).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub AlignmentEndLeavesTheControllerInItsMode()
+        Dim cmc = host.Running(Of Cmc)()
+        cmc.Mode = CmcModes.Joystick
+        ' At the end of a probe head alignment (as the session start with a probe head ends one)
+        ' the calibration sends the calibration matrix request, a command that selects no mode.
+        Dim cal = host.Running(Of Vallerix.Cmm.Support.Calibration.Calibration)()
+        cal.GetType.GetMethod("CmcServer_o_AlignStatus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(cal,
+            New Object() {Vallerix.Cmm.Server.Devices.Interface.CMM_ALIGN_STATUS.CAS_FINISHED, CType(0, Vallerix.Cmm.Server.Devices.Interface.PH_ERROR)})
+        Assert.Equal(CmcModes.Joystick, cmc.Mode)
+    End Sub
+
+    <Fact>
+    Public Sub AxesStatusShowsThePositionVelocityAndFollowingErrorAfterAMove()
+        Dim cmc = host.Running(Of Cmc)()
+        cmc.Mode = CmcModes.Home
+        cmc.Mode = CmcModes.CNC
+        Dim moves As New Queue(Of IMovePoint)
+        moves.Enqueue(New MovePoint(12.5, -3.25, 100, 0, 0, 50, 0, 0, 0, 1))
+        cmc.SendMoves(moves)
+        Dim axes = host.Running(Of Vallerix.Cmm.Support.Toolbox.AxesStatus.ToolBoxAxesStatus)()
+        axes.Service_Tsmi.PerformClick()
+        Dim text = Function(label As String) HostFixture.Find(Of Label)(axes, label).Text
+        ' The window's refresh (its dispatch tick) once the homing has ended and the move has run.
+        HostFixture.WaitFor(Function()
+                                axes.Service_OnDispatchThread()
+                                Return text("LabelApX") = "12.5000"
+                            End Function)
+        Assert.Equal({"12.5000", "-3.2500", "100.0000"}, {text("LabelApX"), text("LabelApY"), text("LabelApZ")})
+        Assert.Equal({"0.0000", "0.0000", "0.0000"}, {text("LabelVx"), text("LabelVy"), text("LabelVz")})
+        Assert.Equal({"0.0000", "0.0000", "0.0000"}, {text("LabelFeX"), text("LabelFeY"), text("LabelFeZ")})
+        axes.Hide()
     End Sub
 
     ''' <summary>The page the report shows (late bound).</summary>
