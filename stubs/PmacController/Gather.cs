@@ -27,7 +27,7 @@ namespace PmacController
         bool GatherCommand(string s, ref int i, StringBuilder answer)
         {
             string rest = s.Substring(i).ToUpperInvariant();
-            foreach (string phrase in new[] { "DELETE GATHER", "DEFINE GATHER", "LIST GATHER", "GATHER", "ENDG", "???", "RX:$2" })
+            foreach (string phrase in new[] { "DELETE GATHER", "DEFINE GATHER", "LIST GATHER", "GATHER", "ENDGATHER", "ENDG", "???", "RX:$2" })
             {
                 if (!rest.StartsWith(phrase) || rest.Length > phrase.Length && !char.IsWhiteSpace(rest[phrase.Length]) && rest[phrase.Length] != '\0')
                     continue;
@@ -53,6 +53,7 @@ namespace PmacController
                         gatherStart = DateTime.UtcNow;
                         Sample();
                         break;
+                    case "ENDGATHER":
                     case "ENDG":
                         gathering = false;
                         break;

@@ -96,6 +96,7 @@ namespace PmacController
         int Handle(Op op, byte[] data, MemoryStream reply)
         {
             Sample(); // the gather samples due before this request
+            ScanPlcs(); // then a scan of the enabled PLCs (Plc.cs)
             switch (op)
             {
                 case Op.Response:
@@ -249,6 +250,7 @@ namespace PmacController
             {
                 char c = char.ToUpperInvariant(s[i]);
                 if (char.IsWhiteSpace(c) || c == '\0') { i++; continue; }
+                if (PlcCommand(s, ref i)) continue;
                 if (MotorCommand(s, ref i, answer)) continue;
                 if ("IPQM".IndexOf(c) >= 0 && i + 1 < s.Length && char.IsDigit(s[i + 1]))
                 {

@@ -55,4 +55,73 @@ Public Class PlotTests
             f.Close()
         Next
     End Sub
+
+    ' The triggered plot on the controller stand-in (the host's controller on the Ethernet link for
+    ' this test): Start sends PLC 30 with the start condition P175>5 and enables it; a move to X 3
+    ' leaves the plot waiting, the move to X 10 starts the gather, and the chart that Stop opens
+    ' holds what was recorded from then on: X 10, then 20 after a further move.
+    <Fact>
+    Public Sub TriggeredPlotStartsWhenAMovePassesTheStartCondition()
+        Dim plot = HostFixture.Running(Of ToolBoxPlot)()
+        Dim dg = HostFixture.Running(Of DataGathering)()
+        Dim cmc = HostFixture.Running(Of Vallerix.Cmm.Driver.Devices.Cmc)()
+        Dim settings = cmc.Controller.Communication.CommunicationSetting
+        Dim move = Sub(x As Double, id As Integer)
+                       Dim q As New Queue(Of Vallerix.Cmm.Driver.Devices.IMovePoint)
+                       q.Enqueue(New Vallerix.Cmm.Driver.Devices.MovePoint(x, id, 0, 0, 0, 50, 0, 0, 0, id))
+                       Assert.Equal(1, cmc.SendMoves(q))
+                       HostFixture.WaitFor(Function() False, 1)
+                   End Sub
+        Using stand As New PmacController.PmacController(0)
+            Try
+                ' The host's session ends before the link changes and starts again on the new one.
+                Vallerix.Cmm.Support.Services.ServiceUI.CmcServer.i_EndSession()
+                cmc.Disconnect()
+                settings.Connection.Type = 1
+                settings.Connection.Ethernet.IP = "127.0.0.1"
+                settings.Connection.Ethernet.Port = stand.Port
+                cmc.Controller.Communication.CommunicationSetting = settings
+                Assert.True(cmc.Connect())
+                Vallerix.Cmm.Support.Services.ServiceUI.CmcServer.i_StartSession()
+                cmc.Mode = Vallerix.Cmm.Driver.Devices.CmcModes.Home
+                cmc.Mode = Vallerix.Cmm.Driver.Devices.CmcModes.CNC
+                plot.MdiParent = host.Form
+                plot.Show()
+                Dim ds = Vallerix.BrileLin.Driver.DataItemSet.Create("Triggered", PlotTypes.TRIGGERED_MODE)
+                ds.Add("P175", cmc.Controller.MemoryMap("P175"), 0, 1, "mm", "ms", 0, True, False, Color.Red)
+                ds.Add("P176", cmc.Controller.MemoryMap("P176"), 0, 1, "mm", "ms", 1, True, False, Color.Blue)
+                dg.DataItemSetSelected = ds
+                Assert.True(HostFixture.WaitFor(Function() HostFixture.Find(Of ComboBox)(plot, "cbPlotType").SelectedIndex = 3, 5))
+                HostFixture.Find(Of TextBox)(plot, "tbSampleRate").Text = "10"
+                HostFixture.Find(Of TextBox)(plot, "tbStartCondition").Text = "P175>5"
+                HostFixture.Click(plot, "bStart")
+                Assert.True(HostFixture.WaitFor(Function() dg.State = DataGatheringStates.WAIT, 10))
+                move(3, 1)
+                Assert.Equal(DataGatheringStates.WAIT, dg.State)
+                move(10, 2)
+                Assert.True(HostFixture.WaitFor(Function() dg.State = DataGatheringStates.STARTED, 10))
+                move(20, 3)
+                HostFixture.Click(plot, "bStart")
+                Dim chart As ToolBoxChart = Nothing
+                Assert.True(HostFixture.WaitFor(Function()
+                                                    chart = host.Form.MdiChildren.OfType(Of ToolBoxChart).FirstOrDefault(Function(f) f.Text = "Triggered")
+                                                    Return chart IsNot Nothing
+                                                End Function, 20))
+                Dim plotName = HostFixture.Find(Of TabControl)(chart, "TabControlCharts").SelectedTab.Text
+                Dim x = ds.Values.Single(Function(d) d.Name = "P175")(plotName).Select(Function(p) p.Y).ToList()
+                Dim y = ds.Values.Single(Function(d) d.Name = "P176")(plotName).Select(Function(p) p.Y).ToList()
+                Assert.Equal({10.0F, 2.0F}, {x.First(), y.First()})
+                Assert.Equal({20.0F, 3.0F}, {x.Last(), y.Last()})
+                Assert.True(x.All(Function(v) v = 10 OrElse v = 20))
+                chart.Close()
+            Finally
+                Vallerix.Cmm.Support.Services.ServiceUI.CmcServer.i_EndSession()
+                cmc.Disconnect()
+                settings.Connection.Type = 2
+                cmc.Controller.Communication.CommunicationSetting = settings
+                cmc.Connect()
+                Vallerix.Cmm.Support.Services.ServiceUI.CmcServer.i_StartSession()
+            End Try
+        End Using
+    End Sub
 End Class
