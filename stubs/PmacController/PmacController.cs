@@ -105,6 +105,7 @@ namespace PmacController
                 Array.Clear(pos, 0, pos.Length);
                 Run();
             }
+            ScanPlcs(); // then a scan of the enabled PLCs (Plc.cs)
             switch (op)
             {
                 case Op.Response:
@@ -262,6 +263,7 @@ namespace PmacController
             {
                 char c = char.ToUpperInvariant(s[i]);
                 if (char.IsWhiteSpace(c) || c == '\0') { i++; continue; }
+                if (PlcCommand(s, ref i)) continue;
                 if (MotorCommand(s, ref i, answer)) continue;
                 if ("IPQM".IndexOf(c) >= 0 && i + 1 < s.Length && char.IsDigit(s[i + 1]))
                 {
