@@ -98,11 +98,10 @@ namespace PmacController
             Sample(); // the gather samples due before this request
             if (homing <= DateTime.UtcNow)
             {
-                // the axes have found their references: they stand at the home position, and
-                // the moves sent meanwhile run
+                // the axes have found their references at the home position, and the moves sent
+                // meanwhile run
                 homing = null;
                 homed = true;
-                Array.Clear(pos, 0, pos.Length);
                 Run();
             }
             ScanPlcs(); // then a scan of the enabled PLCs (Plc.cs)
@@ -166,8 +165,9 @@ namespace PmacController
         // (bit 0 of M883) for this long, so that a status poll sees each move.
         const int MoveTime = 200;
         DateTime movingUntil;
-        // Homing (entered with home mode) runs this long, as a move, whatever the mode meanwhile.
-        const int HomeTime = 300;
+        // Homing (entered with home mode) runs this long, as a move, whatever the mode meanwhile;
+        // the axes reach their references at once, so the position polls see 0 before it ends.
+        const int HomeTime = 1000;
         DateTime? homing; // when the running homing ends
 
         static Point ReadRecord(byte[] b, int at)
@@ -384,6 +384,7 @@ namespace PmacController
             {
                 // homing starts: the axes lose their reference until they have found it again
                 homed = false;
+                Array.Clear(pos, 0, pos.Length);
                 homing = movingUntil = DateTime.UtcNow.AddMilliseconds(HomeTime);
             }
         }
