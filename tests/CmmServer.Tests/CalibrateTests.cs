@@ -1,8 +1,6 @@
 using System;
 using System.IO;
 using System.Linq;
-using System.Net;
-using System.Net.Sockets;
 using System.Xml.Linq;
 using Xunit;
 
@@ -15,25 +13,17 @@ public class CalibrateTests
     {
         using (var controller = new PmacController.PmacController(0))
         {
-            string dir = Path.Combine(Path.GetTempPath(), "cmmcal" + Guid.NewGuid().ToString("N"));
-            string ctx = AppDomain.CurrentDomain.BaseDirectory;
-            while (!Directory.Exists(Path.Combine(ctx, "053_VallerixCmmServer")))
-                ctx = Path.GetDirectoryName(ctx.TrimEnd(Path.DirectorySeparatorChar));
-            ctx = Path.Combine(ctx, "053_VallerixCmmServer", "context-ethernet");
-            var free = new TcpListener(IPAddress.Loopback, 0);
-            free.Start();
-            int port = ((IPEndPoint)free.LocalEndpoint).Port;
-            free.Stop();
-            Directory.CreateDirectory(dir);
-            File.WriteAllText(Path.Combine(dir, "tcp.xml"), File.ReadAllText(Path.Combine(ctx, "tcp.xml")).Replace("<int>1294</int>", "<int>" + port + "</int>"));
-            File.WriteAllText(Path.Combine(dir, "config.xml"), File.ReadAllText(Path.Combine(ctx, "config.xml")).Replace("<int>1027</int>", "<int>" + controller.Port + "</int>"));
             // the server writes its tool catalogue (with the built-in tools a session lists) into
             // the context as tools.xml; RefTool is given the probe direction (0, 0, -1) there as
             // its Alignment.Primary
-            using (var s = new IppServer(dir))
+            string dir;
+            int port;
+            using (var s = new IppServer(null, "context-ethernet", controller.Port))
             {
+                dir = s.Dir;
+                port = s.Port;
                 s.Srv.i_Server_Start();
-                using (var c = new IppClient(port))
+                using (var c = s.Connect())
                 {
                     c.Send("00001 StartSession()");
                     c.Send("00002 EnumTools()");

@@ -1,8 +1,5 @@
 using System;
-using System.IO;
 using System.Linq;
-using System.Net;
-using System.Net.Sockets;
 using Xunit;
 
 // The CMM server's motion over I++ on 127.0.0.1, on a copy of the context folder set to the
@@ -15,22 +12,10 @@ public class ControllerMotionTests
     {
         using (var controller = new PmacController.PmacController(0))
         {
-            string dir = Path.Combine(Path.GetTempPath(), "cmmeth" + Guid.NewGuid().ToString("N"));
-            string ctx = AppDomain.CurrentDomain.BaseDirectory;
-            while (!Directory.Exists(Path.Combine(ctx, "053_VallerixCmmServer")))
-                ctx = Path.GetDirectoryName(ctx.TrimEnd(Path.DirectorySeparatorChar));
-            ctx = Path.Combine(ctx, "053_VallerixCmmServer", "context-ethernet");
-            var free = new TcpListener(IPAddress.Loopback, 0);
-            free.Start();
-            int port = ((IPEndPoint)free.LocalEndpoint).Port;
-            free.Stop();
-            Directory.CreateDirectory(dir);
-            File.WriteAllText(Path.Combine(dir, "tcp.xml"), File.ReadAllText(Path.Combine(ctx, "tcp.xml")).Replace("<int>1294</int>", "<int>" + port + "</int>"));
-            File.WriteAllText(Path.Combine(dir, "config.xml"), File.ReadAllText(Path.Combine(ctx, "config.xml")).Replace("<int>1027</int>", "<int>" + controller.Port + "</int>"));
-            using (var s = new IppServer(dir))
+            using (var s = new IppServer(null, "context-ethernet", controller.Port))
             {
                 s.Srv.i_Server_Start();
-                using (var c = new IppClient(port))
+                using (var c = s.Connect())
                 {
                     Assert.Equal("00001 %", c.Send("00001 StartSession()").Last());
                     // the controller runs no move before its axes are homed; the server reports it
@@ -52,8 +37,6 @@ public class ControllerMotionTests
                     // homing again takes its time, as the first one: the axes lose their reference
                     // until they have found it, and the server sees the homing end
                     Assert.Equal(2, c.Send("00012 Home()").Count);
-                    // the server takes the position from every fourth status poll (300 ms)
-                    System.Threading.Thread.Sleep(400);
                     Assert.Contains("00013 # X(0.000000), Y(0.000000), Z(0.000000)", c.Send("00013 Get(X(), Y(), Z())"));
                     Assert.Equal(2, c.Send("00014 EndSession()").Count);
                     // and in a new session, on the homed machine

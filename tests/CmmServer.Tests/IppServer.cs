@@ -8,20 +8,21 @@ using System.Text;
 using System.Threading;
 using Vallerix.Cmm.Server;
 
-// A server instance on a copy of the shipped context folder (OffLine controller), on a free port.
+// A server instance on a copy of a shipped context folder (context: OffLine controller;
+// context-ethernet: the controller stand-in on controllerPort), on a free port.
 sealed class IppServer : IDisposable
 {
     public readonly string Dir;
     public readonly int Port;
     public readonly COMServer Srv;
 
-    public IppServer(string dir = null)
+    public IppServer(string dir = null, string context = "context", int controllerPort = 1027)
     {
         if (dir == null)
         {
             Dir = Path.Combine(Path.GetTempPath(), "cmmctx" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(Dir);
-            string ctx = Path.Combine(Root(), "053_VallerixCmmServer", "context");
+            string ctx = Path.Combine(Root(), "053_VallerixCmmServer", context);
             foreach (string f in Directory.GetFiles(ctx))
                 File.Copy(f, Path.Combine(Dir, Path.GetFileName(f)));
             var l = new TcpListener(IPAddress.Loopback, 0);
@@ -30,6 +31,8 @@ sealed class IppServer : IDisposable
             l.Stop();
             string tcp = Path.Combine(Dir, "tcp.xml");
             File.WriteAllText(tcp, File.ReadAllText(tcp).Replace("<int>1294</int>", "<int>" + Port + "</int>"));
+            string config = Path.Combine(Dir, "config.xml");
+            File.WriteAllText(config, File.ReadAllText(config).Replace("<int>1027</int>", "<int>" + controllerPort + "</int>"));
         }
         else
         {
