@@ -39,6 +39,11 @@ Public Class GatherTests
             c.Communication.CommunicationSetting = s
             Assert.True(c.Communication.Device.Open())
             m.Mode = Vallerix.Cmm.Driver.Devices.CmcModes.Home
+            Dim homeFlag As Boolean
+            Assert.True(SpinWait.SpinUntil(Function()
+                                               m.GetStatus(homeFlag:=homeFlag)
+                                               Return homeFlag
+                                           End Function, 5000))
             m.Mode = Vallerix.Cmm.Driver.Devices.CmcModes.CNC
             Dim ds = DataItemSet.Create("eth", PlotTypes.FIXED_TIME)
             ds.Samples = 800
