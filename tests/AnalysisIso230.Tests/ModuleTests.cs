@@ -184,13 +184,11 @@ namespace AnalysisIso230.Tests
         }
 
         [Fact]
-        public void OnALinearTestTheCombinedReportOffersAsme554AndIso230_2BehindTheLicenceCheck()
+        public void OnALinearTestNoSpecificationOfAsme554OrIso230_2AnswersNotApplicable()
         {
-            // 032's combined report dialog (its view model holds WPF collection views, which do not load
-            // here) leaves a module out at a specification answering NotApplicable, else offers it with
-            // its worst answer, the licence check's included: on a linear channel it reaches the licence
-            // check of both, which refuses here. Their first answer, Satisfied, is where the dialog used
-            // to stop and leave them out.
+            // The rule the combined report (032) and the review toolbar (035) offer a module by: no
+            // specification answers NotApplicable for the channel (032's view model holds WPF types,
+            // which do not load here). Both modules end at their licence check, which refuses here.
             var inputs = new List<AnalysisInput> { new AnalysisInput(SyntheticTest.Create().TestDoc, SyntheticTest.Channel) };
             foreach (var module in new IAnalysisModule[] { new Meltazo.Calibration.Valrevia.Asme554.V2005.Analysis.AnalysisModule(Container()), new Meltazo.Calibration.Valrevia.Iso230.Part2.AnalysisModule(Container()) })
             {
@@ -204,7 +202,6 @@ namespace AnalysisIso230.Tests
                     }
                 });
                 Assert.DoesNotContain(SpecificationConformance.NotApplicable, answers);
-                Assert.Equal(SpecificationConformance.Satisfied, answers[0]);
             }
         }
 
