@@ -270,7 +270,7 @@ namespace Meltazo.Calibration.XLLaserSystem.DX10Sdk
         #endregion
 
         /// <summary>
-        /// Reflects only the result of the most recent Connect call.
+        /// Reflects the result of the most recent Connect call, and is false after Disconnect.
         /// </summary>
         public override bool IsConnected
         {
@@ -287,6 +287,7 @@ namespace Meltazo.Calibration.XLLaserSystem.DX10Sdk
         public override void Disconnect()
         {
             m_xcWeatherStation.Disconnect();
+            m_isConnected = false;
             
             Power.SetThreadExecutionState(ExecutionStates.Continuous);
         }
