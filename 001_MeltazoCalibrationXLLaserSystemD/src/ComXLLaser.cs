@@ -563,6 +563,7 @@ namespace Meltazo.Calibration.XLLaserSystem.DX10Sdk
         /// </summary>
         public override void Disconnect()
         {
+            m_isConnected = false;
             m_instrument.Disconnect();
             Power.SetThreadExecutionState(ExecutionStates.Continuous);
         }
