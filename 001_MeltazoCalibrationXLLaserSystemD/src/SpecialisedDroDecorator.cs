@@ -27,6 +27,7 @@ namespace Meltazo.Calibration.XLLaserSystem.DX10Sdk
         private int    m_count;
         private int    m_sampleCount;
         private double m_sampleRate;
+        private double m_tickRate;
 
         private DroCallback m_callback;
 
@@ -68,6 +69,7 @@ namespace Meltazo.Calibration.XLLaserSystem.DX10Sdk
             // input of 1000 Hz and an output of 30 Hz gives 33. A value below 1 makes every input
             // sample a tick.
             m_sampleCount = (int) (inputFrequency / sampleRate);
+            m_tickRate = inputFrequency / Math.Max(m_sampleCount, 1);
 
             m_count = m_sampleCount;
             m_pt0 = Double.NaN;
@@ -150,9 +152,9 @@ namespace Meltazo.Calibration.XLLaserSystem.DX10Sdk
                 return Double.NaN;
             }
 
-            // The difference between two ticks is multiplied by the output rate to give a rate per
-            // second. For example, 0.01 between ticks at 30 Hz gives 0.3.
-            double value = m_sampleRate * (m_pt1 - m_pt0);
+            // The difference between two ticks is multiplied by the actual tick rate to give a rate per
+            // second. For example, 0.01 between ticks every 33 samples at 1000 Hz gives about 0.303.
+            double value = m_tickRate * (m_pt1 - m_pt0);
             
             return value;
         }
