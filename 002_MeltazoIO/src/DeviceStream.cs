@@ -54,6 +54,8 @@ namespace Meltazo.IO
 				throw new ArgumentOutOfRangeException("access", DeviceStreamResources.ArgumentOutOfRange_Enum);
 
 			m_isAsync = isAsync;
+			m_readTimeout = 1000;
+			m_writeTimeout = 1000;
 			m_canRead = 0 != (access & FileAccess.Read);
 			m_canWrite = 0 != (access & FileAccess.Write);
 			// An overlapped handle must be bound to the thread pool before any request is issued;
@@ -74,8 +76,9 @@ namespace Meltazo.IO
 					throw new IOException(DeviceStreamResources.IO_BindHandleFailed);
 			}
 
-			// A zero-byte read or write is issued to probe the handle's mode.
-			VerifyHandleIsSync();
+			// For a synchronous stream, a zero-byte read or write is issued to probe the handle's mode.
+			if (!m_isAsync)
+				VerifyHandleIsSync();
 		}
 
 
