@@ -280,6 +280,11 @@ namespace Meltazo.Calibration.Valrevia.SettingsModule.ViewModel
     /// </summary>
     private void HandleRemove()
     {
+      if (this.AvailableConfigs.CurrentItem == null)
+      {
+        return;
+      }
+
       this.RemoveServer = true;
 
       // A second view over the same source list finds the selected item's index in the unfiltered,
@@ -291,8 +296,7 @@ namespace Meltazo.Calibration.Valrevia.SettingsModule.ViewModel
       collView.MoveCurrentTo(this.AvailableConfigs.CurrentItem);
       Guid currentItemId = (collView.CurrentItem as NetworkServerConfigurationViewModel).Id;
       int currentPosition = collView.CurrentPosition;
-      // The same index is removed from both lists so that they stay aligned; with no selection
-      // CurrentPosition is -1 and RemoveAt throws.
+      // The same index is removed from both lists so that they stay aligned.
       AvailableServerSettings.RemoveAt(currentPosition);
       m_databaseConfigService.AvailableConfigs.RemoveAt(currentPosition);
 
