@@ -989,9 +989,10 @@ namespace Meltazo.Calibration.Valrevia.SettingsModule.ViewModel
             // 40 shows 25.
             if (m_numOfTestPerPage == 0 || temp.Find(x => x == m_numOfTestPerPage) == 0)
             {
-                // Moving to position 0 fires RecordsPerPage_CurrentChanged. That handler replaces
-                // an unmatched stored count with 25 and appends "RecordsChange".
+                // A new view already sits on position 0, so RecordsPerPage_CurrentChanged is called
+                // directly. That handler replaces an unmatched stored count with 25 and appends "RecordsChange".
                 m_recordsPerPage.MoveCurrentToPosition(0);
+                RecordsPerPage_CurrentChanged(m_recordsPerPage, EventArgs.Empty);
             }
             else
             {
