@@ -227,9 +227,9 @@ namespace Meltazo.Calibration.Valrevia.SettingsModule.ViewModel
 
         private void DatabaseVersions_CurrentChanged(object sender, EventArgs e)
         {
-            // The first selection change on an empty type stores the fixed Mongo repository name
-            // rather than the item that was selected.
-            if (string.IsNullOrEmpty(DatabaseType))
+            // A selection change on an empty type with no current item stores the fixed Mongo
+            // repository name.
+            if (string.IsNullOrEmpty(DatabaseType) && DatabaseVersions.CurrentItem == null)
             {
                 DatabaseType = "Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0.MongoRepository";
             }
