@@ -46,7 +46,7 @@ namespace Vallerix.Pmac.Client
                 // does not use a device handle.
                 mDeviceId = -1;
                 ErrToString(res, out message);
-                strErr = Encoding.ASCII.GetString(message);
+                strErr = (message != null) ? Encoding.ASCII.GetString(message) : string.Empty;
 
                 Trace.TraceEvent(this.GetType().FullName, Client.version, TraceEventType.Error,
                     Client.baseId + 1, "Open ClientSocket error: " + res + " " + strErr);
@@ -967,7 +967,7 @@ namespace Vallerix.Pmac.Client
 
                 mDeviceId = -1;
                 ErrToString(res, out message);
-                strErr = Encoding.ASCII.GetString(message);
+                strErr = (message != null) ? Encoding.ASCII.GetString(message) : string.Empty;
 
                 Trace.TraceEvent(this.GetType().FullName, ClientUdp.version, TraceEventType.Error,
                     ClientUdp.baseId + 101, "Open ClientSocket UDP error: " + res + " " + strErr);
