@@ -43,4 +43,44 @@ Public Class LinkTests
         End Using
     End Sub
 
+    ' The probe head and hand terminal links' TCP client: a connect that fails (device off) stops
+    ' the client at once, a later Start connects, and a session the device drops is connected again.
+    <Fact>
+    Public Sub TcpLinkConnectsAfterAFailedStartAndAfterADroppedSession()
+        Dim server As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        server.Start()
+        Dim port As Integer = CType(server.LocalEndpoint, Net.IPEndPoint).Port
+        server.Stop()
+        server = New Net.Sockets.TcpListener(Net.IPAddress.Loopback, port)
+        Dim c As New Vallerix.TCP.Client.TCPClient()
+        Try
+            c.Start("127.0.0.1", port)
+            Dim t As Date = Date.Now.AddSeconds(3)
+            While c.Started AndAlso Date.Now < t
+                Threading.Thread.Sleep(10)
+            End While
+            Assert.False(c.Started)
+            Threading.Thread.Sleep(100)
+            server.Start()
+            c.Start("127.0.0.1", port)
+            Dim session As Net.Sockets.TcpClient = Accepted(server)
+            Assert.NotNull(session)
+            session.Close()
+            session = Accepted(server)
+            Assert.NotNull(session)
+            session.Close()
+        Finally
+            c.Stop()
+            server.Stop()
+        End Try
+    End Sub
+
+    Private Shared Function Accepted(server As Net.Sockets.TcpListener) As Net.Sockets.TcpClient
+        Dim t As Date = Date.Now.AddSeconds(3)
+        While Not server.Pending() AndAlso Date.Now < t
+            Threading.Thread.Sleep(10)
+        End While
+        Return If(server.Pending(), server.AcceptTcpClient(), Nothing)
+    End Function
+
 End Class

@@ -210,6 +210,7 @@ namespace Vallerix.TCP.Client
 				this.serverThread = new Thread(new ThreadStart(this.ConnectThreadStart));
 				this.serverThread.Name = "Vallerix.TCP.Client.TCPClient.Connect";
 				this.serverThread.Start();
+				this.stopPurging_flag = false;
 				this.purgingThread = new Thread(new ThreadStart(this.PurgingThreadStart));
 				this.purgingThread.Name = "Vallerix.TCP.Client.TCPClient.PurgingPoll";
 				this.purgingThread.Priority = ThreadPriority.Lowest;
@@ -247,10 +248,13 @@ namespace Vallerix.TCP.Client
 					// Each worker then gets up to 10 seconds before it is aborted.
 					this.client.Close();
 					this.client = null;
-					this.serverThread.Join(10000);
-					if (this.serverThread.IsAlive)
+					if (this.serverThread != Thread.CurrentThread)
 					{
-						this.serverThread.Abort();
+						this.serverThread.Join(10000);
+						if (this.serverThread.IsAlive)
+						{
+							this.serverThread.Abort();
+						}
 					}
 					this.serverThread = null;
 					this.stopPurging_flag = true;
@@ -320,6 +324,10 @@ namespace Vallerix.TCP.Client
 							this._ipNport.Port,
 							")"
 						}));
+						if (tempClient != null)
+						{
+							this.client = new TcpClient();
+						}
 						this.client.Connect(this._ipNport);
 						tempClient = this.client;
 						bool lockTaken = false;
@@ -363,12 +371,18 @@ namespace Vallerix.TCP.Client
 				catch (SocketException exSocket)
 				{
 					Trace.TraceEvent(source, version, TraceEventType.Error, baseId, "Connection error: " + exSocket.ToString());
-					this.Stop();
+					if (!this.stop_flag)
+					{
+						this.Stop();
+					}
 				}
 				catch (Exception exGeneral)
 				{
 					Trace.TraceEvent(source, version, TraceEventType.Error, baseId, "General error: " + exGeneral.ToString());
-					this.Stop();
+					if (!this.stop_flag)
+					{
+						this.Stop();
+					}
 				}
 			}
 			// Clearing the flag on exit lets Stop act again after a later Start.
