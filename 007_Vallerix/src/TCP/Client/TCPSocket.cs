@@ -273,6 +273,7 @@ namespace Vallerix.TCP.Client
 		/// </summary>
 		public void StopSocketListener()
 		{
+			Thread listener = null;
 			bool lockTaken = false;
 			try
 			{
@@ -293,11 +294,7 @@ namespace Vallerix.TCP.Client
 						// Closing the socket makes a pending stream call fail, so the listener
 						// leaves its loop before the 1-second Join runs out.
 						this.m_clientSocket.Close();
-						this.m_clientListenerThread.Join(1000);
-						if (this.m_clientListenerThread.IsAlive)
-						{
-							this.m_clientListenerThread.Abort();
-						}
+						listener = this.m_clientListenerThread;
 						this.m_clientListenerThread = null;
 						this.m_clientSocket = null;
 						this.m_markedForDeletion = true;
@@ -316,6 +313,14 @@ namespace Vallerix.TCP.Client
 				if (lockTaken)
 				{
 					Monitor.Exit(m_receiveLock);
+				}
+			}
+			if (listener != null)
+			{
+				listener.Join(1000);
+				if (listener.IsAlive)
+				{
+					listener.Abort();
 				}
 			}
 		}
