@@ -77,9 +77,12 @@ namespace Meltazo.IO
             // Signal that we are finished...
             try
             {
-                if (m_asyncWaitHandle is not null)
+                lock (this)
                 {
-                    m_asyncWaitHandle.Set();
+                    if (m_asyncWaitHandle is not null)
+                    {
+                        m_asyncWaitHandle.Set();
+                    }
                 }
             }
             catch (Exception e)
