@@ -75,8 +75,9 @@ namespace Meltazo.IO
                     count += buffer.Length;
                 }
 
-                // Subtracts only what was dequeued; bytes left unread in the top chunk still count
-                // toward Length after it is dropped.
+                // Subtracts what was dequeued plus the bytes left unread in the top chunk that is
+                // dropped.
+                count += m_topBuffer is null ? 0 : m_topBuffer.Length - m_topOffset;
                 Interlocked.Add(ref m_length, -count);
 
                 m_topBuffer = null;
@@ -283,9 +284,17 @@ namespace Meltazo.IO
                 if (count > this.Length)
                 {
                     // The semaphore ensures that only one waiter replaces this task at a time.
-                    m_pendingRead = new TaskCompletionSource<int>(count);
-                    cancellationToken.Register(() => m_pendingRead.TrySetCanceled());
-                    await m_pendingRead.Task;
+                    var pending = new TaskCompletionSource<int>(count);
+                    Interlocked.Exchange(ref m_pendingRead, pending);
+                    if (count <= this.Length)
+                    {
+                        pending.TrySetResult(count);
+                    }
+
+                    using (cancellationToken.Register(() => pending.TrySetCanceled()))
+                    {
+                        await pending.Task;
+                    }
                 }
 
                 return InternalRead(buffer, offset, count);
