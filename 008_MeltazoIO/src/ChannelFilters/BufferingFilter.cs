@@ -30,7 +30,9 @@ namespace Meltazo.IO.ChannelFilters
         /// </summary>
         public override double Process (double value)
         {
-            if (this.IsBuffering && this.StartOfCaptureTriggered(value))
+            var asyncResult = this.m_asyncResult;
+
+            if (asyncResult != null && !asyncResult.IsCompleted && this.StartOfCaptureTriggered(value))
             {
                 // A single NaN anywhere in the record clears IsValid for the rest of the session,
                 // because the flag is only ever ANDed here.
@@ -47,7 +49,7 @@ namespace Meltazo.IO.ChannelFilters
                 {
                     // Completing makes IsBuffering false, so values arriving after this point are
                     // not stored.
-                    this.m_asyncResult.Complete();
+                    asyncResult.Complete();
                 }
             }
 
