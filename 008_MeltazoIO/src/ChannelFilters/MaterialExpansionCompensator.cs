@@ -34,6 +34,7 @@ namespace Meltazo.IO.ChannelFilters
         {
             this.m_expansionCoefficient = expansionCoefficient;
             this.m_temperature = temperature;
+            this.UpdateCompensation();
         }
 
         /// <summary>
@@ -102,8 +103,8 @@ namespace Meltazo.IO.ChannelFilters
 
             set
             {
-                // The compensation is recomputed only when the temperature is set. The constructor
-                // assigns the field directly, so the compensation stays 0 until the first set.
+                // The compensation is recomputed whenever the temperature is set. The constructor
+                // assigns the field directly and computes the initial compensation itself.
                 Interlocked.Exchange(ref this.m_temperature, value);
                 this.UpdateCompensation();
             }
