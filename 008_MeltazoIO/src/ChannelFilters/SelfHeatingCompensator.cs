@@ -30,6 +30,7 @@ namespace Meltazo.IO.ChannelFilters
         {
             this.m_expansionCoefficient = expansionCoefficient;
             this.m_temperature = temperature;
+            this.UpdateCompensation();
         }
 
         /// <summary>
@@ -95,8 +96,7 @@ namespace Meltazo.IO.ChannelFilters
 
             set
             {
-                // The constructor skips this, so the compensation stays 0 until Temperature is
-                // first set.
+                // The constructor also computes the compensation for its initial temperature.
                 Interlocked.Exchange(ref this.m_temperature, value);
                 this.UpdateCompensation();
             }
