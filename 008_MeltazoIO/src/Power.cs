@@ -157,9 +157,8 @@ namespace Meltazo.IO
 
         public int BatteryLifetimeLeft
         {
-            // Difference of the two raw fields, for example 7200 - 5400 = 1800. No check is made
-            // for negative or sentinel values.
-            get { return m_powerStatus.BatteryFullLifetime - m_powerStatus.BatteryLifetime; }
+            // Remaining seconds as reported, for example 5400. An unknown value is reported as -1.
+            get { return m_powerStatus.BatteryLifetime; }
         }
 
         public bool RunningOnBattery
