@@ -150,13 +150,13 @@ namespace Meltazo.IO
                 {
                     int index = WaitHandle.WaitAny(m_handles);
 
-                    // Stop is checked first, then the queue, so both win over user handles that
-                    // fire at the same time. The queue runs one item per wake.
+                    // Stop is checked first. Otherwise the handle WaitAny returned is the one that
+                    // runs, since WaitAny may have consumed its signal. The queue runs one item per wake.
                     if (m_stopEvent.WaitOne(0))
                     {
                         m_deactivated = true;
                     }
-                    else if (m_context.WaitHandle.WaitOne(0))
+                    else if (m_handles[index] == m_context.WaitHandle)
                     {
                         m_context.SendOrPostCallbackHandler(null);
                     }
