@@ -221,20 +221,27 @@ namespace Meltazo.IO
 
             // The count is read without the lock, so this only decides whether to wait; the real
             // removal is checked again under the lock.
-            if (m_queue.Count == 0)
-                WaitForQueueNotEmpty();
-
-            // Two consumers woken together can both get here with only one item, and the second
-            // Dequeue will throw on the empty queue.
-            lock (m_syncObject)
+            while (true)
             {
-                // SafeQueue.Clear() in the middle of SafeQueue.Dequeue() can cause Exception
-                item = m_queue.Dequeue();
+                if (m_queue.Count == 0)
+                    WaitForQueueNotEmpty();
 
-                // The event is reset only when this removal empties the queue, so waiters still
-                // wake while items remain.
-                if (m_notEmpty != null && m_queue.Count == 0)
-                    m_notEmpty.Reset();
+                // Two consumers woken together can both get here with only one item, so the
+                // second one goes back to waiting.
+                lock (m_syncObject)
+                {
+                    // SafeQueue.Clear() in the middle of SafeQueue.Dequeue() also leads back to waiting
+                    if (m_queue.Count == 0)
+                        continue;
+
+                    item = m_queue.Dequeue();
+
+                    // The event is reset only when this removal empties the queue, so waiters still
+                    // wake while items remain.
+                    if (m_notEmpty != null && m_queue.Count == 0)
+                        m_notEmpty.Reset();
+                    break;
+                }
             }
 
             return item;
