@@ -236,25 +236,31 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.Analysis
         {
             // The combined systematic deviation is the range of the mean deviations over both
             // directions together, not the sum of the two one-way ranges.
-            AnalysisFeature af = new AnalysisFeature("SysDevE", this.ChannelUnit, Math.Max(max_mean[up], max_mean[down]) - Math.Min(min_mean[up], min_mean[down]));
+            AnalysisFeature af = new AnalysisFeature("SysDevE", this.ChannelUnit, GetRange(Math.Min(min_mean[up], min_mean[down]), Math.Max(max_mean[up], max_mean[down])));
             this.AnalysisResult.Results.Add("SysDevE", af);
-            AnalysisFeature afUp = new AnalysisFeature("SysDevE +", this.ChannelUnit, max_mean[up] - min_mean[up]);
+            AnalysisFeature afUp = new AnalysisFeature("SysDevE +", this.ChannelUnit, GetRange(min_mean[up], max_mean[up]));
             this.AnalysisResult.Results.Add("SysDevE +", afUp);
-            AnalysisFeature afDown = new AnalysisFeature("SysDevE -", this.ChannelUnit, max_mean[down] - min_mean[down]);
+            AnalysisFeature afDown = new AnalysisFeature("SysDevE -", this.ChannelUnit, GetRange(min_mean[down], max_mean[down]));
             this.AnalysisResult.Results.Add("SysDevE -", afDown);
             // MeanDeviation is the range of the per-target midpoints. It is only set when the test
             // is bidirectional.
-            AnalysisFeature afBi = new AnalysisFeature("MeanDeviation", this.ChannelUnit, max_mean[bi] - min_mean[bi]);
+            AnalysisFeature afBi = new AnalysisFeature("MeanDeviation", this.ChannelUnit, GetRange(min_mean[bi], max_mean[bi]));
             this.AnalysisResult.Results.Add("MeanDeviation", afBi);
+        }
+
+        private static double GetRange(double min, double max)
+        {
+            // An entry that no target updated still holds its start values and reports 0.
+            return max < min ? 0 : max - min;
         }
 
         private void AddAnalysisResultWhenNumOfRunsIsNotOne(int up, int down, int bi, double[] min_mean_plusXs, double[] max_mean_plusXs)
         {
-            AnalysisFeature af = new AnalysisFeature("OverallAccuracy", this.ChannelUnit, max_mean_plusXs[bi] - min_mean_plusXs[bi]);
+            AnalysisFeature af = new AnalysisFeature("OverallAccuracy", this.ChannelUnit, GetRange(min_mean_plusXs[bi], max_mean_plusXs[bi]));
             this.AnalysisResult.Results.Add("OverallAccuracy", af);
-            AnalysisFeature afUp = new AnalysisFeature("OverallAccuracy +", this.ChannelUnit, max_mean_plusXs[up] - min_mean_plusXs[up]);
+            AnalysisFeature afUp = new AnalysisFeature("OverallAccuracy +", this.ChannelUnit, GetRange(min_mean_plusXs[up], max_mean_plusXs[up]));
             this.AnalysisResult.Results.Add("OverallAccuracy +", afUp);
-            AnalysisFeature afDown = new AnalysisFeature("OverallAccuracy -", this.ChannelUnit, max_mean_plusXs[down] - min_mean_plusXs[down]);
+            AnalysisFeature afDown = new AnalysisFeature("OverallAccuracy -", this.ChannelUnit, GetRange(min_mean_plusXs[down], max_mean_plusXs[down]));
             this.AnalysisResult.Results.Add("OverallAccuracy -", afDown);
         }
 
