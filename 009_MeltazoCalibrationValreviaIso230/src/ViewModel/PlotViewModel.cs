@@ -221,11 +221,11 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.ViewModel
         {
             var minRigeDelta = 0.001;
 
-            // Each limit is pushed 10% outward from zero. For example, AxisMax 5 gives a maximum
+            // Each limit is pushed outward by 10% of its magnitude. For example, AxisMax 5 gives a maximum
             // of 5.5, and AxisMin -2 gives a minimum of -2.2.
-            GraphModel.YAxes[0].Maximum = AxisMax + .1 * AxisMax;
-            GraphModel.YAxes[1].Maximum = AxisMax + .1 * AxisMax;
-            GraphModel.YAxes[2].Maximum = AxisMax + .1 * AxisMax;
+            GraphModel.YAxes[0].Maximum = AxisMax + .1 * Math.Abs(AxisMax);
+            GraphModel.YAxes[1].Maximum = AxisMax + .1 * Math.Abs(AxisMax);
+            GraphModel.YAxes[2].Maximum = AxisMax + .1 * Math.Abs(AxisMax);
 
             // Only the reversal axis is guarded against a zero limit. It gets ±0.001 so its range
             // never collapses to zero, for example when every reversal and deviation is zero.
@@ -234,9 +234,9 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.ViewModel
                 GraphModel.YAxes[1].Maximum = minRigeDelta;
             }
 
-            GraphModel.YAxes[0].Minimum = AxisMin + .1 * AxisMin;
-            GraphModel.YAxes[1].Minimum = AxisMin + .1 * AxisMin;
-            GraphModel.YAxes[2].Minimum = AxisMin + .1 * AxisMin;
+            GraphModel.YAxes[0].Minimum = AxisMin - .1 * Math.Abs(AxisMin);
+            GraphModel.YAxes[1].Minimum = AxisMin - .1 * Math.Abs(AxisMin);
+            GraphModel.YAxes[2].Minimum = AxisMin - .1 * Math.Abs(AxisMin);
 
             if (GraphModel.YAxes[1].Minimum == 0)
             {
