@@ -641,7 +641,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.ViewModel
 
         /// <summary>
         /// Returns an empty string when the channel has no trend. Otherwise it returns the trend
-        /// rounded to the configured slope precision, followed by "channel unit / target unit".
+        /// rounded to the configured slope precision, followed by the slope unit symbol.
         /// </summary>
         private string GettingSlope()
         {
@@ -649,7 +649,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.ViewModel
             if (Test.Channels[ChannelName].Trend.HasValue)
             {
                 slope = Math.Round(Test.Channels[ChannelName].Trend.Value.ToUnit(m_slopeUnit).Quantity, m_slopePrecision) +
-                        " " + Test.Channels[ChannelName].Unit.Symbol + "/" + Test.Method.TargetInfo.TargetUnit.Symbol;
+                        " " + m_slopeUnit.Symbol;
             }
 
             return slope;
