@@ -667,13 +667,13 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.ViewModels
             this.GraphModel.GraphData.IsLegendVisible = false;
 
             // Assume that there will never be no samples in a plot (because of extent of software)
-            this.GraphModel.YAxes[0].Maximum = axisMax + (0.01 * axisMax);
-            this.GraphModel.YAxes[1].Maximum = axisMax + (0.01 * axisMax);
-            this.GraphModel.YAxes[2].Maximum = axisMax + (0.01 * axisMax);
+            this.GraphModel.YAxes[0].Maximum = axisMax + (0.01 * Math.Abs(axisMax));
+            this.GraphModel.YAxes[1].Maximum = axisMax + (0.01 * Math.Abs(axisMax));
+            this.GraphModel.YAxes[2].Maximum = axisMax + (0.01 * Math.Abs(axisMax));
 
-            this.GraphModel.YAxes[0].Minimum = axisMin + (0.01 * axisMin);
-            this.GraphModel.YAxes[1].Minimum = axisMin + (0.01 * axisMin);
-            this.GraphModel.YAxes[2].Minimum = axisMin + (0.01 * axisMin);
+            this.GraphModel.YAxes[0].Minimum = axisMin - (0.01 * Math.Abs(axisMin));
+            this.GraphModel.YAxes[1].Minimum = axisMin - (0.01 * Math.Abs(axisMin));
+            this.GraphModel.YAxes[2].Minimum = axisMin - (0.01 * Math.Abs(axisMin));
 
             // If a valid offset has been added then plot an annotation.
             if (this.Test.Result.TestParameters.ContainsKey("Zero_point_offset_position"))
