@@ -30,6 +30,7 @@ namespace Meltazo.Calibration.Jalvifen.Api
         private readonly IDeviceService<IXCDevice> m_weatherStationService;
         private IXCDevice m_weatherStation;
         private readonly IXL80TriggerFactory m_triggerFactory;
+        private readonly IEventAggregator m_eventAggregator;
         private CompensationPolicyService m_compensationPolicyService;
         private int m_clearErrorsPacketCount;
         private const int ClearErrorsRetryPeriod = 100;
@@ -63,6 +64,7 @@ namespace Meltazo.Calibration.Jalvifen.Api
             Guard.ArgumentNotNull(compensationPolicyService, "compensationPolicyService");
 
             m_triggerFactory = triggerFactory;
+            m_eventAggregator = eventAggregator;
             m_timer = timer;
 
             m_laserService = laserService;
@@ -89,6 +91,7 @@ namespace Meltazo.Calibration.Jalvifen.Api
             SetUpWeatherStation();
             HandleAxisChanged("X");
             InitializeLinearLaser();
+            HookupLaserHandlers();
         }
 
         /// <summary>
@@ -1210,6 +1213,11 @@ namespace Meltazo.Calibration.Jalvifen.Api
             {
                 if (disposing)
                 {
+                    m_laserService.CurrentChanged -= CurrentLaserChanged;
+                    m_weatherStationService.CurrentChanged -= CurrentWeatherStationChanged;
+                    m_compensationPolicyService.CompensationUpdated -= CompensationUpdated;
+                    m_eventAggregator.GetEvent<UpdateChannelsEvent>().Unsubscribe(HandleAxisChanged);
+                    m_eventAggregator.GetEvent<AngularOpticalFactorChangedEvent>().Unsubscribe(HandleAngularOpticalFactorChanged);
                     TearDownWeatherStation();
                     UnhookLaserHandlers();
                 }
