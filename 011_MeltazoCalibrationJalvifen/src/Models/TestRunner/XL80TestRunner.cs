@@ -74,7 +74,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.TestRunner
             var expectedSign = Math.Sign(TestDocument.TestMethod.TargetSequence[1].Value - firstTarget.Value);
             var detectionTriggerWidth = settings.TriggerWidth;
             var result = await m_laser.DetectSignAsync(firstTarget.Value, detectionTriggerWidth, token).ConfigureAwaitWithDefault();
-            if (result != expectedSign)
+            if (expectedSign != 0 && result != expectedSign)
                 m_laser.ToggleSign();
         }
 
