@@ -111,5 +111,16 @@ namespace Capture.Tests
                 await Assert.ThrowsAsync<TestFailedException>(() => run);
             }
         }
+
+        [Fact]
+        public void DwellOfFiftyReadingsTriggersOnTheFiftiethFrameInTheBand()
+        {
+            // 0.05 s at 1000 Hz is 50 readings, under the cap of 100, so every in-band frame counts.
+            var trigger = new Trigger(10.0, 1000.0, new TriggerSettings { TriggerWidth = 1.0, TriggerStability = 1.0, TriggerDwell = 0.05 }, null);
+            var frame = new LaserFrame { LatestReading = 10.0 };
+            for (int i = 1; i < 50; i++)
+                Assert.False(trigger.IsTriggerDetected(frame));
+            Assert.True(trigger.IsTriggerDetected(frame));
+        }
     }
 }

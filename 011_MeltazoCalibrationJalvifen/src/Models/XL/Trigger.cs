@@ -55,7 +55,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.XL
 			// For example 2 s at 1000 Hz gives 2000 readings, above the limit of 100, so the dwell
 			// uses 100 readings, taking every 20th in-band frame.
 			double readingCount = Math.Ceiling(settings.TriggerDwell * samplingRate);
-			double factor = readingCount;
+			double factor = 1;
 
 			if(readingCount > readingMaxCount)
 			{
@@ -63,8 +63,8 @@ namespace Meltazo.Calibration.Jalvifen.Models.XL
 				readingCount = readingMaxCount;
 			}
 
-			// Without any downsampling the factor is the reading count itself, so every reading
-			// count gives at least that many frames per check, unless it is capped.
+			// Without any downsampling the factor is one, so every in-band frame is checked
+			// unless the reading count is capped.
 			DownsamplingCount = (int)Math.Ceiling(factor);
 
 			m_stability = new StabilityBuffer(m_settings.TriggerStability, readingCount, progress);
