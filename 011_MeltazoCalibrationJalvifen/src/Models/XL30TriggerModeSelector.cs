@@ -45,11 +45,12 @@ namespace Meltazo.Calibration.Jalvifen.Models
         }
 
         /// <summary>
-        /// Modes other than Linear and Angular keep all four triggers, TPin included.
+        /// Modes other than Linear and Angular keep every trigger except TPin.
         /// </summary>
         private static IList<string> GetAvailableTriggerModes(MeasurementMode mode)
         {
             IList<string> availableModes = new List<string>(AllAvailableTriggerModes);
+            availableModes.Remove("TPin");
             switch (mode)
             {
                 case MeasurementMode.Linear:
