@@ -291,7 +291,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.XM60
 
                 m_packetProcessor.Process(buffer, 0, count);
                 CheckSynchronization();
-                CheckReceiverConnection(buffer);
+                CheckReceiverConnection(count > 0 ? buffer.Take(count).ToArray() : buffer);
 
                 if (m_monitoringAmbientLight)
                 {
