@@ -728,6 +728,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.XM60
 		{
 			m_presetRotations = new Point3D();
 			m_presetTranslations = new Point3D();
+			m_preset = 0.0;
 			// Only the offsets are cleared; the rotation part of the matrix keeps the current
 			// orientation.
 			m_receiverToMachineMatrix.OffsetX = 0.0;
