@@ -116,10 +116,10 @@ namespace Meltazo.Calibration.Jalvifen.Models.XM60
             Guard.BufferArgumentInvalid(buffer, offset, count);
             m_xm60PacketRecorder.Record(buffer, offset, count);
 
-            // This loops over the whole buffer, not just the offset and count range that was
-            // recorded.
-            foreach (var packet in buffer)
+            // This loops over the same offset and count range that was recorded.
+            for (int i = offset; i < offset + count; i++)
             {
+                var packet = buffer[i];
                 // The first faulted packet ends processing of the rest of the buffer and faults
                 // the task.
                 if (((int)packet.Status & LightFaultStatusMask) != 0)
