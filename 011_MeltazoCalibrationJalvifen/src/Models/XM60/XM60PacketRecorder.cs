@@ -132,10 +132,10 @@ namespace Meltazo.Calibration.Jalvifen.Models.XM60
 
             lock (m_syncObject)
             {
-                // The loop runs from offset up to count, not offset + count, so count acts as an
-                // end index. With offset 2 and count 5, rows 2, 3 and 4 are written. When count <=
-                // offset, nothing is written, but the writer is still flushed.
-                for (int i = offset; i < count; ++i)
+                // The loop runs from offset up to offset + count. With offset 2 and count 5, rows 2
+                // to 6 are written. When count is zero, nothing is written, but the writer is still
+                // flushed.
+                for (int i = offset; i < offset + count; ++i)
                 {
                     LaunchPacket packet = buffer[i];
 
@@ -169,7 +169,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.XM60
 
             lock (m_syncObject)
             {
-                for (int i = offset; i < count; ++i)
+                for (int i = offset; i < offset + count; ++i)
                 {
                     ReceiverPacket packet = buffer[i];
 
