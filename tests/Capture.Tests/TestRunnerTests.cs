@@ -10,6 +10,7 @@ using Meltazo.Calibration.Jalvifen.Api;
 using Meltazo.Calibration.Jalvifen.Models;
 using Meltazo.Calibration.Jalvifen.Models.TestRunner;
 using Meltazo.Calibration.Jalvifen.Models.XL;
+using Meltazo.Calibration.Jalvifen.Models.XM60;
 using Meltazo.Calibration.Jalvifen.Services;
 using Microsoft.Practices.Prism.PubSubEvents;
 using Microsoft.Practices.Unity;
@@ -121,6 +122,32 @@ namespace Capture.Tests
             for (int i = 1; i < 50; i++)
                 Assert.False(trigger.IsTriggerDetected(frame));
             Assert.True(trigger.IsTriggerDetected(frame));
+        }
+
+        private sealed class FirstReadingTrigger : IXM60Trigger
+        {
+            public XM60Reading TriggeredValue { get; private set; }
+            public bool IsTriggerDetected(XM60Reading value) { TriggeredValue = value; return true; }
+            public bool IsTargetMissed(XM60Reading value) { return false; }
+        }
+
+        [Fact]
+        public async Task CancellingAnEndedXM60TriggerLeavesTheNextOnePending()
+        {
+            var detector = new XM60TriggerDetector();
+            using (var first = new CancellationTokenSource())
+            using (var second = new CancellationTokenSource())
+            {
+                var ended = detector.TriggerAsync(new FirstReadingTrigger(), first.Token);
+                detector.Process(new XM60Reading());
+                await ended;
+                var next = detector.TriggerAsync(new FirstReadingTrigger(), second.Token);
+                first.Cancel();
+                Assert.False(next.IsCanceled);
+                var reading = new XM60Reading();
+                detector.Process(reading);
+                Assert.Same(reading, await next);
+            }
         }
     }
 }

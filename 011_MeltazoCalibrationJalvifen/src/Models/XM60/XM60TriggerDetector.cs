@@ -79,9 +79,16 @@ namespace Meltazo.Calibration.Jalvifen.Models.XM60
                 throw new InvalidOperationException();
             }
 
-            // The registration is never removed. A cancel that arrives after completion finds the
-            // field null, or belonging to a later request, and would cancel that later request.
-            token.Register(() => SetCanceled());
+            // A cancel only takes effect while this request is still the pending one. The
+            // registration is removed once the request completes.
+            var registration = token.Register(() =>
+            {
+                if (Interlocked.CompareExchange(ref m_triggerTask, null, triggerTask) == triggerTask)
+                {
+                    triggerTask.TrySetCanceled();
+                }
+            });
+            triggerTask.Task.ContinueWith(t => registration.Dispose(), TaskContinuationOptions.ExecuteSynchronously);
 
             return triggerTask.Task;
         }
@@ -236,9 +243,9 @@ namespace Meltazo.Calibration.Jalvifen.Models.XM60
                 return false;
             }
 
-            // Exchanging the field with its own value acts as an atomic read. It still runs
-            // alongside the null check above, so the second null test is needed.
-            var triggerTask = Interlocked.Exchange(ref m_triggerTask, m_triggerTask);
+            // A volatile read of the field. It still runs alongside the null check above, so
+            // the second null test is needed.
+            var triggerTask = Volatile.Read(ref m_triggerTask);
             if (triggerTask == null)
             {
                 return false;
