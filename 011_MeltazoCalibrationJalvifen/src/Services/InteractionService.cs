@@ -25,8 +25,8 @@ namespace Meltazo.Calibration.Jalvifen.Services
         IUnityContainer m_container;
 
         /// <summary>
-        /// Holds only the most recent non-modal request; a second call before the first box closes
-        /// replaces it, so the earlier task is never completed.
+        /// Holds the most recent non-modal request; each request's task is completed by its own
+        /// box when that box closes.
         /// </summary>
         TaskCompletionSource<MessageBoxResult> m_tcs;
 
@@ -72,20 +72,21 @@ namespace Meltazo.Calibration.Jalvifen.Services
         public Task<MessageBoxResult> ShowNonModalMessageBox(string message, string title, MessageBoxButton buttons, MessageBoxImage image, CancellationToken token)
         {
             var messageBox = new MessageBoxControl(GetMessageBoxIcon(ConvertFromMessageBoxImage(image)), title, message, buttons);
+            var tcs = new TaskCompletionSource<MessageBoxResult>();
             // The result is set from the Closed handler, so the box must be subscribed before it
             // is shown.
-            messageBox.Closed += MessageBox_Closed;
+            messageBox.Closed += (sender, e) => tcs.SetResult(messageBox.Result);
             // Cancelling the token asks the box to cancel; the task still completes through Closed
             // with the box's own result.
             token.Register(() => messageBox.CancelRequested());
 
             // Created before Show so Closed can never find an unset source.
-            m_tcs = new TaskCompletionSource<MessageBoxResult>();
+            m_tcs = tcs;
             messageBox.Owner = Application.Current.MainWindow;
             messageBox.WindowStartupLocation = WindowStartupLocation.CenterOwner;
             messageBox.Show();
                   
-            return m_tcs.Task;
+            return tcs.Task;
         }
 
         private void MessageBox_Closed(object sender, EventArgs e)
@@ -103,7 +104,7 @@ namespace Meltazo.Calibration.Jalvifen.Services
         {
             if (image == MessageBoxImage.Asterisk)
             {
-                return MeltazoMessageBoxImage.Asterisk;
+                return MeltazoMessageBoxImage.Information;
             }
 
             if (image == MessageBoxImage.Error)
