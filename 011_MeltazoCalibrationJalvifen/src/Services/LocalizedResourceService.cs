@@ -92,7 +92,7 @@ namespace Meltazo.Calibration.Jalvifen.Services
 
                     var directoryInfo = new DirectoryInfo(folderPath);
 
-                    if (directoryInfo != null)
+                    if (directoryInfo.Exists)
                     {
                         var files = directoryInfo.GetFiles("*" + extension);
                         foreach (var file in files)
