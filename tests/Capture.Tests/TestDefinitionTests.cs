@@ -65,5 +65,14 @@ namespace Capture.Tests
             Assert.True(service.ValidateTotalTargets(11, true, 400));
             Assert.False(service.ValidateTotalTargets(11, true, 500));
         }
+
+        [Fact]
+        public void NewDocumentTakesTheAxisExpansionCoefficient()
+        {
+            var service = NewService();
+            service.CreateTestDocument();
+            Assert.NotEqual(0.0, service.Axis.MaterialExpansionCoefficient);
+            Assert.Equal(service.Axis.MaterialExpansionCoefficient, service.Current.TestMethod.MaterialExpansionCoefficient);
+        }
     }
 }

@@ -76,6 +76,7 @@ namespace Meltazo.Calibration.Jalvifen.Services
             // target template; this runs after m_testMethod is assigned so the template also
             // receives it.
             this.TargetResolution = m_testMethod.AxisDefinition.Resolution;
+            this.MaterialExpansionCoefficient = m_axis.MaterialExpansionCoefficient;
         }
 
         private void HandleTargetResolutionChanged( EventArgs obj )
