@@ -96,6 +96,7 @@ namespace Meltazo.Calibration.Jalvifen.ViewModels
                 m_backingStore.Add(currentTarget.Quantity);
                 m_baseValues.Add(currentTarget.Quantity);
             }
+            RaisePropertyChanged("DisplayTargets");
         }
     
         bool CanConfirmTargets()
@@ -124,6 +125,7 @@ namespace Meltazo.Calibration.Jalvifen.ViewModels
         void HandleCancelTargets()
         {
             InitializeTargetsInternal();
+            m_targetsRandomized = m_testDocumentService.TestMethod.RandomTargets;
         }
 
         bool CanRandomizeTargets()
