@@ -118,10 +118,9 @@ namespace Meltazo.Calibration.Jalvifen.ViewModels
 
         private void HandleCancel()
         {
-            // Cancel only restores the default-unit choice from settings. Because the
-            // SelectedDefaultUnitsIndex setter runs the metric or English command, this also
-            // resets the unit selections to that preset and discards any per-unit changes.
-            SelectedDefaultUnitsIndex = Settings.Default.DefaultUnitOptionMetric ? 0 : 1;
+            // Cancel reloads every option from the stored settings and unit preferences,
+            // discarding any unsaved changes.
+            InitialiseCurrentUnitPreferences();
         }
 
         private void HandleSaveSettings()
