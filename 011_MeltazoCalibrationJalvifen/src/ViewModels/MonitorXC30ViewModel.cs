@@ -108,6 +108,9 @@ namespace Meltazo.Calibration.Jalvifen.ViewModels
 
         private void HandleCalibrationNotificationChanged(EventArgs obj)
         {
+            // Before the first attachment the readings are null and cannot be rated.
+            if (m_hasNeverBeenAttached)
+                return;
             CheckSensorCalibrationStatuses();
         }
 
