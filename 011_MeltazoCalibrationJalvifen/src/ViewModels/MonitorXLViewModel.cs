@@ -76,6 +76,7 @@ namespace Meltazo.Calibration.Jalvifen.ViewModels
             {
                 m_calibrationDate = value;
                 RaisePropertyChanged(nameof(CalibrationDate));
+                RaisePropertyChanged(nameof(CalibrationDueDate));
             }
         }
 
