@@ -39,6 +39,7 @@ namespace Meltazo.Calibration.Jalvifen.ViewModels
         public void ClearErrorChannelColumns()
         {
             (this.Items as List<IDataCaptureHeading>).RemoveAll(x => x.HeaderType == DataCaptureHeaderType.ErrorChannel);
+            OnCollectionChanged(new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset));
         }
 
         void ErrorChannelPropertyChanged(object sender, PropertyChangedEventArgs e)
