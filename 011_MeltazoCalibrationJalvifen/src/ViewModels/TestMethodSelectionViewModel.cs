@@ -221,11 +221,10 @@ namespace Meltazo.Calibration.Jalvifen.ViewModels
             }
             else
             {
-                // The filter is upper-cased with the invariant culture, but ContainsValue
-                // upper-cases cell text with the current culture. Under a culture with different
-                // casing rules the two can differ; for example, the Turkish culture maps "i" to
-                // dotted "İ".
-                string upperSearchFilter = SearchFilter.ToUpper(CultureInfo.InvariantCulture);
+                // The filter is upper-cased with the current culture, as ContainsValue does for
+                // cell text. Under a culture with different casing rules both sides still agree;
+                // for example, the Turkish culture maps "i" to dotted "İ" on both.
+                string upperSearchFilter = SearchFilter.ToUpper(System.Threading.Thread.CurrentThread.CurrentCulture);
 
                 foreach (TestSummary ts in m_completeTestList)
                 {
