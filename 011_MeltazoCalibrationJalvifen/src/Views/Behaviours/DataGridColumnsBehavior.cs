@@ -75,12 +75,12 @@ namespace Meltazo.Calibration.Jalvifen.Views.Behaviours
          newColumns.CollectionChanged += (sender, e2) =>
          {
             NotifyCollectionChangedEventArgs args = e2;
-            // Only Add rebuilds the columns, and it uses just the first added item, which must
-            // itself be an IList of headings; other actions are ignored.
+            // Only Add rebuilds the columns, from the whole collection of headings; other actions
+            // are ignored.
             if (args.Action == NotifyCollectionChangedAction.Add)
             {
                dataGrid.Columns.Clear();
-               PopulateDatagridColumns(containingGrid, dataGrid, args.NewItems[0] as IList);
+               PopulateDatagridColumns(containingGrid, dataGrid, newColumns);
             }
          };
       }
