@@ -84,7 +84,7 @@ namespace Meltazo.Calibration.Jalvifen.Views.Controls
                 return;
 
             // if header is empty then collapse the toggle button.
-            if (string.IsNullOrEmpty((string)Header))
+            if (Header == null || Equals(Header, string.Empty))
                 m_toggleButton.Visibility = Visibility.Collapsed;
         }
         #endregion
