@@ -165,8 +165,8 @@ namespace Meltazo.Calibration.Jalvifen.Views.Controls
             PlotModel.Axes.Clear();
             CreateTargetAxis();
             CreateErrorAxis();
-            // The target axis must exist before resizing because ResizeTargetAxis writes to it
-            // without a null check; CreateTargetAxis leaves it unset when there is no target unit.
+            // The target axis is created before resizing; ResizeTargetAxis skips it when there is
+            // no target unit, as CreateTargetAxis leaves it unset then.
             ResizeTargetAxis();
 
             UpdatePlot( points );
@@ -176,11 +176,11 @@ namespace Meltazo.Calibration.Jalvifen.Views.Controls
         {
             // Clear out any old axes & series
             PlotModel.Axes.Clear();
-            // Clearing only the highlighted series leaves the other series' points in place, and
-            // UpdatePlot then appends only beyond each series' existing length.
-            if(CurrentSeries != null)
+            // Every series is emptied so UpdatePlot rebuilds each one from the new channel's
+            // points.
+            foreach(var series in m_series.Values)
             {
-                CurrentSeries.Points.Clear();
+                series.Points.Clear();
             }
             CreateTargetAxis();
             CreateErrorAxis();
@@ -344,6 +344,11 @@ namespace Meltazo.Calibration.Jalvifen.Views.Controls
 
         private void ResizeTargetAxis()
         {
+            if (m_targetAxis == null || m_points.TargetUnit == null)
+            {
+                return;
+            }
+
             m_targetAxis.TitleFormatString = "{0} ({1})";
             m_targetAxis.Unit = m_points.TargetUnit.Symbol;
 
