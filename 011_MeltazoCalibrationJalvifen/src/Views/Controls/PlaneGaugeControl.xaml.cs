@@ -67,7 +67,7 @@ namespace Meltazo.Calibration.Jalvifen.Views.Controls
 
 		    var height1 = -diff;
 
-            if (!double.IsNaN(diff))
+            if (!double.IsNaN(width))
 		    {
                 // Whichever half lies on the far side of the chord from the centre needs the large
                 // arc, so the two flags are always opposite.
