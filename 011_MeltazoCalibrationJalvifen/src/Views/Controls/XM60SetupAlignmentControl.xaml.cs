@@ -143,7 +143,7 @@ namespace Meltazo.Calibration.Jalvifen.Views.Controls
         /// </summary>
         private static void OnAlignedChanged(DependencyObject sender, DependencyPropertyChangedEventArgs e)
         {
-            ((XM60SetupAlignmentControl)sender).Aligned = (bool)e.NewValue;
+            ((XM60SetupAlignmentControl)sender).SetCurrentValue(AlignedProperty, (bool)e.NewValue);
         }
 
         public XM60SetupAlignmentControl()
@@ -154,6 +154,12 @@ namespace Meltazo.Calibration.Jalvifen.Views.Controls
             // readings between frames cost only one update. The static Rendering event keeps a
             // reference to this control until the handler is removed.
             CompositionTarget.Rendering += new EventHandler(this.RenderFrame);
+            this.Loaded += (s, args) =>
+            {
+                CompositionTarget.Rendering -= this.RenderFrame;
+                CompositionTarget.Rendering += this.RenderFrame;
+            };
+            this.Unloaded += (s, args) => CompositionTarget.Rendering -= this.RenderFrame;
             // The transform is created once and only its X and Y change on each frame, so no new
             // object is made per frame.
             redCircle.RenderTransform = this.m_ellipseTranslateTransform;
