@@ -58,6 +58,8 @@ namespace Meltazo.Calibration.Jalvifen.Views.Controls
 
             yawControl.ReceiverYaw = (double)e.NewValue;
             // Sets the display angle after the setter so the limited value wins over the raw one.
+            if (Double.IsNaN((double)e.NewValue))
+                return;
             yawControl.YawRotation.Angle = ConvertToDisplayAngle((double)e.NewValue);
             yawControl.ImageYawRotation.Angle = ConvertToDisplayAngle((double)e.NewValue);
         }
