@@ -21,14 +21,19 @@ namespace Meltazo.Calibration.Jalvifen.Views.Converters
 		{
 			Guard.ArgumentNotNull (values, nameof (values));
 
+			if (!(values[0] is Measurement) || !(values[1] is int))
+			{
+				return DependencyProperty.UnsetValue;
+			}
+
 			Measurement reading = (Measurement)values[0];
 		    int resolution = default(int);
-            // A direct cast, so an unset or non-int second binding throws here.
+            // The type of the second binding was checked above.
             resolution = (int)values[1];
 
             string formattedReading = string.Empty;
 
-            // Checked after the casts, so a bad values[1] throws even for an empty reading.
+            // An empty reading gives the unset value.
             if (reading == Measurement.Null)
 			{
 				return DependencyProperty.UnsetValue;
