@@ -31,14 +31,13 @@ namespace Meltazo.Calibration.Jalvifen.Views.Converters
       }
 
       var sensor = values[0] as string;
-      // The cast runs before the sensor name is checked, so an unset or non-status second value
-      // throws even when the name is null.
-      var status = (CalibrationStatus)values[1];
-
-      if (sensor == null)
+      // An unset or non-status second value, or a missing sensor name, shows no icon.
+      if (sensor == null || !(values[1] is CalibrationStatus))
       {
         return null;
       }
+
+      var status = (CalibrationStatus)values[1];
 
       // Names are matched case-sensitively; any other sensor gets no icon. All numbered material
       // temperature sensors share one icon set.
