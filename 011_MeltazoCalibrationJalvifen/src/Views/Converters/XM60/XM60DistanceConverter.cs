@@ -22,8 +22,13 @@ namespace Meltazo.Calibration.Jalvifen.Views.Converters.XM60
                 return Binding.DoNothing;
             }
 
-            // Expects values[0] to be a Measurement and values[1] a bool; any other shape throws
-            // on the cast.
+            // Expects values[0] to be a Measurement and values[1] a bool; while either is not yet
+            // resolved, UnsetValue is returned.
+            if (!(values[0] is Measurement) || !(values[1] is bool))
+            {
+                return DependencyProperty.UnsetValue;
+            }
+
             Measurement measuredDistance = (Measurement)values[0];
             bool isCalibrated = (bool)values[1];
             string displayString = string.Empty;
