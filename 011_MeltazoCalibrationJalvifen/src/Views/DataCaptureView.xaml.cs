@@ -115,7 +115,8 @@ namespace Meltazo.Calibration.Jalvifen.Views
                 var lastMeasuredTargetIndex = m_viewModel.NextTargetIndex - 1;
                 if (lastMeasuredTargetIndex >= 0 && 
                     lastMeasuredTargetIndex > FirstVisible
-                    && LastVisible > 0 && lastMeasuredTargetIndex < LastVisible)
+                    && LastVisible > 0 && lastMeasuredTargetIndex < LastVisible
+                    && lastMeasuredTargetIndex + 1 < m_dataGrid.Items.Count)
                 {
                     // Scrolls to the next target, one row past the last measured one. Only scrolls
                     // while the last measured row is inside the known visible range, so a user who
@@ -231,6 +232,12 @@ namespace Meltazo.Calibration.Jalvifen.Views
             // Arrow keys are taken over here; any other key falls through to the grid's normal
             // handling.
             e.Handled = true;
+
+            if (m_dataGrid.CurrentColumn == null)
+            {
+                e.Handled = false;
+                return;
+            }
 
             // Up and Down move between columns and Left and Right between rows, so the grid is
             // navigated as if turned on its side.
