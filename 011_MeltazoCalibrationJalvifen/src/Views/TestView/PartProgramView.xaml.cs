@@ -46,9 +46,8 @@ namespace Meltazo.Calibration.Jalvifen.Views.TestView
 
         private void HandleException(object sender, ValidationErrorEventArgs e)
         {
-            // Only errors raised by a thrown exception are counted. The validation rules here
-            // report failures without an exception, so those failures never change the count.
-            if (e.Error.Exception != null)
+            // Every validation error is counted, whether or not it was raised by a thrown exception.
+            if (e.Error != null)
             {
                 if (e.Action == ValidationErrorEventAction.Added)
                 {
