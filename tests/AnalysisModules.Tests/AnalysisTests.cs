@@ -210,5 +210,32 @@ namespace AnalysisModules.Tests
             Assert.Equal(3 * 1.73, Feature(s, "MaxRepeatabilityRange").Value.ToUnit(Micrometres).Quantity, 9);
             Assert.Equal(3, s.SummaryStatistics.Count);
         }
+
+        [Fact]
+        public void TemplateAnalysesCountOnlyTheReadingsOfTheirLastCall()
+        {
+            // The VDI 2617 and ISO 10360 templates analysed twice on one instance: the second call
+            // gives the first call's count and mean percentage, not their sum.
+            var vdi = new Meltazo.Calibration.Valrevia.Analysis.Vdi2617.Analysis.TemplateAnalysisService
+            {
+                Ap = 2, Kp = 0.01, Bp = 10, OriginPosition = 0,
+                MeasurementUnit = Micrometres, TargetUnit = Units.FindUnit("millimetres", "UT_LENGTH")
+            };
+            vdi.Analyse(Interleaved(Create()), Channel);
+            vdi.Analyse(Interleaved(Create()), Channel);
+            Assert.Equal(1, vdi.TotalPointsOutside);
+            Assert.Equal(8.333, Math.Round(vdi.PercentageMeanOut, 3));
+
+            var iso = new Meltazo.Calibration.Analysis.Iso10360.Iso10360_GraphAnalysis
+            {
+                Ap = 2, Kp = 0.01, Bp = 10, OriginPosition = 0,
+                MeasurementUnit = Micrometres, TargetUnit = Units.FindUnit("millimetres", "UT_LENGTH")
+            };
+            iso.Analyse(Interleaved(Create()), Channel);
+            int first = iso.TotalOut;
+            iso.Analyse(Interleaved(Create()), Channel);
+            Assert.NotEqual(0, first);
+            Assert.Equal(first, iso.TotalOut);
+        }
     }
 }

@@ -265,6 +265,7 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617.Analysis
             m_maxOut = int.MinValue;
             m_minOut = int.MaxValue;
             m_outPositionStatuses = new Dictionary<string, List<bool>>();
+            this.TotalPointsOutside = 0;
 
             decimal tmpTemplateValue;
             decimal devSign;
@@ -310,8 +311,8 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617.Analysis
                     }
                 }
 
-                // TotalPointsOutside is never reset here, so calling Analyse repeatedly on one
-                // instance adds onto the earlier total.
+                // TotalPointsOutside is reset at the start of this method, so each Analyse call
+                // on one instance counts only its own readings.
                 this.TotalPointsOutside += numberOfPointsOutside;
                 m_minOut = Math.Min(m_minOut, numberOfPointsOutside);
                 m_maxOut = Math.Max(m_maxOut, numberOfPointsOutside);
