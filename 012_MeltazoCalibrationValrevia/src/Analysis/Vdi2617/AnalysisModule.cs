@@ -290,8 +290,7 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617
 
             m_test = test;
             // For straightness channels, slope removal runs on a clone so that the caller's test
-            // document is not detrended. Note that the analysis further down uses m_test rather
-            // than processedTest.
+            // document is not detrended. The analysis further down uses processedTest.
             if (ChannelLibrary.IsStraightnessChannel(channelName))
             {
                 processedTest = m_test.Clone() as AnalysisTestDocument;
@@ -304,7 +303,7 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617
 
             int dummy, tolDummy;
             var analyser = new AnalysisService(m_stringService);
-            analyser.Analyse(m_test, channelName);
+            analyser.Analyse(processedTest, channelName);
             analyser.TargetUnit = SettingsManager.Instance.GetLocalTargetUnit(m_test.TestDoc, out tolDummy);
             analyser.MeasurementUnit = SettingsManager.Instance.GetMeasurementUnit(m_test.TestDoc.Channels[channelName], out dummy);
             analyser.UnitService = m_unitService;
