@@ -282,9 +282,8 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
             };
 
             document.CreateHtml(printModel, PrintLayout.Portrait);
-            // The stream that File.Create returns is not closed here, so the file stays open until
-            // that stream is finalised.
-            File.Create(path + "\\Landscape.txt");
+            // The stream that File.Create returns is closed at once, so the file is not left open.
+            File.Create(path + "\\Landscape.txt").Dispose();
         }
         #endregion
 
@@ -563,6 +562,7 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
                 series.Direction = direction;
                 series.StrokeThickness = 1;
                 GraphModel.AddSeries(series);
+                m++;
             }
 
             // Add vdi series
