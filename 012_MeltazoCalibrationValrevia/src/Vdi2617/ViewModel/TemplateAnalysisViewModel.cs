@@ -9,6 +9,7 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
     using System.Globalization;
     using System.IO;
     using System.Linq;
+    using System.Runtime.ExceptionServices;
     using System.Threading;
     using System.Windows;
     using System.Windows.Data;
@@ -714,6 +715,11 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
             // This handler runs after DoWork, so m_templateAnalysis holds the fresh results used
             // by the table and graph below.
             m_loadingProgressViewModel.RequestViewClose = true;
+            if (e.Error != null)
+            {
+                ExceptionDispatchInfo.Capture(e.Error).Throw();
+            }
+
             // PopulateCharacteristicValues builds a new list without the worst-position entry, so
             // that entry only reappears after another search.
             PopulateCharacteristicValues();
