@@ -187,7 +187,11 @@ namespace Meltazo.Calibration.Valrevia
             // Each repository is registered under its full type name, so several can coexist
             // without replacing one another.
             Container.RegisterType(typeof(ITestRepository), type, type.FullName);
-            m_repositoryAdded = true;
+            if (isActiveTestRepository)
+            {
+                Container.RegisterType(typeof(ITestRepository), type, null, new ContainerControlledLifetimeManager());
+                m_repositoryAdded = true;
+            }
         }
 
         private void ScanAndRegisterAnalysisModules()
@@ -337,7 +341,10 @@ namespace Meltazo.Calibration.Valrevia
 
         private void VerifyAndRegisterRepository(Type type, Assembly assembly)
         {
-            RegisterRepository(type, assembly, false);
+            bool isActive = string.IsNullOrEmpty(m_testRepositoryRequested)
+                || string.Equals(type.FullName, m_testRepositoryRequested, StringComparison.OrdinalIgnoreCase)
+                || string.Equals(type.Name, m_testRepositoryRequested, StringComparison.OrdinalIgnoreCase);
+            RegisterRepository(type, assembly, isActive);
         }
 
         private void VerifyInterfaces(Type type, Assembly assembly)
@@ -346,7 +353,7 @@ namespace Meltazo.Calibration.Valrevia
 
             foreach (Type itype in interfaces)
             {
-                if (!type.IsInterface)
+                if (!type.IsInterface && !type.IsAbstract)
                 {
                     // Interfaces are compared by simple name only, so any interface with the same
                     // name in another namespace also matches.
