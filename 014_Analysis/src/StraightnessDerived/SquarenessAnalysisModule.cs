@@ -291,7 +291,7 @@ namespace StraightnessDerived
         /// </summary>
         private void OnSettingsChanged(SettingsModelPayload obj)
         {
-            if (obj.SettingsKey.Contains("Prism"))
+            if (obj.SettingsKey.Contains("Prism") && m_viewModel.Test1 != null && m_viewModel.Test2 != null)
             {
                 PerformSquarenessAnalysis(m_viewModel);
             }
