@@ -564,8 +564,8 @@ namespace Meltazo.Calibration.Analysis.Iso10360 {
             m_percentageOutAtRefPos = (double)OutAtRefPosition / (double)m_numberOfRuns * 100;
             m_percentageOutAtWorstPos = (double)m_maxOut / (double)m_numberOfRuns * 100;
             m_percentageBestOut = (double)m_minOut / (double)m_numberOfRuns * 100;
-            // m_totalOut keeps growing across calls, because FindTotalMeasurementsOutsideTemplate
-            // adds to it and nothing sets it back to zero.
+            // m_totalOut holds only this call's count, because FindTotalMeasurementsOutsideTemplate
+            // sets it back to zero before adding to it.
             m_percentageMeanOout = (double)this.m_totalOut / (double)(this.m_numberOfRuns * m_numberOfTargets) * 100;
         }
 
@@ -741,6 +741,7 @@ namespace Meltazo.Calibration.Analysis.Iso10360 {
             // targets they stay at int.MinValue and int.MaxValue.
             m_maxOut = int.MinValue;
             m_minOut = int.MaxValue;
+            m_totalOut = 0;
             m_outPositionStatuses = new Dictionary<string, List<bool>>();
             
             for (pp = 0; pp < m_numberOfTargets; pp++)
