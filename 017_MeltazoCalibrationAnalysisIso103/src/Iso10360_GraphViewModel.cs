@@ -6,6 +6,7 @@ using System.ComponentModel;
 using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Runtime.ExceptionServices;
 using System.Windows.Data;
 using System.Windows.Input;
 using Meltazo.Calibration.Analysis.Iso10360.Printing;
@@ -668,6 +669,11 @@ namespace Meltazo.Calibration.Analysis.Iso10360
         private void BgWorker_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
             m_loadingProgressViewModel.RequestViewClose = true;
+
+            if (e.Error != null)
+            {
+                ExceptionDispatchInfo.Capture(e.Error).Throw();
+            }
 
             PopulateTargetsList();
             PlotGrpah();
