@@ -316,8 +316,8 @@ namespace Meltazo.Calibration.Analysis.Iso10360
         }
 
         /// <summary>
-        /// Every entry overwrites the result, so the value of the last comment is returned whatever
-        /// its key. With no comments the result is an empty string.
+        /// A test-notes entry is returned when present; otherwise every entry overwrites the result,
+        /// so the value of the last comment is returned. With no comments the result is an empty string.
         /// </summary>
         private string GetTestComments(ITestDocument test)
         {
@@ -327,6 +327,7 @@ namespace Meltazo.Calibration.Analysis.Iso10360
                 if (("_" + entry.Key.ToLower()).Equals("_testnotes"))
                 {
                     comment = entry.Value;                  
+                    break;
                 }
                 else
                 {
