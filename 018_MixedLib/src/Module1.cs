@@ -2269,7 +2269,7 @@ internal partial class Module1
                         {
                             // If the large growth fails, a smaller reallocation is tried before
                             // giving up.
-                            System.IntPtr tmpptr = new System.IntPtr((int)(*__pexit_list_size * 4 + 8));
+                            System.IntPtr tmpptr = new System.IntPtr((int)((*__pexit_list_size + 4) * 4));
                             System.IntPtr tmpold = new System.IntPtr(_First);
                             System.IntPtr tmpret = System.Runtime.InteropServices.Marshal.ReAllocHGlobal(tmpold, tmpptr);
                             _Last = (delegate*<void>*)((byte*)tmpret.ToPointer() + ((byte*)_Last - (byte*)_First));
