@@ -47,12 +47,12 @@ namespace CustomMBA
         /// </value>
         public bool IsCancelled
         {
-            // The registration view exists before the progress view, so a missing registration
-            // view means nothing could have been cancelled yet.
+            // Without a registration view (repair or uninstall), only the progress view can
+            // carry a cancel.
             get
             {
                 if (m_registrationVm == null)
-                    return false;
+                    return m_progressVm != null && m_progressVm.IsCanceled;
 
                 if (m_progressVm == null)
                     return m_registrationVm.IsCancelled;
@@ -470,7 +470,8 @@ namespace CustomMBA
                 m_cacheProgress = 100;
                 // Cache and execute each count 0 to 100 and are averaged; a Layout only caches, so
                 // cache progress alone is used. Example: cache 100 and execute 40 gives 70.
-                m_progressVm.Progress = (m_cacheProgress + m_executeProgress) / ((m_model.Action == LaunchAction.Layout) ? 1 : 2);
+                if (m_progressVm != null)
+                    m_progressVm.Progress = (m_cacheProgress + m_executeProgress) / ((m_model.Action == LaunchAction.Layout) ? 1 : 2);
             }
         }
 
@@ -479,7 +480,8 @@ namespace CustomMBA
             lock (this)
             {
                 m_cacheProgress = e.OverallPercentage;
-                m_progressVm.Progress = (m_cacheProgress + m_executeProgress) / ((m_model.Action == LaunchAction.Layout) ? 1 : 2);
+                if (m_progressVm != null)
+                    m_progressVm.Progress = (m_cacheProgress + m_executeProgress) / ((m_model.Action == LaunchAction.Layout) ? 1 : 2);
                 e.Result = IsCancelled ? BootstrapperResult.Cancel : BootstrapperResult.Ok;
             }
         }
@@ -490,12 +492,14 @@ namespace CustomMBA
             {
                 m_executeProgress = e.OverallPercentage;
                 // Always halved here, since Layout raises no execute progress.
-                m_progressVm.Progress = (m_cacheProgress + m_executeProgress) / 2;
+                int overallProgress = (m_cacheProgress + m_executeProgress) / 2;
+                if (m_progressVm != null)
+                    m_progressVm.Progress = overallProgress;
                 if (this.Command.Display == Display.Embedded)
                 {
                     // In embedded mode the parent process receives both this package's and the
                     // overall percentage.
-                    this.Engine.SendEmbeddedProgress(e.ProgressPercentage, m_progressVm.Progress);
+                    this.Engine.SendEmbeddedProgress(e.ProgressPercentage, overallProgress);
                 }
 
                 // Returning Cancel from a progress callback is how a user cancel reaches the
@@ -508,7 +512,8 @@ namespace CustomMBA
         {
             lock (this)
             {
-                m_progressVm.Title = e.Message;
+                if (m_progressVm != null)
+                    m_progressVm.Title = e.Message;
                 e.Result = IsCancelled ? BootstrapperResult.Cancel : BootstrapperResult.Ok;
             }
         }
@@ -546,6 +551,16 @@ namespace CustomMBA
                 }
             }
 
+            // Without a window there is no view to show, so the requested action is planned directly.
+            if (this.Command.Display != Display.Passive && this.Command.Display != Display.Full)
+            {
+                Engine.Log(LogLevel.Verbose, "Invoking automatic plan without a window");
+                if (this.Command.Action == LaunchAction.Install)
+                    PlanMsiFeature += CustomBA_PlanMsiFeature;
+                Engine.Plan(this.Command.Action);
+                return;
+            }
+
             this.ShowFirstScreen();
         }
 
@@ -564,7 +579,7 @@ namespace CustomMBA
                 m_bootstrapperDispatcher.BeginInvoke(new Action(() =>
                 {
                     Engine.Log(LogLevel.Verbose, "Programatically restarting..");
-                    MsgBoxResult result = MsgBox.Show(m_shell, Resources.MB_RestartSystemNotice, Resources.MB_Restart);
+                    MsgBoxResult result = MsgBox.Show(m_shell, Resources.MB_RestartSystemNotice, Resources.MB_Restart, MessageBoxButton.OKCancel);
                     if (result == MsgBoxResult.OK)
                     {
                         // Restart is requested only when the user agrees; otherwise the window
