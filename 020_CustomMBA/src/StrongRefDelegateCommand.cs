@@ -14,6 +14,7 @@ namespace CustomMBA
         private Func<object, bool> m_canExecuteMethod;
         private Action<object> m_executeMethod;
         private SynchronizationContext m_clientContext;
+        private EventHandler m_requeryHandler;
 
         public StrongRefDelegateCommand(Action executeMethod) : this(executeMethod, () => true) { }
 
@@ -33,7 +34,8 @@ namespace CustomMBA
             m_clientContext = SynchronizationContext.Current ?? new SynchronizationContext();
             // Re-raises on every WPF requery, so bound controls refresh their enabled state
             // without explicit calls.
-            CommandManager.RequerySuggested += (s, e) => RaiseCanExecuteChanged();
+            m_requeryHandler = (s, e) => RaiseCanExecuteChanged();
+            CommandManager.RequerySuggested += m_requeryHandler;
         }
 
         public bool CanExecute(object parameter)
