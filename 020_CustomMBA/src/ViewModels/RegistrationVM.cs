@@ -415,8 +415,16 @@ namespace CustomMBA.ViewModels
   {
     CultureInfo info = CultureInfo.CurrentUICulture;
     // SetCurrentCountry looks up the region by LCID; a culture with no region, e.g. a neutral one,
-    // throws here.
-    RegionInfo ri = new RegionInfo(new CultureInfo(info.Name,false).LCID);                  
+    // leaves no country pre-selected.
+    RegionInfo ri;
+    try
+    {
+      ri = new RegionInfo(new CultureInfo(info.Name,false).LCID);
+    }
+    catch (ArgumentException)
+    {
+      return;
+    }
     KeyValuePair<string, string> c = new KeyValuePair<string, string>
       (ri.EnglishName.ToString(),ri.DisplayName.ToString());
     
