@@ -11,13 +11,13 @@ namespace Vallerix.Cmm.Server.Interface
         double i2;
         double j2;
         double k2;
-        public double I1 { get; set; }
-        public double J1 { get; set; }
-        public double K1 { get; set; }
-        public bool HasOrientationVector { get; set; }
-        public double I2 { get; set; }
-        public double J2 { get; set; }
-        public double K2 { get; set; }
+        public double I1 { get { return i1; } set { i1 = value; } }
+        public double J1 { get { return j1; } set { j1 = value; } }
+        public double K1 { get { return k1; } set { k1 = value; } }
+        public bool HasOrientationVector { get { return hasOrientationVector; } set { hasOrientationVector = value; } }
+        public double I2 { get { return i2; } set { i2 = value; } }
+        public double J2 { get { return j2; } set { j2 = value; } }
+        public double K2 { get { return k2; } set { k2 = value; } }
 
         public AlignmentCommand(int tgNum) : base(tgNum, tagIdType.CommandTag, commandNameType.Alignment)
         {
