@@ -93,6 +93,7 @@ namespace Vallerix.Cmm.Server.Interface
                     return 14;
             }
             // Values are taken from their item positions, so the order is i1, j1, k1, i2, j2, k2.
+            toolType = (otherKeyType)argKeywords[0].Item1;
             i1 = argDoubles[4];
             j1 = argDoubles[6];
             k1 = argDoubles[8];
