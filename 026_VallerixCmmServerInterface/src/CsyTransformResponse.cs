@@ -22,6 +22,8 @@ namespace Vallerix.Cmm.Server.Interface
         {
             if (((XYZResponse)a) != ((XYZResponse)b))
                 return false;
+            if ((object)a == null || (object)b == null)
+                return ((object)a == (object)b);
             return (a.getContext() == b.getContext());
         }
 
