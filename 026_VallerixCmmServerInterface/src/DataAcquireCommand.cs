@@ -281,8 +281,9 @@ namespace Vallerix.Cmm.Server.Interface
         /// Checks items by position. Index 0 is a string, 2 a DataAcquireType keyword, 4 a string
         /// and 6 the point count N. Points start at 8, with 18 items per point (nine values, each
         /// followed by a separator), and the speed comes at 8 + 18N. Returns 0, 75 for fewer than 7
-        /// items, 14 for a wrong item and 17 for an item past the speed. Type, N and the arrays are
-        /// written as parsing goes, so a failed call leaves them partly changed.
+        /// items or a list that ends before the speed, 14 for a wrong item and 17 for an item past
+        /// the speed. Type, N and the arrays are written as parsing goes, so a failed call leaves
+        /// them partly changed.
         /// </summary>
         public override int CheckArguments(int argCount, double[] argDoubles, Tuple<int, Type>[] argKeywords,
             int argSize, String[] argStrings, argItemType[] argTypes)
@@ -432,6 +433,10 @@ namespace Vallerix.Cmm.Server.Interface
                     return 2 + 15; //Invalid Command length
                 }
 
+            }
+            if (argCount < 9 + (N * 18))
+            {
+                return 75; //too few variables
             }
             // The names are copied only after every item has passed.
             acqName = argStrings[0];

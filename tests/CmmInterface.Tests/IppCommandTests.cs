@@ -105,6 +105,16 @@ namespace CmmInterface.Tests
         }
 
         [Fact]
+        public void DataAcquireNeedsEveryPointAndTheSpeed()
+        {
+            Assert.Equal(0, Check(new DataAcquireCommand(9), "\"a\", SingleShot, \"s\", 1, 1, 2, 3, 0, 0, 1, 0, 0, 0, 10"));
+            // A list that ends after the point count or within the points is refused, rather than
+            // run with zeroed points.
+            Assert.Equal((int)parserCmdErrorId.TOO_FEW_ARGUMENTS, Check(new DataAcquireCommand(9), "\"a\", SingleShot, \"s\", 2"));
+            Assert.Equal((int)parserCmdErrorId.TOO_FEW_ARGUMENTS, Check(new DataAcquireCommand(9), "\"a\", SingleShot, \"s\", 1, 1, 2, 3"));
+        }
+
+        [Fact]
         public void ErrorClassesOverrideTheTableEntry()
         {
             IppError e = new Error0002();
