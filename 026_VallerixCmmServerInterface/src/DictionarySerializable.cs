@@ -14,7 +14,7 @@ namespace Vallerix.Cmm.Server.Interface
     public class DictionarySerializable<TKey, TValue> : IXmlSerializable
     {
         /// <summary>
-        /// The data and keys collections must always hold the same keys; only Add adds to both.
+        /// The data and keys collections must always hold the same keys; Add and the indexer add to both.
         /// </summary>
         Dictionary<TKey, TValue> data = new Dictionary<TKey, TValue>();
         List<TKey> keys = new List<TKey>();
@@ -41,9 +41,9 @@ namespace Vallerix.Cmm.Server.Interface
         public TValue this[TKey key] 
         {
             get { return data[key]; }
-            // The indexer setter writes data only; setting a new key through it leaves it out of
+            // The indexer setter also appends a new key to the order list, so it shows in
             // Keys, Values and WriteXml.
-            set { data[key] = value; }
+            set { if (!data.ContainsKey(key)) keys.Add(key); data[key] = value; }
         }
  
         public void Add(TKey key, TValue value)
