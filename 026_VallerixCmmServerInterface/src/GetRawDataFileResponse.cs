@@ -23,6 +23,8 @@ namespace Vallerix.Cmm.Server.Interface
 		{
 			if (((Response)a) != ((Response)b))
 				return false;
+			if ((object)a == null || (object)b == null)
+				return (object)a == (object)b;
 			return (a.getAcqUrl() == b.getAcqUrl());
 		}
 
