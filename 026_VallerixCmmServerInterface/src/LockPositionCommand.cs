@@ -126,7 +126,7 @@ namespace Vallerix.Cmm.Server.Interface
                     return 9;
                 }
                 // Items must be separated by commas; only the last item may omit one (code 16).
-                if (argTypes[i + 3] != argItemType.ARGCOMMA && i + 3 != argCount -1)
+                if (i + 3 != argCount && argTypes[i + 3] != argItemType.ARGCOMMA)
                 {
                     return 16;
                 }
