@@ -201,7 +201,7 @@ namespace Vallerix.Cmm.Server.Interface
                 {
                     // After ")" a type-0 separator is allowed only when another group follows it.
                     // "X ( ) ," with nothing after gives 14.
-                    if (((argTypes[j1 + 1] != argItemType.ARGPARENOPN)
+                    if (((j1 + 2 >= argCount) || (argTypes[j1 + 1] != argItemType.ARGPARENOPN)
                         || (argTypes[j1 + 2] != argItemType.ARGPARENCLS)
                         || (((j1 + 3 < argCount) && (argTypes[j1 + 3] != 0)))
                         || (((j1 + 3 < argCount) && ((j1 + 4) == argCount)))))
@@ -256,7 +256,7 @@ namespace Vallerix.Cmm.Server.Interface
                 {
                     // Same shape check as a plain group, offset by the ".keyword" pair. An
                     // incomplete tool group, or a separator with nothing after it, gives 14.
-                    if ((j1 + 3 >= argCount) || (argTypes[j1 + 1] != argItemType.ARGDOT) || (argTypes[j1 + 2] != argItemType.ARGKEYWORD) || (argTypes[j1 + 3] != argItemType.ARGPARENOPN)
+                    if ((j1 + 4 >= argCount) || (argTypes[j1 + 1] != argItemType.ARGDOT) || (argTypes[j1 + 2] != argItemType.ARGKEYWORD) || (argTypes[j1 + 3] != argItemType.ARGPARENOPN)
                         || (argTypes[j1 + 4] != argItemType.ARGPARENCLS) || ((j1 + 5 < argCount) && (argTypes[j1 + 5] != 0))
                         || ((j1 + 5 < argCount) && ((j1 + 6) == argCount)))
                     {
