@@ -127,8 +127,7 @@ namespace Vallerix.Cmm.Server.Interface
 
         /// <summary>
         /// Parentheses are added only when there is at least one key, e.g. "HW.Name(\"abc\")"; with
-        /// no keys just the data is returned. Keys must not be null here, because Count is read
-        /// directly.
+        /// no keys just the data is returned. Null keys are treated like an empty key list.
         /// </summary>
         public override String ToString()
         {
@@ -136,14 +135,14 @@ namespace Vallerix.Cmm.Server.Interface
 
             s = KeysToString();
             
-            if (keys.Count > 0)
+            if (keys != null && keys.Count > 0)
             {
                 s += "(";
             }
             
             s += DataToString();
 
-            if (keys.Count > 0)
+            if (keys != null && keys.Count > 0)
             {
                 s += ")";
             }
@@ -243,8 +242,17 @@ namespace Vallerix.Cmm.Server.Interface
             {        
                  for (int i = 0; i < a.Count; i++)
                 {
-                    // A null item in either list throws here, because GetType is called on it. An
+                    // A null item matches only another null item. An
                     // Int32 and a Double holding the same number count as different.
+                    if (a[i] == null || b[i] == null)
+                    {
+                        if (a[i] != b[i])
+                        {
+                            areEqual = false;
+                            break;
+                        }
+                        continue;
+                    }
                     if (a[i].GetType() != b[i].GetType())
                     {
                         areEqual = false;
