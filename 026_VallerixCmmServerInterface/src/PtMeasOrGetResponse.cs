@@ -25,6 +25,8 @@ namespace Vallerix.Cmm.Server.Interface
         {
             if (((XYZResponse)a) != ((XYZResponse)b))
                 return false;
+            if ((object)a == null || (object)b == null)
+                return (object)a == (object)b;
             // The ER value and IJK values are compared even when their flags are false. Two
             // replies that print the same text can still be unequal.
             return a.getHasER() == b.getHasER() &&
