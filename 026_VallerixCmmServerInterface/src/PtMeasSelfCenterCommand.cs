@@ -41,28 +41,28 @@ namespace Vallerix.Cmm.Server.Interface
                                 {
                                     return 61;
                                 }
-                                hasX = true;
+                                hasX = HasX = true;
                                 break;
                             case targetPosType.Y:
                                 if (hasY)
                                 {
                                     return 64;
                                 }
-                                hasY = true;
+                                hasY = HasY = true;
                                 break;
                             case targetPosType.Z:
                                 if (hasZ)
                                 {
                                     return 66;
                                 }
-                                hasZ = true;
+                                hasZ = HasZ = true;
                                 break;
                             case targetPosType.IJK:
                                 if (hasIJK)
                                 {
                                     return 36;
                                 }
-                                hasIJK = true;
+                                hasIJK = HasIJK = true;
                                 break;
                             default:
                                 return 23;
