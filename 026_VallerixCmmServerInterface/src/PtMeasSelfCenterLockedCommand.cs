@@ -11,11 +11,11 @@ namespace Vallerix.Cmm.Server.Interface
         bool hasIJK;
         bool hasLMN;
 
-        public bool HasX { get; set; }
-        public bool HasY { get; set; }
-        public bool HasZ { get; set; }
-        public bool HasIJK { get; set; }
-        public bool HasLMN { get; set; }
+        public bool HasX { get { return hasX; } set { hasX = value; } }
+        public bool HasY { get { return hasY; } set { hasY = value; } }
+        public bool HasZ { get { return hasZ; } set { hasZ = value; } }
+        public bool HasIJK { get { return hasIJK; } set { hasIJK = value; } }
+        public bool HasLMN { get { return hasLMN; } set { hasLMN = value; } }
 
         public PtMeasSelfCenterLockedCommand(int tgNum) : base(tgNum, tagIdType.CommandTag, commandNameType.PtMeasSelfCenterLocked)
         {
