@@ -23,23 +23,23 @@ namespace Vallerix.Cmm.Server.Interface
         double h;
         double dr;
         double dh;
-        public double I { get; set; }
-        public double J { get; set; }
-        public double K { get; set; }
-        public double L { get; set; }
-        public double M { get; set; }
-        public double N { get; set; }
-        public double R { get; set; }
-        public double H { get; set; }
-        public double Dr { get; set; }
-        public double Dh { get; set; }
-        public bool HasArguments { get; set; }
-        public string RoiName { get; set; }
-        public regionInclusionType Inclusion { get; set; }
-        public featureType RoiType { get; set; }
-        public double[] X { get; set; }
-        public double[] Y { get; set; }
-        public double[] Z { get; set; }
+        public double I { get { return i; } set { i = value; } }
+        public double J { get { return j; } set { j = value; } }
+        public double K { get { return k; } set { k = value; } }
+        public double L { get { return l; } set { l = value; } }
+        public double M { get { return m; } set { m = value; } }
+        public double N { get { return n; } set { n = value; } }
+        public double R { get { return r; } set { r = value; } }
+        public double H { get { return h; } set { h = value; } }
+        public double Dr { get { return dr; } set { dr = value; } }
+        public double Dh { get { return dh; } set { dh = value; } }
+        public bool HasArguments { get { return hasArguments; } set { hasArguments = value; } }
+        public string RoiName { get { return roiName; } set { roiName = value; } }
+        public regionInclusionType Inclusion { get { return inclusion; } set { inclusion = value; } }
+        public featureType RoiType { get { return roiType; } set { roiType = value; } }
+        public double[] X { get { return x; } set { x = value; } }
+        public double[] Y { get { return y; } set { y = value; } }
+        public double[] Z { get { return z; } set { z = value; } }
 
         private Dictionary<featureType,int> featureArgSize =  new Dictionary<featureType, int> { 
                         { featureType.Cylinder, 11 },
@@ -84,6 +84,7 @@ namespace Vallerix.Cmm.Server.Interface
 
             roiName = argStrings[0];
             inclusion = (regionInclusionType)argKeywords[argCount - 1].Item1;
+            roiType = (featureType)argKeywords[2].Item1;
 
             int count = 0;
             int halfArgNum;
@@ -125,7 +126,7 @@ namespace Vallerix.Cmm.Server.Interface
                                 }
                                 break;
                             default:
-                                tmpDoubles[tmpIndex] = argDoubles[i];
+                                tmpDoubles[tmpIndex++] = argDoubles[i];
                                 break;
                         }
                     }
@@ -144,16 +145,16 @@ namespace Vallerix.Cmm.Server.Interface
             }
             else
             {
-                if (tmpIndex < 2)
+                if (tmpIndex <= 2)
                 {
                     dr = tmpDoubles[0];
                     dh = tmpDoubles[1];
                 }
                 else
                 {
-                    x[0] = tmpDoubles[0];
-                    y[0] = tmpDoubles[1];
-                    z[0] = tmpDoubles[2];
+                    x = new double[] { tmpDoubles[0] };
+                    y = new double[] { tmpDoubles[1] };
+                    z = new double[] { tmpDoubles[2] };
                     i = tmpDoubles[3];
                     j = tmpDoubles[4];
                     k = tmpDoubles[5];
