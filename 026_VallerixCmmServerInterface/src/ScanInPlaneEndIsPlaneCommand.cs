@@ -267,7 +267,7 @@ namespace Vallerix.Cmm.Server.Interface
 		#region Check for correctness of arguments
 		public override int CheckArguments(int argCount, double[] argDoubles, Tuple<int, Type>[] argKeywords, int argSize, string[] argStrings, argItemType[] argTypes)
 		{
-			// The parser produces alternating entries: a value, then a separator keyword. So value
+			// The parser produces alternating entries: a value, then a separator. So value
 			// k sits at index 2k, and 45 entries hold 23 values.
 			if (argCount != 45)
 				return ReportNode.ERR_COMMAND_COULD_NOT_BE_PARSED;
@@ -293,7 +293,7 @@ namespace Vallerix.Cmm.Server.Interface
 			// This checks the value/separator alternation for indices 0 to 41.
 			for (int argCountIndex = 0; argCountIndex < 21; argCountIndex++)
 			{
-				if (argTypes[2 * argCountIndex] != argItemType.ARGDOUBLE || argTypes[2 * argCountIndex + 1] != argItemType.ARGKEYWORD)
+				if (argTypes[2 * argCountIndex] != argItemType.ARGDOUBLE || argTypes[2 * argCountIndex + 1] == argItemType.ARGDOUBLE)
 					return ReportNode.ERR_COMMAND_COULD_NOT_BE_PARSED;
 			}
 
@@ -301,6 +301,7 @@ namespace Vallerix.Cmm.Server.Interface
 			sy = argDoubles[2];
 			sz = argDoubles[4];
 			sIJK = new TargetVector(argDoubles[6], argDoubles[8], argDoubles[10]);
+			nIJK = new TargetVector(argDoubles[12], argDoubles[14], argDoubles[16]);
 			dx = argDoubles[18];
 			dy = argDoubles[20];
 			dz = argDoubles[22];
