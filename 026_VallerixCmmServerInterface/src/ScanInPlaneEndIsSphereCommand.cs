@@ -267,7 +267,7 @@ namespace Vallerix.Cmm.Server.Interface
 			// checked on its own below.
 			for (argCountIndex = 0; argCountIndex < argCount / 2; argCountIndex++)
 			{
-				if (argTypes[argCountIndex * 2] != argItemType.ARGDOUBLE || argTypes[argCountIndex * 2 + 1] != argItemType.ARGKEYWORD)
+				if (argTypes[argCountIndex * 2] != argItemType.ARGDOUBLE || argTypes[argCountIndex * 2 + 1] == argItemType.ARGDOUBLE)
 					return ReportNode.ERR_COMMAND_WRONG_ARGUMENT;
 			}
 			if (argTypes[40] != argItemType.ARGDOUBLE)
@@ -292,7 +292,7 @@ namespace Vallerix.Cmm.Server.Interface
 			// code.
 			for (argCountIndex = 0; argCountIndex < 16; argCountIndex++)
 			{
-				if (argTypes[2 * argCountIndex] != argItemType.ARGDOUBLE || argTypes[2 * argCountIndex + 1] != argItemType.ARGKEYWORD)
+				if (argTypes[2 * argCountIndex] != argItemType.ARGDOUBLE || argTypes[2 * argCountIndex + 1] == argItemType.ARGDOUBLE)
 					return ReportNode.ERR_COMMAND_COULD_NOT_BE_PARSED;
 			}
 
@@ -300,6 +300,7 @@ namespace Vallerix.Cmm.Server.Interface
 			sy = argDoubles[2];
 			sz = argDoubles[4];
 			sIJK = new TargetVector(argDoubles[6], argDoubles[8], argDoubles[10]);
+			nIJK = new TargetVector(argDoubles[12], argDoubles[14], argDoubles[16]);
 			dx = argDoubles[18];
 			dy = argDoubles[20];
 			dz = argDoubles[22];
