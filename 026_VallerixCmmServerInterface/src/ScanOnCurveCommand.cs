@@ -12,13 +12,13 @@ namespace Vallerix.Cmm.Server.Interface
         bool rt;
         double[][] data;
         int numData;
-        public bool IsPFormat { get; set; }
-        public bool IsSFormat { get; set; }
-        public int NumData { get; set; }
-        public bool Closed { get; set; }
-        public bool HasRT { get; set; }
-        public bool Rt { get; set; }
-        public double[][] Data { get; set; }
+        public bool IsPFormat { get { return isPFormat; } set { isPFormat = value; } }
+        public bool IsSFormat { get { return isSFormat; } set { isSFormat = value; } }
+        public int NumData { get { return numData; } set { numData = value; } }
+        public bool Closed { get { return closed; } set { closed = value; } }
+        public bool HasRT { get { return hasRT; } set { hasRT = value; } }
+        public bool Rt { get { return rt; } set { rt = value; } }
+        public double[][] Data { get { return data; } set { data = value; } }
 
         public ScanOnCurveCommand(int tgNum) : base(tgNum, tagIdType.CommandTag, commandNameType.ScanOnCurve)
         {
@@ -147,7 +147,7 @@ namespace Vallerix.Cmm.Server.Interface
             {
                 return 14;
             }
-            int pointsInAllArguments = argCount - (nextFormat + 3);
+            int pointsInAllArguments = argCount - (nextFormat + 2);
             int pointsInAllArgumentsWithoutBlanks = pointsInAllArguments / 2;
             if ((pointsInAllArgumentsWithoutBlanks) % numData != 0)
             {
