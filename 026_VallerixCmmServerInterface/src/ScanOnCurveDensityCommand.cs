@@ -8,10 +8,10 @@ namespace Vallerix.Cmm.Server.Interface
         double angle;
         double angleBaseLength;
         bool atNominals;
-        public double Distance { get; set; }
-        public double Angle { get; set; }
-        public double AngleBaseLength { get; set; }
-        public bool AtNominals { get; set; }
+        public double Distance { get { return distance; } set { distance = value; } }
+        public double Angle { get { return angle; } set { angle = value; } }
+        public double AngleBaseLength { get { return angleBaseLength; } set { angleBaseLength = value; } }
+        public bool AtNominals { get { return atNominals; } set { atNominals = value; } }
 
         public ScanOnCurveDensityCommand(int tgNum) : base(tgNum, tagIdType.CommandTag, commandNameType.ScanOnCurveDensity)
         {
