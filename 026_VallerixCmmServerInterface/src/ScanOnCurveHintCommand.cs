@@ -6,8 +6,8 @@ namespace Vallerix.Cmm.Server.Interface
     {
         double deviation;
         double minRadiusOfCurvature;
-        public double Deviation { get; set; }
-        public double MinRadiusOfCurvature { get; set; }
+        public double Deviation { get { return deviation; } set { deviation = value; } }
+        public double MinRadiusOfCurvature { get { return minRadiusOfCurvature; } set { minRadiusOfCurvature = value; } }
 
         public ScanOnCurveHintCommand(int tgNum) : base(tgNum, tagIdType.CommandTag, commandNameType.ScanOnCurveHint)
         {
