@@ -17,19 +17,19 @@ namespace Vallerix.Cmm.Server.Interface
         double sfa;
         double stepW;
         double pitch;
-        public double Cx { get; set; }
-        public double Cy { get; set; }
-        public double Cz { get; set; }
-        public double Sx { get; set; }
-        public double Sy { get; set; }
-        public double Sz { get; set; }
-        public double I { get; set; }
-        public double J { get; set; }
-        public double K { get; set; }
-        public double Delta { get; set; }
-        public double Sfa { get; set; }
-        public double StepW { get; set; }
-        public double Pitch { get; set; }
+        public double Cx { get { return cx; } set { cx = value; } }
+        public double Cy { get { return cy; } set { cy = value; } }
+        public double Cz { get { return cz; } set { cz = value; } }
+        public double Sx { get { return sx; } set { sx = value; } }
+        public double Sy { get { return sy; } set { sy = value; } }
+        public double Sz { get { return sz; } set { sz = value; } }
+        public double I { get { return i; } set { i = value; } }
+        public double J { get { return j; } set { j = value; } }
+        public double K { get { return k; } set { k = value; } }
+        public double Delta { get { return delta; } set { delta = value; } }
+        public double Sfa { get { return sfa; } set { sfa = value; } }
+        public double StepW { get { return stepW; } set { stepW = value; } }
+        public double Pitch { get { return pitch; } set { pitch = value; } }
 
         public ScanOnHelixCommand(int tgNum) : base(tgNum, tagIdType.CommandTag, commandNameType.ScanOnHelix)
         {
