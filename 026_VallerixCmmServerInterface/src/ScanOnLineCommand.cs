@@ -165,7 +165,7 @@ namespace Vallerix.Cmm.Server.Interface
 			// The 9 value/separator pairs cover indices 0 to 17.
 			for (int argCountIndex = 0; argCountIndex < 9; argCountIndex++)
 			{
-				if (argTypes[2 * argCountIndex] != argItemType.ARGDOUBLE || argTypes[2 * argCountIndex + 1] != argItemType.ARGKEYWORD)
+				if (argTypes[2 * argCountIndex] != argItemType.ARGDOUBLE || argTypes[2 * argCountIndex + 1] == argItemType.ARGDOUBLE)
 					return ReportNode.ERR_COMMAND_COULD_NOT_BE_PARSED;
 			}
 
