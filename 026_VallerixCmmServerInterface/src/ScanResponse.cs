@@ -25,12 +25,14 @@ namespace Vallerix.Cmm.Server.Interface
         {
             if (((Response)a) != ((Response)b))
                 return false;
+            if ((object)a == null || (object)b == null)
+                return (object)a == (object)b;
             if (a.getDataSize() == b.getDataSize())
             {
                 double[] datA = a.getData();
                 double[] datB = b.getData();
 
-                for (int i = 0; i < datA.Length; i++)
+                for (int i = 0; i < a.getDataSize(); i++)
                 {
                     if (datA[i] != datB[i])
                         return false;
@@ -62,7 +64,7 @@ namespace Vallerix.Cmm.Server.Interface
                 double[] datA = getData();
                 double[] datB = b.getData();
 
-                for (int i = 0; i < datA.Length; i++)
+                for (int i = 0; i < getDataSize(); i++)
                 {
                     if (datA[i] != datB[i])
                         return false;
@@ -84,7 +86,7 @@ namespace Vallerix.Cmm.Server.Interface
                 double[] datA = getData();
                 double[] datB = b.getData();
 
-                for (int i = 0; i < datA.Length; i++)
+                for (int i = 0; i < getDataSize(); i++)
                 {
                     if (datA[i] != datB[i])
                         return false;
