@@ -37,9 +37,9 @@ namespace Vallerix.Cmm.Server.Interface
                 }
                 index++;
             }
-            distance = argDoubles[2];
-            angle = argDoubles[7];
-            angleBaseLength = argDoubles[12];
+            Distance = argDoubles[2];
+            Angle = argDoubles[7];
+            AngleBaseLength = argDoubles[12];
             return 0;
         }
     }
