@@ -63,10 +63,11 @@ namespace Vallerix.Cmm.Server.Interface
 			if (argCount != 1)
 				return ReportNode.ERR_COMMAND_WRONG_NUMBER_OF_ARGUMENTS;
 			// The single entry must be a keyword. Item1 holds the enum value as an int and Item2
-			// holds the enum's type. The listed systems are stage, workpiece, sheet and basis.
+			// holds the enum's type, the coordinate-system type of the keyword table. The listed
+			// systems are stage, workpiece, sheet and basis.
 			if (argTypes[0] != argItemType.ARGKEYWORD || (argKeywords[0].Item1 != (int)Command.coordSysType.cdStageCsy &&
 				argKeywords[0].Item1 != (int)Command.coordSysType.cdWorkpieceCsy && argKeywords[0].Item1 != (int)Command.coordSysType.cdSheetCsy &&
-				argKeywords[0].Item1 != (int)Command.coordSysType.cdBasisCsy && argKeywords[0].Item2 != typeof(coordSysType)))
+				argKeywords[0].Item1 != (int)Command.coordSysType.cdBasisCsy) || argKeywords[0].Item2 != typeof(global::Vallerix.Cmm.Server.Interface.coordSysType))
 			{
 				return ReportNode.ERR_COMMAND_COULD_NOT_BE_PARSED;
 			}
