@@ -53,7 +53,7 @@ namespace Vallerix.Cmm.Server.Interface
         /// <summary>
         /// Writes E0000 itself. The first three keys are always printed, joined by dots.
         /// </summary>
-        public string getResponseStringT()
+        protected override string getResponseStringT(string tagString)
 		{
 			NumberFormatInfo nfi = NumberFormatInfo.InvariantInfo;
 			string retString = string.Format(nfi, "E0000 # SetProp({0}.{1}.{2}", getKeyString(key1), getKeyString(key2), getKeyString(key3) );
@@ -63,7 +63,7 @@ namespace Vallerix.Cmm.Server.Interface
 			    retString += string.Format(nfi, ".{0}", getKeyString(key4));
             }
 			// The value follows directly in parentheses with 6 decimals, e.g. "(12.500000)".
-			retString += string.Format(nfi, "({0:f6})", propertyValue);
+			retString += string.Format(nfi, "({0:f6}))", propertyValue);
 
 			return retString;
 		}
