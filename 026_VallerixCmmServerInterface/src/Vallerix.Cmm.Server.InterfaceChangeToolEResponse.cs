@@ -38,7 +38,7 @@ namespace Vallerix.Cmm.Server.Interface
         /// The tag prefix is fixed as E0000 rather than built from a tag string. A null tool name
         /// is written as two empty quotes.
         /// </summary>
-        public string getResponseStringT()
+        protected override string getResponseStringT(string tagString)
         {
             return string.Format(NumberFormatInfo.InvariantInfo, "E0000 # ChangeTool({0}{1}{2})", new object[] { '"', this.toolName, '"' });
         }
