@@ -36,6 +36,10 @@ namespace Vallerix.Cmm.Server.Interface
             {
                 return false;
             }
+            if (((object) a == null) || ((object) b == null))
+            {
+                return ((object) a == (object) b);
+            }
             // Doubles are compared with ==, so NaN never equals itself and 0.0 equals -0.0.
             return (((((((a.getHasR() == b.getHasR()) && (a.getHasToolA() == b.getHasToolA())) && (a.getHasToolB() == b.getHasToolB())) && ((a.getHasToolC() == b.getHasToolC()) && (a.getHasX() == b.getHasX()))) && ((a.getHasY() == b.getHasY()) && (a.getHasZ() == b.getHasZ()))) && (((a.getR() == b.getR()) && (a.getToolA() == b.getToolA())) && ((a.getToolB() == b.getToolB()) && (a.getToolC() == b.getToolC())))) && ((a.getX() == b.getX()) && ((a.getY() == b.getY()) && (a.getZ() == b.getZ()))));
         }
