@@ -592,12 +592,13 @@ namespace Vallerix.Cmm.Driver
                                         RemoveEmptyEntries))
                                     {
                                         double vDouble;
-                                        // Unlike the scalar branch, this parse uses the current
-                                        // culture with default styles. In a culture that uses a
-                                        // comma as the decimal mark, the text produced by GetProp
-                                        // parses differently.
+                                        // Like the scalar branch, this parse uses the invariant
+                                        // culture, so the text produced by GetProp parses the
+                                        // same way on any machine.
                                         if (Double.TryParse(
                                             st,
+                                            NumberStyles.Float,
+                                            CultureInfo.InvariantCulture,
                                             out vDouble)
                                             )
                                         {
@@ -716,13 +717,17 @@ namespace Vallerix.Cmm.Driver
                             {
                                 if (value.GetType() == typeof(string))
                                 {
-                                    // Elements are not trimmed, so "a, b" gives "a" and " b". This
-                                    // is exactly what GetProp's ", " joining produces. Empty
-                                    // entries are dropped, so an empty string element written by
-                                    // GetProp does not survive a round trip.
+                                    // Elements are trimmed, so "a, b" gives "a" and "b", matching
+                                    // GetProp's ", " joining. Empty entries are dropped, so an
+                                    // empty string element written by GetProp does not survive a
+                                    // round trip.
                                     string[] vStringArray = ((string)value).Split(
                                         new char[] { ',' }, 
                                         StringSplitOptions.RemoveEmptyEntries);
+                                    for (int i = 0; i < vStringArray.Length; i++)
+                                    {
+                                        vStringArray[i] = vStringArray[i].Trim();
+                                    }
 
                                     value = vStringArray;
                                 }
@@ -1058,9 +1063,9 @@ namespace Vallerix.Cmm.Driver
                                 values = pr.GetValue(this, null) as IList;
                                 if (values != null)
                                 {
-                                    // An empty list is always an error, even when the member's
-                                    // element type is known, because its type is judged from its
-                                    // first element.
+                                    // An empty list is an error unless the member is a plain
+                                    // double, int or string array, because otherwise its type is
+                                    // judged from its first element.
                                     if (values.Count > 0)
                                     {
                                         /// test if the list has IProperty elements by checking only the first
@@ -1081,7 +1086,9 @@ namespace Vallerix.Cmm.Driver
                                             }
                                         }
                                     }
-                                    else
+                                    else if (pr.PropertyType != typeof(double[])
+                                        && pr.PropertyType != typeof(int[])
+                                        && pr.PropertyType != typeof(string[]))
                                     {
                                         o_response.Code = RETURN_CODES.ERR_CODE;
                                         o_response.ErrorResponse.Method = "FindProp";
@@ -1658,7 +1665,7 @@ namespace Vallerix.Cmm.Driver
                 {
                     proplist.Remove(sp);
                 }
-                else
+                else if (sp == null)
                 {
                     Trace.TraceEvent(source, version, TraceEventType.Error, baseId, 
                         "Property not found deserializing object of type " + GetType().Name + ", at xml node " + reader.Name);
