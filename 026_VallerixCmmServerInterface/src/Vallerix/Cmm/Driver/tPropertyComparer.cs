@@ -24,16 +24,16 @@ namespace Vallerix.Cmm.Driver
 			}
 
 			// When the lengths differ, only the shorter name's length is compared. So "Speed" and
-			// "SpeedMax" count as equal names, and their Type decides the order.
+			// "SpeedMax" match on that part, and the shorter name comes first.
 			if( lx > ly )
 			{
 				if( 0 == (rval = x.Name.Substring(0, ly).CompareTo(y.Name)))
-					rval = x.Type.CompareTo( y.Type ); 
+					rval = lx - ly; 
 			}
 			else
 			{
 				if( 0 == (rval = x.Name.CompareTo(y.Name.Substring(0, lx))))
-					rval = x.Type.CompareTo( y.Type ); 
+					rval = lx - ly; 
 			}
 
 			return rval;
