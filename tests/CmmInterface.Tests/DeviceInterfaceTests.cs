@@ -1,3 +1,4 @@
+using System;
 using Vallerix.Cmm.Server.Devices.Interface;
 using Vallerix.Cmm.Server.Interface;
 using Xunit;
@@ -33,6 +34,41 @@ namespace CmmInterface.Tests
             Assert.Equal(60, pc.Array.Length);
             pc[3, 2] = 7.5;
             Assert.Equal(7.5, pc.Array[11]);
+        }
+
+        // The items the server's parser hands to CheckArguments for a list of numbers: the values
+        // with a comma between each two.
+        static int CheckNumbers(Command cmd, params double[] values)
+        {
+            int n = 2 * values.Length - 1;
+            var types = new argItemType[n];
+            var dbl = new double[n];
+            for (int i = 0; i < n; i++)
+            {
+                types[i] = i % 2 == 0 ? argItemType.ARGDOUBLE : argItemType.ARGCOMMA;
+                dbl[i] = i % 2 == 0 ? values[i / 2] : 0;
+            }
+            return cmd.CheckArguments(n, dbl, new Tuple<int, Type>[n], n, new string[n], types);
+        }
+
+        [Fact]
+        public void ParsedCommandsKeepTheirArguments()
+        {
+            var align = new AlignToolCommand(1);
+            Assert.Equal(0, CheckNumbers(align, 0, 0, 1, 45));
+            Assert.Equal("00001 AlignTool(0.000000000,0.000000000,1.000000000,45.000000)", align.getCommandString());
+            Assert.Equal(0, CheckNumbers(align, 0, 0, 1, 1, 0, 0, 30, 60));
+            Assert.Equal("00001 AlignTool(0.000000000,0.000000000,1.000000000,1.000000000,0.000000000,0.000000000,30.000000,60.000000)", align.getCommandString());
+
+            Assert.Equal(0, CheckNumbers(new ScanOnLineCommand(2), 0, 0, 0, 10, 0, 0, 0, 0, 1, 0.5));
+            var plane = new ScanInPlaneEndIsPlaneCommand(3);
+            Assert.Equal(0, CheckNumbers(plane, 0, 0, 0, 0, 0, 1, 1, 0, 0, 0, 0, 1, 0.5, 10, 0, 0, 1, 0, 0, 1, 0, 0, 1));
+            Assert.Equal("00003 ScanInPlaneEndIsPlane(0.00000,0.00000,0.00000,0.00000,0.00000,1.00000,1.00000,0.00000,0.00000,"
+                + "0.00000,0.00000,1.00000,0.50000,10.00000,0.00000,0.00000,1.00000,0.00000,0.00000,1,0.00000,0.00000,1.00000)", plane.getCommandString());
+
+            // a coordinate-system keyword as the parser's keyword table gives it
+            var csy = new SetCoordSystemCommand(4);
+            Assert.Equal(0, csy.CheckArguments(1, new double[1], new[] { Tuple.Create((int)coordSysType.PartCsy, typeof(coordSysType)) }, 1, new string[1], new[] { argItemType.ARGKEYWORD }));
         }
 
         [Fact]

@@ -1141,6 +1141,25 @@ namespace Vallerix
                                             return 14;
                                         }
                                     }
+                                    // One-vector layout: vector1 at 0, 2, 4; alpha at 6.
+                                    // Two-vector layout: vector1 at 0, 2, 4; vector2 at 6, 8,
+                                    // 10; alpha at 12; beta at 14.
+                                    if (argCount == 7)
+                                    {
+                                        this.vector1 = new TargetVector(argDoubles[0], argDoubles[2], argDoubles[4]);
+                                        this.vector2 = new TargetVector(0.0, 0.0, 0.0);
+                                        this.alpha = argDoubles[6];
+                                        this.beta = 0.0;
+                                        this.has2 = false;
+                                    }
+                                    else
+                                    {
+                                        this.vector1 = new TargetVector(argDoubles[0], argDoubles[2], argDoubles[4]);
+                                        this.vector2 = new TargetVector(argDoubles[6], argDoubles[8], argDoubles[10]);
+                                        this.alpha = argDoubles[12];
+                                        this.beta = argDoubles[14];
+                                        this.has2 = true;
+                                    }
                                     return 0;
                                 }
                             default:
