@@ -227,5 +227,23 @@ namespace AnalysisCore.Tests
             OxyPlot.Wpf.PngExporter.Export(plot, png, 400, 300, OxyColors.White);
             Assert.Equal(new byte[] { 0x89, 0x50, 0x4E, 0x47 }, File.ReadAllBytes(png).Take(4));
         }
+
+        [Fact]
+        public void DynamicCaptureWithoutActualSampleRateKeepsItsActualTimes()
+        {
+            // Triggered one sample late at 10 Hz, and no actual sample rate in the header.
+            string file = Path.Combine(m_dir, "Capture.rtx");
+            using (var w = new BinaryWriter(File.Create(file)))
+            {
+                w.Write(System.Text.Encoding.ASCII.GetBytes("HEADER::\nOwner: Linear\nVersion no: V1.0\nTARGET DATA::\nSample-number: 3\nSample-rate: 10\nTriggerPoint: 1\nFlags: 0 0 0 0 0\nUSER-TEXT::\nMachine: Mill 1\nDEVIATIONS::\nRun Target Data:\n"));
+                foreach (var v in new[] { 0.25, 0.5, 0.75 })
+                {
+                    w.Write(v);
+                }
+            }
+
+            var run = Repository().OpenTest(file, null).TestDoc.Result.Runs.Single();
+            Assert.Equal(new[] { -0.1, 0, 0.1 }, run.ActualTargets.Select(t => Math.Round(t.Quantity, 9)));
+        }
     }
 }

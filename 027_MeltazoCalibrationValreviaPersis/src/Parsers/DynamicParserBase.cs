@@ -263,9 +263,9 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
                 startpos = (double)StartPos;
             }
 
-            // The start offset is divided by ActualSampleRate. When that rate is zero the division
-            // gives infinity or NaN rather than throwing.
-            var actualTargetInfo = new TargetInfo((0 - startpos) / ActualSampleRate, NumberOfSamples, singlePeriodSeconds, targetInfo.TargetUnit);   
+            // The start offset is scaled by the single period, which uses ActualSampleRate when
+            // it is nonzero and SampleRate otherwise.
+            var actualTargetInfo = new TargetInfo((0 - startpos) * singlePeriodSeconds, NumberOfSamples, singlePeriodSeconds, targetInfo.TargetUnit);   
 
             testRun.ActualTargets = new MeasurementCollection(actualTargetInfo.Targets);
             testRun.NominalTargets = new MeasurementCollection(targetInfo.Targets);
@@ -424,7 +424,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
             // The header is read one ASCII character at a time through the same BinaryReader. That
             // way the stream sits exactly where the binary samples begin once the marker line
             // ends.
-            using (FileStream readStream = new FileStream(filePath, FileMode.Open))
+            using (FileStream readStream = new FileStream(filePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
             {
                 var binReader = new BinaryReader(readStream, System.Text.Encoding.ASCII);
 
@@ -673,7 +673,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
 
         /// <summary>
         /// Returns 0 when there is no separator or the value does not parse, and parsing uses the
-        /// current culture. With both ':' and '=' as separators, only the text between the first
+        /// invariant culture. With both ':' and '=' as separators, only the text between the first
         /// two of them is read.
         /// </summary>
         private double ReadDouble(string line)
@@ -685,7 +685,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
                
                 if (splits.Length > 1)
                 {
-                    double.TryParse(splits[1], out readingValue);
+                    double.TryParse(splits[1], NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out readingValue);
                 }
             }
 
