@@ -26,7 +26,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
         /// <summary>
         /// Stored Number of environmental readings.
         /// </summary>
-        private static int m_numberOfEnvReadings = 2;
+        private int m_numberOfEnvReadings = 2;
 
         /// <summary>
         /// Text to set as the test file owner.
@@ -270,11 +270,22 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
         /// <returns>ITestDocument model.</returns>
         internal ITestDocument Deserialise(string filePath)
         {
-            // Only the env log and the targets are reset for each call. The readings, notes,
-            // counters and header fields belong to the instance and keep their values if
+            // The env log, targets, readings, notes, timestamps and counters are reset for each
+            // call. The header fields belong to the instance and keep their values if
             // Deserialise is called again.
             m_envLog = new Dictionary<string, IList<Measurement>>();
             m_targets = new List<double>();
+            m_readings = new Dictionary<string, List<double>>();
+            m_notes = new Dictionary<string, string>();
+            m_timeStamps = null;
+            m_currentRunName = null;
+            m_readingTargets = false;
+            m_runIndex = 0;
+            m_runCount = 0;
+            m_targetCount = 0;
+            m_userTextIndex = 0;
+            m_matTempSensorCount = 0;
+            m_numberOfEnvReadings = 2;
             ParseFile(filePath);
             Validate();
             ITestDocument testDocument = CreateTestDocument();
@@ -289,7 +300,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
         /// <returns>
         /// List of Measurements.
         /// </returns>
-        protected static List<Measurement> ParseEnvReadingList(string fieldValue, IUnit unit)
+        protected List<Measurement> ParseEnvReadingList(string fieldValue, IUnit unit)
         {
             string[] readingSplit = fieldValue.Split(m_splitTokens);
             List<Measurement> readingList = new List<Measurement>();
@@ -297,8 +308,8 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
             int count = 0;
             foreach (string val in readingSplit)
             {
-                // m_numberOfEnvReadings is static, so the count from a date log line carries over
-                // to later env lines and to every other parser instance. Because the test is '>'
+                // m_numberOfEnvReadings is reset for each parsed file, so the count from a date log
+                // line carries over only to later env lines of that file. Because the test is '>'
                 // rather than '>=', up to m_numberOfEnvReadings + 1 tokens are examined. Empty
                 // pieces left by consecutive spaces or quotes still count toward the limit even
                 // though they add no measurement.
@@ -534,7 +545,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
                         this.m_timeStamps = this.ParseDatesList(line);
                         // The number of timestamps becomes the reading limit only for env lines
                         // that come after this one in the file. Lines read earlier used the
-                        // previous value of the static field.
+                        // previous value of the field.
                         m_numberOfEnvReadings = m_timeStamps.Count;
                     }
                 }
