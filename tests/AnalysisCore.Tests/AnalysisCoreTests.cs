@@ -245,5 +245,17 @@ namespace AnalysisCore.Tests
             var run = Repository().OpenTest(file, null).TestDoc.Result.Runs.Single();
             Assert.Equal(new[] { -0.1, 0, 0.1 }, run.ActualTargets.Select(t => Math.Round(t.Quantity, 9)));
         }
+
+        [Fact]
+        public void OldStraightnessFileWithAnOddUnidirectionalRunCountOpens()
+        {
+            // The older straightness layout: unidirectional (second flag 1), three runs.
+            string file = Path.Combine(m_dir, "Old.sta");
+            File.WriteAllText(file, "Target-count: 3\nTargets :\n0 100 200\n0 1 0\nUSER-TEXT:\nMachine: Mill 1\nSerial No: S-42\nDate: 10:30 Mar 05 21\nBy: Tester\nAxis: X\nLocation: Lab\nTITLE: Old\nRUN-COUNT=3\nDEVIATIONS\n"
+                + "1 1 0.0\n1 2 1.0\n1 3 2.0\n2 1 0.0\n2 2 0.0\n2 3 0.0\n3 1 0.2\n3 2 1.2\n3 3 2.2\nEOF\n");
+            var doc = Repository().OpenTest(file, null).TestDoc;
+            Assert.Equal(2, doc.Result.Runs.Count);
+            Assert.Equal(new[] { 0.2, 1.2, 2.2 }, Deviations(doc.Result.Runs[1]));
+        }
     }
 }

@@ -71,6 +71,11 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
         {
             // Reset so that a parser instance can be reused for another stream.
             IsContainingInvalidData = false;
+            m_targets            = new List<double>();
+            m_flags              = new List<int>();
+            m_notes              = new Dictionary<string, string>();
+            m_userTextIndex      = 0;
+            m_pseudoTargetsAdded = false;
             m_test  = new CalibrationTestDocument();
             m_state = ParserStates.Header;
             // Needs a seekable stream; parsing always starts from the beginning whatever the
@@ -199,8 +204,8 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
             else
             {
                 // Unidirectional results keep only the even-indexed runs, so the expected count is
-                // half the file's run count, rounded down.
-                if (test.Result.Runs.Count != m_numRuns / 2)
+                // half the file's run count, rounded up.
+                if (test.Result.Runs.Count != (m_numRuns + 1) / 2)
                 {
                     throw new FileParseException(Resources.FileParser_Exception_InvalidData);
                 }
