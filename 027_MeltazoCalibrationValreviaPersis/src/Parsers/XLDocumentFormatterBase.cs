@@ -244,7 +244,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
                     }
                 }
             }
-            else if (prevTarget > method.TargetInfo.Targets[targetNum - 1].Quantity)
+            else if (prevTarget < method.TargetInfo.Targets[targetNum - 1].Quantity)
             {
                 direction = ApproachDirectionKind.Forward;
             }
@@ -261,10 +261,10 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
         /// <returns></returns>
         protected static List<ChannelReading> ParseEnvReadingList(List<DateTime> timeStampList, string fieldValue, IUnit unit)
         {
-            // Splitting on both space and quote leaves empty tokens between adjacent delimiters.
-            // Those fail to parse but still advance the timestamp index, so each reading keeps its
-            // position relative to the timestamp list.
-            string[] readings = fieldValue.Split(m_splitTokens);
+            // Splitting on both space and quote would leave empty tokens between adjacent
+            // delimiters. Those are removed, so each reading keeps its position relative to the
+            // timestamp list.
+            string[] readings = fieldValue.Split(m_splitTokens, StringSplitOptions.RemoveEmptyEntries);
             List<ChannelReading> channelReadingList = new List<ChannelReading>();
             int timestampIdx = 0;
             foreach (var s in readings)
