@@ -136,10 +136,9 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0.Models
         /// A new instance.
         /// </returns>
         public override IReading<T> Clone() {
-            // Clone goes through the status-only constructor, so validity is recomputed from
-            // Status. A reading built with an isValid that disagrees with its status loses that
-            // flag on cloning.
-            return new SensorReading<T>(this.SensorName, this.ValueOf, this.Status, this.Unit);
+            // Clone copies every field, so validity is kept as it is even when it disagrees
+            // with Status.
+            return (IReading<T>)this.MemberwiseClone();
         }
 
         /// <summary>
