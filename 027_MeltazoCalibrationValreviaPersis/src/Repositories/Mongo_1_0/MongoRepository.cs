@@ -287,7 +287,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Repositories.Mongo_1_0
             }
             catch
             {
-                return true;
+                return false;
             }
         }
 
