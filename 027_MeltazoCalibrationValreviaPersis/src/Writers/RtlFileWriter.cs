@@ -135,9 +135,8 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Writers
 
 			flags.Append("2 ");
 
-			// This dereferences EnvironmentalLog without a null check, so a null log throws here,
-			// before WriteEnvironmentLog's own check is reached.
-			if (m_test.Result.EnvironmentalLog.Count > 0)
+			// A null log counts as no environment data, as in WriteEnvironmentLog.
+			if (m_test.Result.EnvironmentalLog != null && m_test.Result.EnvironmentalLog.Count > 0)
 			{
 				flags.Append("2");
 			}
