@@ -206,8 +206,12 @@ namespace Meltazo.Calibration.Valrevia.QueryModule.Commands
 
         private void BgWorker_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
-            // Raised without checking e.Error, so a failed run passes on the view model from the
-            // previous run or null.
+            // A failed run passes on an empty summary carrying the error message.
+            if (e.Error != null)
+            {
+                this.m_fileOperationVM = new FileOperationSummaryViewModel(new List<FileOpResultViewModel>(), this.m_stringService.GetStringForCulture("ExportSummary", CultureInfo.CurrentCulture), e.Error.Message);
+            }
+
             this.ExtractTestCommandExecuted(this, new FileOperationEventArgs(this.m_fileOperationVM));
         }
 
