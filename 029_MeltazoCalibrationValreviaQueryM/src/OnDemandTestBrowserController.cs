@@ -240,9 +240,13 @@ namespace Meltazo.Calibration.Valrevia.QueryModule
                     throw new ArgumentException(string.Format(CultureInfo.InvariantCulture, m_stringService.GetString("ChannelSelectionError"), m_measurementKind));
                 }
 
-                // When a measurement kind is set, m_equipmentKind must not be null, or Contains
-                // throws; any kind containing "XL" uses the XL-80 spelling check.
-                if (m_equipmentKind.Contains("XL"))
+                // Without an equipment kind no equipment check runs; any kind containing "XL"
+                // uses the XL-80 spelling check.
+                if (m_equipmentKind == null)
+                {
+                    // No equipment filter was requested.
+                }
+                else if (m_equipmentKind.Contains("XL"))
                 {
                     CheckForEquipmentKindXl80(e);
                 }
