@@ -66,12 +66,12 @@ namespace Meltazo.Calibration.Valrevia.QueryModule.ViewModels
         }
 
         /// <summary>
-        /// For full tests the check is the inverse of the header overload: only tests with neither
+        /// For full tests the check matches the header overload: only tests with either
         /// deleted tag pass this check.
         /// </summary>
         protected override bool ValidateTestCritera(ITest test)
         {
-            return !test.TestDoc.SystemTags.Contains("deleted") && !test.TestDoc.SystemTags.Contains("[SYS]deleted");
+            return test.TestDoc.SystemTags.Contains("deleted") || test.TestDoc.SystemTags.Contains("[SYS]deleted");
         }
 
         protected override bool ValidateTestCritera(TestHeader test)
