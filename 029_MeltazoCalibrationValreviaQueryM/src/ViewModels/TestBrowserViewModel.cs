@@ -1405,7 +1405,7 @@ namespace Meltazo.Calibration.Valrevia.QueryModule.ViewModels
 
         /// <summary>
         /// Runs the deletions on a BackgroundWorker after confirmation. The worker enumerates
-        /// SelectedTests on that thread, so the selection must not be replaced while it runs.
+        /// a copy of SelectedTests taken when it starts.
         /// </summary>
         private void HandleDelete()
         {
@@ -1430,18 +1430,18 @@ namespace Meltazo.Calibration.Valrevia.QueryModule.ViewModels
 
             if (result == MessageBoxResult.OK || result == MessageBoxResult.Yes)
             {
+                m_busyWindowIndicator.ShowBusy(m_stringService.GetStringForCulture("LoadingTests", CultureInfo.CurrentCulture));
+                IsLoading = true;
                 var bgWorker = new BackgroundWorker();
                 bgWorker.DoWork += BgWorker_DoWork;
                 bgWorker.RunWorkerCompleted += BgWorker_RunWorkerCompleted;
-                bgWorker.RunWorkerAsync();
+                bgWorker.RunWorkerAsync(SelectedTests.Cast<TestHeader>().ToList());
             }
         }
         private void BgWorker_DoWork(object sender, DoWorkEventArgs e)
         {
-            m_busyWindowIndicator.ShowBusy(m_stringService.GetStringForCulture("LoadingTests", CultureInfo.CurrentCulture));
-            IsLoading = true;
             var repo = TestRepository as ISupportDeletion<Guid>;
-            foreach (TestHeader header in SelectedTests)
+            foreach (TestHeader header in (IEnumerable)e.Argument)
             {
                 repo.Delete(header.Id);
             }
@@ -1577,6 +1577,7 @@ namespace Meltazo.Calibration.Valrevia.QueryModule.ViewModels
                 StatusMessage = string.Format(m_stringService.GetString("LoadingATest"), SelectedTestName);
             }
 
+            bool channelBrowser = m_channelBrowser;
             try
             {
                 m_busyWindowIndicator.ShowBusy(StatusMessage);
@@ -1651,7 +1652,7 @@ namespace Meltazo.Calibration.Valrevia.QueryModule.ViewModels
 
                 if (m_systemFilterTag == "battersby" || m_systemFilterTag == "angst")
                 {
-                    m_channelBrowser = false;
+                    m_channelBrowser = channelBrowser;
                 }
 
                 throw new InvalidOperationException(errorMessage);
@@ -1662,7 +1663,7 @@ namespace Meltazo.Calibration.Valrevia.QueryModule.ViewModels
             {
                 if (m_systemFilterTag == "battersby" || m_systemFilterTag == "angst")
                 {
-                    m_channelBrowser = false;
+                    m_channelBrowser = channelBrowser;
                 }
 
                 m_busyWindowIndicator.Close();
