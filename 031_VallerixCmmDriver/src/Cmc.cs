@@ -158,8 +158,17 @@ namespace Vallerix.Cmm.Driver
                                 Trace.TraceEvent(this.GetType().FullName, Cmc.version, TraceEventType.Information, baseId + 1, "Scanner connect: RET=" + ret);
                                 // A scanner that reports an error state is reset before the
                                 // default settings are applied to it.
-                                if (Cmc.scanner.IsInErrorState() == true) Cmc.scanner.ResetErrorState();
-                                this.SetDefaultScannerSettings();
+                                try
+                                {
+                                    if (Cmc.scanner.IsInErrorState() == true) Cmc.scanner.ResetErrorState();
+                                    this.SetDefaultScannerSettings();
+                                }
+                                catch (Exception ex)
+                                {
+                                    ret = false;
+                                    Trace.TraceEvent(this.GetType().FullName, Cmc.version, TraceEventType.Error, baseId + 1, ex.ToString());
+                                    Cmc.scanner.Disconnect();
+                                }
                             }
                             else
                             {
@@ -184,9 +193,8 @@ namespace Vallerix.Cmm.Driver
                 Trace.TraceEvent(this.GetType().FullName, Cmc.version, TraceEventType.Error, baseId + 1, ex.ToString());
             }
 
-            // The exception path leaves ret at whatever it held when the throw happened. After a
-            // throw inside the scanner block, ret can still be true, and the session is then
-            // marked active.
+            // The exception path leaves ret at whatever it held when the throw happened. A throw
+            // while the scanner is reset or set up is caught above and sets ret to false.
             if (ret == true)
             {
                 // Initial session flag
