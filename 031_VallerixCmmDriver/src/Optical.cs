@@ -36,9 +36,9 @@ namespace Vallerix.Cmm.Driver
             // The scanner's DelayTime is passed through as the read's delay argument.
             int s = scanner.Get2DData(linesExt, maxNumLines, ref numLines, maxNumPoints, ref numPoints, ref fifoCount, scanner.DelayTime);
 			
-            // The check result is ignored here, so a failed read still returns the default
-            // response code.
-            SCANNER_CHECK_RETURN( scanner, "LS.Get2DData", s );
+            // A failed read is reported as RC_ERROR.
+            if (!SCANNER_CHECK_RETURN( scanner, "LS.Get2DData", s ))
+                response.Code = RETURN_CODES.RC_ERROR;
             return response;
         }
 
