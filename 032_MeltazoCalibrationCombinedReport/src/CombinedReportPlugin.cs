@@ -249,6 +249,11 @@ namespace Meltazo.Calibration.CombinedReport
             // Every output folder of one print run shares this time stamp; the "hh-mm-ss" format
             // is 12-hour, so two runs at 09:15:00 and 21:15:00 write to the same folder.
             this.m_printTime = DateTime.Now;
+            string printFolder = Path.Combine(Path.GetTempPath(), this.m_printTime.ToString("hh-mm-ss"));
+            if (Directory.Exists(printFolder))
+            {
+                Directory.Delete(printFolder, true);
+            }
             for (int i = 0; i < printableModules.Count; i++)
             {
                 // The test explorer is matched by display name rather than ShortName, and is
