@@ -169,9 +169,10 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer
             var input = new List<AnalysisInput>();
             input.Add(axInput);
 
-            // ValidModuleGuids is rebuilt on every call, but ValidModules is only created in the
-            // constructor, so a second call appends a second set of commands to the same list.
+            // ValidModuleGuids and ValidModules are rebuilt on every call, so a second call
+            // starts from empty lists.
             this.ValidModuleGuids = new List<Guid>();
+            this.ValidModules = new List<ReviewCommand>();
             
             // Must run before SortAnalysesModules, which can only rank the commands
             // GetValidModules has already added to ValidModules.
@@ -334,11 +335,18 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer
                 }
                 else if (cmd != "Compare")
                 {
+                    // The active module is unloaded first, wherever it sits in the dictionary.
+                    if (this.m_currentAnalysis != null)
+                    {
+                        this.m_currentAnalysis.Unload();
+                    }
+
                     // Find the module that produced this command and execute it.
                     foreach (var module in this.m_analysisModules.Values)
                     {
-                        // Modules met before the match are unloaded; those after the break keep
-                        // their state, and the matched one is unloaded and then initialised.
+                        // Modules met before the match are unloaded; those after the break, other
+                        // than the active one, keep their state, and the matched one is unloaded
+                        // and then initialised.
                         module.Unload();
                         if (module.ShortName.Equals(cmd))
                         {
