@@ -206,8 +206,9 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.Services
             }
 
             // The instance test is replaced before the notes and the serialisation run. The
-            // capture times still come from the static field set in the constructor.
+            // capture times are rebuilt from this test.
             this.m_test = test;
+            m_captureTimeInOrder = TestInformationPrintService.GetTargetsCaptureTime(this.m_test);
             this.m_testNotesValue = GetTestComments(this.m_test);
 
             TestInformation testInfo = this.SerialiseTest(test);
