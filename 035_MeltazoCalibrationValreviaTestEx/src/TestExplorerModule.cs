@@ -222,21 +222,21 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer
             object viewMainregion = m_mainRegion.GetView("TestExplorer");
             m_mainRegion.Remove(viewMainregion);
 
-            // Removal happens while iterating each region's Views, so this depends on the region's
-            // view collection tolerating changes during enumeration.
-            foreach (object item in m_testExplorerDataRegion.Views)
+            // Each region's Views is copied before removal, so the collection is not changed while
+            // it is being enumerated.
+            foreach (object item in m_testExplorerDataRegion.Views.ToList())
             {
                 m_testExplorerDataRegion.Remove(item);
             }
-            foreach (object item in m_testExplorerRegion.Views)
+            foreach (object item in m_testExplorerRegion.Views.ToList())
             {
                 m_testExplorerRegion.Remove(item);
             }
-            foreach (object item in m_reviewNavigationRegion.Views)
+            foreach (object item in m_reviewNavigationRegion.Views.ToList())
             {
                 m_reviewNavigationRegion.Remove(item);
             }
-            foreach (object item in m_testExplorerToolbarRegion.Views)
+            foreach (object item in m_testExplorerToolbarRegion.Views.ToList())
             {
                 m_testExplorerToolbarRegion.Remove(item);
             }
@@ -478,7 +478,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer
             // instances keep their own handler.
             m_sixDoFTestViewModel.FireAggregateAnalysisEvent += ViewTest_FireAggregateAnalysisEvent;
             testView.DataContext = m_sixDoFTestViewModel;
-            foreach (object item in m_testExplorerDataRegion.Views)
+            foreach (object item in m_testExplorerDataRegion.Views.ToList())
             {
                 m_testExplorerDataRegion.Remove(item);
             }
@@ -610,6 +610,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer
             if (null == testExplorerControl || null == testExplorerHeader)
             {
                 testExplorerControl = CreateTestExplorer();
+                testExplorerHeader = m_headerRegion.GetView("TestExplorerHeader") as IView;
             }
             else
             {
@@ -624,8 +625,8 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer
                 m_testExplViewModel.CloseRequest += TestExplorerControlViewModel_CloseRequest;
                 m_testExplViewModel.PropertyChanged += TestExplorerControlViewModel_PropertyChanged;
                 testExplorerControl.DataContext = m_testExplViewModel;
-                // The header gets its DataContext from the view fetched at the start, so it must
-                // have been found in the header region.
+                // The header gets its DataContext from the view found in the header region, either
+                // at the start or after the explorer was rebuilt.
                 testExplorerHeader.DataContext = m_testExplViewModel;
 
                 var channels = m_currentTest.TestDoc.Channels
@@ -703,10 +704,16 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer
                         m_reviewController.ValidModules, "Straightness", m_stringService);
                 }
 
+                if (null == m_sortAnalysisVM)
+                {
+                    return;
+                }
+
                 m_sortAnalysisView = m_container.Resolve<IView>(ViewNames.SortAnalysisView);
                 m_sortAnalysisView.DataContext = m_sortAnalysisVM;
                 // A handler is attached to whichever view model is current each time the dialog
                 // opens.
+                m_sortAnalysisVM.PropertyChanged -= this.SortAnalysisVM_PropertyChanged;
                 m_sortAnalysisVM.PropertyChanged += this.SortAnalysisVM_PropertyChanged;
                 m_modalDialogService.ShowDialog(m_sortAnalysisView as UserControl, true, null);
             }
