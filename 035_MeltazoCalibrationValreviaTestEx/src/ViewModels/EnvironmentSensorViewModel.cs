@@ -76,7 +76,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
             m_test = test;
             m_channel = test.Channels[channelName];
             // This unit is captured once here and is not updated by a settings change. The printed
-            // AnalysisUnit therefore shows the unit from construction time.
+            // AnalysisUnit reads the current settings unit instead.
             m_channelUnit = m_channel.Unit;
             m_eventAggregator = eventAggregator;
 
@@ -369,7 +369,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 CharacteristicName = SensorName,
                 ApplicaitonNameVersion = AssemblyInformationProvider.GetLonsbroughVersion(),
                 PrintDate = DateTime.Now.ToShortDateString(),
-                AnalysisUnit = m_channelUnit.Symbol,
+                AnalysisUnit = SettingsManager.Instance.GetEnvironmentalChannelUnit(m_test.Channels[m_channel.Name].Name).Symbol,
                 SlopeRemoved = slopeRemovedText,
                 CompanyLogo = SettingsManager.Instance.LogoPath,
                 Title = m_test.Method.Title,
