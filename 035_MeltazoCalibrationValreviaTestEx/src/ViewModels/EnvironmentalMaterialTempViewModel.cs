@@ -433,7 +433,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
             var machine = m_test.TestDoc.AxesUnderTest.Machine;
             var characteristicName = string.Empty;
             var axisName = m_test.TestDoc.AxesUnderTest.Name;
-            var esu = m_channelUnit;
+            var esu = GetCurrentUnitForMeasurement(m_channel.Name);
 
             // Change notification is raised so the notes shown in the view match what is about to
             // be printed.
