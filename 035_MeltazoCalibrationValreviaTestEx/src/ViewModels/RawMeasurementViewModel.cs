@@ -603,9 +603,8 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
             {
                 reverseRun = this.m_test.TestDoc.Result.Runs[bidirectionRunCount + 1];
                 var targNeg = reverseRun.ChannelMeasurements[this.m_channelName][t];
-                // The reverse value is written before its validity is checked. It is cleared again
-                // below only when positions are being added.
-                value.NegValue = targNeg.Value.ValueOf.ToUnit(measuredUnit).ToString(measRes, m_curCulture);
+                // The reverse value is left empty when its reading is invalid.
+                value.NegValue = targNeg.Value.Valid ? targNeg.Value.ValueOf.ToUnit(measuredUnit).ToString(measRes, m_curCulture) : string.Empty;
 
                 if (addActualPositions)
                 {
@@ -1155,6 +1154,11 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                         var cm = run.NominalTargets[j];
                         cm = cm.ToUnit(this.m_targetUnit);
                         var targVal = cm.Quantity;
+                        if (!run.ChannelMeasurements[this.m_channelName][j].Value.Valid)
+                        {
+                            continue;
+                        }
+
                         var cm1 = run.ChannelMeasurements[this.m_channelName][j].Value.ValueOf;
                         cm1 = cm1.ToUnit(this.m_measuredUnit);
                         var measurementVal = cm1.Quantity;
@@ -1297,7 +1301,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
             {
                 forwardRun = this.m_test.TestDoc.Result.Runs[bidirectionRunCount + 1];
                 var targ = forwardRun.ChannelMeasurements[this.m_channelName][t];
-                value.PosValue = targ.Value.ValueOf.ToUnit(measuredUnit).ToString(measRes, m_curCulture);
+                value.PosValue = targ.Value.Valid ? targ.Value.ValueOf.ToUnit(measuredUnit).ToString(measRes, m_curCulture) : string.Empty;
 
                 if (addActualPositions)
                 {
@@ -1490,14 +1494,14 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 {
                     reverseRun = this.m_test.TestDoc.Result.Runs[bidirectionRunCount];
                     var targNeg = reverseRun.ChannelMeasurements[this.m_channelName][j];
-                    value.NegValue = targNeg.Value.ValueOf.ToUnit(measuredUnit).ToString(measRes, curCulture);
+                    value.NegValue = targNeg.Value.Valid ? targNeg.Value.ValueOf.ToUnit(measuredUnit).ToString(measRes, curCulture) : string.Empty;
                     reverseRun = this.ReverseDirectionPositionSet(targRes, measRes, targUnit, measuredUnit, curCulture, actualFwTargets, actualBwTargets, bidirectionRunCount, addActualPositions, j, value, forwardRun, targNeg);
                 }
                 else
                 {
                     forwardRun = this.m_test.TestDoc.Result.Runs[bidirectionRunCount];
                     var targPos = forwardRun.ChannelMeasurements[this.m_channelName][j];
-                    value.PosValue = targPos.Value.ValueOf.ToUnit(measuredUnit).ToString(measRes, curCulture);
+                    value.PosValue = targPos.Value.Valid ? targPos.Value.ValueOf.ToUnit(measuredUnit).ToString(measRes, curCulture) : string.Empty;
                     forwardRun = this.ForwardDirectionPositionSet(targRes, measRes, targUnit, measuredUnit, curCulture, actualFwTargets, actualBwTargets, bidirectionRunCount, addActualPositions, j, value, forwardRun, targPos);
                 }
 
