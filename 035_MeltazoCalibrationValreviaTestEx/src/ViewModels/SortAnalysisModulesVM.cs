@@ -261,10 +261,8 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 }
 
 
-                // Only visible entries are kept, so an existing entry whose IsVisible is false is
-                // dropped from the group here along with its position.
+                // All entries are kept, hidden ones included, ordered by their position.
                 var viewAnalysisPositions = from module in measurementGroup.AnalysisPositions
-                                                      where module.IsVisible
                                                       orderby module.Position
                                                       select module;
                                                                
@@ -517,11 +515,17 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 UpdateAnalysisPositionIfGroupNotExist(measurementGroup, validModules, validModuleIds);
             }
             
-            if (m_analysisPositions.Count != 0)
+            if (m_analysisPositions.Count != 0 && IsMeasurementGroupAvailable(measurementGroup))
             {
-                // The built list is added as another group entry under the same name, sharing the
-                // list instance with m_analysisPositions; lookups by name still return the first
-                // group with that name.
+                // Entries missing from an existing group are appended to that group, and the
+                // whole group is then loaded below.
+                GetMeasurementGroup(measurementGroup).AnalysisPositions.AddRange(m_analysisPositions);
+                m_analysisPositions.Clear();
+            }
+            else if (m_analysisPositions.Count != 0)
+            {
+                // The built list is added as a new group entry under this name, sharing the
+                // list instance with m_analysisPositions.
                 SortAnalysisManager.Instance.AnalysisGroups.Add(new AnalysisGroupInfo()
                 {   
                     MeasurementGroupName = measurementGroup,
@@ -529,7 +533,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 });
             }
 
-            // Applies only when nothing was collected above; the saved entries are then copied
+            // Applies only when m_analysisPositions is empty here; the saved entries are then copied
             // into new AnalysisPosition objects, so edits here do not change the stored group
             // until Save.
             ShowPreviousSavedStatusOfAnalysisGroups(measurementGroup);
@@ -588,8 +592,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
         {
             if (m_analysisPositions.Count == 0)
             {
-                // Stays -1 when the name is not found, which the index below needs to be a real
-                // group.
+                // Stays -1 when the name is not found, and then nothing is copied.
                 int selectedMeasurementGroup = -1;
                 for (int i = 0; i < SortAnalysisManager.Instance.AnalysisGroups.Count; i++)
                 {
@@ -600,7 +603,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                     }
                 }
 
-                for (int i = 0; i < SortAnalysisManager.Instance.AnalysisGroups[selectedMeasurementGroup].AnalysisPositions.Count; i++)
+                for (int i = 0; selectedMeasurementGroup >= 0 && i < SortAnalysisManager.Instance.AnalysisGroups[selectedMeasurementGroup].AnalysisPositions.Count; i++)
                 {
                     m_analysisPositions.Add(new AnalysisPosition()
                     {
@@ -672,6 +675,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 AnalysisModules.CurrentChanged += AnalysisModules_CurrentChanged;
                 OnPropertyChanged(() => AnalysisModules);
                 AnalysisModules.MoveCurrentTo(field);
+                SetCommandStatus();
             }
         }
 
