@@ -327,9 +327,15 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                     for (int j = 0; j < m_treeNodes[i].Children.Count; j++)
                     {
                         var measureNode = m_treeNodes[i].Children[j] as TestNavigationNode;
-                        // The current display name is decoded again rather than the channel's
-                        // original DisplayName.
-                        measureNode.Name = SettingsManager.Instance.DecodeChannelNamesToIsoStandard(measureNode.Name);
+                        // The channel's original DisplayName is decoded, not the current display name.
+                        foreach (KeyValuePair<string, ChannelInfo> ch in m_test.Channels)
+                        {
+                            if (ch.Value.Name == measureNode.DataKey)
+                            {
+                                measureNode.Name = SettingsManager.Instance.DecodeChannelNamesToIsoStandard(ch.Value.DisplayName);
+                                break;
+                            }
+                        }
                     }
                 }
             }
