@@ -1095,7 +1095,7 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 if (isPseudoTest)
                 {
                     IUnit localUnit = this.m_unitService.FindUnit(SettingsManager.Instance.TargetLinearUnit, "UT_LENGTH");
-                    Measurement convertedMeasurement = new Measurement(reading.Quantity, localUnit, targetRes);
+                    Measurement convertedMeasurement = reading;
                     parameterValue = convertedMeasurement.ToUnit(localUnit).ToString(targetRes, dynamicCulture) + " " + localUnit.Symbol;
                 }
                 else
