@@ -265,8 +265,8 @@ namespace Meltazo.Calibration.UnitService.Interface
                     }
 
                     // Any other format is treated as a double format string. Resolution and unit
-                    // are ignored, and the current culture applies rather than cultureInfo.
-                    return measurement.Quantity.ToString(format);
+                    // are ignored, and cultureInfo supplies the number formatting.
+                    return measurement.Quantity.ToString(format, cultureInfo);
             }
 
             return builder.ToString();
@@ -362,7 +362,7 @@ namespace Meltazo.Calibration.UnitService.Interface
                     }
 
                     // Could be a format for a double,
-                    return measurement.Quantity.ToString(format);
+                    return measurement.Quantity.ToString(format, cultureInfo);
             }
 
             return builder.ToString();

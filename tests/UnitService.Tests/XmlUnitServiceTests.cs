@@ -113,5 +113,14 @@ namespace UnitService.Tests
       Exception e = Assert.ThrowsAny<Exception>(() => new MeasurementTypeConverter().ConvertFrom(null, Inv, "abc,millimetres,UT_LENGTH"));
       Assert.IsType<FormatException>(e.InnerException);
     }
+
+    [Fact]
+    public void NumericFormatUsesTheGivenCulture()
+    {
+      Measurement mm = m_service.CreateMeasurement(1234.5, "millimetres", "UT_LENGTH");
+      var de = new CultureInfo("de-DE");
+      Assert.Equal("1.234,50", mm.ToString("N2", de));
+      Assert.Equal("1.234,50", string.Format(new MeasurementFormatProvider(de), "{0:N2}", mm));
+    }
   }
 }
