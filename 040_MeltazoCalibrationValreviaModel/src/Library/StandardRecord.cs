@@ -134,16 +134,18 @@ namespace Meltazo.Calibration.Valrevia.Model.Library
                 return null;
             }
 
-            // Splits on every space and every comma, so a number containing a space is split
-            // apart. "ABC 123,2000" gives the three columns ABC, 123 and 2000.
-            var columns = s.Split( new[] { ' ', ',' } );
-            string organization = columns[0];
+            // The text after the first comma is the year; the rest splits on spaces, so a number
+            // containing a space is split apart. "ABC 123,2000" gives ABC, 123 and 2000.
+            int comma = s.IndexOf( ',' );
+            string head = comma < 0 ? s : s.Substring( 0, comma );
+            var columns = head.Split( new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries );
+            string organization = columns.Length > 0 ? columns[0] : string.Empty;
             string number = string.Empty;
-            string year = string.Empty;
+            string year = comma < 0 ? string.Empty : s.Substring( comma + 1 ).Trim();
             if ( columns.Length > 1 ) {
                 number = columns[1];
             }
-            if ( columns.Length > 2 ) {
+            if ( columns.Length > 2 && comma < 0 ) {
                 year = columns[2];
             }
 
