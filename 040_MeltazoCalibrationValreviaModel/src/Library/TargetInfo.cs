@@ -330,6 +330,10 @@ namespace Meltazo.Calibration.Valrevia.Model.Library
             double tolerance = Math.Pow(10, -dp)/2;
             IList<double> results = new List<double>();
             interval = Math.Abs(interval);
+            if (interval == 0 && Math.Abs(last - first) > tolerance)
+            {
+                throw new ArgumentOutOfRangeException("interval");
+            }
             // i is the direction sign. It makes (last - value) * i positive while value is still
             // short of last, in either direction.
             int i = 1;
@@ -339,8 +343,8 @@ namespace Meltazo.Calibration.Valrevia.Model.Library
             double value = first;
 
             // The loop stops once value is within tolerance of last or has passed it. A zero
-            // interval with first not equal to last never reaches either condition, so the loop
-            // never ends.
+            // interval with first not equal to last is rejected above, because value would never
+            // move.
             while (Math.Abs(last - value) > tolerance && (last - value) * i > 0)
             {
                 results.Add(value);
