@@ -257,5 +257,16 @@ namespace AnalysisCore.Tests
             Assert.Equal(2, doc.Result.Runs.Count);
             Assert.Equal(new[] { 0.2, 1.2, 2.2 }, Deviations(doc.Result.Runs[1]));
         }
+
+        [Fact]
+        public void TwoZeroPointOffsetsAreBothUndone()
+        {
+            var doc = Repository().OpenTest(CopySample(), null).TestDoc;
+            new DataOffsetter(doc, new[] { "ATA" }).OffsetZeroPoint(ZeroPointOffsetTypes.SingleRun, 100, 0, "ATA");
+            new DataOffsetter(doc, new[] { "ATA" }).OffsetZeroPoint(ZeroPointOffsetTypes.SingleRun, 200, 0, "ATA");
+            Assert.Equal(new[] { -2.0, -1, 0 }, Deviations(doc.Result.Runs[0]));
+            new DataOffsetter(doc, new[] { "ATA" }).UndoOffset();
+            Assert.Equal(new[] { 0.0, 1, 2 }, Deviations(doc.Result.Runs[0]));
+        }
     }
 }

@@ -38,7 +38,7 @@ namespace Meltazo.Calibration.Valrevia.Model.Maths
         /// <summary>
         /// How much the zero point readings of each channel were offset by
         /// </summary>
-        private static IDictionary<string, double> m_channelOffsetAmount;
+        private static IDictionary<string, double> m_channelOffsetAmount = new Dictionary<string, double>();
 
         /// <summary>
         /// The list of keys for the channels to apply the zero point offset to
@@ -89,9 +89,12 @@ namespace Meltazo.Calibration.Valrevia.Model.Maths
         public void OffsetZeroPoint(ZeroPointOffsetTypes type, double position, int run, string currentChannel)
         {
             double interpolatedReading = 0;
-            // Static, so it is shared by all instances and replaced on every call; UndoOffset on
-            // any instance sees only the most recent offset's amounts.
-            m_channelOffsetAmount = new Dictionary<string, double>();
+            // Static, so it is shared by all instances; it is started afresh when the test has no
+            // offset recorded and otherwise accumulates, so UndoOffset sees all amounts.
+            if (!m_test.Result.TestParameters.ContainsKey(KeyZPOffsetAmount))
+            {
+                m_channelOffsetAmount = new Dictionary<string, double>();
+            }
             
             // Find the targets the position lies within and find the fraction of the way the
             // position lies between the targets leftMostTargInd and rightOfTargInd
@@ -112,9 +115,12 @@ namespace Meltazo.Calibration.Valrevia.Model.Maths
                 // Store the amount the readings has been modified by
                 if (!m_channelOffsetAmount.ContainsKey(chan))
                 {
-                    // Duplicate channel keys are offset twice, but only the first amount is
-                    // recorded, so undo restores only one of them.
+                    // Amounts for a channel are summed, so undo restores every offset applied.
                     m_channelOffsetAmount.Add(chan, interpolatedReading);
+                }
+                else
+                {
+                    m_channelOffsetAmount[chan] += interpolatedReading;
                 }
             }
 
