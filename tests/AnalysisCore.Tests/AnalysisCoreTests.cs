@@ -268,5 +268,16 @@ namespace AnalysisCore.Tests
             new DataOffsetter(doc, new[] { "ATA" }).UndoOffset();
             Assert.Equal(new[] { 0.0, 1, 2 }, Deviations(doc.Result.Runs[0]));
         }
+
+        [Fact]
+        public void InvalidReadingsWithNoValidNeighbourAboveTakeTheMeanOfTheValidOnes()
+        {
+            // Run 1 reads 3 at the first target and nothing valid after it.
+            string file = CopySample();
+            File.WriteAllText(file, File.ReadAllText(file).Replace("1   1      0.000", "1   1      3.000")
+                .Replace("1   2      1.000", "1   2      -100000000000000000000.000").Replace("1   3      2.000", "1   3      -100000000000000000000.000"));
+            var doc = Repository().OpenTest(file, null).TestDoc;
+            Assert.Equal(new[] { 3.0, 3, 3 }, Deviations(doc.Result.Runs[0]));
+        }
     }
 }

@@ -298,18 +298,20 @@ namespace Meltazo.Calibration.Valrevia.Model.Test
             low = run.ChannelMeasurements[channel][0].Value.ValueOf.Quantity;
             parametricPos = 1.0;
             double mean = 0;
+            int validCount = 0;
             for (int n = 0; n < numPoints; n++)
             {
                 var val = run.ChannelMeasurements[channel][n].Value.ValueOf.Quantity;
                 if (!(this.IsInvalid(val)))
                 {
                     mean = mean + val;
+                    validCount++;
                 }
             }
 
-            // The sum covers only valid readings but is divided by all targets, so invalid points
-            // pull the mean toward zero. With readings 2, NaN and 4 the mean is 2, not 3.
-            mean = mean / numPoints;
+            // The sum covers only valid readings and is divided by their count. With readings 2,
+            // NaN and 4 the mean is 3.
+            mean = validCount > 0 ? mean / validCount : 0;
 
             int j = 0;
 
