@@ -113,9 +113,10 @@ namespace Meltazo.Calibration.Valrevia.Model.Test
             }
 
             // The constructor resets the actual position to nominal, so ActualTargetPosition is
-            // not carried into the clone. A null Channels also makes the constructor's guard run
+            // copied into the clone afterwards. A null Channels also makes the constructor's guard run
             // on the copy.
             var tempClone = new TestMeasurement(tempValues, tempTarget);
+            tempClone.m_actualTargetPosition = this.m_actualTargetPosition;
 
             return tempClone;
         }
