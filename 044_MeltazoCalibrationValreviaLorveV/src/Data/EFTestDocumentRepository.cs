@@ -175,9 +175,27 @@ namespace Meltazo.Calibration.Valrevia.LorveVik.Data
             }
             catch (Exception ex)
             {
-                // Any failure here is swallowed, and the results gathered so far are returned. The
-                // temporary folder is deleted only on the success path.
+                // Any failure here is swallowed. The results gathered so far are returned marked
+                // FAILED, since no archive can be relied on, and the temporary folder is removed.
                 string message = ex.Message;
+                foreach (var key in extractResult.Keys.ToList())
+                {
+                    extractResult[key] = "FAILED";
+                }
+
+                try
+                {
+                    if (Directory.Exists(folder))
+                    {
+                        Directory.Delete(folder, true);
+                    }
+                }
+                catch (IOException)
+                {
+                }
+                catch (UnauthorizedAccessException)
+                {
+                }
             }
 
             return extractResult;
@@ -743,8 +761,8 @@ namespace Meltazo.Calibration.Valrevia.LorveVik.Data
         }
 
         /// <summary>
-        /// Only DbEntityValidationException is caught here. Any other exception reaches the caller,
-        /// which in ReadFileTests marks the file as FAILED.
+        /// A DbEntityValidationException is traced here and then rethrown. Any exception reaches the
+        /// caller, which in ReadFileTests marks the file as FAILED.
         /// </summary>
         private static void SaveToDatabase(bool updateDatabase, CartoDb context)
         {
@@ -763,6 +781,8 @@ namespace Meltazo.Calibration.Valrevia.LorveVik.Data
                             Trace.TraceInformation("Property: {0} Error: {1}", validationError.PropertyName, validationError.ErrorMessage);
                         }
                     }
+
+                    throw;
                 }
             }
         }
@@ -844,9 +864,15 @@ namespace Meltazo.Calibration.Valrevia.LorveVik.Data
                         JsonSerializerSettings settings = new JsonSerializerSettings { PreserveReferencesHandling = PreserveReferencesHandling.Objects };
                         JsonSerializer serializer = JsonSerializer.Create(settings);
                         // Each invalid file name character becomes "_". For example, "a/b" becomes
-                        // "a_b". Two names that clean to the same text write to the same file
-                        // path.
+                        // "a_b". A name that is already used gets a numbered suffix, so each test
+                        // writes its own file.
                         string validTestDocumentName = ValidatePathForInvalidChars(test.Value);
+                        string baseTestDocumentName = validTestDocumentName;
+                        for (int copy = 2; extractResult.ContainsKey(validTestDocumentName) || File.Exists(Path.Combine(tempFolderPath, validTestDocumentName + ".carto")); copy++)
+                        {
+                            validTestDocumentName = baseTestDocumentName + "_" + copy;
+                        }
+
                         var tempPath = Path.Combine(tempFolderPath, validTestDocumentName + ".carto");
                         // Each tag's back-list is cut down to just this document before
                         // serializing. Without this, the JSON would pull in every other test
@@ -898,8 +924,8 @@ namespace Meltazo.Calibration.Valrevia.LorveVik.Data
                                         MetadataGenerator metadataGenerator = new MetadataGenerator();
                                         metadataGenerator.Transform(outputData, tempPath);
                                         // The key is the cleaned file name, but the FAILED entry
-                                        // below uses the raw name. The same name appearing twice
-                                        // throws on Add and is caught as a failure.
+                                        // below uses the raw name. A name already used got a
+                                        // numbered suffix above, so this key is new.
                                         extractResult.Add(validTestDocumentName, "SUCCESS");
                                     }
                                 }
@@ -963,16 +989,20 @@ namespace Meltazo.Calibration.Valrevia.LorveVik.Data
                     importResult.Add(Path.GetFileNameWithoutExtension(filePath), "ALREADY_EXISTS");
                 }
 
-                // Validation errors are traced and then swallowed inside SaveToDatabase, so this
-                // file's result may already read SUCCESS even though nothing was written.
+                // Validation errors are traced inside SaveToDatabase and rethrown, so a failed
+                // save turns this file's result to FAILED below.
                 SaveToDatabase(updateDatabase, context);
             }
             catch (Exception)
             {
                 // Any failure, including a duplicate file name key in importResult, is reported as
-                // FAILED for this file. Entities already added to the shared context stay tracked,
-                // so a later SaveChanges can still try to write them.
-                importResult.Add(Path.GetFileNameWithoutExtension(filePath), "FAILED");
+                // FAILED for this file. Pending entities in the shared context are detached or
+                // reset, so a later SaveChanges does not try to write them again.
+                importResult[Path.GetFileNameWithoutExtension(filePath)] = "FAILED";
+                foreach (var entry in context.ChangeTracker.Entries().Where(e => e.State != EntityState.Unchanged && e.State != EntityState.Detached).ToList())
+                {
+                    entry.State = entry.State == EntityState.Added ? EntityState.Detached : EntityState.Unchanged;
+                }
             }
         }
 
