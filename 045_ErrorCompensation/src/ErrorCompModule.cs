@@ -183,6 +183,7 @@ namespace ErrorCompensation
             {
                 m_test = errorCompArgs.Channels[0].Test;
                 m_channel = errorCompArgs.Channels[0].ChannelName;
+                Unload();
                 LoadViews();
             }
         }
@@ -201,6 +202,8 @@ namespace ErrorCompensation
             IView headerControl = m_container.Resolve<IView>("ErrorCompensationHeader");
 
             //// //Region hook
+            RemoveViewFromRegion(regionMain, "Error Compensation");
+            RemoveViewFromRegion(regionHeader, "ErrorCompensationHeader");
             regionMain.Add(errorCompView, "Error Compensation");
             // The header views are added and activated after the main view, so both regions show
             // the compensation screen together.
