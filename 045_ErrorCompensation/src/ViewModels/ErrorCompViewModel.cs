@@ -1386,6 +1386,7 @@ namespace ErrorCompensation.ViewModels
 
             this.m_tableTypes = new ListCollectionView(tableTypes);
             this.m_tableTypes.CurrentChanged += this.TableTypes_CurrentChanged;
+            this.m_combinedTable = this.m_tableTypes.CurrentPosition == 0;
 
             var compTypes = new[]
             {
