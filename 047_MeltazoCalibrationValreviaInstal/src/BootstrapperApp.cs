@@ -23,6 +23,7 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper
         private int m_cacheProgress;
         private Command m_command;
         private int m_executeProgress;
+        private int m_finalResult;
         private InstallerModel m_model;
         private ProgressWindowVM m_progressVm;
         private MainView m_shell;
@@ -45,8 +46,8 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper
 
         /// <summary>
         /// Run owns the UI thread: it keeps the dispatcher for cross-thread posts, blocks in
-        /// Dispatcher.Run until some handler calls InvokeShutdown, and then always quits with exit
-        /// code 0.
+        /// Dispatcher.Run until some handler calls InvokeShutdown, and then quits with the recorded
+        /// result code.
         /// </summary>
         protected override void Run()
         {
@@ -54,7 +55,7 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper
             m_bootstrapperDispatcher = Dispatcher.CurrentDispatcher;
             Initialise();
             Dispatcher.Run();
-            Engine.Quit(0);
+            Engine.Quit(m_finalResult);
         }
 
         private void AcVM_ExitInitiated(object sender, ApplyCompletedEventArgs e)
@@ -68,11 +69,12 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper
         private void Bootstrapper_ApplyComplete(object sender, ApplyCompleteEventArgs e)
         {
             System.Windows.MessageBoxResult mbr;
+            m_finalResult = e.Status;
 
-            // Both restart outcomes ask the user on the UI thread and block with Wait(), so
-            // e.Result is final before the checks below read it. Restart is set only when the user
-            // presses OK.
-            if (e.Restart == ApplyRestart.RestartRequired || e.Restart == ApplyRestart.RestartInitiated)
+            // In full and passive runs both restart outcomes ask the user on the UI thread and block
+            // with Wait(), so e.Result is final before the checks below read it. Restart is set only
+            // when the user presses OK.
+            if ((e.Restart == ApplyRestart.RestartRequired || e.Restart == ApplyRestart.RestartInitiated) && !RunningInSilentMode)
             {
                 m_bootstrapperDispatcher.BeginInvoke((System.Action)(() =>
                 {
@@ -174,12 +176,14 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper
             {
                 Engine.Log(LogLevel.Verbose, "Invoking automatic plan for uninstall");
 
+                m_progressVm = new ProgressWindowVM(m_model);
                 Engine.Plan(LaunchAction.Install);
             }
 
             if ((m_command.Action == LaunchAction.Uninstall) && RunningInSilentMode)
             {
                 Engine.Log(LogLevel.Verbose, "Invoking automatic plan for uninstall");
+                m_progressVm = new ProgressWindowVM(m_model);
                 Engine.Plan(LaunchAction.Uninstall);
             }
             else // Show the first view
@@ -197,11 +201,17 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper
 
         private void Bootstrapper_PlanComplete(object sender, PlanCompleteEventArgs e)
         {
-            // Apply starts only when planning returned a non-negative HRESULT. Otherwise the run
-            // stays on its current view with nothing applied.
+            // Apply starts only when planning returned a non-negative HRESULT. Otherwise the
+            // failure is recorded and the run ends with nothing applied.
             if (e.Status >= 0)
             {
                 Engine.Apply(IntPtr.Zero);
+            }
+            else
+            {
+                Engine.Log(LogLevel.Error, "Planning failed");
+                m_finalResult = e.Status;
+                m_bootstrapperDispatcher.InvokeShutdown();
             }
         }
 
@@ -237,7 +247,10 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper
                 //Close the thinkSplash screen.
                 Engine.CloseSplashScreen();
                 //Inform the user that a newer version is currently installed.
-                System.Windows.MessageBox.Show(Meltazo.Calibration.Valrevia.Installer.Bootstrapper.Properties.Resources.MB_DowngradeWarning);
+                if (Command.Display == Display.Full || Command.Display == Display.Passive)
+                {
+                    System.Windows.MessageBox.Show(Meltazo.Calibration.Valrevia.Installer.Bootstrapper.Properties.Resources.MB_DowngradeWarning);
+                }
                 //cancel process.
                 e.Result = Result.Cancel;
                 //shut down the process.
@@ -350,7 +363,7 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper
                 m_shellVM.CloseInstallerEvent += ShellVM_CloseInstallerEvent;
                 m_shell.DataContext = m_shellVM;
                 // Closing the main window ends the dispatcher loop, which makes Run go on to quit
-                // the engine with exit code 0.
+                // the engine with the recorded result code.
                 m_shell.Closed += (sender, e) => m_bootstrapperDispatcher.InvokeShutdown();
                 m_shell.Show();
             }
