@@ -55,7 +55,7 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper.ViewModels
         #region Private Methods
 
         /// <summary>
-        /// Until the current item changes, the code is 0 and the culture is null.
+        /// Raises the selection event with the current item's code and culture.
         /// </summary>
         void HandleSelectLanguage()
         {
@@ -93,9 +93,10 @@ namespace Meltazo.Calibration.Valrevia.Installer.Bootstrapper.ViewModels
             // Create view of languages
             this.Languages = new ListCollectionView(LanguageCodes);
             // The view is created with its first item current, before this handler is attached, so
-            // CurrentChanged does not fire for that item and the selection fields stay unset until
-            // the user moves the selection.
+            // CurrentChanged does not fire for that item and the handler is called once here to
+            // record it.
             this.Languages.CurrentChanged += this.Languages_CurrentChanged;
+            this.Languages_CurrentChanged(this.Languages, EventArgs.Empty);
         }
         #endregion
 
