@@ -168,7 +168,8 @@ namespace Meltazo.Calibration.Devices.Infrastructure
                 Recipient = UsbIORequestRecipient.Endpoint,
                 Type = UsbIORequestType.Class,
                 Request = UsbTmcRequest.INITIATE_ABORT_BULK_IN,
-                Index = (ushort)m_endpointReader.EndpointAddress
+                Index = (ushort)m_endpointReader.EndpointAddress,
+                Value = m_expectedbTag
             };
 
             if (m_device.ClassOrVendorInRequest(parameters, buffer) < 1)
