@@ -85,7 +85,7 @@ namespace Meltazo.Calibration.Devices.XC
             foreach (string path in m_deviceEnumerator.GetAttachedDevices())
             {
                 // A new proxy is made for each path. A proxy that opens but reports another
-                // product is not closed, and is overwritten by the next attempt.
+                // product is closed before the next attempt.
                 device = new XCProxy();
                 try
                 {
@@ -95,6 +95,7 @@ namespace Meltazo.Calibration.Devices.XC
                         IsPending = false;
                         return true;
                     }
+                    device.Close();
                 }
                 catch (System.IO.IOException)
                 {
