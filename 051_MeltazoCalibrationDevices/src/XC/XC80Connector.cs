@@ -84,7 +84,7 @@ namespace Meltazo.Calibration.Devices.XC
             foreach (string path in m_deviceEnumerator.GetAttachedDevices())
             {
                 // A new proxy is made for each path. A proxy that opens but reports another
-                // product is not closed, and only IOException is caught.
+                // product is closed, and only IOException is caught.
                 device = new XCProxy();
                 try
                 {
@@ -94,6 +94,7 @@ namespace Meltazo.Calibration.Devices.XC
                         IsPending = false;
                         return true;
                     }
+                    device.Close();
                 }
                 catch (System.IO.IOException)
                 {
