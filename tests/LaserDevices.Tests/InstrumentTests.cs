@@ -157,6 +157,22 @@ namespace LaserDevices.Tests
         }
 
         [Fact]
+        public async Task XC80ReportsNotConnectedWhenItsNotificationReadFails()
+        {
+            var xc = XC80();
+            var paths = new DevicePaths();
+            paths.Attach(XCDevicePathEnumerator.XCDriverInterfaceGuid, "xc80");
+            var proxy = await new XC80Connector(new RealTimer(), paths, xc).ConnectAsync();
+            var device = new XCDevice(proxy, new XCDevicePathEnumerator(paths));
+            device.Initialize();
+
+            var waiting = proxy.AwaitNotification();
+            xc.Unplug();
+            await Assert.ThrowsAnyAsync<Exception>(() => waiting);   // not a notification on port 0
+            await Until(() => device.ConnectionStatus == ConnectionStatus.NotConnected);
+        }
+
+        [Fact]
         public async Task XC80ConnectorIgnoresAnXC30()
         {
             var xc = XC80();

@@ -198,8 +198,8 @@ namespace Meltazo.Calibration.Devices.XC
 
         /// <summary>
         /// Each completed notification handles its port and then arms the next wait, so at most one
-        /// wait is pending at a time. If a wait faults, task.Result throws inside the continuation
-        /// and the loop stops.
+        /// wait is pending at a time. If a wait faults or a read throws, the loop stops and the
+        /// device is reported as NotConnected.
         /// </summary>
         private void AwaitSensorUpdate()
         {
@@ -207,8 +207,16 @@ namespace Meltazo.Calibration.Devices.XC
             {
                 // This continuation runs on a thread-pool thread, so SensorUpdated handlers are
                 // raised off the caller's thread.
-                var portNumber = task.Result;
-                HandleSensorUpdate(portNumber);
+                try
+                {
+                    var portNumber = task.Result;
+                    HandleSensorUpdate(portNumber);
+                }
+                catch (Exception)
+                {
+                    ConnectionStatus = ConnectionStatus.NotConnected;
+                    return;
+                }
                 AwaitSensorUpdate();
             });
         }
