@@ -211,10 +211,19 @@ namespace Meltazo.Calibration.Devices.XC
             // to XCPortNumber without checking it against the defined ports.
             m_interruptIn.ReadAsync(data, 0, data.Length).ContinueWith(x =>
             {
+                // If the read faults or is cancelled, the returned task faults or is cancelled in
+                // the same way.
+                if (x.IsFaulted)
+                {
+                    tcs.SetException(x.Exception.InnerExceptions);
+                    return;
+                }
+                if (x.IsCanceled)
+                {
+                    tcs.SetCanceled();
+                    return;
+                }
                 var port = (Int32)data[1];
-                // The read's outcome is not checked, so if the read faults or is cancelled, the
-                // task still completes with whatever is in data, which is port 0 if no bytes
-                // arrived.
                 tcs.SetResult((XCPortNumber)port);
             });
 
