@@ -98,6 +98,23 @@ namespace LaserDevices.Tests
             }
         }
 
+        [Fact]
+        public async Task TriggerIsNotCancelledByAnEarlierWaitsTokenAndFailsWhenTheLaserIsNotAvailable()
+        {
+            var detector = new TriggerDetector();
+            var first = new CancellationTokenSource();
+            var done = detector.TriggerAsync(new LevelTrigger { Level = 1.0 }, first.Token);
+            detector.Process(new LaserFrame { LatestReading = 2.0 });
+            Assert.Equal(2.0, await done);
+
+            var pending = detector.TriggerAsync(new LevelTrigger { Level = 1.0 }, CancellationToken.None);
+            first.Cancel();
+            Assert.False(pending.IsCompleted);
+
+            detector.Process(new LaserFrame { LatestReading = 2.0, LaserErrorStatus = Meltazo.Calibration.Laser.LaserErrorStatus.NotAvailable });
+            await Assert.ThrowsAsync<Meltazo.Calibration.Devices.Infrastructure.TriggerFailedException>(() => pending);
+        }
+
         private static byte[] Rcu(int reading, int offset = 0, int portStatus = 0)
         {
             var b = new byte[20];

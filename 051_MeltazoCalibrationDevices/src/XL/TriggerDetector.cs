@@ -122,7 +122,14 @@ namespace Meltazo.Calibration.Devices.XL
             }
             // Cancellation uses TrySetCanceled; if the task has already been taken the callback
             // does nothing.
-            token.Register(() => SetCanceled());
+            var registration = token.Register(() =>
+            {
+                if (Interlocked.CompareExchange(ref m_triggerTask, null, task) == task)
+                {
+                    task.TrySetCanceled();
+                }
+            });
+            task.Task.ContinueWith(_ => registration.Dispose(), TaskContinuationOptions.ExecuteSynchronously);
             return task.Task;
         }
 
@@ -138,6 +145,7 @@ namespace Meltazo.Calibration.Devices.XL
             return (frame.LaserErrorStatus & (LaserErrorStatus.BeamLoss
                                               | LaserErrorStatus.CommunicationsError
                                               | LaserErrorStatus.DataLoss
+                                              | LaserErrorStatus.NotAvailable
                                               | LaserErrorStatus.Overspeed
                                               | LaserErrorStatus.Overflow)) != 0;
         }
@@ -153,12 +161,6 @@ namespace Meltazo.Calibration.Devices.XL
         {
             var task = Interlocked.Exchange(ref m_triggerTask, null);
             task?.SetResult(value);
-        }
-
-        private void SetCanceled()
-        {
-            var task = Interlocked.Exchange(ref m_triggerTask, null);
-            task?.TrySetCanceled();
         }
 
         private bool AwaitingTrigger(out ITrigger trigger)
