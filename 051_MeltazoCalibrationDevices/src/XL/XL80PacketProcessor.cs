@@ -98,9 +98,9 @@ namespace Meltazo.Calibration.Devices.XL
                 throw new ArgumentException("", "frames");
             }
 
-            // count is used as an end index, not a length, so frames run from offset up to count -
+            // count is the number of frames, so frames run from offset up to offset + count -
             // 1.
-            for (int i = offset; i < count; i++)
+            for (int i = offset; i < offset + count; i++)
             {
                 XLFrame frame = frames[i];
                 LaserErrorStatus errorStatus = LaserErrorStatusHelper.ToLaserErrorStatus(frame.Status);
