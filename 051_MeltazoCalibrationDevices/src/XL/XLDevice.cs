@@ -173,10 +173,15 @@ namespace Meltazo.Calibration.Devices.XL
 
             // Checks the token only between reads, so a read already waiting is not interrupted by
             // this check.
-            while (!m_readingCts.Token.IsCancellationRequested)
+            var readingToken = m_readingCts.Token;
+            while (!readingToken.IsCancellationRequested)
             {
                 var numLoaded = await m_proxy.ReadAsync(buffer, 0, buffer.Length)
                                              .ConfigureAwaitWithDefault();
+                if (readingToken.IsCancellationRequested)
+                {
+                    break;
+                }
                 // Only the first numLoaded entries are valid; older frames may remain in the rest
                 // of the buffer.
                 m_packetProcessor.Process(buffer, 0, numLoaded);
