@@ -91,7 +91,12 @@ namespace Meltazo.Calibration.Devices.XM.Configurator
             var bytes = new byte[512];
             m_device.ClassOrVendorInRequest(request, bytes);
             var length = BitConverter.ToUInt16(bytes, 0);
-            // The stored length is used unchecked; it comes first, and the checksum over that many
+            if (length > bytes.Length - 4)
+            {
+                throw new InvalidDataException("Invalid length");
+            }
+
+            // The stored length must fit the image; it comes first, and the checksum over that many
             // content bytes must match the last two bytes.
             var expected = VerificationAlgorithms.Fletcher16Algorithm(bytes, 2, length);
             var actual = BitConverter.ToUInt16(bytes, bytes.Length - 2);
