@@ -71,8 +71,14 @@ namespace Meltazo.Calibration.Devices.XM.RollTuning
             // The offset is measured with Diode1 selected for both diode and modulation, then
             // normal diode selection is restored.
             m_xm60.SetDiodeMode(DiodeSelection.Diode1, ModulationSelection.Diode1, false);
-            DifferenceElectronicOffset = await TaskExtensions.ConfigureAwaitWithDefault(deo.PerformDifferenceElectronicOffsetAsync(DeoNumberOfSamples, AveragingWindowSize, token));
-            m_xm60.SetDiodeMode(DiodeSelection.Normal, ModulationSelection.Diode1, false);
+            try
+            {
+                DifferenceElectronicOffset = await TaskExtensions.ConfigureAwaitWithDefault(deo.PerformDifferenceElectronicOffsetAsync(DeoNumberOfSamples, AveragingWindowSize, token));
+            }
+            finally
+            {
+                m_xm60.SetDiodeMode(DiodeSelection.Normal, ModulationSelection.Diode1, false);
+            }
             Trace.WriteLine("Base DEO = " + DifferenceElectronicOffset);
             Trace.WriteLine("Gain balancing - initialise operating values");            
 
