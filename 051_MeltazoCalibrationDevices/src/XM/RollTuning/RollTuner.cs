@@ -53,9 +53,8 @@ namespace Meltazo.Calibration.Devices.XM.RollTuning
             m_xm60 = proxy;
             m_rollCalibrator = rollCalibrator;
 
-            // Gain balancing searches gain between MinGain and MaxGain, starting at half their
-            // difference. Example: MinGain 100 and MaxGain 900 start it at 400, not at the
-            // midpoint 500.
+            // Gain balancing searches gain between MinGain and MaxGain, starting at their
+            // midpoint. Example: MinGain 100 and MaxGain 900 start it at 500.
             m_gainBalancing = new GainBalancingProcedure(m_xm60, m_rollCalibrator)
             {
                 MaxStepServoLevel = parameters.MaxStepServoLevel,
@@ -66,7 +65,7 @@ namespace Meltazo.Calibration.Devices.XM.RollTuning
                 MaximumIterations = parameters.GainBalancingMaxIterations,
                 MinBoundary = parameters.MinGain,
                 MaxBoundary = parameters.MaxGain,
-                InputToFunction = (int)((parameters.MaxGain - parameters.MinGain) / 2.0),
+                InputToFunction = (int)((parameters.MaxGain + parameters.MinGain) / 2.0),
             };
 
             // Zero point nulling searches the servo step range starting from zero. NominalGainA
