@@ -279,5 +279,27 @@ namespace LaserDevices.Tests
             Assert.Equal(6.0, calibrator.CalculateCalibratedRoll(sample, 4), 9);
             Assert.Equal(200.0 / 1400, calibrator.CalculateGainImbalance(600, 800), 9);
         }
+
+        private class RootSearch : Meltazo.Calibration.Devices.XM.RollTuning.RootFindingProcedure
+        {
+            public Func<int, double> Function;
+
+            public override Task<double> CalculateValue(int input, CancellationToken token)
+            {
+                return Task.FromResult(Function(input));
+            }
+        }
+
+        [Fact]
+        public async Task RootSearchRefusesABoundThatNoLongerBracketsTheRootOnALaterCall()
+        {
+            var search = new RootSearch { Function = x => x - 30, MinBoundary = 0, MaxBoundary = 100, InputToFunction = 50, MaximumIterations = 20, ConvergenceRange = 0.5 };
+            Assert.Equal(30, await search.FindRoot(CancellationToken.None));
+
+            // The response has moved: positive from 0 to 100, so no root lies between the bounds.
+            search.Function = x => x + 10;
+            search.InputToFunction = 50;
+            await Assert.ThrowsAsync<Meltazo.Calibration.Devices.XM.RollTuning.RootNotWithinBracketingIntervalException>(() => search.FindRoot(CancellationToken.None));
+        }
     }
 }

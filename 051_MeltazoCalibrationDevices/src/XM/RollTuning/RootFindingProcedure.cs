@@ -162,6 +162,10 @@ namespace Meltazo.Calibration.Devices.XM.RollTuning
 
                     WorkingMinBoundary = MinBoundary;
                     MinOutput = await CalculateValue(WorkingMinBoundary, token).ConfigureAwaitWithDefault();
+                    if (MinOutput >= 0)
+                    {
+                        throw new RootNotWithinBracketingIntervalException();
+                    }
                 }
                 else
                 {
@@ -170,6 +174,10 @@ namespace Meltazo.Calibration.Devices.XM.RollTuning
 
                     WorkingMaxBoundary = MaxBoundary;
                     MaxOutput = await CalculateValue(WorkingMaxBoundary, token).ConfigureAwaitWithDefault();
+                    if (MaxOutput < 0)
+                    {
+                        throw new RootNotWithinBracketingIntervalException();
+                    }
                 }
             }
 
