@@ -94,13 +94,16 @@ namespace Meltazo.Calibration.Devices.XM
 			if (m_tcs != null && !m_tcs.Task.IsCompleted)
 				throw new InvalidOperationException();
 			m_tcs = new TaskCompletionSource<IXM60Proxy>();
+			var tcs = m_tcs;
 			m_deviceEnumerator.DeviceAttached += HandleDeviceAttached;
-			// The registration is never disposed, so cancelling after success still unsubscribes,
-			// and its TrySetCanceled on a finished task does nothing.
+			// The registration is never disposed, so cancelling after success still runs it; it
+			// unsubscribes only while this connect is the current one, and its TrySetCanceled on
+			// a finished task does nothing.
 			token.Register(() =>
 			{
-				m_deviceEnumerator.DeviceAttached -= HandleDeviceAttached;
-				m_tcs.TrySetCanceled();
+				if (m_tcs == tcs)
+					m_deviceEnumerator.DeviceAttached -= HandleDeviceAttached;
+				tcs.TrySetCanceled();
 			});
 
 			// A device already attached connects at once, since no attach event will come for it.
