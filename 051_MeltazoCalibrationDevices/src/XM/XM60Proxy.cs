@@ -211,7 +211,12 @@ namespace Meltazo.Calibration.Devices.XM
         /// <param name="token">A cancellation token.</param>
         public Task StartLaunchStreamAsync(CancellationToken token)
         {
-            // Each call replaces the previous stream interface and task without disposing them.
+            // Each call disposes the previous stream interface before replacing it and its task.
+            if (this.m_usbTmcLaunchStream != null)
+            {
+                this.m_usbTmcLaunchStream.Dispose();
+            }
+
             this.m_usbTmcLaunchStream = new UsbTmcStreamInterface(this.m_pipeFactory, this.Path, LaunchStreamEndpointAddress, MaximumTransferSize, NumberOfBuffers, this.m_endianMarshaler);
             this.m_launchStreamTask = this.m_usbTmcLaunchStream.StartStreaming(token);
             return this.m_launchStreamTask;
@@ -228,6 +233,11 @@ namespace Meltazo.Calibration.Devices.XM
 
         public Task StartReceiverStreamingAsync(bool laser1Sampled, bool laser2Sampled, bool blankingPulseSampled, CancellationToken token)
         {
+            if (this.m_usbTmcReceiverStream != null)
+            {
+                this.m_usbTmcReceiverStream.Dispose();
+            }
+
             this.m_usbTmcReceiverStream = new UsbTmcStreamInterface(this.m_pipeFactory, this.Path, ReceiverStreamEndpointAddress, MaximumTransferSize, NumberOfBuffers, this.m_endianMarshaler);
 
             byte mode = ConvertReceiverMode(laser1Sampled, laser2Sampled, blankingPulseSampled);
