@@ -107,9 +107,9 @@ namespace Meltazo.Calibration.Devices.XM
         /// </summary>
         public void Close()
         {
-            // Post returns at once, so the device may still be open when Close returns and any
-            // failure is not seen by the caller.
-            m_context.Post(x =>
+            // Send blocks until the device has been closed on the reactor thread, and exceptions
+            // from it reach the caller.
+            m_context.Send(x =>
                 {
                     m_proxy.Close();
                 }
