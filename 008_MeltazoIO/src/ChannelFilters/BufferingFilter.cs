@@ -207,7 +207,7 @@ namespace Meltazo.IO.ChannelFilters
             {
                 this.m_canceled = true;
 
-                this.m_asyncResult.Complete();
+                ((AsyncResult)result).Complete();
             }
         }
 
