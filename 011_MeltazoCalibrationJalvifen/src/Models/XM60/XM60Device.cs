@@ -282,9 +282,8 @@ namespace Meltazo.Calibration.Jalvifen.Models.XM60
             {
                 var count = await m_proxy.ReadReceiverStreamAsync(buffer, 0, buffer.Length).ConfigureAwaitWithDefault();
                 m_rollProxy.Update(buffer, count);
-                // Iterates the whole buffer, not just the first count entries, so slots left over
-                // from an earlier read are also passed to the diode monitor.
-                foreach (var packet in buffer)
+                // Iterates only the first count entries, the packets this read filled.
+                foreach (var packet in buffer.Take(count))
                 {
                     m_diodeModeMonitor.Process(packet);
                 }
