@@ -100,5 +100,18 @@ namespace AnalysisIso230.Tests
             Assert.Equal(9.0, calculator.MaxStandardDeviation.Value.Quantity, 9);
             Assert.Equal(9.0, calculator.MaxReversal.Value.Quantity, 9);
         }
+
+        [Fact]
+        public void AForwardOnlyTestReportsNoSpanForTheMissingDirections()
+        {
+            // Forward runs only: the reverse and bidirectional extremes are never set, so their
+            // spans are 0 (not negative infinity); the forward means 2, 3, 5 give E+ = E = 3.
+            var iso1988 = new Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.Analysis.AnalysisService(Strings) { StandardDeviationFactor = 3 };
+            foreach (var s in new[] { new Iso230Service(Strings), iso1988 })
+            {
+                s.Analyse(SyntheticTest.Create(reverse: new double[0][]), SyntheticTest.Channel);
+                AssertResults(s, "SysDevE +", 3.0, "SysDevE -", 0.0, "SysDevE", 3.0, "MeanDeviation", 0.0, "OverallAccuracy -", 0.0);
+            }
+        }
     }
 }

@@ -387,27 +387,33 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.Analysis
         {
             // The combined systematic deviation spans both directions: the highest
             // forward-or-reverse mean minus the lowest one.
-            AnalysisFeature feature1 = new AnalysisFeature("SysDevE", m_channelUnit, (double)(Math.Max(max_mean[up], max_mean[down]) - Math.Min(min_mean[up], min_mean[down])));
+            AnalysisFeature feature1 = new AnalysisFeature("SysDevE", m_channelUnit, GetRange(Math.Min(min_mean[up], min_mean[down]), Math.Max(max_mean[up], max_mean[down])));
             AnalysisResult.Results.Add("SysDevE", feature1);
-            AnalysisFeature feature2 = new AnalysisFeature("SysDevE +", m_channelUnit, (double)(max_mean[up] - min_mean[up]));
+            AnalysisFeature feature2 = new AnalysisFeature("SysDevE +", m_channelUnit, GetRange(min_mean[up], max_mean[up]));
             AnalysisResult.Results.Add("SysDevE +", feature2);
-            AnalysisFeature feature3 = new AnalysisFeature("SysDevE -", m_channelUnit, (double)(max_mean[down] - min_mean[down]));
+            AnalysisFeature feature3 = new AnalysisFeature("SysDevE -", m_channelUnit, GetRange(min_mean[down], max_mean[down]));
             AnalysisResult.Results.Add("SysDevE -", feature3);
             // The range of the bidirectional means (Fw+Bw)/2. These are only gathered for
             // bidirectional tests.
-            AnalysisFeature feature4 = new AnalysisFeature("MeanDeviation", m_channelUnit, (double)(max_mean[bi] - min_mean[bi]));
+            AnalysisFeature feature4 = new AnalysisFeature("MeanDeviation", m_channelUnit, GetRange(min_mean[bi], max_mean[bi]));
             AnalysisResult.Results.Add("MeanDeviation", feature4);
+        }
+
+        private static double GetRange(double min, double max)
+        {
+            // An entry that no target updated still holds its start values and reports 0.
+            return max < min ? 0 : max - min;
         }
 
         private void AddAnalysisResultWhenNumOfRunsIsNotOne(int up, int down, int bi, double[] min_mean_plusXs, double[] max_mean_plusXs)
         {
             // Range of mean ± factor·s over all targets and directions. Example with factor 2:
             // means -1 and 3, each with s = 0.5, give (3 + 1) - (-1 - 1) = 6.
-            AnalysisFeature feature1 = new AnalysisFeature("OverallAccuracy", m_channelUnit, (double)(max_mean_plusXs[bi] - min_mean_plusXs[bi]));
+            AnalysisFeature feature1 = new AnalysisFeature("OverallAccuracy", m_channelUnit, GetRange(min_mean_plusXs[bi], max_mean_plusXs[bi]));
             AnalysisResult.Results.Add("OverallAccuracy", feature1);
-            AnalysisFeature feature2 = new AnalysisFeature("OverallAccuracy +", m_channelUnit, (double)(max_mean_plusXs[up] - min_mean_plusXs[up]));
+            AnalysisFeature feature2 = new AnalysisFeature("OverallAccuracy +", m_channelUnit, GetRange(min_mean_plusXs[up], max_mean_plusXs[up]));
             AnalysisResult.Results.Add("OverallAccuracy +", feature2);
-            AnalysisFeature feature3 = new AnalysisFeature("OverallAccuracy -", m_channelUnit, (double)(max_mean_plusXs[down] - min_mean_plusXs[down]));
+            AnalysisFeature feature3 = new AnalysisFeature("OverallAccuracy -", m_channelUnit, GetRange(min_mean_plusXs[down], max_mean_plusXs[down]));
             AnalysisResult.Results.Add("OverallAccuracy -", feature3);
         }
 
