@@ -237,5 +237,14 @@ namespace AnalysisModules.Tests
             Assert.NotEqual(0, first);
             Assert.Equal(first, iso.TotalOut);
         }
+
+        [Fact]
+        public void TheTestNotesAreReportedOverAnyLaterComment()
+        {
+            var test = Create();
+            test.TestDoc.Comments = new Dictionary<string, string> { { "TestNotes", "Notes" }, { "Operator", "Someone" } };
+
+            Assert.Equal("Notes", Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels.ModuleTestNoteProvider.GetTestComments(test.TestDoc));
+        }
     }
 }

@@ -13,14 +13,15 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
 
             foreach (KeyValuePair<string, string> pair in test.Comments)
             {
-                // This key is skipped; for all others, the value of the last pair reached
-                // overwrites any earlier one.
+                // This key is skipped. A test-notes pair is returned when present; otherwise the
+                // value of the last pair reached overwrites any earlier one.
                 if (!pair.Key.Equals("AngularToStraightnesConverted"))
                 {
                     // The key is compared without case, so "TestNotes" matches too.
                     if (("_" + pair.Key.ToLower(CultureInfo.InvariantCulture)).Equals("_testnotes"))
                     {
                         comment = pair.Value;
+                        break;
                     }
                     else
                     {
