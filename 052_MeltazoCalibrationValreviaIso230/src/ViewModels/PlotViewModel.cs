@@ -553,18 +553,16 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
             //Add Series for bidirectional deviation plot
             this.AddBiDirectionalStatsToTripletPlot(bidirPlotName);
 
-            // The 1% margin is relative to the value itself, so it widens the range only when
-            // AxisMax is positive. Example: AxisMax 4.0 gives 4.04, but AxisMax -2.0 gives -2.02,
-            // which moves the top edge down below the largest value.
-            this.GraphModel.YAxes[0].Maximum = AxisMax + ( 0.01 * AxisMax );
-            this.GraphModel.YAxes[1].Maximum = AxisMax + ( 0.01 * AxisMax );
-            this.GraphModel.YAxes[2].Maximum = AxisMax + ( 0.01 * AxisMax );
+            // The 1% margin is taken from the size of the value, so it always widens the range.
+            // Example: AxisMax 4.0 gives 4.04, and AxisMax -2.0 gives -1.98.
+            this.GraphModel.YAxes[0].Maximum = AxisMax + ( 0.01 * Math.Abs(AxisMax) );
+            this.GraphModel.YAxes[1].Maximum = AxisMax + ( 0.01 * Math.Abs(AxisMax) );
+            this.GraphModel.YAxes[2].Maximum = AxisMax + ( 0.01 * Math.Abs(AxisMax) );
 
-            // Same relative margin on the lower edge. AxisMin -3.0 gives -3.03, which widens the
-            // range, but AxisMin 1.0 gives 1.01, which cuts off the smallest value.
-            this.GraphModel.YAxes[0].Minimum = AxisMin + ( 0.01 * AxisMin );
-            this.GraphModel.YAxes[1].Minimum = AxisMin + ( 0.01 * AxisMin );
-            this.GraphModel.YAxes[2].Minimum = AxisMin + ( 0.01 * AxisMin );
+            // Same margin on the lower edge. AxisMin -3.0 gives -3.03, and AxisMin 1.0 gives 0.99.
+            this.GraphModel.YAxes[0].Minimum = AxisMin - ( 0.01 * Math.Abs(AxisMin) );
+            this.GraphModel.YAxes[1].Minimum = AxisMin - ( 0.01 * Math.Abs(AxisMin) );
+            this.GraphModel.YAxes[2].Minimum = AxisMin - ( 0.01 * Math.Abs(AxisMin) );
 
             // The zero line is drawn once on each of the three panels. Only the top one carries
             // the label, so it is not repeated.
