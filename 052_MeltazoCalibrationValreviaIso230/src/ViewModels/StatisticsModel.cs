@@ -690,9 +690,8 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
             if (Test.Channels[ChannelName].Trend.HasValue == true)
             {
                 // The value is rounded to m_slopePrecision decimals, so 0.012345 with precision 3
-                // becomes 0.012. The unit text is taken from the channel and target units rather
-                // than from m_slopeUnit.
-                slope = Math.Round(Test.Channels[ChannelName].Trend.Value.ToUnit(m_slopeUnit).Quantity, m_slopePrecision) + " " + Test.Channels[ChannelName].Unit.Symbol + "/" + Test.Method.TargetInfo.TargetUnit.Symbol;
+                // becomes 0.012, followed by the slope unit symbol.
+                slope = Math.Round(Test.Channels[ChannelName].Trend.Value.ToUnit(m_slopeUnit).Quantity, m_slopePrecision) + " " + m_slopeUnit.Symbol;
             }
 
             return slope;
