@@ -116,8 +116,13 @@ namespace Analysis.Straightness
         /// <param name="args">The arguments.</param>
         public void Invoke(IPluginArguments args)
         {
-            // Each invocation builds a new controller and overwrites the field without disposing
-            // the previous one, whose settings subscription stays live.
+            // Each invocation builds a new controller, releasing the previous one and its
+            // subscription first.
+            if (m_squarenessController != null)
+            {
+                m_squarenessController.ExitRequest -= SquarenessController_ExitRequest;
+                m_squarenessController.Dispose();
+            }
             m_squarenessController = new SquarenessController(m_container, AnalysisType.Squareness);
             m_squarenessController.Invoke();
 
