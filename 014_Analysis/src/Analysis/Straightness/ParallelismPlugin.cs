@@ -107,8 +107,13 @@ namespace Analysis.Straightness
         /// <param name="args"></param>
         public void Invoke(IPluginArguments args)
         {
-            // Each Invoke replaces the controller without disposing the previous one, and the
-            // previous one stays subscribed to this plugin.
+            // Each Invoke replaces the controller, releasing the previous one and its subscription
+            // first.
+            if (m_squarenessController != null)
+            {
+                m_squarenessController.ExitRequest -= SquarenessController_ExitRequest;
+                m_squarenessController.Dispose();
+            }
             m_squarenessController = new SquarenessController(m_container, AnalysisType.Parallelism);
             m_squarenessController.Invoke();
             // The handler is attached after Invoke, so an exit raised during Invoke is not seen
