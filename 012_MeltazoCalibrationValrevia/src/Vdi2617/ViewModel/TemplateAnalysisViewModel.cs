@@ -1341,7 +1341,10 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
         private void WorstCaseBgWorker_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
             m_loadingProgressViewModel.RequestViewClose = true;
-            AddWorstPosToCharacteristics();
+            if (e.Error == null)
+            {
+                AddWorstPosToCharacteristics();
+            }
 
             // These flags are restored after AddWorstPosToCharacteristics so the commands are
             // re-enabled only once the table is updated.
@@ -1349,6 +1352,11 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
             m_canFindWorstPos = true;
             m_worstCaseCommand.RaiseCanExecuteChanged();
             m_analyseCommand.RaiseCanExecuteChanged();
+
+            if (e.Error != null)
+            {
+                ExceptionDispatchInfo.Capture(e.Error).Throw();
+            }
 
             WorstPositionFound = true;
         }
