@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Runtime.ExceptionServices;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Windows.Input;
@@ -912,6 +913,11 @@ namespace ErrorCompensation.ViewModels
         private void BgWorker_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
             this.m_loadingProgressViewModel.RequestViewClose = true;
+            if (e.Error != null)
+            {
+                ExceptionDispatchInfo.Capture(e.Error).Throw();
+            }
+
             this.PopulateTables(this.m_compCal);
             this.RenderGraphPlot(this.m_compCal);
             this.EnablePrinting();
