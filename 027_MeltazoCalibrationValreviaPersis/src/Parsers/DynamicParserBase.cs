@@ -42,10 +42,9 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
 
         #region Properties
         /// <summary>
-        /// Static, so a date list parsed by any instance changes the limit for every parser in the
-        /// process, and each constructor resets it to 2.
+        /// Set to 2 by each constructor and to the number of dates by a date list.
         /// </summary>
-        protected static int NumberOfEnvReadings { get; set; }
+        protected int NumberOfEnvReadings { get; set; }
 
         protected IUnit TargetUnit { get; set; }
 
@@ -126,7 +125,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Parsers
         /// entries give no measurement. Parsing uses the "en" culture, so a decimal point is
         /// expected whatever the machine culture.
         /// </summary>
-        protected static List<Measurement> ParseEnvReadingList(string fieldValue, IUnit unit)
+        protected List<Measurement> ParseEnvReadingList(string fieldValue, IUnit unit)
         {
             string[] readings = fieldValue.Split(m_splitTokens);
             var measurementList = new List<Measurement>();
