@@ -36,7 +36,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Writers
 			else
 				s.Append("1 ");
 			s.Append("2 ");
-			if (Test.Result.EnvironmentalLog.Count > 0)
+			if (Test.Result.EnvironmentalLog != null && Test.Result.EnvironmentalLog.Count > 0)
 				s.Append("2");
 			else
 				s.Append("0");
