@@ -279,5 +279,25 @@ namespace AnalysisCore.Tests
             var doc = Repository().OpenTest(file, null).TestDoc;
             Assert.Equal(new[] { 3.0, 3, 3 }, Deviations(doc.Result.Runs[0]));
         }
+
+        [Theory]
+        [InlineData(".rtl", "Linear")]
+        [InlineData(".rta", "Angle")]
+        [InlineData(".sta", "Straight")]
+        public void TestWithoutEnvironmentLogExportsToXl80FileThatReadsBack(string extension, string owner)
+        {
+            string file = Path.ChangeExtension(CopySample(), extension);
+            File.WriteAllText(file, File.ReadAllText(Path.Combine(m_dir, "Sample.rtl"))
+                .Replace("Owner: Linear", "Owner: " + owner).Replace("File type: RTL", "File type: " + extension.Substring(1).ToUpperInvariant()));
+            var repo = Repository();
+            var doc = repo.OpenTest(file, null).TestDoc;
+            ((TestResult)doc.Result).EnvironmentalLog = null;
+
+            string export = Path.Combine(m_dir, "export");
+            Directory.CreateDirectory(export);
+            new XL80Exporter(m_units, export).Export(doc);
+            var back = repo.OpenTest(Directory.GetFiles(export).Single(), null).TestDoc;
+            Assert.Equal(Deviations(doc.Result.Runs[3]), Deviations(back.Result.Runs[3]));
+        }
     }
 }

@@ -42,7 +42,7 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Writers
 			// 1 instead of 2.
 			flags.Append("1 ");
 
-			if (Test.Result.EnvironmentalLog.Count > 0)
+			if (Test.Result.EnvironmentalLog != null && Test.Result.EnvironmentalLog.Count > 0)
 			{
 				flags.Append("1");
 			}
