@@ -167,7 +167,9 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.Services
             }
 
             // The notes are computed before SerialiseTest, because SerialiseTest reads
-            // TestNotesValue to fill TestNotes and CommentExistence.
+            // TestNotesValue to fill TestNotes and CommentExistence. The capture times are
+            // rebuilt from this test, since another instance may have replaced them.
+            m_captureTimeInOrder = TestInformationPrintService.GetTargetsCaptureTime(this.m_test);
             this.m_testNotesValue = GetTestComments(this.m_test);
             TestInformation test = this.SerialiseTest(this.m_test);
 
