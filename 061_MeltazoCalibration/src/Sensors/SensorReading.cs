@@ -77,9 +77,7 @@ namespace Meltazo.Calibration.Sensors
         /// </returns>
         public override IReading<T> Clone()
         {
-            // Goes through the status-based constructor, so a reading made with an explicit
-            // isValid gets its validity recomputed from status in the clone.
-            return new SensorReading<T>(SensorName, ValueOf, Status, Unit);
+            return new SensorReading<T>(SensorName, ValueOf, Valid, Status, Unit);
         }
 
         /// <summary>
