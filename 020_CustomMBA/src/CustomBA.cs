@@ -35,6 +35,7 @@ namespace CustomMBA
         private RegistrationVM m_registrationVm;
         private int m_executeProgress;
         private int m_cacheProgress;
+        private int m_finalResult;
         private bool m_analyticsAccepted;
 
         #region properties
@@ -91,8 +92,8 @@ namespace CustomMBA
             // Launch the App 
             Dispatcher.Run();
             // Reached only after the dispatcher is shut down, so the engine quits once the window
-            // has closed.
-            Engine.Quit(0);
+            // has closed, with the recorded result code.
+            Engine.Quit(m_finalResult);
         }
 
         /// <summary>
@@ -202,7 +203,8 @@ namespace CustomMBA
             if (e.Operation == RelatedOperation.Downgrade)
             {       // not possible even with force, so stop here
                 Engine.CloseSplashScreen();
-                MsgBox.Show(Resources.MB_DowngradeWarning);
+                if (this.Command.Display == Display.Passive || this.Command.Display == Display.Full)
+                    MsgBox.Show(Resources.MB_DowngradeWarning);
                 e.Result = BootstrapperResult.Cancel;
                 m_bootstrapperDispatcher.InvokeShutdown();
             }
@@ -528,11 +530,16 @@ namespace CustomMBA
         {
             Engine.Log(LogLevel.Standard, string.Format("Bootstrapper->PlanComplete: Status {0}", e.Status));
 
-            // Non-negative HRESULTs count as success; on failure nothing is applied and no further
-            // step starts here.
+            // Non-negative HRESULTs count as success; on failure nothing is applied and the run
+            // ends with the failure recorded.
             if (e.Status >= 0)  // HResult.S_OK
             {
                 Engine.Apply(IntPtr.Zero);
+            }
+            else
+            {
+                m_finalResult = e.Status;
+                m_bootstrapperDispatcher.InvokeShutdown();
             }
         }
 
@@ -572,7 +579,10 @@ namespace CustomMBA
 
         void m_bootstrapper_ApplyComplete(object sender, ApplyCompleteEventArgs e)
         {
-            if (e.Restart == ApplyRestart.RestartRequired || e.Restart == ApplyRestart.RestartInitiated)
+            m_finalResult = e.Status;
+            // Only passive and full runs have a window to ask in.
+            if ((e.Restart == ApplyRestart.RestartRequired || e.Restart == ApplyRestart.RestartInitiated)
+                && (this.Command.Display == Display.Passive || this.Command.Display == Display.Full))
             {
                 // Wait blocks this engine thread until the user answers, so e.Result is set before
                 // the engine reads it.
