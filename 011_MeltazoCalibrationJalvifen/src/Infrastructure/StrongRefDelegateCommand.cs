@@ -18,6 +18,7 @@ namespace Meltazo.Calibration.Jalvifen.Infrastructure
         private readonly Func<object, bool> m_canExecuteMethod;
         private readonly Action<object> m_executeMethod;
         private readonly SynchronizationContext m_clientContext;
+        private readonly EventHandler m_requeryHandler;
 
         /// <summary>
         /// Initializes a new instance of the <see cref="StrongRefDelegateCommand"/> class.
@@ -78,7 +79,8 @@ namespace Meltazo.Calibration.Jalvifen.Infrastructure
 
             // Re-raises CanExecuteChanged whenever WPF suggests a requery, so bound controls
             // re-evaluate CanExecute without explicit calls.
-            CommandManager.RequerySuggested += (s, e) => { RaiseCanExecuteChanged(); };
+            m_requeryHandler = (s, e) => { RaiseCanExecuteChanged(); };
+            CommandManager.RequerySuggested += m_requeryHandler;
         }
 
         /// <summary>
