@@ -19,6 +19,7 @@ namespace Meltazo.Calibration.Jalvifen.Infrastructure
         private readonly List<Func<bool>> m_canExecuteHandlers;
         private readonly List<Action> m_executeHandlers;
         private readonly SynchronizationContext m_clientContext;
+        private readonly EventHandler m_requeryHandler;
         
         /// <summary>
         /// Event that is raised when the CanExecute property changes
@@ -40,7 +41,8 @@ namespace Meltazo.Calibration.Jalvifen.Infrastructure
             m_clientContext = SynchronizationContext.Current ?? new SynchronizationContext();
             // Re-raises CanExecuteChanged on every WPF requery suggestion so bindings pick up
             // changed handler results.
-            CommandManager.RequerySuggested += (s, e) => { RaiseCanExecuteChanged(); };
+            m_requeryHandler = (s, e) => { RaiseCanExecuteChanged(); };
+            CommandManager.RequerySuggested += m_requeryHandler;
         }
 
         /// <summary>
