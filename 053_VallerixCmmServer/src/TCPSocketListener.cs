@@ -209,6 +209,7 @@ namespace Vallerix.Cmm.Server
 
         public void i_Stop()
         {
+            Thread listener = null;
             lock (m_clientLock)
             {
                 // Check whether there is a socket to close
@@ -220,16 +221,19 @@ namespace Vallerix.Cmm.Server
                     // Closing the socket makes any blocked stream call on the client thread fail,
                     // so the loop ends.
                     m_clientSocket.Close();
-                    // The client thread gets up to 1000 ms to exit; it needs this lock, so it can
-                    // only finish once this method returns.
-                    m_clientListenerThread.Join(1000);
-                    if (m_clientListenerThread.IsAlive)
-                    {
-                        m_clientListenerThread.Abort();
-                    }
+                    listener = m_clientListenerThread;
                     m_clientListenerThread = null;
                     // Clearing this allows the next i_Start to attach a new client.
                     m_clientSocket = null;
+                }
+            }
+            // The client thread needs the lock, so it gets its 1000 ms to exit once the lock is released.
+            if (listener != null)
+            {
+                listener.Join(1000);
+                if (listener.IsAlive)
+                {
+                    listener.Abort();
                 }
             }
         }
