@@ -48,7 +48,7 @@ namespace Vallerix.Cmm.Server.Interface
 		/// Writes the fixed event tag E0000 itself and does not use a tag string from the base
 		/// class. The key name goes inside double quotes, e.g. E0000 # KeyPress("F1").
 		/// </summary>
-		public string getResponseStringT()
+		protected override string getResponseStringT(string tagString)
 		{
 			NumberFormatInfo nfi = NumberFormatInfo.InvariantInfo;
             return string.Format(nfi, "E0000 # KeyPress({0}{1}{2})", '"', keyName, '"');
