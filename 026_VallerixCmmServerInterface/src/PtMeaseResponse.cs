@@ -150,7 +150,7 @@ namespace Vallerix.Cmm.Server.Interface
 		/// Writes the fixed event tag E0000 and opens the "PtMeas(" list itself, without a tag
 		/// string from the base class.
 		/// </summary>
-		public string getResponseStringT()
+		protected override string getResponseStringT(string tagString)
 		{
 			NumberFormatInfo nfi = NumberFormatInfo.InvariantInfo;
             string retString = string.Format(nfi, "E0000 # PtMeas(");
