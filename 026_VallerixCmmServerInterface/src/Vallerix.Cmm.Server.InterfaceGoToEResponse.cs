@@ -63,7 +63,7 @@ namespace Vallerix.Cmm.Server.Interface
         /// Written with a fixed E0000 prefix. ER and IJK come first, each followed by ", ", and
         /// then the XYZ part closes the paren.
         /// </summary>
-        public string getResponseStringT()
+        protected override string getResponseStringT(string tagString)
         {
             string retStr = "E0000 # GoTo(";
             if (this.hasER)
