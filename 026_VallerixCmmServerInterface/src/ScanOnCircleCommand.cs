@@ -187,7 +187,7 @@ namespace Vallerix.Cmm.Server.Interface
 			// The 11 value/separator pairs cover indices 0 to 21.
 			for (int argCountIndex = 0; argCountIndex < 11; argCountIndex++)
 			{
-				if (argTypes[2 * argCountIndex] != argItemType.ARGDOUBLE || argTypes[2 * argCountIndex + 1] != argItemType.ARGKEYWORD)
+				if (argTypes[2 * argCountIndex] != argItemType.ARGDOUBLE || argTypes[2 * argCountIndex + 1] == argItemType.ARGDOUBLE)
 					return ReportNode.ERR_COMMAND_COULD_NOT_BE_PARSED;
 			}
 
