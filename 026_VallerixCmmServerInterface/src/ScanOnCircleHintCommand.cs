@@ -74,7 +74,7 @@ namespace Vallerix.Cmm.Server.Interface
 			// There are 3 entries: a value, a separator, a value. Negative values are rejected,
 			// but zero is accepted.
 			if (argCount != 3 ||
-				argTypes[0] != argItemType.ARGDOUBLE || argTypes[1] != argItemType.ARGKEYWORD ||
+				argTypes[0] != argItemType.ARGDOUBLE || argTypes[1] == argItemType.ARGDOUBLE ||
 				argTypes[2] != argItemType.ARGDOUBLE ||
 				argDoubles[0] < 0.0 || argDoubles[2] < 0.0)
 			{
