@@ -6,7 +6,8 @@ namespace Vallerix.Cmm.Server.Interface
 {
     /// <summary>
     /// Orders properties by name prefix: the longer name is cut to the shorter one's length before
-    /// comparing. For example, "Tool" and "ToolA" compare equal on name, then fall back to Type.
+    /// comparing. For example, "Tool" and "ToolA" match on that part, and the shorter name comes
+    /// first.
     /// </summary>
     public class tPropertyComparer : IComparer<tProperty>
     {
@@ -26,11 +27,11 @@ namespace Vallerix.Cmm.Server.Interface
             }
             else if (xlen > ylen)
             {
-                // Names that differ only past the shorter length count as equal here.
+                // Names that differ only past the shorter length match here.
                 result = x.Name.Substring(0, ylen).CompareTo(y.Name);
                 if (result == 0)
                 {
-                    result = x.Type.CompareTo(y.Type);
+                    result = xlen - ylen;
                 }
             }
             else
@@ -38,7 +39,7 @@ namespace Vallerix.Cmm.Server.Interface
                 result = x.Name.CompareTo(y.Name.Substring(0, xlen));
                 if (result == 0)
                 {
-                    result = x.Type.CompareTo(y.Type);
+                    result = xlen - ylen;
                 }
             }
             return result;
