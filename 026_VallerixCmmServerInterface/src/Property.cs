@@ -465,10 +465,9 @@ namespace Vallerix.Cmm.Server.Interface
                                         foreach (string str in splited)
                                         {
                                             double val;
-                                            // This parse passes no culture, so it follows the
-                                            // thread's current culture, unlike the scalar double
-                                            // branch above.
-                                            if (double.TryParse(str, out val))
+                                            // Like the scalar double branch above, this parse uses
+                                            // the invariant culture that GetProp writes.
+                                            if (double.TryParse(str, NumberStyles.Float, CultureInfo.InvariantCulture, out val))
                                             {
                                                 vals.Add(val);
                                             }
@@ -566,10 +565,13 @@ namespace Vallerix.Cmm.Server.Interface
                                 {
                                     if (value.GetType() == typeof(string))
                                     {
-                                        // Splitting is on the comma only. The spaces that GetProp
-                                        // writes after each comma stay at the start of the
-                                        // following elements.
+                                        // Splitting is on the comma, and the spaces that GetProp
+                                        // writes after each comma are trimmed.
                                         string[] vals = ((string)value).Split(new char[] { ',' }, StringSplitOptions.RemoveEmptyEntries);
+                                        for (int i = 0; i < vals.Length; i++)
+                                        {
+                                            vals[i] = vals[i].Trim();
+                                        }
                                         value = vals;
                                     }
                                     else
@@ -856,10 +858,13 @@ namespace Vallerix.Cmm.Server.Interface
                                         }
                                     }
                                 }
-                                else
+                                else if (pr.PropertyType != typeof(double[])
+                                    && pr.PropertyType != typeof(int[])
+                                    && pr.PropertyType != typeof(string[]))
                                 {
                                     // An empty list cannot be checked for its element type, so
-                                    // even a valid index fails here.
+                                    // even a valid index fails here, unless the member is a plain
+                                    // double, int or string array.
                                     rsp.Code = RETURN_CODES.RC_ERROR; rsp.ErrorResponse.Method = "FindProp";
                                     rsp.ErrorResponse.Text = "Property " + prp + ": is an array but it is empty, can not determine the type of the array";
                                 }

@@ -1,6 +1,9 @@
+using System.Globalization;
 using System.IO;
+using System.Threading;
 using System.Xml.Serialization;
 using Vallerix.Cmm.Driver.Interface.v400;
+using Vallerix.Cmm.Server.Interface.Properties.Catalogue.Kbase.Alignment;
 using Vallerix.Cmm.Server.Interface.Properties.Configuration;
 using Vallerix.Cmm.Server.Interface.Properties.Server.TCPServer;
 using Xunit;
@@ -49,6 +52,30 @@ namespace CmmInterface.Tests
             string port = null;
             RoundTrip(tcp, "tcp").GetProp(null, "TCPServer.TCP.Port", ref port);
             Assert.Equal("1300", port);
+        }
+
+        [Fact]
+        public void ArrayPropertyTakesBackTheTextGetPropWrites()
+        {
+            var alignment = new Alignment();
+            alignment.Primary = new[] { 1.5, -2.25, 3 };
+            CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                string text = null;
+                Assert.Equal(RETURN_CODES.RC_OK, alignment.GetProp(null, "Alignment.Primary", ref text).Code);
+                Assert.Equal(RETURN_CODES.RC_OK, alignment.SetProp(null, "Alignment.Primary", text).Code);
+                Assert.Equal(new[] { 1.5, -2.25, 3 }, alignment.Primary);
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = culture;
+            }
+            // an emptied array can be set again
+            Assert.Equal(RETURN_CODES.RC_OK, alignment.SetProp(null, "Alignment.Primary", "").Code);
+            Assert.Equal(RETURN_CODES.RC_OK, alignment.SetProp(null, "Alignment.Primary", "0, 0, -1").Code);
+            Assert.Equal(new[] { 0.0, 0, -1 }, alignment.Primary);
         }
 
         [Theory]
