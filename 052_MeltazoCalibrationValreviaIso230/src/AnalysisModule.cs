@@ -244,9 +244,9 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2
 
                 if (_selectedPrintableReportNames.Contains("GraphPlotTitle"))
                 {
-                    // The model is kept in the field, so it replaces the one shown by Analyse and
-                    // is what Unload and Dispose will release afterwards.
-                    m_isoPlotModel = PlotViewModel.CreateDefault(test.TestDoc, channelName, m_isoPlot, m_eventAggregator, m_stringService);
+                    // The report gets a model of its own, released once it has printed, so the one
+                    // shown by Analyse stays in the field for Unload and Dispose to release.
+                    var plotModel = PlotViewModel.CreateDefault(test.TestDoc, channelName, m_isoPlot, m_eventAggregator, m_stringService);
 
                     // The folder name is the caller's number formatted with the invariant culture,
                     // so the same number always yields the same folder name whatever the user's
@@ -259,13 +259,14 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2
                     // Created when missing so each selected report prints into a folder named
                     // after its number, e.g. number 2 prints under "modulePrintPath\2"; the number
                     // comes from the caller's dictionary value, not from this module.
-                    m_isoPlotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"], CultureInfo.InvariantCulture)));
+                    plotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"], CultureInfo.InvariantCulture)));
+                    plotModel.Dispose();
                 }
                 // Printing builds the triplet plot whenever it is selected, without the
                 // bidirectional check that Analyse applies before showing it.
                 if (_selectedPrintableReportNames.Contains("TripletPlotTitle"))
                 {
-                    m_isoTripletPlotModel = PlotViewModel.CreateWithTripletPlot(test.TestDoc, channelName, m_isoPlot, m_eventAggregator, m_stringService);
+                    var tripletPlotModel = PlotViewModel.CreateWithTripletPlot(test.TestDoc, channelName, m_isoPlot, m_eventAggregator, m_stringService);
 
                     // Create shared plot title directory
                     if (!Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"], CultureInfo.InvariantCulture))))
@@ -273,12 +274,13 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2
                         Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"], CultureInfo.InvariantCulture)));
                     }
 
-                    m_isoTripletPlotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"], CultureInfo.InvariantCulture)));
+                    tripletPlotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"], CultureInfo.InvariantCulture)));
+                    tripletPlotModel.Dispose();
                 }
                 if (_selectedPrintableReportNames.Contains("StatisticsTableTitle"))
                 {
                     // stats
-                    m_statsVM = new StatisticsModel(test.TestDoc, channelName, m_isoPlot, m_eventAggregator, m_stringService);
+                    var statsVM = new StatisticsModel(test.TestDoc, channelName, m_isoPlot, m_eventAggregator, m_stringService);
 
                     // Create shared plot title directory
                     if (!Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"], CultureInfo.InvariantCulture))))
@@ -286,7 +288,8 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2
                         Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"], CultureInfo.InvariantCulture)));
                     }
 
-                    m_statsVM.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"], CultureInfo.InvariantCulture)));
+                    statsVM.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"], CultureInfo.InvariantCulture)));
+                    statsVM.Dispose();
 
                 }
             }
