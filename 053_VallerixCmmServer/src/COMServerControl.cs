@@ -71,6 +71,8 @@ namespace Vallerix.Cmm.Server
             {
                 serverPollingThread = new Thread(new ThreadStart(this.RefreshGuiPolling));
                 serverPollingThread.Name = "Vallerix.Cmm.Server.Ipp.COMServerControl.GUIPoll";
+                serverPollingThread.IsBackground = true;
+                this.Disposed += delegate { stop_flag = true; };
                 serverPollingThread.Start();
             }
         }
