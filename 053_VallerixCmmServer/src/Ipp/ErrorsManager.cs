@@ -44,6 +44,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         rd(new ErrorResponse(cmd.getTag(), errorNameType.ArgumentOutOfRange, "ServerIpp.Server.ErrorsManager.Abort"));
                         rd(new Response(cmd.getTag(), responseNameType.Complete));
                     }
+                    return;
                 }
 
                 // Abort records whether this command may be queued. This uses the same canBeQueued
