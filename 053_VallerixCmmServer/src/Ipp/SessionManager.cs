@@ -169,6 +169,10 @@ namespace Vallerix.Cmm.Server.Ipp
 					t.Invks = o_EndSession.GetInvocationList().Length;
 					ti.PendQ.Enqueue(t);
 				}
+				else
+				{
+					inSession = false;		// No end-session step will respond, so leave the session now
+				}
 				pendQ.Enqueue(ti);
         	}
 			else   // Cannot proceed
