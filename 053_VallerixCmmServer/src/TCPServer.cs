@@ -181,11 +181,11 @@ namespace Vallerix.Cmm.Server
                     }
                     this.server = new TcpListener(ipNport);
                     Vallerix.Diagnostics.Trace.TraceEvent(source, version, TraceEventType.Verbose, baseId, "Start server request (" + IPAddress.Parse(((System.Net.IPEndPoint)server.LocalEndpoint).Address.ToString()) + ":" + ((IPEndPoint)server.LocalEndpoint).Port.ToString() + ")");
-                    // Marked as started before server.Start, so if binding throws the flag stays
-                    // true and the next i_Start or i_Stop treats the server as running.
-                    started_flag = true;
+                    // Marked as started only once server.Start has bound the port, so a failed
+                    // bind leaves the server treated as not running.
                     stop_flag = false;
                     server.Start();
+                    started_flag = true;
                     serverThread = new Thread(new ThreadStart(ServerThreadStart));
                     serverThread.Name = "Vallerix.Cmm.Server.Ipp.TCPServer.ListenPoll";
                     serverThread.Start();
@@ -311,7 +311,7 @@ namespace Vallerix.Cmm.Server
 
                     // Right after an accept, a not-yet-connected client gets one more pass before
                     // being treated as gone.
-                    if (listen_flag && !poll_flag)
+                    if (listen_flag && !poll_flag && !skipListenForOne)
                     {
                         skipListenForOne = true;
                     }
@@ -337,7 +337,10 @@ namespace Vallerix.Cmm.Server
                     Vallerix.Diagnostics.Trace.TraceEvent(source, version, TraceEventType.Error, baseId, "Connection error: " + e.ToString());
                     // This thread calls i_Stop on itself, and i_Stop then waits on this same
                     // thread with Join until the time limit runs out.
-                    i_Stop();
+                    if (!stop_flag)
+                    {
+                        i_Stop();
+                    }
                 }
                 catch (Exception e)
                 {

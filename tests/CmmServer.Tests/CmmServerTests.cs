@@ -60,6 +60,19 @@ public class CmmServerTests
     }
 
     [Fact]
+    public void StopWhileWaitingForAClientIsPrompt()
+    {
+        using (var s = new IppServer())
+        {
+            s.Srv.i_Server_Start();
+            System.Threading.Thread.Sleep(500);
+            var watch = System.Diagnostics.Stopwatch.StartNew();
+            s.Srv.i_Server_Stop();
+            Assert.True(watch.ElapsedMilliseconds < 5000, watch.ElapsedMilliseconds + " ms");
+        }
+    }
+
+    [Fact]
     public void SessionCommands()
     {
         using (var s = new IppServer())
