@@ -26,7 +26,7 @@ namespace Vallerix.Math
         //Computes the phase of the complex number
         public System.Single Phase()
         {
-            return (System.Single)System.Math.Atan(_imag / _real);
+            return (System.Single)System.Math.Atan2(_imag, _real);
         }
     };
 }
