@@ -128,9 +128,9 @@ namespace Vallerix.Math.Statistics
                 double aval = (double)x;
                 sn += ((aval - _Average) * (aval - _Average));
             }
-            // Squared deviations are divided by Count times (Count - 1); e.g. values 1 and 3 give
-            // sn = 2, 2 / (2 * 1) = 1, so the result is 1.
-            _StdDev = System.Math.Sqrt(sn / ((double)_Count * (double)(_Count - 1)));
+            // Squared deviations are divided by (Count - 1); e.g. values 1 and 3 give
+            // sn = 2, 2 / 1 = 2, so the result is sqrt(2). A single value gives 0.
+            _StdDev = _Count > 1 ? System.Math.Sqrt(sn / (double)(_Count - 1)) : 0.0;
 
             return _StdDev;
         }
