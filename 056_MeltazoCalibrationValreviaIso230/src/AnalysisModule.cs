@@ -214,6 +214,12 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V2006
                 AnalysisService analysisService = new AnalysisService(m_stringService);
                 analysisService.Analyse(test, channelName);
                 List<string> presentItems = new List<string>(selectedPrintableReportNames.Keys);
+                string uncertainty = m_stringService.GetSettingsCultureString("NotTested");
+                string storedUncertainty;
+                if (m_persistentData.TryGetValue(test.TestDoc.Name + test.TestDoc.Date.ToString("yyyy.MM.dd.HH.mm.ss") + test.TestDoc.Result.Operator, out storedUncertainty))
+                {
+                    uncertainty = storedUncertainty;
+                }
 
                 if (presentItems.Contains("GraphPlotTitle"))
                 {
@@ -221,6 +227,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V2006
                     // IsographPlotModel afterwards refers to this model, not the one bound to the
                     // view.
                     m_iso2006GraphPlotModel = PlotViewModel.CreateDefault(test.TestDoc, channelName, analysisService, m_eventAggregator, "iso", m_stringService);
+                    m_iso2006GraphPlotModel.UncertaintyComment = uncertainty;
                     string destinationPath = Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"], CultureInfo.InvariantCulture));
                     // CreateDirectory is a no-op on an existing folder; the check only avoids the
                     // call.
@@ -233,6 +240,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V2006
                 if (presentItems.Contains("TripletPlotTitle"))
                 {
                     m_iso2006TripletPlotModel = PlotViewModel.CreateWithTripletPlot(test.TestDoc, channelName, analysisService, m_eventAggregator, "iso", m_stringService);
+                    m_iso2006TripletPlotModel.UncertaintyComment = uncertainty;
                     string destinationPath = Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"], CultureInfo.InvariantCulture));
                     if (!Directory.Exists(destinationPath))
                     {
@@ -243,10 +251,11 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V2006
 
                 if (presentItems.Contains("StatisticsTableTitle"))
                 {
-                    // Unlike the view models made in Analyse, none of these is given the stored
-                    // uncertainty note, so it prints with whatever UncertaintyChangedEvent sets
-                    // later, or with none.
-                    m_isoStatsViewModel = new Meltazo.Calibration.Valrevia.Iso230.Part2.V2006.ViewModels.StatsViewModel(test.TestDoc, channelName, analysisService, m_eventAggregator, "iso", m_stringService);
+                    // Like the view models made in Analyse, each of these starts from the stored
+                    // uncertainty note for the test.
+                    var printStatsViewModel = new Meltazo.Calibration.Valrevia.Iso230.Part2.V2006.ViewModels.StatsViewModel(test.TestDoc, channelName, analysisService, m_eventAggregator, "iso", m_stringService);
+                    printStatsViewModel.UncertaintyComment = uncertainty;
+                    m_isoStatsViewModel = printStatsViewModel;
                     string destinationPath = Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"], CultureInfo.InvariantCulture));
                     if (!Directory.Exists(destinationPath))
                     {
