@@ -35,11 +35,11 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
         /// <param name="region">The region.</param>
         public static void LoadLastViewInRegion(IRegion region)
         {
-            // Activates the first view in the region's collection; an empty region is left
+            // Activates the last view in the region's collection; an empty region is left
             // unchanged.
             if (region.Views.Any())
             {
-                var lastView = region.Views.FirstOrDefault();
+                var lastView = region.Views.LastOrDefault();
                 region.Activate(lastView);
             }
         }
