@@ -182,6 +182,16 @@ namespace AnalysisApp.Tests
         }
 
         [Fact]
+        public void UpdateCheckSettingsFallBackWhereTheProductKeyIsMissing()
+        {
+            // No Meltazo key in this user's registry (a machine the installer never ran on).
+            var storage = new RegistryStorage();
+
+            Assert.Equal(DateTime.Today, storage.SoftwareVersionCheckDate);
+            Assert.Equal(string.Empty, storage.NoCheckForVersion);
+        }
+
+        [Fact]
         public void ShippedConfigRegistersWhatTheViewsAndModulesResolve()
         {
             var container = ApiHost.ConfiguredContainer();

@@ -41,7 +41,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
             DateTime softwareVersionCheckDate;
             // Each read opens a fresh chain; when the product key is missing, the result falls
             // back to today.
-            if (Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Meltazo plc").OpenSubKey("Meltazo CARTO") != null)
+            if (Registry.CurrentUser.OpenSubKey(@"Software\Meltazo plc\Meltazo CARTO") != null)
             {
                 if (Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Meltazo plc").OpenSubKey("Meltazo CARTO").GetValue("SoftwareVersionCheckDate") != null)
                 {
@@ -81,7 +81,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
         /// <returns>string value</returns>
         private string GetNoCheckForVersionFromCurrentUser()
         {
-            if (Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Meltazo plc").OpenSubKey("Meltazo CARTO") != null)
+            if (Registry.CurrentUser.OpenSubKey(@"Software\Meltazo plc\Meltazo CARTO") != null)
             {
                 if (Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Meltazo plc").OpenSubKey("Meltazo CARTO").GetValue("NoCheckForVersion") != null)
                 {
@@ -104,7 +104,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
         /// <param name="value">string value</param>
         private void SetNoCheckForVersionFromCurrentUser(string value)
         {
-            if (Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Meltazo plc").OpenSubKey("Meltazo CARTO") != null)
+            if (Registry.CurrentUser.OpenSubKey(@"Software\Meltazo plc\Meltazo CARTO") != null)
             {
                 Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Meltazo plc").OpenSubKey("Meltazo CARTO", true).SetValue("NoCheckForVersion", value);
             }
