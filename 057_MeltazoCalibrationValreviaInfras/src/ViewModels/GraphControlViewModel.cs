@@ -259,12 +259,28 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
         /// </summary>
         public void AddSeries(IGraphSeries series)
         {
-            // AddNewItem on a ListCollectionView leaves a pending add transaction open, and no
-            // commit is made here.
+            // AddNewItem on a ListCollectionView leaves a pending add transaction open, so it is
+            // committed straight away.
             Series.AddNewItem(series);
+            Series.CommitNew();
             GraphData.Series.Add(series as Series);
             GraphData.InvalidatePlot(true);
             FindDataMaxMinValues(series);
+
+            if (m_defaultsStored)
+            {
+                SetDefaultsGraphBounds();
+
+                if (GraphConfigurationService.GetInstance().XAxisScaleMode == AxisScaleMode.Automatic && XAxes.Count > 0)
+                {
+                    SetXAxisGraphBounds(GraphConfigurationService.GetInstance(), default(AxisScale));
+                }
+
+                if (GraphConfigurationService.GetInstance().YAxisScaleMode == AxisScaleMode.Automatic)
+                {
+                    SetYAxisGraphBounds(GraphConfigurationService.GetInstance(), default(AxisScale));
+                }
+            }
 
             //override the graph bounds for limits
             if (GraphConfigurationService.GetInstance().XAxisScaleMode != AxisScaleMode.Automatic && XAxes.Count > 0)
@@ -564,7 +580,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
         }
 
         /// <summary>
-        /// Hidden series are not added to the new plot at all. RemoveColour and RestoreColour are
+        /// Hidden series are added too, so they can be shown again without a rebuild. RemoveColour and RestoreColour are
         /// chosen by monochrome mode, and only when colours are being changed.
         /// </summary>
         private void AddSeriesToGraphPlot(bool colorChanges, PlotModel plot)
@@ -573,7 +589,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             {
                 IGraphSeries currentSeries = m_series.GetItemAt(i) as IGraphSeries;
 
-                if (currentSeries != null && currentSeries.Visible)
+                if (currentSeries != null)
                 {
                     if (colorChanges)
                     {
@@ -677,8 +693,8 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             AxisScale currentXAxis = manualAxesScale.Where(M => M.Key == "X").FirstOrDefault();
             AxisScale currentYAxis = manualAxesScale.Where(M => M.Key == "Y").FirstOrDefault();
 
-            // The default bounds are captured only on the first options change, so series added
-            // after that do not alter the automatic bounds.
+            // The default bounds are first captured on the first options change; AddSeries
+            // refreshes them after that.
             if (!m_defaultsStored)
             {
                 SetDefaultsGraphBounds();
@@ -798,7 +814,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             m_series.CurrentChanged += SeriesCurrentChanged;
 
             // With no aggregator, the options-changed subscription is skipped, and the customise
-            // command would then fail on a null reference.
+            // command then does nothing.
             if (m_eventAggregator != null)
             {
                 // subscribe to messages
@@ -817,9 +833,8 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
         }
 
         /// <summary>
-        /// These handlers only toggle visibility and redraw the current model. Because UpdateGraph
-        /// leaves out hidden series, series hidden here stay missing from the plot until the next
-        /// rebuild.
+        /// These handlers only toggle visibility and redraw the current model. UpdateGraph keeps
+        /// hidden series in the model, so they reappear when made visible again.
         /// </summary>
         private void InvertSelectionHandler()
         {
@@ -868,8 +883,14 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
                 System.Windows.Window window = new System.Windows.Window() { Content = grid };
                 grid.Children.Add(plotControl);
                 window.Show();
-                plotControl.SaveBitmap("C:\\GraphScreenShot.png", 0, 0, null);
-                window.Close();
+                try
+                {
+                    plotControl.SaveBitmap(System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyPictures), "GraphScreenShot.png"), 0, 0, null);
+                }
+                finally
+                {
+                    window.Close();
+                }
             }
         }
 
@@ -1001,10 +1022,10 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             m_actualYmin = m_yDataMin;
 
             // The X bounds are scaled by their own value rather than by the span, so a max of 500
-            // becomes 501 and a min of 100 becomes 99.8; when the min is negative, subtracting
-            // 0.2% of it moves the bound towards zero instead of outward.
-            m_actualXmax += 0.002 * m_actualXmax;
-            m_actualXmin -= 0.002 * m_actualXmin;
+            // becomes 501 and a min of 100 becomes 99.8; for negative values the magnitude is
+            // used, so the bounds still move outward.
+            m_actualXmax += 0.002 * Math.Abs(m_actualXmax);
+            m_actualXmin -= 0.002 * Math.Abs(m_actualXmin);
         }
 
         /// <summary>
@@ -1100,7 +1121,10 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
 
         private void ShowCustomizeGraphControl()
         {
-            m_eventAggregator.GetEvent<ChangeGraphControlOptions>().Publish(m_graphPropertyManipulators);
+            if (m_eventAggregator != null)
+            {
+                m_eventAggregator.GetEvent<ChangeGraphControlOptions>().Publish(m_graphPropertyManipulators);
+            }
         }
 
         private void UpdateAxes()
