@@ -239,7 +239,8 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             lineSeries.MarkerFill = OxyColor.FromRgb(BrushPalette.ColourList[i].R, BrushPalette.ColourList[i].G, BrushPalette.ColourList[i].B);
             lineSeries.MarkerSize = 2.0;
             lineSeries.StrokeThickness = 1.0;            
-            // Only the Y axis key is applied; xAxisKey is accepted but not set here.
+            // Both the X and Y axis keys are applied.
+            lineSeries.XAxisKey = xAxisKey;
             lineSeries.YAxisKey = yAxisKey;
             
             // Must run after the forward styling, because it overwrites the marker settings for
@@ -260,6 +261,7 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             }
 
             LonsbroughLineSeries lineSeries = new LonsbroughLineSeries(name);
+            lineSeries.XAxisKey = xAxisKey;
             lineSeries.Color = OxyColor.FromRgb(BrushPalette.ColourList[i].R, BrushPalette.ColourList[i].G, BrushPalette.ColourList[i].B);
             lineSeries.MarkerType = MarkerType.Circle;
             lineSeries.MarkerStrokeThickness = 1.0;            
