@@ -8,6 +8,7 @@ using Meltazo.Calibration.CombinedReport.ViewModel;
 using Meltazo.Calibration.UnitService.Interface;
 using Meltazo.Calibration.Valrevia.Infrastructure.Entities;
 using Meltazo.Calibration.Valrevia.Infrastructure.Library.Services;
+using Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels;
 using Meltazo.Calibration.Valrevia.Model.Constants;
 using Meltazo.Calibration.Valrevia.Persistence;
 using Meltazo.Calibration.Valrevia.Model.Test;
@@ -84,6 +85,19 @@ namespace AnalysisApp.Tests
 
             string pdf = Directory.GetFiles(Path.GetTempPath() + "Lonsbrough", test.TestDoc.Name + "*.pdf").OrderBy(File.GetLastWriteTime).Last();
             Assert.Contains("Mill 1", File.ReadAllText(pdf));
+        }
+
+        [Fact]
+        public void EnvironmentConditionsPreviewPrintsATestWithoutReadings()
+        {
+            // The sample holds no environmental log, so the conditions table has no rows.
+            var test = ApiHost.Sample(m_dir).TestDoc;
+            PdfPrintService.VirtualMode = true;
+            var conditions = TestConditionsViewModel.CreateDefault(test, null);
+            conditions.OutputFileName = Path.Combine(m_dir, "conditions.html");
+
+            conditions.ViewPdfCommand.Execute(null);
+            Assert.Contains("Mill 1", File.ReadAllText(conditions.OutputFileName));
         }
 
         [Fact]

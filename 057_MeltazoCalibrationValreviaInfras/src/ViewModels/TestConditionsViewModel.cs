@@ -112,7 +112,6 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             }
             set
             {
-                LblStartReading = value;
                 OnPropertyChanged(() => LblEndReading);
             }
         }
@@ -125,7 +124,6 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             }
             set
             {
-                LblMaxReading = value;
                 OnPropertyChanged(() => LblMaxReading);
             }
         }
@@ -138,7 +136,6 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             }
             set
             {
-                LblMinReading = value;
                 OnPropertyChanged(() => LblMinReading);
             }
         }
@@ -151,7 +148,6 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             }
             set
             {
-                LblSensor = value;
                 OnPropertyChanged(() => LblSensor);
             }
         }
@@ -164,7 +160,6 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             }
             set
             {
-                LblStartReading = value;
                 OnPropertyChanged(() => LblStartReading);
             }
         }
@@ -177,7 +172,6 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             }
             set
             {
-                LblTimestamp = value;
                 OnPropertyChanged(() => LblTimestamp);
             }
         }
@@ -560,8 +554,11 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
             printDataModel.UpdateRunInformation(m_analysisTestDocument);
             printDataModel.EnvironmentCondition = new List<TestEnvironmentDataModel>();
             // Takes the list built at construction or last refresh; if the log was empty,
-            // m_envStamp is null and AddRange throws.
-            printDataModel.EnvironmentCondition.AddRange(m_envStamp);
+            // m_envStamp is null and the list stays empty.
+            if (m_envStamp != null)
+            {
+                printDataModel.EnvironmentCondition.AddRange(m_envStamp);
+            }
             printDataModel.StartTime = m_startTimeStamp;
             printDataModel.EndTime = m_endTimeStamp;
             printDocument.Header = new PrintDocumentHeader
