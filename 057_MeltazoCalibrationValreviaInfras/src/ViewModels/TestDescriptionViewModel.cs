@@ -35,6 +35,8 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.ViewModels
         /// <param name="eventAggregator">Event aggregator</param>
         public TestDescriptionViewModel(ITestDocument test, IEventAggregator eventAggregator)
         {
+            m_loadMachineViewCommand = new DelegateCommand(LoadMachine);
+
             // Subscribes before the guards run, so a null test throws only after the handler has
             // been registered.
             if (eventAggregator != null)
