@@ -242,6 +242,10 @@ namespace Meltazo.Calibration
                         m_isDirty = true;
                     }
                 }
+                else
+                {
+                    m_isDirty = true;
+                }
                 m_dict[key] = value;
                 AddToDirtyList(value);
             }
