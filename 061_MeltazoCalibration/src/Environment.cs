@@ -60,6 +60,10 @@ namespace Meltazo.Calibration
             var builder = new StringBuilder(260);
             NativeMethods.SHGetFolderPath(IntPtr.Zero, (int)folder, IntPtr.Zero, 0, builder);
             var folderPath = builder.ToString();
+            if (folderPath.Length == 0)
+            {
+                return string.Empty;
+            }
             // Demands PathDiscovery on the returned path, so a caller without that permission gets
             // a SecurityException.
             new FileIOPermission(FileIOPermissionAccess.PathDiscovery, folderPath).Demand();
