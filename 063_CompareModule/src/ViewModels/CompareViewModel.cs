@@ -503,9 +503,8 @@ namespace CompareModule.ViewModels
         /// </returns>
         public bool CanReset()
         {
-            // Reads the view, not the list; the view must be set before the command asks, or this
-            // throws.
-            return m_channels.Count > 0;
+            // Reads the view, not the list; before any view is set there is nothing to reset.
+            return m_channels != null && m_channels.Count > 0;
         }
 
         /// <summary>
@@ -706,7 +705,7 @@ namespace CompareModule.ViewModels
         private Dictionary<string, bool> GetChannelsInListBox()
         {
             Dictionary<string, bool> storedChannels = new Dictionary<string, bool>();
-            List<CompareViewChannel> source = Channels.SourceCollection as List<CompareViewChannel>;            
+            List<CompareViewChannel> source = Channels != null ? Channels.SourceCollection as List<CompareViewChannel> : m_channelList;
             // Duplicate display names collapse to one entry; the entry ends up true if any channel
             // with that name is selected.
             if (source.Count() > 0)
@@ -757,7 +756,7 @@ namespace CompareModule.ViewModels
         {
             // A vertical line is drawn only when the working copy stores a zero point offset
             // position, converted to the channel's target unit.
-            if (channel != null && channel.AnalysisTestDocumentWorkingCopy.TestDoc.Result.TestParameters.ContainsKey("Zero_point_offset_position"))
+            if (channel != null && channel.AnalysisTestDocumentWorkingCopy != null && channel.AnalysisTestDocumentWorkingCopy.TestDoc.Result.TestParameters.ContainsKey("Zero_point_offset_position"))
             {
                 LineAnnotation lineAnnotationForZPO = new LineAnnotation();
                 lineAnnotationForZPO.StrokeThickness = 2;
