@@ -102,6 +102,23 @@ namespace AnalysisIso230.Tests
         }
 
         [Fact]
+        public void Iso230_6_TakesTheWorstCaseOfTheDiagonalsLeftAfterOneIsRemoved()
+        {
+            var face = new DiagonalTestInfo(SyntheticTest.Create(name: "Face")) { DiagonalName = "Face XY" };
+            var body = new DiagonalTestInfo(SyntheticTest.Create(new[] { new[] { 0.0, 9, 1 }, new[] { 0.0, 9, 1 } }, new[] { new[] { 0.0, 0, 0 }, new[] { 0.0, 0, 0 } }, "Body")) { DiagonalName = "Body PPP" };
+            var diagonals = new List<DiagonalTestInfo> { face, body };
+            var calculator = new ResultCalculator(diagonals, Strings);
+            calculator.ComputeMaxResults();
+
+            // The calculator reads the caller's list again: only the face diagonal is left.
+            diagonals.Remove(body);
+            calculator.ComputeMaxResults();
+
+            Assert.Equal(5.0, calculator.MaxStandardDeviation.Value.Quantity, 9);
+            Assert.Equal(3.0, calculator.MaxReversal.Value.Quantity, 9);
+        }
+
+        [Fact]
         public void AForwardOnlyTestReportsNoSpanForTheMissingDirections()
         {
             // Forward runs only: the reverse and bidirectional extremes are never set, so their

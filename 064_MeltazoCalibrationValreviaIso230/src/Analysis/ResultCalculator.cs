@@ -79,6 +79,8 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.Analysis
             // A fresh list on each call, so AnalysisServices only holds the services from the
             // latest run.
             m_analysisServices = new List<AnalysisService>();
+            m_maxReversal = null;
+            m_maxStandardDeviation = null;
 
             foreach (var diagonalTestInfo in m_diagonalTests)
             {
