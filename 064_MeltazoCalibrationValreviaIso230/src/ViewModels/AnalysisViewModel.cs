@@ -347,6 +347,11 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.ViewModels
         private string m_testNotesValue;
 
         /// <summary>
+        /// Holds the test comments added to the notes by the most recent print.
+        /// </summary>
+        private string m_printedTestComments;
+
+        /// <summary>
         /// Initializes a new instance of the <see cref="AnalysisViewModel"/> class.
         /// </summary>
         /// <param name="testRepo">The test repository.</param>
@@ -644,9 +649,16 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.ViewModels
                     // The file entry is found by test name, not by path; FirstOrDefault picks the
                     // first file whose test has that name.
                     KeyValuePair<string, string> kvpair = this.m_loadedFiles.Where(M => M.Value.Equals(selectedTestName)).FirstOrDefault();
+                    int diagonalIndex = this.m_diagonalTests.IndexOf(diagonalTest);
+                    if (diagonalIndex >= 0 && diagonalIndex < this.m_diagonal.Count)
+                    {
+                        this.m_diagonal.RemoveAt(diagonalIndex);
+                    }
+
                     this.m_diagonalTests.Remove(diagonalTest);
                     this.m_loadedFiles.Remove(kvpair.Key);
                     this.m_canGenerateReport = false;
+                    this.m_resultsCalculator = null;
 
                     // Once every test is removed, the reference is cleared so that the next load
                     // sets a new one.
@@ -1080,6 +1092,13 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.ViewModels
 
             PrintDocument<PlotPrintModel> printDocument = this.InitializingThePrintDocument();
 
+            if (!string.IsNullOrEmpty(this.m_printedTestComments) && this.m_testNotesValue != null && this.m_testNotesValue.EndsWith(this.m_printedTestComments, StringComparison.Ordinal))
+            {
+                this.m_testNotesValue = this.m_testNotesValue.Substring(0, this.m_testNotesValue.Length - this.m_printedTestComments.Length);
+            }
+
+            this.m_printedTestComments = string.Empty;
+
             List<TestInformation> testInfo = new List<TestInformation>();
             foreach (var diagonal in this.m_diagonalTests)
             {
@@ -1093,8 +1112,11 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.ViewModels
                 this.AddTestEquipmentDetails(loadedTest, info);
                 testInfo.Add(info);
 
-                // Each diagonal's test comments are appended to the stored notes on every call.
-                this.m_testNotesValue += ModuleTestNoteProvider.GetTestComments(loadedTest.TestDoc);
+                // Each diagonal's test comments are appended to the stored notes; comments added by
+                // an earlier call are removed first.
+                var testComments = ModuleTestNoteProvider.GetTestComments(loadedTest.TestDoc);
+                this.m_testNotesValue += testComments;
+                this.m_printedTestComments += testComments;
             }
 
             var printModel = this.InitializingThePrintModel(testInfo);
@@ -1184,6 +1206,12 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.ViewModels
         /// <returns>Reference to the most recently loaded file Info.</returns>
         private DiagonalTestInfo SameDiagonalChannelFileInfo(string diagonalName, ref DiagonalTestInfo diagonalInfo, int positionOfRepeatedDiagonal)
         {
+            // With other diagonals still present, the new test must match the existing reference.
+            if (this.m_diagonal.Count > 2)
+            {
+                this.CompareTargetDetails();
+            }
+
             // Removes the older occurrence of the name; the new one, appended last, stays.
             this.m_diagonal.RemoveAt(positionOfRepeatedDiagonal);
             // If the replaced diagonal was the only one, the new test becomes the reference and
@@ -1192,12 +1220,6 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.ViewModels
             {
                 this.m_targetInfoRef = this.m_lastLoadedTest.TestDoc.Method.TargetInfo;
                 this.LoadCurrentUnits();
-            }
-
-            // With other diagonals still present, the new test must match the existing reference.
-            if (this.m_diagonal.Count > 1)
-            {
-                this.CompareTargetDetails();
             }
 
             diagonalInfo = new Meltazo.Calibration.Valrevia.Infrastructure.Library.Entities.DiagonalTestInfo(this.m_lastLoadedTest);
@@ -1510,11 +1532,11 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.ViewModels
             var forwardMeans = analysisResult.Series["Fw Mean Deviations"];
             var reverseMeans = analysisResult.Series["Bw Mean Deviations"];
 
-            // The x positions come from the first run of the most recently loaded test; this is
-            // valid only because all diagonals share identical targets.
+            // The x positions come from the first run of this diagonal's loaded test; all
+            // diagonals share identical targets.
             for (int num = 0; num < this.m_targetInfoRef.NumberOfTargets; num++)
             {
-                double tar1 = this.m_lastLoadedTest.TestDoc.Result.Runs[0].NominalTargets[num].ToUnit(this.m_targetUnit).Quantity;
+                double tar1 = this.m_diagonalTests[testNum].DiagonalTest.TestDoc.Result.Runs[0].NominalTargets[num].ToUnit(this.m_targetUnit).Quantity;
                 double fwValue1 = forwardMeans[num].ToUnit(this.m_channelUnit).Quantity;
                 double reverseValue1 = reverseMeans[num].ToUnit(this.m_channelUnit).Quantity;
 
