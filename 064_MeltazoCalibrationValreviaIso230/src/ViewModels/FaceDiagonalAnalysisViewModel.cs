@@ -160,6 +160,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part6.ViewModels
 
             // Default the list box to item 0, this won't fire the CurrentChanged event. 
             AnalysisFaceList.MoveCurrentToFirst();
+            AnalysisFaceList_CurrentChanged(AnalysisFaceList, System.EventArgs.Empty);
         }
 
         void AnalysisFaceList_CurrentChanged(object sender, System.EventArgs e)
