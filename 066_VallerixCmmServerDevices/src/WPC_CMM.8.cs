@@ -427,9 +427,9 @@ namespace Vallerix.Cmm.Server.Devices
                 }
             }
 
-            // Because the sent count never exceeds the known count, this condition holds after the
-            // first call, so the end-of-sequence marker goes out then.
-            if (m_knownPointsN >= m_PointsSentToCNC && !m_EndOfScanningPath)
+            // Once every path point from index 1 onward has been accepted, the end-of-sequence
+            // marker goes out.
+            if (m_PointsSentToCNC + 1 >= m_knownPointsN && !m_EndOfScanningPath)
             {
                 sendEndOfSequence(wpcTag);
                 m_EndOfScanningPath = true;
