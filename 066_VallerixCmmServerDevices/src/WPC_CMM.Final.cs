@@ -700,7 +700,7 @@ namespace Vallerix.Cmm.Server.Devices
                 alignment.B = ph.B;
             }
 
-            return RETURN_CODE.SUCCESS;
+            return res;
         }
 
         /// <summary>
