@@ -204,8 +204,15 @@ namespace Vallerix.Cmm.Server.Devices
                 return phc10_Rotate(ref phRot);
             }
             else
+            {
                 // Reset probe head and try again
-                return phc10_Reset();
+                err = phc10_Reset();
+                if (err != RETURN_CODE.success)
+                    return err;
+                JoinThread(ref m_tmrRotTimeout);
+                m_rotInProgress = true;
+                return phc10_Rotate(ref phRot);
+            }
         }
 
         public RETURN_CODE i_GetActualPosition(ref PH_POSITION phRot)
