@@ -128,6 +128,17 @@ namespace AnalysisModules.Tests
         }
 
         [Fact]
+        public void Vdi3441_AnalysesAgainOnTheSameInput()
+        {
+            // As its summary says: PerformVdiAnalysis runs the analysis once more after Analyse.
+            var s = new Meltazo.Calibration.Vdi3341.Analysis.AnalysisService(Strings);
+            s.Analyse(Create(), Channel);
+            s.PerformVdiAnalysis();
+
+            AssertResults(s, "PositionalDeviation", 3, "MaximumReversal", 3, "MeanScatter", 4 * R2);
+        }
+
+        [Fact]
         public void Vdi2617_UMaxIsTheNarrowestBandOfParallelLinesAfterDetrending()
         {
             // Each run is symmetric (no slope of its own): the residuals of the least-squares

@@ -324,8 +324,8 @@ namespace Meltazo.Calibration.Vdi3341.Analysis
          m_series.Add(GraphSeriesNames.BwMeanDeviations, new MeasurementCollection(meanDeviationsBw, m_measuredUnit));
          m_series.Add(GraphSeriesNames.BwPositionalScatter, new MeasurementCollection(reversalScatter, m_measuredUnit));
          m_series.Add(GraphSeriesNames.PositionalDeviations, new MeasurementCollection(positionalDeviations, m_measuredUnit));
-         // SetAnalysisFeatures adds keys to the results dictionary, so calling PerformVdiAnalysis
-         // twice without a new Analyse call would add duplicate keys to the same document.
+         // SetAnalysisFeatures sets keys in the results dictionary, so calling PerformVdiAnalysis
+         // again without a new Analyse call replaces the earlier features in the same document.
          SetAnalysisFeatures();
          
       }
@@ -486,32 +486,32 @@ namespace Meltazo.Calibration.Vdi3341.Analysis
          // Converting to the unit the value is already in leaves the quantity as it is.
          AnalysisFeature localMaximumReversal = new AnalysisFeature(FeatureNames.MaxReversal, m_measuredUnit, localMaximumReversalError.ToUnit(m_measuredUnit).Quantity);
          localMaximumReversal.MaxTargetNumber = maxReversalTargetNo;
-         AnalysisResult.Results.Add(FeatureNames.MaxReversal, localMaximumReversal);
+         AnalysisResult.Results[FeatureNames.MaxReversal] = localMaximumReversal;
 
          Measurement localMaximumScatterError = new Measurement(maxScatter, m_measuredUnit);
          AnalysisFeature localMaximumScatter = new AnalysisFeature(FeatureNames.MaxScatter, m_measuredUnit, localMaximumScatterError.ToUnit(m_measuredUnit).Quantity);
          localMaximumScatter.MaxTargetNumber = maxScatterTargetNo;
-         AnalysisResult.Results.Add(FeatureNames.MaxScatter, localMaximumScatter);
+         AnalysisResult.Results[FeatureNames.MaxScatter] = localMaximumScatter;
 
          Measurement localMeanReversalError = new Measurement(meanReversal, m_measuredUnit);
          AnalysisFeature localMeanReversal = new AnalysisFeature(FeatureNames.MeanReversal, m_measuredUnit, localMeanReversalError.ToUnit(m_measuredUnit).Quantity);
-         AnalysisResult.Results.Add(FeatureNames.MeanReversal, localMeanReversal);
+         AnalysisResult.Results[FeatureNames.MeanReversal] = localMeanReversal;
 
          Measurement localMeanScatterError = new Measurement(meanScatter, m_measuredUnit);
          AnalysisFeature localMeanScatter = new AnalysisFeature(FeatureNames.MeanScatter, m_measuredUnit, localMeanScatterError.ToUnit(m_measuredUnit).Quantity);
-         AnalysisResult.Results.Add(FeatureNames.MeanScatter, localMeanScatter);
+         AnalysisResult.Results[FeatureNames.MeanScatter] = localMeanScatter;
 
          Measurement localPositionalUncertaintyError = new Measurement(positionalUncertainty, m_measuredUnit);
          AnalysisFeature localPositionalUncertainty = new AnalysisFeature(FeatureNames.PositionalUncertainty, m_measuredUnit, localPositionalUncertaintyError.ToUnit(m_measuredUnit).Quantity);
          localPositionalUncertainty.MaxTargetNumber = maxPosUTargetNo;
          localPositionalUncertainty.MinTargetNumber = minPosUTargetNo;
-         AnalysisResult.Results.Add(FeatureNames.PositionalUncertainty, localPositionalUncertainty);
+         AnalysisResult.Results[FeatureNames.PositionalUncertainty] = localPositionalUncertainty;
 
          Measurement localPositionalDeviationError = new Measurement(positionalDeviation, m_measuredUnit);
          AnalysisFeature localPositionalDeviation = new AnalysisFeature(FeatureNames.PositionalDeviation, m_measuredUnit, localPositionalDeviationError.ToUnit(m_measuredUnit).Quantity);
          localPositionalDeviation.MaxTargetNumber = maxPosDevTargetNo;
          localPositionalDeviation.MinTargetNumber = minPosDevTargetNo;
-         AnalysisResult.Results.Add(FeatureNames.PositionalDeviation, localPositionalDeviation);
+         AnalysisResult.Results[FeatureNames.PositionalDeviation] = localPositionalDeviation;
       }
       #endregion Public methods
 
