@@ -189,6 +189,7 @@ namespace Vallerix.BrileLin.Driver
 			bool res = false;
 			m_lineInit = false;
 			m_ManufacturingModeEnabled = false;
+			_qCMD.Clear();
 			try
 			{
 				res = m_PHcomm.Device.Open();
