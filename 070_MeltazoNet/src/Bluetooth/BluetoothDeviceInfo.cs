@@ -95,12 +95,12 @@ namespace Meltazo.Net.Bluetooth
                 return false;
 
 
-			// Names are compared by value, end points by reference
-			bool isEqual = (m_name == other.m_name) && ReferenceEquals(m_endPoint, other.m_endPoint);
+			// Names and end points are compared by value
+			bool isEqual = (m_name == other.m_name) && m_endPoint.Equals(other.m_endPoint);
 
 
-			// Two device infos built from equal but separate end point objects compare unequal
-			// here, because the end point is compared by reference.
+			// Two device infos built from equal but separate end point objects compare equal
+			// here, because the end point is compared by value.
 			return isEqual;
         }
 
