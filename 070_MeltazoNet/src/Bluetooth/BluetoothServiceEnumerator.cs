@@ -49,6 +49,10 @@ namespace Meltazo.Net.Bluetooth
 		/// <summary>internal dispose.</summary>
 		private unsafe void InternalDispose()
 		{
+			if (this.m_isDisposed)
+			{
+				return;
+			}
 			// Ending the lookup comes first; if it throws, the buffer is not freed and the
 			// disposed flag is not set.
 			this.InternalReset();
