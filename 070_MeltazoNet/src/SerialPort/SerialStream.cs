@@ -116,7 +116,7 @@ namespace Meltazo.Net.SerialPort
 
         public bool IsOpen
         {
-            get { return ((m_hSerialPort != null) && !m_hSerialPort.IsInvalid); }
+            get { return ((m_hSerialPort != null) && !m_hSerialPort.IsInvalid && !m_hSerialPort.IsClosed); }
         }
 
         override public bool CanRead
