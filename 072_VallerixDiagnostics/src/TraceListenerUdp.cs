@@ -248,8 +248,9 @@ namespace Vallerix.Diagnostics
     #region Private methods
     private void Send(string message)
     {
-      // Characters outside ASCII become '?'. message must not be null, because GetBytes throws on
-      // it.
+      // Characters outside ASCII become '?'. A null message sends nothing.
+      if (message == null)
+        return;
       byte[] data = System.Text.Encoding.ASCII.GetBytes(message);
       SendTraceData(data);
     }
@@ -343,7 +344,8 @@ namespace Vallerix.Diagnostics
     ~TraceListenerUdp()
     {
       // The socket is closed only here, not in Close.
-      notifier.Close();
+      if (notifier != null)
+        notifier.Close();
     }
   }
 }
