@@ -133,7 +133,7 @@ namespace Vallerix.Diagnostics
     {
       // The message is formatted here, so a format string that does not match args throws before
       // anything is sent.
-      Send(eventCache, source, eventType, id, string.Format(format, args));
+      Send(eventCache, source, eventType, id, args != null ? string.Format(format, args) : format);
     }
 
     /// <summary>
