@@ -15,8 +15,8 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Converters
         private Dictionary<string, IconPresenter> environmentalIcon;
 
         /// <summary>
-        /// Each converter instance owns one presenter per key, so every channel converted with the
-        /// same key gets the same element.
+        /// Each converter instance keeps one presenter per key as a template; every conversion
+        /// creates a new element of that template's type.
         /// </summary>
         public ChannelIconConverter()
         {
@@ -47,7 +47,7 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Converters
                 // text fallback.
                 if (environmentalIcon.ContainsKey(item.DataKey))
                 {
-                    IconPresenter icon = environmentalIcon[item.DataKey];  
+                    IconPresenter icon = (IconPresenter)Activator.CreateInstance(environmentalIcon[item.DataKey].GetType());
                     // The bridge subscribes to the item's PropertyChanged, so the item keeps it
                     // alive and icon selection stays in sync after Convert returns.
                     IconPresenterBridge iconPresenterBridge = new IconPresenterBridge(item, icon);
