@@ -8,8 +8,8 @@ using Meltazo.UI.Icons.LCPD;
 namespace Meltazo.Calibration.Valrevia.Presentation.UI.Converters
 {
     /// <summary>
-    /// Maps a command's Icon key to a shared IconPresenter instance; the same element is returned
-    /// for every command with that key.
+    /// Maps a command's Icon key to an IconPresenter; a new element of the registered type is returned
+    /// on each call for that key.
     /// </summary>
     public class CommandIconConverter : IValueConverter
     {
@@ -44,7 +44,7 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Converters
                 // must have a non-null Icon.
                 if (registeredIcons.ContainsKey(item.Icon))
                 {
-                    return registeredIcons[item.Icon];
+                    return Activator.CreateInstance(registeredIcons[item.Icon].GetType());
                 }
                 
                 // Commands without a registered icon fall back to their name as text.
