@@ -33,9 +33,9 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Converters
             {    
                 if (pluginIcon.ContainsKey(item))
                 {
-                    // The registered instance is returned and resized in place, so repeated
-                    // conversions share one element.
-                    icon = pluginIcon[item];  
+                    // A new instance of the registered icon type is returned and resized, so
+                    // repeated conversions do not share one element.
+                    icon = (IconPresenter)Activator.CreateInstance(pluginIcon[item].GetType());
                     icon.Width = 80;
                     icon.Height = 80;
                     return icon;
