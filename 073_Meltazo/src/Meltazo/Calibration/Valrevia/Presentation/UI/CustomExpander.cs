@@ -86,9 +86,9 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI
             if (m_toggleButton == null)
                 return;
 
-            // The cast throws if Header is set to a non-string object. The toggle is only ever
+            // A header that is not a string counts as present. The toggle is only ever
             // collapsed, never shown again.
-            if (string.IsNullOrEmpty((string)this.Header))
+            if (this.Header == null || object.Equals(this.Header, string.Empty))
             {
                 m_toggleButton.Visibility = Visibility.Collapsed;
             }
