@@ -45,8 +45,8 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Services
         }
 
         /// <summary>
-        /// Pops one entry per call. Only the last remaining window, the base screen, has its mask
-        /// and blur removed; the effects on windows popped earlier are left as set.
+        /// Pops one entry per call. The popped window has its mask and blur removed unless it is
+        /// still on the stack from an earlier push.
         /// </summary>
         public void ClearEffect()
         {
@@ -55,7 +55,12 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Services
                 // Don't clear the base screen
                 if (m_backgroundWindows.Count > 1)
                 {
-                    m_backgroundWindows.Pop();
+                    Window popped = m_backgroundWindows.Pop();
+                    if (!m_backgroundWindows.Contains(popped))
+                    {
+                        popped.OpacityMask = null;
+                        popped.Effect = null;
+                    }
                 }            
                 else if (m_backgroundWindows.Count == 1)
                 {
