@@ -68,8 +68,11 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Services
                 this.m_context.Post(x => 
                 {
                     this.m_window.Close();
-                    WindowEffectApplicator.Instance.ClearEffect();
-                    this.m_parent.IsEnabled = true;
+                    if (this.m_parent != null)
+                    {
+                        WindowEffectApplicator.Instance.ClearEffect();
+                        this.m_parent.IsEnabled = true;
+                    }
                 }, null);
 
                 // The count is changed on the caller's thread right away, before the posted close
@@ -98,13 +101,16 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Services
                         this.m_window.Title = message;
                         this.m_window.Content = user;
                         // Owning the window by the parent keeps it above the parent; the
-                        // constructor without a parent leaves this null and the next line would
-                        // fail.
+                        // constructor without a parent leaves this null, so the parent steps are
+                        // skipped.
                         this.m_window.Owner = this.m_parent;
                         // Disabling the parent blocks input, since a modeless Show does not do
                         // that itself.
-                        this.m_parent.IsEnabled = false;
-                        WindowEffectApplicator.Instance.SendToBackground(this.m_parent);
+                        if (this.m_parent != null)
+                        {
+                            this.m_parent.IsEnabled = false;
+                            WindowEffectApplicator.Instance.SendToBackground(this.m_parent);
+                        }
                         this.m_window.Closing += new CancelEventHandler(this.PopupClosing);
                         this.m_window.Show();
                     }, null);
