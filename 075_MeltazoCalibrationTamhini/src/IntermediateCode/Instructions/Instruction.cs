@@ -79,7 +79,7 @@ namespace Meltazo.Calibration.Tamhini.IntermediateCode.Instructions
                             // An argument that parses as an integer equal to this instruction's
                             // own LineNumber is re-added as an int rather than as its original
                             // type.
-                            if (int.TryParse(arg.ToString(), out argInt) && (Convert.ToInt32(arg, CultureInfo.InvariantCulture) == LineNumber))
+                            if (arg != null && int.TryParse(arg.ToString(), out argInt) && (Convert.ToInt32(arg, CultureInfo.InvariantCulture) == LineNumber))
                             {
                                 arguments.Add(Convert.ToInt32(argInt, CultureInfo.InvariantCulture));
                             }
