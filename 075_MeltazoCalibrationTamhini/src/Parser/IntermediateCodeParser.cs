@@ -20,7 +20,7 @@ namespace Meltazo.Calibration.Tamhini.Parser
         /// </summary>
         private readonly Dictionary<string, Label> m_labels;
         /// <summary>
-        /// Variables are not cleared in Parse, so a second Parse on the same parser still sees
+        /// Variables are cleared in Parse, so a second Parse on the same parser does not see
         /// variables declared by the first.
         /// </summary>
         private readonly Dictionary<string, Variable> m_variables;
@@ -56,6 +56,7 @@ namespace Meltazo.Calibration.Tamhini.Parser
             // Labels are cleared per parse so that a second program can reuse label names without
             // a duplicate-key error.
             this.m_labels.Clear();
+            this.m_variables.Clear();
 
             try
             {
@@ -173,7 +174,10 @@ namespace Meltazo.Calibration.Tamhini.Parser
                 {
                     arglist.Add(intMatch);
                 }
-                else if (Double.TryParse(trimmedArg, out parsedValue))
+                else if (Double.TryParse(trimmedArg,
+                                         System.Globalization.NumberStyles.Float | System.Globalization.NumberStyles.AllowThousands,
+                                         System.Globalization.CultureInfo.InvariantCulture,
+                                         out parsedValue))
                 {
                     arglist.Add(parsedValue);
                 }
