@@ -17,6 +17,7 @@ namespace Vallerix.Cmm.Server.Calibration
     public class Calibration : ICalibration
     {
         object calimero_lock = new object(); // This lock is used to prohibit simultaneous calls into cmlibdll!!
+        object queue_lock = new object();
         public const int MERGE_LOOP_INTERVAL = 100;
 
         private IScanCompensator m_ScanCompensator;
@@ -127,7 +128,9 @@ namespace Vallerix.Cmm.Server.Calibration
                         // The empty array is only a starting value. Compensate either replaces it
                         // or leaves it alone on an error path.
                         tProbePoint[] cmmPoints = new tProbePoint[0];
-                        TactileData td = tCompensateQ.Dequeue();
+                        TactileData td;
+                        lock (queue_lock)
+                            td = tCompensateQ.Dequeue();
                         CALIB_RETURN_CODE ret = Compensate(td, ref cmmPoints);
 
                         // After cancellation, points are never handed out, even when compensation
@@ -143,14 +146,16 @@ namespace Vallerix.Cmm.Server.Calibration
                     if (mergeQ.Count > 0)
                     {
                         tProbePoint[] cmmPoints = new tProbePoint[0];
-                        MergeData md = mergeQ.Dequeue();
+                        MergeData md;
+                        lock (queue_lock)
+                            md = mergeQ.Dequeue();
                         CALIB_RETURN_CODE ret = Merge(md, ref cmmPoints);
 
                         // A failed merge is reported as ABORTED only when this tag has no earlier
-                        // successful result at the head of MergeTagResultQ. After a success for
+                        // successful result in MergeTagResultQ. After a success for
                         // the tag, a later failure is sent through the normal branch below. A
                         // cancellation aborts in every case.
-                        if ((ret != CALIB_RETURN_CODE.OK && (MergeTagResultQ.Count == 0 || MergeTagResultQ.Peek() != md.tag)) || (cts != null && cts.IsCancellationRequested))
+                        if ((ret != CALIB_RETURN_CODE.OK && !MergeTagResultQ.Contains(md.tag)) || (cts != null && cts.IsCancellationRequested))
                         {
                             o_CalibStatus(CMM_CALIB_STATUS.ABORTED);
                             o_Merged(md.tag, ret, null);
@@ -243,7 +248,11 @@ namespace Vallerix.Cmm.Server.Calibration
             configQ.Enqueue(new Tuple<tCalibrationConfig, tTool>(config, tool));
             CALIB_RETURN_CODE ret = CmmSetTool(tool);
             if (ret != CALIB_RETURN_CODE.OK)
+            {
+                configQ.Clear();
+                m_CalibInProgress = 0;
                 return ret;
+            }
 
             // Returns OK as soon as the work is started on a task. The outcome arrives later
             // through o_Calibrated or o_Qualified.
@@ -261,7 +270,11 @@ namespace Vallerix.Cmm.Server.Calibration
             configQ.Enqueue(new Tuple<tCalibrationConfig, tTool>(config, tool));
             CALIB_RETURN_CODE ret = CmmSetTool(tool);
             if (ret !=  CALIB_RETURN_CODE.OK)
+            {
+                configQ.Clear();
+                m_CalibInProgress = 0;
                 return ret;
+            }
             CmmCalibrate(config, tool, currpos);
 
             return CALIB_RETURN_CODE.OK;
@@ -282,7 +295,11 @@ namespace Vallerix.Cmm.Server.Calibration
             configQ.Enqueue(new Tuple<tCalibrationConfig, tTool>(calibConfig, tool));
             CALIB_RETURN_CODE ret = CmmSetTool(tool);
             if (ret != CALIB_RETURN_CODE.OK)
+            {
+                configQ.Clear();
+                m_CalibInProgress = 0;
                 return ret;
+            }
 
             // The result arrives later through o_Validated.
             CmmValidate(config, tool, currpos);
@@ -699,10 +716,13 @@ namespace Vallerix.Cmm.Server.Calibration
             // pp must not be null, since its Length is read here.
             trace(true, "Calibration.CmmCompensatePoints", "TAG=" + tag + " point.count=" + pp.Length + " measComplete=" + measComplete + " CalibInProgress=" + m_CalibInProgress);
 
-            if (m_CalibInProgress > 0)
-                tCalibQ.Enqueue(td);
-            else
-                tCompensateQ.Enqueue(td);
+            lock (queue_lock)
+            {
+                if (m_CalibInProgress > 0)
+                    tCalibQ.Enqueue(td);
+                else
+                    tCompensateQ.Enqueue(td);
+            }
 
             return CALIB_RETURN_CODE.OK;
         }
@@ -718,10 +738,13 @@ namespace Vallerix.Cmm.Server.Calibration
             // Same routing as for tactile data: during calibration the laser batches are collected
             // in calibQ for CalcCalib, and otherwise they are merged one at a time by the server
             // loop.
-            if (m_CalibInProgress > 0)
-                calibQ.Enqueue(md);
-            else
-                mergeQ.Enqueue(md);
+            lock (queue_lock)
+            {
+                if (m_CalibInProgress > 0)
+                    calibQ.Enqueue(md);
+                else
+                    mergeQ.Enqueue(md);
+            }
             return CALIB_RETURN_CODE.OK;
         }
 
@@ -1039,6 +1062,18 @@ namespace Vallerix.Cmm.Server.Calibration
                                                                         o_SetMovesBufferLocked,
                                                                         o_EnableUser,
                                                                         ct);
+                        if (ret != CALIB_RETURN_CODE.OK && !ct.IsCancellationRequested)
+                        {
+                            PublishResult(ret, config.Sphere.IsSphereCenterDefined ? TaskType.Qualification : TaskType.Calibration, new tCalibrationResult
+                            {
+                                CalibID = config.CalibID
+                            });
+                            m_CalibInProgress = 0;
+                            lock (queue_lock)
+                                calibQ.Clear();
+                            configQ.Clear();
+                            return;
+                        }
                     }
                     else
                     {
@@ -1165,6 +1200,8 @@ namespace Vallerix.Cmm.Server.Calibration
                         PublishResult(ret, config.Sphere.IsSphereCenterDefined ? TaskType.Qualification : TaskType.Calibration, calib_result);
                         // Resetting only after publishing keeps new requests out until subscribers
                         // have the result.
+                        if (configQ.Count > 0)
+                            configQ.Dequeue();
                         m_CalibInProgress = 0;
                         return;
                     }
@@ -1189,8 +1226,10 @@ namespace Vallerix.Cmm.Server.Calibration
                         while (m_CalibInProgress != 2)
                         {
                             Thread.Sleep(MERGE_LOOP_INTERVAL);
-                            // On timeout the partial batches stay in calibQ. Only the state is
-                            // reset.
+                            if (ct.IsCancellationRequested)
+                                return;
+                            // On timeout the partial batches and the config are dropped and the
+                            // state is reset.
                             if (tmrCalibrationDataWaitTimeout.ElapsedMilliseconds > calibrationTimeout)
                             {
                                 trace(true, "CalibrationServer.PerformCalibration", "Error collecting calibration data (Timeout), CalibrationQueue Count=" + calibQ.Count);
@@ -1199,6 +1238,9 @@ namespace Vallerix.Cmm.Server.Calibration
                                     CalibID = config.CalibID
                                 });
                                 m_CalibInProgress = 0;
+                                lock (queue_lock)
+                                    calibQ.Clear();
+                                configQ.Clear();
                                 return;
                             }
                         }
@@ -1258,6 +1300,8 @@ namespace Vallerix.Cmm.Server.Calibration
                     {
                         CalibID = config.CalibID
                     });
+                    if (configQ.Count > 0)
+                        configQ.Dequeue();
                     m_CalibInProgress = 0;
                     break;
                 case CMM_PROBE_TYPE.TIP_VIRTUAL:
@@ -1315,6 +1359,8 @@ namespace Vallerix.Cmm.Server.Calibration
 
                     trace(true, "CalibrationServer.PerformCalibration", "PublishResult (ret=" + ret + ")");
                     this.PublishResult(ret, TaskType.Validation, calib_result);
+                    if (configQ.Count > 0)
+                        configQ.Dequeue();
                     m_CalibInProgress = 0;
                     return;
                 default:
@@ -1357,7 +1403,9 @@ namespace Vallerix.Cmm.Server.Calibration
             // add up to one data set.
             while (calibQ.Count > 0)
             {
-                MergeData md = calibQ.Dequeue();
+                MergeData md;
+                lock (queue_lock)
+                    md = calibQ.Dequeue();
 
                 #region merge calibration data
                 CMMFrameWRP[] rCMMFrame = new CMMFrameWRP[md.cmmPoints.Length];
