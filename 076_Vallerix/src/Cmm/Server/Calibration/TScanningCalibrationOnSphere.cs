@@ -252,9 +252,13 @@ namespace Vallerix.Cmm.Server.Calibration
             nextDirT = TRotation.Rotate(CalibrationData.Align.X, new TRotation(CalibrationData.Align.Y, -CalibrationData.LowerDegreeLimit));
             tipDirection = TRotation.Rotate(CalibrationData.Align.Y, new TRotation(CalibrationData.Align.X, CalibrationData.LowerDegreeLimit));
             theoreticalPoints = TSpherePointsFactory.GenerateShortestPath(sphereT, nextDirT, tipDirection, ShortestPath, tool);
-            // This return code is not checked, so the vertical scan below runs even if this move
-            // failed.
+            // The vertical scan below runs only if this move succeeds.
             rc = Executor.ExecuteTouchPath(theoreticalPoints, ApproachDistance, o_GoTo, o_PtMeas, o_EnableUser, o_SetMovesBufferLocked, ref dataQ, ref tempResult, ct);
+            if (rc != RETURN_CODE.NO_ERROR)
+            {
+                result = res.ToArray();
+                return rc;
+            }
             circleT2.Normal = CalibrationData.Align.X;
             circlemodeT2.StartDirection = tipDirection;
             circlemodeT2.CircularSetting.MovingWay = TMovingWay.mwCounterClockWise;
@@ -586,8 +590,12 @@ namespace Vallerix.Cmm.Server.Calibration
 
                 res2.AddRange(vecP3);
                 // Returns to the calibre position between the two deflection passes so that the
-                // max-deflection pass starts from the same place. Its return code is ignored.
-                MoveOnCalibrePosition(CalibrationData, -(CalibrationData.Tool.PrimaryDirection), finalPosition, o_GoTo, o_PtMeas, o_EnableUser, o_SetMovesBufferLocked, ref dataQ, ct);
+                // max-deflection pass starts from the same place. A failed move ends the calibration.
+                rc = MoveOnCalibrePosition(CalibrationData, -(CalibrationData.Tool.PrimaryDirection), finalPosition, o_GoTo, o_PtMeas, o_EnableUser, o_SetMovesBufferLocked, ref dataQ, ct);
+                if (rc != RETURN_CODE.NO_ERROR)
+                {
+                    return rc;
+                }
                 o_Probe_SetDesiredDeflection(MaxDeflection);
                 o_SetScanRetractDistance(ApproachDistance + MaxDeflection);
 
