@@ -252,7 +252,7 @@ namespace Vallerix.Cmm.Server.Calibration
             }
 
             // Keeps the last standoff before pos is overwritten by the return rotation.
-            TLocation KPos = pos;
+            TLocation KPos = tipCurrentLoc;
 
             /////// rotation de l'outil sur lui meme
             tcDir = PathPlanning.SphericalCoordinatePointFactory.RotatePoint(ref pos, calibre.Sphere.Center, tool, 0, 0, axeExt, axeTool, radius);
@@ -403,7 +403,7 @@ namespace Vallerix.Cmm.Server.Calibration
                 pointIndex++;
             }
 
-            TLocation KPos = pos;
+            TLocation KPos = tipCurrentLoc;
 
             /////// rotation de l'outil sur lui meme
             tcDir = PathPlanning.SphericalCoordinatePointFactory.RotatePoint(ref pos, calibre.Sphere.Center, tool, 0, 0, axeExt, axeTool, radius);
