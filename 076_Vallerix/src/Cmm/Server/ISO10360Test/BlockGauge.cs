@@ -179,6 +179,7 @@ namespace Vallerix.Cmm.Server.ISO10360Test
             // single pass.
             if (!config.Bidirectional)
             {
+                MoveToSafePosition(safeDir, SafeDistance, ref targetLocation, ref path);
                 foreach (TTheoreticalPoint p in path)
                 {
                     repeatPath.Add(p);
