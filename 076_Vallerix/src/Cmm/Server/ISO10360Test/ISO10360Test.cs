@@ -95,7 +95,17 @@ namespace Vallerix.Cmm.Server.ISO10360Test
 				// The work runs on a Task, so this method returns Okay as soon as the task is
 				// queued. Failures inside the task are reported only through PublishResult. The
 				// catch blocks here see only exceptions raised while the task is being started.
-				Action execute = () => ExecuteISO10360(config, tool, currpos, o_GoTo, o_PtMeas, o_SetMovesBufferLocked, o_EnableUser, ref compensatedDataQ, cts.Token);
+				Action execute = () =>
+				{
+					try
+					{
+						ExecuteISO10360(config, tool, currpos, o_GoTo, o_PtMeas, o_SetMovesBufferLocked, o_EnableUser, ref compensatedDataQ, cts.Token);
+					}
+					catch (Exception)
+					{
+						PublishResult(ISO10360_RETURN_CODE.Isotest_UnexpectedError, new tISO10360Result(), config.StepGauge);
+					}
+				};
 				Task task = new Task(execute);
 				task.Start();
 			}
