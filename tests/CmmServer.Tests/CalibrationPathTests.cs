@@ -1,5 +1,7 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
+using Vallerix.Cmm.Server.ISO10360Test;
 using Vallerix.Math.Geometry;
 using Vallerix.Math.Geometry.PathPlanning;
 using Xunit;
@@ -36,5 +38,18 @@ public class CalibrationPathTests
             Assert.Equal(-dy / 11, p.Direction.j, 6);
         }
         Assert.Contains(path, p => p.kind == TPointKind.pkPos);
+    }
+
+    [Fact]
+    public void StepGaugePositionsGrowByTheExpansionInPartsPerMillion()
+    {
+        // rail 1000, blocks 20 with gaps 30: faces every 50 mm, the last at 950; steel at 25 degrees
+        var gauge = new StepGauge(1000, 10, 20, 30, null) { Temperature = 25, TempCoef = 11.5 };
+        List<Tuple<int, double>> uni = null, bi = null;
+
+        gauge.GetMeasurementPositions(5, ref uni, ref bi);
+
+        Assert.Equal(950 * (1 + 11.5 * 5 / 1e6), uni.Last().Item2, 9);
+        Assert.Equal(970 * (1 + 11.5 * 5 / 1e6), bi.Last().Item2, 9);
     }
 }

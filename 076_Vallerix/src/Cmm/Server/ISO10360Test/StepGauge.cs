@@ -144,9 +144,9 @@ namespace Vallerix.Cmm.Server.ISO10360Test
             int cnt = 0;
             double mpos = 0;
 
-            // TempCoef is applied per 1000 and relative to 20 degrees, e.g. coef 11.5 at 25
-            // degrees gives 1 + 11.5*5/1000 = 1.0575.
-            double tempFac = 1 + TempCoef * (Temperature - 20) / 1000.0d;
+            // TempCoef is applied per million and relative to 20 degrees, e.g. coef 11.5 at 25
+            // degrees gives 1 + 11.5*5/1000000 = 1.0000575.
+            double tempFac = 1 + TempCoef * (Temperature - 20) / 1000000.0d;
 
             availableUniDirMeasPos.Add(new Tuple<int, double>(cnt, mpos * tempFac));
 
