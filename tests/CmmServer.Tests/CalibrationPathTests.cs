@@ -1,7 +1,12 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Threading;
+using Vallerix.Cmm.Server.Calibration;
+using Vallerix.Cmm.Server.Devices.Interface;
 using Vallerix.Cmm.Server.ISO10360Test;
+using Vallerix.Cmm.Server.Process;
+using Vallerix.Collections;
 using Vallerix.Math.Geometry;
 using Vallerix.Math.Geometry.PathPlanning;
 using Xunit;
@@ -51,5 +56,23 @@ public class CalibrationPathTests
 
         Assert.Equal(950 * (1 + 11.5 * 5 / 1e6), uni.Last().Item2, 9);
         Assert.Equal(970 * (1 + 11.5 * 5 / 1e6), bi.Last().Item2, 9);
+    }
+
+    [Fact]
+    public void FailedMoveOfATouchPathUnlocksTheMovesBufferAndGivesTheMachineBack()
+    {
+        var path = new TTheoreticalPointArray();
+        path.Add(new TTheoreticalPoint(TPointKind.pkPos, new TLocation(0, 0, 10), new TDirection(0, 0, -1)));
+        bool locked = false, user = false;
+        var dataQ = new Queue<TactileData>();
+        var basket = new TMeasuredPointList();
+
+        RETURN_CODE rc = Executor.ExecuteTouchPath(path, 2, (tag, p) => RETURN_CODE.RET_CALL_FAILED, (tag, p) => RETURN_CODE.RET_SUCCESS,
+            (value, force) => { user = value; return RETURN_CODE.RET_SUCCESS; }, value => { locked = value; return RETURN_CODE.RET_SUCCESS; },
+            ref dataQ, ref basket, CancellationToken.None);
+
+        Assert.Equal(RETURN_CODE.RET_CALL_FAILED, rc);
+        Assert.False(locked);
+        Assert.True(user);
     }
 }

@@ -225,6 +225,9 @@ namespace Vallerix.Cmm.Server.Process
             // User control is switched off and the moves buffer locked before the first step.
             o_EnableUser(false, true);
             o_SetMovesBufferLocked(true);
+            bool completed = false;
+            try
+            {
             for (int i = 0; i < path.Count; i++)
             {
                 switch (path[i].kind)
@@ -271,7 +274,17 @@ namespace Vallerix.Cmm.Server.Process
             }
             // Reached only when every step succeeded; the buffer is left unlocked.
             o_SetMovesBufferLocked(false);
+            completed = true;
             return RETURN_CODE.RET_SUCCESS;
+            }
+            finally
+            {
+                if (!completed)
+                {
+                    o_SetMovesBufferLocked(false);
+                    o_EnableUser(true, true);
+                }
+            }
         }
 
         /// <summary>
