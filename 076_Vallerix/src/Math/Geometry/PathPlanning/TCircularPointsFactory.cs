@@ -117,8 +117,11 @@ namespace Vallerix.Math.Geometry.PathPlanning
                 {
                     case TPathKind.pkComplete:
                     case TPathKind.pkOnlyClearance:
-                        s = CircularClearanceStep(center, -rvs.Last.Direction, endDirection, moveDistance, chordalError, false);
-                        rvs.AddRange(CircularClearance(center.Move(normalPlane, hs * (numberOfPoint - 1)), -rvs.Last.Direction, s,false, hs));
+                        if (moveDistance > 0)
+                        {
+                            s = CircularClearanceStep(center, -rvs.Last.Direction, endDirection, moveDistance, chordalError, false);
+                            rvs.AddRange(CircularClearance(center.Move(normalPlane, hs * (numberOfPoint - 1)), -rvs.Last.Direction, s,false, hs));
+                        }
                         rvs.Add(new TTheoreticalPoint(TPointKind.pkPos, center.Move(endDirection, moveDistance).Move(normalPlane, hs * numberOfPoint), -endDirection));
                         break;
                 }
@@ -146,8 +149,7 @@ namespace Vallerix.Math.Geometry.PathPlanning
             for (i = 0; i <= count - 2; i++)
             {
                 dir = clearenceInfo.Rotation.Rotate(dir);
-                TTheoreticalPoint tp = new TTheoreticalPoint(TPointKind.pkPos, center.Move(dir, moveDistance), -dir);
-                tp.Location.Move(clearenceInfo.Rotation.Z, hs * (i+1));
+                TTheoreticalPoint tp = new TTheoreticalPoint(TPointKind.pkPos, center.Move(dir, moveDistance).Move(clearenceInfo.Rotation.Z, hs * (i+1)), -dir);
                 rv.Add(tp);
             }
             return rv;
