@@ -218,8 +218,8 @@ namespace Vallerix.Math.Geometry.PathPlanning
 			// se invertire il percorso delle punte
 			if(Modality.CircularSetting.TouchSide == TTouchSide.tsInside){
 
-				// Unlike the circle factory, the last point keeps its direction.
-				for (int i = 0; i < points.Count-1; i++) {
+				// Every point, the last included, has its direction inverted.
+				for (int i = 0; i < points.Count; i++) {
 					TTheoreticalPoint tp = points[i];
 					tp.Direction = -tp.Direction;
 					points[i] = tp;
