@@ -67,7 +67,7 @@ namespace Vallerix.Math.Geometry
 			TRotation rot = new TRotation(normalPlane, SpaceUtils.ZDirectionPos);
 
 			projection = rot.Rotate(vector);
-			TTern tTern = vector;
+			TTern tTern = projection;
 			projection = new TDirection(tTern.x, tTern.y, 0);
 			projection = rot.Transpose().Rotate(projection);
 
