@@ -1501,6 +1501,7 @@ namespace Vallerix.Cmm.Support.Calibration
             var RotationRequired = false;
             if (!PHAngles_Validate(ref RotationRequired))
             {
+                CmcServer.SetPassiveMode(true);
                 return;
             }
             if (_IsProbeHeadConfigured)
@@ -1508,6 +1509,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 if (RotationRequired)
                 {
                     ShowMessage("Please rotate the head before starting the calibration!");
+                    CmcServer.SetPassiveMode(true);
                     return;
                 }
             }
@@ -1562,6 +1564,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 {
                     ShowMessage("Failed to get default matrix! (" + retCode + ")");
+                    CmcServer.SetPassiveMode(true);
                     return;
                 }
 
@@ -1575,6 +1578,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 {
                     ShowMessage("Failed to get rotated matrix! (" + retCode + ")");
+                    CmcServer.SetPassiveMode(true);
                     return;
                 }
 
@@ -1593,6 +1597,7 @@ namespace Vallerix.Cmm.Support.Calibration
             if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
             {
                 ShowMessage("Failed to get rotated vector! (" + retCode + ")");
+                CmcServer.SetPassiveMode(true);
                 return;
             }
             this._tool.PrimaryDirection = vector;
@@ -1611,6 +1616,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 {
                     ShowMessage("Failed to get rotated vector! (" + retCode + ")");
+                    CmcServer.SetPassiveMode(true);
                     return;
                 }
                 this._tool.SecondaryDirection = vector;
@@ -1822,6 +1828,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 {
                     ShowMessage("Failed to get default matrix! (" + retCode + ")");
+                    CmcServer.SetPassiveMode(true);
                     return;
                 }
 
@@ -1837,6 +1844,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 {
                     ShowMessage("Failed to get rotated matrix! (" + retCode + ")");
+                    CmcServer.SetPassiveMode(true);
                     return;
                 }
 
@@ -1868,6 +1876,7 @@ namespace Vallerix.Cmm.Support.Calibration
             if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
             {
                 ShowMessage("Failed to get rotated vector! (" + retCode + ")");
+                CmcServer.SetPassiveMode(true);
                 return;
             }
             this._tool.PrimaryDirection = vector;
@@ -1883,6 +1892,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 {
                     ShowMessage("Failed to get rotated vector! (" + retCode + ")");
+                    CmcServer.SetPassiveMode(true);
                     return;
                 }
                 this._tool.SecondaryDirection = vector;
@@ -2033,6 +2043,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 btnCalibrate.Enabled = true;
                 btnQualify.Enabled = true;
                 btnValidate.Enabled = true;
+                _IsValidationActive = false;
             }));
 
             // Same wait as after calibration before returning the controller to Auto mode.
@@ -2065,6 +2076,8 @@ namespace Vallerix.Cmm.Support.Calibration
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 {
                     ShowMessage("Failed to get rotated vector! (" + retCode + ")");
+                    _IsValidationActive = false;
+                    CmcServer.SetPassiveMode(true);
                     return;
                 }
                 this._tool.SecondaryDirection = vector;
@@ -2093,6 +2106,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 btnCalibrate.Enabled = true;
                 btnQualify.Enabled = true;
                 btnValidate.Enabled = true;
+                _IsValidationActive = false;
                 return;
             }
         }
