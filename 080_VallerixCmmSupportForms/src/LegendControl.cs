@@ -169,6 +169,7 @@ namespace Vallerix.Cmm.Support.Forms
                 // Only the background takes the Alpha setting, giving the semi-transparent box.
                 SolidBrush backBrushSemi = new SolidBrush(Color.FromArgb((int)alpha, (int)backgroundColor.R, (int)backgroundColor.G, (int)backgroundColor.B));
                 SolidBrush seriesBrush;
+                Pen blackPen = new Pen(blackBrushSemi);
                 StringFormat format1 = new StringFormat(StringFormatFlags.NoWrap);
                 format1.Alignment = StringAlignment.Center;
                 format1.Trimming = StringTrimming.EllipsisCharacter;
@@ -260,13 +261,15 @@ namespace Vallerix.Cmm.Support.Forms
                 // Draw the Legend title line
                 if (backgroundColor.R > 20 && backgroundColor.G > 20 && backgroundColor.B > 20)
                 {
+                    SolidBrush titleBrush = new SolidBrush(Color.FromArgb((int)alpha, backgroundColor.R - 20, backgroundColor.G - 20, backgroundColor.B - 20));
                     // The 23.8-pixel pies have radius about 12, matching the row height, and sit
                     // 0.1 inset so the 24-pixel outline arcs cover their edges.
-                    g.FillPie(new SolidBrush(Color.FromArgb((int)alpha, backgroundColor.R - 20, backgroundColor.G - 20, backgroundColor.B - 20)), legendRectL.Left + .1f, legendRectL.Top + .1f, 23.8f, 23.8f, 180, 90);
+                    g.FillPie(titleBrush, legendRectL.Left + .1f, legendRectL.Top + .1f, 23.8f, 23.8f, 180, 90);
                     // The rectangle is widened by 1 on each side and 1 taller to close hairline
                     // gaps against the pies and the next row.
-                    g.FillRectangle(new SolidBrush(Color.FromArgb((int)alpha, backgroundColor.R - 20, backgroundColor.G - 20, backgroundColor.B - 20)), legendRectM.Left - 1, legendRectM.Top, legendRectM.Width + 2, legendRectM.Height + 1);
-                    g.FillPie(new SolidBrush(Color.FromArgb((int)alpha, backgroundColor.R - 20, backgroundColor.G - 20, backgroundColor.B - 20)), legendRectR.Left - 11.9f, legendRectR.Top + .1f, 23.8f, 23.8f, 270, 90);
+                    g.FillRectangle(titleBrush, legendRectM.Left - 1, legendRectM.Top, legendRectM.Width + 2, legendRectM.Height + 1);
+                    g.FillPie(titleBrush, legendRectR.Left - 11.9f, legendRectR.Top + .1f, 23.8f, 23.8f, 270, 90);
+                    titleBrush.Dispose();
                 }
                 else
                 {
@@ -275,10 +278,10 @@ namespace Vallerix.Cmm.Support.Forms
                     g.FillPie(backBrushSemi, legendRectR.Left - 11.9f, legendRectR.Top + .1f, 23.8f, 23.8f, 270, 90);
                 }
                 g.DrawString("Legend", boldFont, blackBrushSemi, legendRectM, format2);
-                g.DrawArc(new Pen(blackBrushSemi), legendRectL.Left, legendRectL.Top, 24, 24, 180, 90);
-                g.DrawLine(new Pen(blackBrushSemi), legendRectM.Location, legendRectR.Location);
-                g.DrawLine(new Pen(blackBrushSemi), legendRect.Left, legendRectM.Bottom, legendRect.Right, legendRectM.Bottom);
-                g.DrawArc(new Pen(blackBrushSemi), legendRectR.Left - 12, legendRectR.Top, 24, 24, 270, 90);
+                g.DrawArc(blackPen, legendRectL.Left, legendRectL.Top, 24, 24, 180, 90);
+                g.DrawLine(blackPen, legendRectM.Location, legendRectR.Location);
+                g.DrawLine(blackPen, legendRect.Left, legendRectM.Bottom, legendRect.Right, legendRectM.Bottom);
+                g.DrawArc(blackPen, legendRectR.Left - 12, legendRectR.Top, 24, 24, 270, 90);
 
                 // Draw the series information
                 for (int i = 0; i < seriesCount; i++)
@@ -297,9 +300,9 @@ namespace Vallerix.Cmm.Support.Forms
                     g.FillRectangle(backBrushSemi, legendRectR.Left, legendRectR.Top, legendRectR.Width, legendRectR.Height + 1);
 
                     // Left differentiation line
-                    g.DrawLine(new Pen(blackBrushSemi), legendRectL.Left, legendRectL.Top, legendRectL.Left, legendRectL.Bottom);
+                    g.DrawLine(blackPen, legendRectL.Left, legendRectL.Top, legendRectL.Left, legendRectL.Bottom);
                     // Right differentiation line
-                    g.DrawLine(new Pen(blackBrushSemi), legendRectR.Right, legendRectR.Top, legendRectR.Right, legendRectR.Bottom);
+                    g.DrawLine(blackPen, legendRectR.Right, legendRectR.Top, legendRectR.Right, legendRectR.Bottom);
 
                     // Draw the series
                     float xc = legendRectL.Left + (legendRectL.Width / 2);
@@ -379,6 +382,8 @@ namespace Vallerix.Cmm.Support.Forms
                     }
                     // Draw the Series.Name String
                     g.DrawString(legend.Series[i].Name, textFont, blackBrushSemi, legendRectV, format1);
+                    seriesPen.Dispose();
+                    seriesBrush.Dispose();
                 }
 
                 // Draw the Legend Bottom line
@@ -392,11 +397,19 @@ namespace Vallerix.Cmm.Support.Forms
                 g.FillPie(backBrushSemi, legendRectR.Left - 11.9f, (float)legendRectL.Top - 11.9f, 23.8f, 23.8f, 0, 90);
 
                 // Draw the corner accents
-                g.DrawArc(new Pen(blackBrushSemi), legendRectL.Left, legendRectL.Top - 12, 24, 24, 90, 90);
-                g.DrawArc(new Pen(blackBrushSemi), legendRectR.Left - 12, legendRectR.Top - 12, 24, 24, 0, 90);
+                g.DrawArc(blackPen, legendRectL.Left, legendRectL.Top - 12, 24, 24, 90, 90);
+                g.DrawArc(blackPen, legendRectR.Left - 12, legendRectR.Top - 12, 24, 24, 0, 90);
                 // The bottom edge runs from the left cell's bottom-right to the right cell's
                 // bottom-left, meeting the corner arcs.
-                g.DrawLine(new Pen(blackBrushSemi), legendRectL.Right, legendRectL.Bottom, legendRectR.Left, legendRectR.Bottom);
+                g.DrawLine(blackPen, legendRectL.Right, legendRectL.Bottom, legendRectR.Left, legendRectR.Bottom);
+
+                blackPen.Dispose();
+                blackBrushSemi.Dispose();
+                backBrushSemi.Dispose();
+                format1.Dispose();
+                format2.Dispose();
+                textFont.Dispose();
+                boldFont.Dispose();
             }
         }
     }
