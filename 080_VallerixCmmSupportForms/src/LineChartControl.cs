@@ -147,7 +147,7 @@ namespace Vallerix.Cmm.Support.Forms {
         /// Order matters. Series are cleared and axis strips detached while graph and legend still
         /// exist, since both steps read graph.Axes; graph is disposed only afterwards.
         /// </summary>
-        private void Dispose(bool disposing) {
+        protected override void Dispose(bool disposing) {
             if (!this.disposed) {
                 if (disposing) {
                     if (components != null) {
@@ -1221,6 +1221,7 @@ namespace Vallerix.Cmm.Support.Forms {
             }
             if (b != null) {
                 g.DrawImage(b, new RectangleF(clipXMin + 5, clipYMax - 30, 50, 25));
+                b.Dispose();
             }
             // An empty X axis means no series is shown; DrawBlank draws the bare frame and the
             // data pass is skipped.
