@@ -285,8 +285,8 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 
         #region ControlSwitch
         /// <summary>
-        /// Each setter only ORs a bit in and never clears one, so switching a flag off after it was
-        /// on leaves both its on and off bits set. The getter reads only the on bit. Changes reach
+        /// Each setter sets the bit for the chosen state and clears the bit for the other state.
+        /// The getter reads only the on bit. Changes reach
         /// the laser only through SetEnvironment.
         /// </summary>
         public bool UseAirTempSensor
@@ -295,11 +295,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x1;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x2) | 0x1;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x2;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x1) | 0x2;
                 }
             }
             get
@@ -314,11 +314,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x800000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x1000000) | 0x800000;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x1000000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x800000) | 0x1000000;
                 }
             }
             get
@@ -332,11 +332,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x4;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x8) | 0x4;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x8;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x4) | 0x8;
                 }
             }
             get
@@ -350,11 +350,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x10;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x20) | 0x10;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x20;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x10) | 0x20;
                 }
             }
             get
@@ -368,11 +368,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x2000000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x4000000) | 0x2000000;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x4000000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x2000000) | 0x4000000;
                 }
             }
             get
@@ -386,11 +386,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x8000000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x10000000) | 0x8000000;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x10000000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x8000000) | 0x10000000;
                 }
             }
             get
@@ -404,11 +404,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x40;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x80) | 0x40;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x80;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x40) | 0x80;
                 }
             }
             get
@@ -417,7 +417,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
         }
         /// <summary>
-        /// Units_* setters follow the same rule: false sets a separate bit and does not clear the
+        /// Units_* setters follow the same rule: false sets a separate bit and clears the
         /// true bit.
         /// </summary>
         public bool Units_Linear_Imperial
@@ -426,11 +426,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x100;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x200) | 0x100;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x200;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x100) | 0x200;
                 }
             }
             get
@@ -447,11 +447,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x1000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x800) | 0x1000;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x800;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x1000) | 0x800;
                 }
             }
             get
@@ -465,11 +465,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x400;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x800) | 0x400;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x800;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x400) | 0x800;
                 }
             }
             get
@@ -483,11 +483,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x2000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x4000) | 0x2000;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x4000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x2000) | 0x4000;
                 }
             }
             get
@@ -501,11 +501,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x8000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x10000) | 0x8000;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x10000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x8000) | 0x10000;
                 }
             }
             get
@@ -519,11 +519,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x20000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x40000) | 0x20000;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x40000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x20000) | 0x40000;
                 }
             }
             get
@@ -537,11 +537,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x80000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x100000) | 0x80000;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch = EnvironmentValues.ControlSwitch | 0x100000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x80000) | 0x100000;
                 }
             }
             get
@@ -561,11 +561,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             {
                 if (value == true)
                 {
-                    EnvironmentValues.ControlSwitch |= 0x400000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x200000) | 0x400000;
                 }
                 else
                 {
-                    EnvironmentValues.ControlSwitch |= 0x200000;
+                    EnvironmentValues.ControlSwitch = (EnvironmentValues.ControlSwitch & ~(long)0x400000) | 0x200000;
                 }
             }
             get
