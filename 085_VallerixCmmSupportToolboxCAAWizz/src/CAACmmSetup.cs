@@ -356,9 +356,17 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             double _offsetY = 0.0;
             double _offsetZ = 0.0;
 
-            _offsetX = Convert.ToDouble(tbToolOffsetX.Text);
-            _offsetY = Convert.ToDouble(tbToolOffsetY.Text);
-            _offsetZ = Convert.ToDouble(tbToolOffsetZ.Text);
+            try
+            {
+                _offsetX = Convert.ToDouble(tbToolOffsetX.Text);
+                _offsetY = Convert.ToDouble(tbToolOffsetY.Text);
+                _offsetZ = Convert.ToDouble(tbToolOffsetZ.Text);
+            }
+            catch (System.Exception)
+            {
+                MessageBox.Show("No valid input for tool offset", "Error");
+                return;
+            }
 
             // Store the default tool offset locally
             CAAWizzard.CaaData.Configuration.DefaultToolOffset[0] = _offsetX;
@@ -615,10 +623,10 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 
             List<CMMGeometryEntry> geometries = new List<CMMGeometryEntry>();
             geometries.Add(new CMMGeometryEntry { Name = "Bridge CMM" });
-            // Reads as WPC selected, or (CaaHA_Unlocked false and experimental features on). The
+            // Reads as WPC selected, or (CaaHA_Unlocked true and experimental features on). The
             // second entry is offered only in those cases.
             if (CAAWizzard.WPCbasedCAA_Selected ||
-                (!CAAWizzard.CaaHA_Unlocked) && ServiceSettings.Default.CAAEnableExperimentalFeatures)
+                (CAAWizzard.CaaHA_Unlocked) && ServiceSettings.Default.CAAEnableExperimentalFeatures)
             {
                 geometries.Add(new CMMGeometryEntry { Name = "Horizontal arm CMM (beta)" });
             }
@@ -644,7 +652,14 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             cbCMMGeometry.SelectedIndexChanged -= cbCMMGeometry_SelectedIndexChanged;
             // The stored geometry sets the index while the handler is detached, so loading neither
             // writes it back nor shows the axes message.
-            cbCMMGeometry.SelectedIndex = (int)CAAWizzard.CaaData.Configuration.MachineGeometry;
+            if ((int)CAAWizzard.CaaData.Configuration.MachineGeometry < cbCMMGeometry.Items.Count)
+            {
+                cbCMMGeometry.SelectedIndex = (int)CAAWizzard.CaaData.Configuration.MachineGeometry;
+            }
+            else
+            {
+                cbCMMGeometry.SelectedIndex = 0;
+            }
             if (CAAWizzard.CaaHA_Unlocked || CAAWizzard.WPCbasedCAA_Selected)
             {
                 cbCMMGeometry.Enabled = true;

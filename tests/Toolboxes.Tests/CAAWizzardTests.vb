@@ -16,3 +16,19 @@ Public Class CAAWizzardTests
         Assert.Equal(Tuple.Create(100.0, 4), Tuple.Create(pos, id))
     End Sub
 End Class
+
+<Collection("host")>
+Public Class CAACmmSetupTests
+    <Fact>
+    Public Sub SetToolOffsetWithAnEmptyBoxIsReportedNotThrown()
+        Dim wizard = HostFixture.Running(Of Vallerix.Cmm.Support.Toolbox.CAAWizzard.CAAWizzard)()
+        ' Its pages are made when the window first loads.
+        HostFixture.ClosingMessageBoxes(Sub()
+                                            wizard.Show()
+                                            wizard.SetContent(CAACmmSetup.ClassKey)
+                                        End Sub)
+        HostFixture.Find(Of TextBox)(wizard, "tbToolOffsetY").Text = ""
+        Assert.Equal(1, HostFixture.ClosingMessageBoxes(Sub() HostFixture.Click(wizard, "btnSetToolOffset")))
+        wizard.Hide()
+    End Sub
+End Class
