@@ -495,6 +495,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 wActual.Unload(true);
             }
 
+            ActivateSoftwareLimits();
             Hide();
         }
 
@@ -514,6 +515,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 {
                     wActual.Unload(false);
                 }
+                ActivateSoftwareLimits();
                 Hide();
                 return;
             }
