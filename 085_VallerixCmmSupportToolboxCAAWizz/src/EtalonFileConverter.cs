@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 
 namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 {
@@ -35,8 +36,8 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             double first = 0, last = 0, pitch = 0;
             try
             {
-                first = Convert.ToDouble(values[0]);
-                last = Convert.ToDouble(values[dim - 1]);
+                first = Convert.ToDouble(values[0], CultureInfo.InvariantCulture);
+                last = Convert.ToDouble(values[dim - 1], CultureInfo.InvariantCulture);
                 // This assumes equal spacing. For example, positions 0 and 100 across 11 rows give
                 // a pitch of 10.
                 pitch = (last - first) / (dim - 1);
@@ -59,7 +60,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                     {
                         try
                         {
-                            caadata.Axis[1].Linear.Values[j] = Convert.ToDouble(errors[j]);
+                            caadata.Axis[1].Linear.Values[j] = Convert.ToDouble(errors[j], CultureInfo.InvariantCulture);
                         }
                         catch (Exception e4)
                         {
