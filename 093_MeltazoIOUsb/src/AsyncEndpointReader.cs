@@ -89,8 +89,9 @@ namespace Meltazo.IO.Usb
             if (m_thread != null)
                 StopReading();
 
-            // StopReading has already joined the worker, so the endpoint and event below can be
-            // released without that thread still using them. The final ClearPending on the worker
+            // StopReading has already joined the worker, or this runs on the worker after its final
+            // ClearPending, so the endpoint and event below can be released without that thread
+            // still using them. The final ClearPending on the worker
             // calls AbortPipe and EndRead on the endpoint, and Abort sets the event. Nulling each
             // field makes a second Dispose skip every step.
             m_thread = null;
@@ -170,8 +171,8 @@ namespace Meltazo.IO.Usb
             if (readerAsyncResult != m_asyncResult)
                 throw new InvalidOperationException();
 
-            // StopReading joins the worker. By the time it returns, ServiceMain has stored any
-            // exception and the readComplete callback has run on the worker thread.
+            // Unless called on the worker, StopReading joins it. By the time it returns, ServiceMain
+            // has stored any exception and the readComplete callback has run on the worker thread.
             StopReading();
 
             // Errors raised on the reader thread reach the caller only here. Any exception type
@@ -408,7 +409,7 @@ namespace Meltazo.IO.Usb
             // therefore, restricting reader thread initiation and shutdown to Begin/EndRead.
 
             // Must alert our worker thread (m_wakeThreadEvent) before waiting for it lest our operation hangs.
-            if (m_thread != null && m_thread.ThreadState != ThreadState.Stopped)
+            if (m_thread != null && m_thread.ThreadState != ThreadState.Stopped && m_thread != Thread.CurrentThread)
             {
                 // Setting the wake event makes WaitAny return at once instead of after the
                 // timeout. Join then waits until OnThreadExit has finished.
