@@ -28,6 +28,17 @@ namespace LaserDevices.Tests
         }
 
         [Fact]
+        public void SignalStrengthTriggerArmsAndDisarmsWhileTheLaserIsNotConnected()
+        {
+            var laser = new Meltazo.Calibration.XLLaserSystem.Laser.XLInstrument();
+            var trigger = new Meltazo.Calibration.XLLaserSystem.Laser.XLTriggerFactory(laser).CreateSignalStrengthTrigger();
+            trigger.Arm();
+            Assert.True(laser.IgnoreLatchedBeamLoss);
+            trigger.Disarm();
+            Assert.False(laser.IgnoreLatchedBeamLoss);
+        }
+
+        [Fact]
         public void RefusedCallsReportWhy()
         {
             using (var dx10 = new ComDX10Adaptor())

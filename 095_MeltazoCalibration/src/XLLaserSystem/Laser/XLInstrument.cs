@@ -770,8 +770,11 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
             {
                 m_ignoreBeamLoss = value;
                 // Recomputes the cached error flags at once so the new masking applies without
-                // waiting for a status change; this needs a connected reader.
-                m_errorKinds = this.ExtractXLErrorKinds(m_source.XLFrame.LaserStatus);
+                // waiting for a status change; this is only done while a reader is connected.
+                if (m_source != null)
+                {
+                    m_errorKinds = this.ExtractXLErrorKinds(m_source.XLFrame.LaserStatus);
+                }
             }
         }
 
