@@ -87,7 +87,8 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
       if (!m_initialised || m_frame.ResetInProgress)
       {
         // A tag gap is expected on the first packet and during a laser reset, so it is not
-        // reported then. Count, sync and tag-matching errors still are.
+        // reported then. Sync and tag-matching errors still are, and so are count errors after
+        // the first packet.
         m_decodeErrors &= ~XLDecodeErrors.TagSequenceError;
       }
 
@@ -626,6 +627,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
     /// </summary>
     public void Reset()
     {
+      m_lastCountValid = false;
     }
 
     /// <summary>
@@ -640,7 +642,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
       m_decodeErrors = XLDecodeErrors.None;
 
       // Continue with count discontinuity checking
-      if (m_lastCount != m_frame.FullCount)
+      if (m_lastCountValid && m_lastCount != m_frame.FullCount)
       {
         m_decodeErrors |= XLDecodeErrors.CountError;
       }
@@ -705,6 +707,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
 
       // Store for next latch
       this.m_lastCount = m_frame.FullCount;
+      this.m_lastCountValid = true;
 
       // Count it
       this.m_frameIndex++;
@@ -898,6 +901,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
     IncrementalPacket[] m_incrementals; // Array of incrementals
 
     long m_lastCount;                   // Last full count decoded
+    bool m_lastCountValid;              // True once a full count has been stored
     int m_frameIndex;                   // Next frame to be returned
 
     XLDecodeErrors m_decodeErrors;      // Current errors
