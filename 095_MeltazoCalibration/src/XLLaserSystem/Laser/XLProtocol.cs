@@ -185,11 +185,15 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
             {
                 if(descriptor.IdProduct == IdXL30Product)
                 {
+                    connector.Disconnect(m_device);
+                    m_device = null;
                     throw new NotSupportedException();
                 }
             }
             else if (descriptor.IdProduct != m_productId)
             {
+                connector.Disconnect(m_device);
+                m_device = null;
                 throw new NotSupportedException();
             }
 
@@ -219,6 +223,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
                 m_usbTmcInterface.Dispose();
                 m_usbTmcInterface = null;
             }
+            m_asyncResult = null;
 
             // Disconnect the device
             lock (m_syncObject)
