@@ -409,7 +409,8 @@ namespace Vallerix.Diagnostics
     /// </summary>
     ~TraceListenerUdpXml()
     {
-      notifier.Close();
+      if (notifier != null)
+        notifier.Close();
     }
   }
 }
