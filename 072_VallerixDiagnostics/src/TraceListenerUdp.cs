@@ -114,7 +114,7 @@ namespace Vallerix.Diagnostics
     /// <param name="args">Arguments to the format placeholder.</param>
     public override void TraceEvent(TraceEventCache eventCache, string source, TraceEventType eventType, int id, string format, params object[] args)
     {
-      Send(string.Format(format, args));
+      Send(args != null ? string.Format(format, args) : format);
     }
 
     /// <summary>

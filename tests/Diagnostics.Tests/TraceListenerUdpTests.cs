@@ -1,3 +1,4 @@
+using System.Diagnostics;
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
@@ -20,6 +21,26 @@ namespace Diagnostics.Tests
         IPEndPoint from = null;
         string text = Encoding.ASCII.GetString(receiver.Receive(ref from));
         Assert.Contains("hello trace", text);
+      }
+    }
+
+    [Fact]
+    public void FormatWithoutArgumentsReachesBothListeners()
+    {
+      // as .NET's TraceInformation does: a format with a null argument array
+      using (var receiver = new UdpClient(new IPEndPoint(IPAddress.Loopback, 0)))
+      {
+        string hostPort = "127.0.0.1:" + ((IPEndPoint)receiver.Client.LocalEndPoint).Port;
+        receiver.Client.ReceiveTimeout = 5000;
+        foreach (TraceListener listener in new TraceListener[] { new TraceListenerUdp(hostPort), new TraceListenerUdpXml(hostPort) })
+        {
+          var source = new TraceSource("Diagnostics.Tests", SourceLevels.All);
+          source.Listeners.Clear();
+          source.Listeners.Add(listener);
+          source.TraceEvent(TraceEventType.Information, 0, "server started", null);
+          IPEndPoint from = null;
+          Assert.Contains("server started", Encoding.ASCII.GetString(receiver.Receive(ref from)));
+        }
       }
     }
   }
