@@ -14,7 +14,7 @@ namespace Vallerix.Cmm.Server
     public class TCPSocketListener : ITCPSocketListener
     {
         /// <summary>
-        /// Shared by the client thread, i_Tx and i_Stop, so queueing, sending and teardown never
+        /// Shared by the client thread, i_Tx and i_Stop, so queueing, dequeuing and teardown never
         /// overlap.
         /// </summary>
         private object m_clientLock = new object();            // Lock for synchronized accessing of the socket and the send queue
@@ -78,6 +78,8 @@ namespace Vallerix.Cmm.Server
                 }
                 // Okay to proceed so update the class members
                 m_clientSocket = clientSocket;
+                // Data queued for an earlier client is not sent to this one.
+                txQ.Clear();
 
 
                 // Spawn of a thread to handle the comms to and from the client
@@ -101,8 +103,16 @@ namespace Vallerix.Cmm.Server
             string errorString = null;
             Exception eReturned = null;
 
-            // Get a stream for writing and reading
-            m_networkStream = m_clientSocket.GetStream();
+            // Get a stream for writing and reading; i_Stop may already have closed the socket
+            try
+            {
+                m_networkStream = m_clientSocket.GetStream();
+            }
+            catch (Exception e)
+            {
+                Vallerix.Diagnostics.Trace.TraceEvent(source, version, TraceEventType.Verbose, baseId, "Connection closed before start: " + e.ToString());
+                return;
+            }
 
             m_lastReceiveDateTime = DateTime.Now;
             m_currentReceiveDateTime = DateTime.Now;
@@ -120,6 +130,7 @@ namespace Vallerix.Cmm.Server
             {
 
                 byte[] dta;
+                d = null;
                 try
                 {
                     // o_Rx is raised while the lock is held, so a handler that calls i_Tx runs on
@@ -159,7 +170,6 @@ namespace Vallerix.Cmm.Server
                             // slowly.
                             d = txQ.Dequeue();
                             m_currentSendDateTime = DateTime.Now;
-                            m_networkStream.Write(d, 0, d.Length);
                         }
 
                         // Check whether the client has closed the connection without informing us
@@ -168,6 +178,13 @@ namespace Vallerix.Cmm.Server
                             // Set an exit condition
                             m_stopClient = true;
                         }
+                    }
+
+                    // Written outside the lock: a peer that stops reading blocks only this
+                    // thread, and i_Stop can still close the socket, which ends the write.
+                    if (d != null)
+                    {
+                        m_networkStream.Write(d, 0, d.Length);
                     }
                 }
                 catch (Exception e)
