@@ -164,7 +164,17 @@ namespace Vallerix.TCP.Client
 			Int32 byteCountToSend = 0;
 			byte data;
 
-			this.m_networkStream = this.m_clientSocket.GetStream();
+			// StopSocketListener may already have closed the socket
+			try
+			{
+				this.m_networkStream = this.m_clientSocket.GetStream();
+			}
+			catch (Exception exGeneral)
+			{
+				Trace.TraceEvent(source, version, TraceEventType.Verbose, baseId, "Connection closed before start: " + exGeneral.ToString());
+				m_markedForDeletion = true;
+				return;
+			}
 			this.m_lastReceiveDateTime = DateTime.Now;
 			this.m_currentReceiveDateTime = DateTime.Now;
 			this.m_lastSendDateTime = DateTime.Now;
@@ -210,6 +220,7 @@ namespace Vallerix.TCP.Client
 					}
 
 					bool lockTaken1 = false;
+					byteCountToSend = 0;
 					try
 					{
 						Monitor.Enter(m_sendLock, ref lockTaken1);
@@ -228,10 +239,6 @@ namespace Vallerix.TCP.Client
 								dataToSend[i] = data;
 							}
 							this.m_currentSendDateTime = DateTime.Now;
-							Trace.TraceEvent(source, version, TraceEventType.Verbose, baseId, "Socket sent data(" + byteCountToSend + ": " + ASCIIEncoding.ASCII.GetString(dataToSend, 0, byteCountToSend) + ")");
-							// The write happens under the send lock, so Output callers wait until
-							// it finishes.
-							this.m_networkStream.Write(dataToSend, 0, byteCountToSend);
 						}
 					}
 					finally
@@ -240,6 +247,13 @@ namespace Vallerix.TCP.Client
 						{
 							Monitor.Exit(m_sendLock);
 						}
+					}
+					// The write happens outside the send lock: a peer that stops reading blocks
+					// only this thread, and StopSocketListener can still close the socket.
+					if (byteCountToSend > 0)
+					{
+						Trace.TraceEvent(source, version, TraceEventType.Verbose, baseId, "Socket sent data(" + byteCountToSend + ": " + ASCIIEncoding.ASCII.GetString(dataToSend, 0, byteCountToSend) + ")");
+						this.m_networkStream.Write(dataToSend, 0, byteCountToSend);
 					}
 
 					// check if the client has disconnected
