@@ -97,7 +97,17 @@ namespace Vallerix.Cmm.Server.ISO10360Test
                 // The shared compensatedDataQ is handed over by ref, so points queued by
                 // i_CompensatedPoints on the caller's thread reach this task through the same
                 // instance.
-                Task tZRZTest = new Task(() => ExecuteZRZ(config, tool, currpos, o_GoTo, o_PtMeas, o_SetMovesBufferLocked, o_EnableUser, ref compensatedDataQ, cts.Token));
+                Task tZRZTest = new Task(() =>
+                {
+                    try
+                    {
+                        ExecuteZRZ(config, tool, currpos, o_GoTo, o_PtMeas, o_SetMovesBufferLocked, o_EnableUser, ref compensatedDataQ, cts.Token);
+                    }
+                    catch (Exception)
+                    {
+                        PublishResult(ZRZ_RETURN_CODE.ZRZ_TEST_INTERNAL_ERROR, new tZRZResult(), config.BlockGauge);
+                    }
+                });
                 tZRZTest.Start();
             }
             catch (OperationCanceledException)
