@@ -236,35 +236,38 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988
             if (testPrintableReports.Contains("GraphPlotTitle"))
             {
                 // The graph plot is built with false and the triplet plot with true, the same as
-                // in Analyse, so printed output matches the on-screen views.
-                m_iso1988GraphPlotModel = PlotViewModel.Create1988GraphPlot(test.TestDoc, channelName, m_analysisService, m_eventAggregator, m_stringService, false, 3);
+                // in Analyse, so printed output matches the on-screen views. Each report gets a
+                // model of its own, released once it has printed, so the models Analyse showed
+                // stay in the fields for Unload and Dispose to release.
+                var graphPlotModel = PlotViewModel.Create1988GraphPlot(test.TestDoc, channelName, m_analysisService, m_eventAggregator, m_stringService, false, 3);
 
                 // CreateDirectory would also succeed when the folder exists; the Exists check only
                 // skips that call.
                 if (!System.IO.Directory.Exists(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"]))))
                     System.IO.Directory.CreateDirectory(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
 
-                m_iso1988GraphPlotModel.Print(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                graphPlotModel.Print(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                graphPlotModel.Dispose();
             }
             if (testPrintableReports.Contains("TripletPlotTitle"))
             {
-                m_iso1988TripletPlotModel = PlotViewModel.Create1988Triplet(test.TestDoc, channelName, m_analysisService, m_eventAggregator, m_stringService, true, 3);
+                var tripletPlotModel = PlotViewModel.Create1988Triplet(test.TestDoc, channelName, m_analysisService, m_eventAggregator, m_stringService, true, 3);
 
                 if (!System.IO.Directory.Exists(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"]))))
                     System.IO.Directory.CreateDirectory(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"])));
 
-                m_iso1988TripletPlotModel.Print(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"])));
+                tripletPlotModel.Print(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"])));
+                tripletPlotModel.Dispose();
             }
             if (testPrintableReports.Contains("StatisticsTableTitle"))
             {
-                // Print replaces the module's view models. Any view still bound to the earlier
-                // instances keeps them, and those earlier instances are not disposed here.
-                m_statsVM = new StatisticsViewModel(test.TestDoc, channelName, m_analysisService, m_eventAggregator, m_stringService, 3);
+                var statsVM = new StatisticsViewModel(test.TestDoc, channelName, m_analysisService, m_eventAggregator, m_stringService, 3);
 
                 if (!System.IO.Directory.Exists(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"]))))
                     System.IO.Directory.CreateDirectory(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
 
-                m_statsVM.Print(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                statsVM.Print(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                statsVM.Dispose();
             }
         }
 
@@ -419,7 +422,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988
         protected virtual void Dispose(bool disposing)
         {
             // Models already disposed and cleared by Unload are null here and are skipped. Models
-            // replaced by a later Analyse or Print are not disposed by this method.
+            // replaced by a later Analyse are not disposed by this method.
             if (disposing)
             {
                 if (m_statsVM != null)
