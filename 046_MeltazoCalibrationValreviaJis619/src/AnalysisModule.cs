@@ -204,7 +204,8 @@ namespace Meltazo.Calibration.Valrevia.Jis6190.Part2.V2008
             // A null selection throws here, before any analysis work is done.
             Guard.ArgumentNotNull(selectedPrintableReportNames, "selectedPrintableReportNames");
             // Printing runs its own fresh analysis and does not reuse the views built by Analyse.
-            // It does overwrite the same view model fields.
+            // Each report gets a view model of its own, released once it has printed, so the
+            // fields keep the models Analyse showed for Dispose to release.
             AnalysisService analysisService = new AnalysisService(m_stringService);
             analysisService.Analyse(test, channelName);
             List<string> printableNames = new List<string>(selectedPrintableReportNames.Keys);
@@ -212,32 +213,35 @@ namespace Meltazo.Calibration.Valrevia.Jis6190.Part2.V2008
             // Unknown keys are ignored.
             if (printableNames.Contains("GraphPlotTitle"))
             {
-                m_jis2008PlotModel = PlotViewModel.CreateDefault(test.TestDoc, channelName, analysisService, m_eventAggregator, "jis", m_stringService);
+                var plotModel = PlotViewModel.CreateDefault(test.TestDoc, channelName, analysisService, m_eventAggregator, "jis", m_stringService);
                 // CreateDirectory also creates any missing parent folders, so only the existence
                 // check is needed.
                 if (!Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"]))))
                 {
                     Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
                 }
-                m_jis2008PlotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                plotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                plotModel.Dispose();
             }
             if (printableNames.Contains("TripletPlotTitle"))
             {
-                m_jis2008TripletPlotModel = PlotViewModel.CreateWithTripletPlot(test.TestDoc, channelName, analysisService, m_eventAggregator, "jis", m_stringService);
+                var tripletPlotModel = PlotViewModel.CreateWithTripletPlot(test.TestDoc, channelName, analysisService, m_eventAggregator, "jis", m_stringService);
                 if (!Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"]))))
                 {
                     Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"])));
                 }
-                m_jis2008TripletPlotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"])));
+                tripletPlotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"])));
+                tripletPlotModel.Dispose();
             }
             if (printableNames.Contains("StatisticsTableTitle"))
             {
-                m_statsVM = new StatsViewModel(test.TestDoc, channelName, analysisService, m_eventAggregator, "jis", m_stringService);
+                var statsVM = new StatsViewModel(test.TestDoc, channelName, analysisService, m_eventAggregator, "jis", m_stringService);
                 if (!Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"]))))
                 {
                     Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
                 }
-                m_statsVM.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                statsVM.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                statsVM.Dispose();
             }
         }
 
@@ -353,7 +357,7 @@ namespace Meltazo.Calibration.Valrevia.Jis6190.Part2.V2008
 
         /// <summary>
         /// Managed view models are disposed only when called from Dispose(), not from a finalizer.
-        /// Each field is checked for null because Analyse or Print may never have set it.
+        /// Each field is checked for null because Analyse may never have set it.
         /// </summary>
         protected virtual void Dispose(bool disposing)
         {
