@@ -209,11 +209,20 @@ namespace Meltazo.Calibration.Valrevia.Jis6190.Part2.V2008
             AnalysisService analysisService = new AnalysisService(m_stringService);
             analysisService.Analyse(test, channelName);
             List<string> printableNames = new List<string>(selectedPrintableReportNames.Keys);
+            // Like the view models made in Analyse, each report starts from the stored uncertainty
+            // note for the test.
+            string uncertaintyString = m_stringService.GetSettingsCultureString("NotTested");
+            string storedUncertainty;
+            if (m_persistentData.TryGetValue(test.TestDoc.Name + test.TestDoc.Date.ToString("yyyy.MM.dd.HH.mm.ss") + test.TestDoc.Result.Operator, out storedUncertainty))
+            {
+                uncertaintyString = storedUncertainty;
+            }
             // Only keys present in the selection are looked up, so the indexer below never misses.
             // Unknown keys are ignored.
             if (printableNames.Contains("GraphPlotTitle"))
             {
                 var plotModel = PlotViewModel.CreateDefault(test.TestDoc, channelName, analysisService, m_eventAggregator, "jis", m_stringService);
+                plotModel.UncertaintyComment = uncertaintyString;
                 // CreateDirectory also creates any missing parent folders, so only the existence
                 // check is needed.
                 if (!Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"]))))
@@ -226,6 +235,7 @@ namespace Meltazo.Calibration.Valrevia.Jis6190.Part2.V2008
             if (printableNames.Contains("TripletPlotTitle"))
             {
                 var tripletPlotModel = PlotViewModel.CreateWithTripletPlot(test.TestDoc, channelName, analysisService, m_eventAggregator, "jis", m_stringService);
+                tripletPlotModel.UncertaintyComment = uncertaintyString;
                 if (!Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"]))))
                 {
                     Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"])));
@@ -236,6 +246,7 @@ namespace Meltazo.Calibration.Valrevia.Jis6190.Part2.V2008
             if (printableNames.Contains("StatisticsTableTitle"))
             {
                 var statsVM = new StatsViewModel(test.TestDoc, channelName, analysisService, m_eventAggregator, "jis", m_stringService);
+                statsVM.UncertaintyComment = uncertaintyString;
                 if (!Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"]))))
                 {
                     Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
