@@ -283,6 +283,15 @@ namespace Meltazo.Calibration.Valrevia.Iso230_2_2014
             var printableKeys = new List<string>();
             printableKeys.AddRange(selectedPrintableReportNames.Keys);
 
+            // Like the view models made in Analyse, each report starts from the stored uncertainty
+            // note for the test.
+            var errorBandUncertainty = m_stringService.GetSettingsCultureString("NotTested");
+            string storedUncertainty;
+            if (m_persistentData.TryGetValue(test.TestDoc.Name + test.TestDoc.Date.ToString("yyyy.MM.dd.HH.mm.ss", SettingsManager.Instance.GetCurrentCulture()) + test.TestDoc.Result.Operator, out storedUncertainty))
+            {
+                errorBandUncertainty = storedUncertainty;
+            }
+
             if (printableKeys.Contains("GraphPlotTitle"))
             {
                 var iso2006GraphPlotModel = PlotViewModel2014.CreateDefault(
@@ -292,6 +301,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230_2_2014
                                                             m_eventAggregator,
                                                             "iso",
                                                             m_stringService);
+                iso2006GraphPlotModel.UncertaintyComment = errorBandUncertainty;
                 // The folder is created when missing so the view model can write into it.
                 if (!System.IO.Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"]))))
                 {
@@ -312,6 +322,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230_2_2014
                                                             m_eventAggregator,
                                                             "iso",
                                                             m_stringService);
+                iso2006TripletPlotModel.UncertaintyComment = errorBandUncertainty;
                 if (!System.IO.Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"]))))
                 {
                     System.IO.Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"])));
@@ -329,6 +340,7 @@ namespace Meltazo.Calibration.Valrevia.Iso230_2_2014
                                                                     m_eventAggregator,
                                                                     "iso",
                                                                     m_stringService);
+                iso2006StatsViewModel.UncertaintyComment = errorBandUncertainty;
                 if (!System.IO.Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"]))))
                 {
                     System.IO.Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
