@@ -223,11 +223,10 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V2006
 
                 if (presentItems.Contains("GraphPlotTitle"))
                 {
-                    // The stored graph model is replaced by the print-time one, so
-                    // IsographPlotModel afterwards refers to this model, not the one bound to the
-                    // view.
-                    m_iso2006GraphPlotModel = PlotViewModel.CreateDefault(test.TestDoc, channelName, analysisService, m_eventAggregator, "iso", m_stringService);
-                    m_iso2006GraphPlotModel.UncertaintyComment = uncertainty;
+                    // Each report gets a model of its own, released once it has printed; the
+                    // fields keep the models bound to the views.
+                    var graphPlotModel = PlotViewModel.CreateDefault(test.TestDoc, channelName, analysisService, m_eventAggregator, "iso", m_stringService);
+                    graphPlotModel.UncertaintyComment = uncertainty;
                     string destinationPath = Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"], CultureInfo.InvariantCulture));
                     // CreateDirectory is a no-op on an existing folder; the check only avoids the
                     // call.
@@ -235,18 +234,20 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V2006
                     {
                         Directory.CreateDirectory(destinationPath);
                     }
-                    m_iso2006GraphPlotModel.Print(destinationPath);
+                    graphPlotModel.Print(destinationPath);
+                    graphPlotModel.Dispose();
                 }
                 if (presentItems.Contains("TripletPlotTitle"))
                 {
-                    m_iso2006TripletPlotModel = PlotViewModel.CreateWithTripletPlot(test.TestDoc, channelName, analysisService, m_eventAggregator, "iso", m_stringService);
-                    m_iso2006TripletPlotModel.UncertaintyComment = uncertainty;
+                    var tripletPlotModel = PlotViewModel.CreateWithTripletPlot(test.TestDoc, channelName, analysisService, m_eventAggregator, "iso", m_stringService);
+                    tripletPlotModel.UncertaintyComment = uncertainty;
                     string destinationPath = Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TripletPlotTitle"], CultureInfo.InvariantCulture));
                     if (!Directory.Exists(destinationPath))
                     {
                         Directory.CreateDirectory(destinationPath);
                     }
-                    m_iso2006TripletPlotModel.Print(destinationPath);
+                    tripletPlotModel.Print(destinationPath);
+                    tripletPlotModel.Dispose();
                 }
 
                 if (presentItems.Contains("StatisticsTableTitle"))
@@ -255,13 +256,13 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V2006
                     // uncertainty note for the test.
                     var printStatsViewModel = new Meltazo.Calibration.Valrevia.Iso230.Part2.V2006.ViewModels.StatsViewModel(test.TestDoc, channelName, analysisService, m_eventAggregator, "iso", m_stringService);
                     printStatsViewModel.UncertaintyComment = uncertainty;
-                    m_isoStatsViewModel = printStatsViewModel;
                     string destinationPath = Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"], CultureInfo.InvariantCulture));
                     if (!Directory.Exists(destinationPath))
                     {
                         Directory.CreateDirectory(destinationPath);
                     }
-                    m_isoStatsViewModel.Print(destinationPath);
+                    printStatsViewModel.Print(destinationPath);
+                    printStatsViewModel.Dispose();
                 }
             }
         }
