@@ -213,14 +213,15 @@ namespace Meltazo.Calibration.Valrevia.Jis6192
             // only choose folders, and two reports with the same number share one folder.
             if (printKeys.Contains("GraphPlotTitle"))
             {
-                // Replaces the graph model stored by Analyse, so after printing IsographPlotModel
-                // returns the printed model.
-                m_iso2006GraphPlotModel = PlotViewModel.CreateDefault(test.TestDoc, channelName, analysisService, m_eventAggregator, m_stringService);
+                // A model of its own, released once it has printed, so the field keeps the model
+                // Analyse showed.
+                var graphPlotModel = PlotViewModel.CreateDefault(test.TestDoc, channelName, analysisService, m_eventAggregator, m_stringService);
                 if (!Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"]))))
                 {
                     Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
                 }
-                m_iso2006GraphPlotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                graphPlotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                graphPlotModel.Dispose();
             }
             if (printKeys.Contains("TripletPlotTitle"))
             {
@@ -234,14 +235,14 @@ namespace Meltazo.Calibration.Valrevia.Jis6192
             }
             if (printKeys.Contains("StatisticsTableTitle"))
             {
-                // Replaces the stored statistics model without disposing the earlier one; Dispose
-                // releases only whichever model is current.
-                m_isoStatsViewModel = new StatisticsModel(test.TestDoc, channelName, analysisService, m_eventAggregator, m_stringService);
+                // Likewise, so Dispose releases the statistics model Analyse showed.
+                var statsModel = new StatisticsModel(test.TestDoc, channelName, analysisService, m_eventAggregator, m_stringService);
                 if (!Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"]))))
                 {
                     Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
                 }
-                m_isoStatsViewModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                statsModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                statsModel.Dispose();
             }
         }
         #endregion  // IAnalysisPrintModule implementation
