@@ -280,9 +280,9 @@ namespace Meltazo.Calibration.Valrevia.Vdi3341
                 List<string> selectedReportsKeys = new List<string>(selectedPrintableReportNames.Keys);
                 //Print Graph Plot..         
                 if (selectedReportsKeys.Contains("GraphPlotTitle")) {
-                    // This replaces the plot model held by the module, so after printing,
-                    // VdiPlotModel refers to the printed test.
-                    m_vdiPlotModel = new GraphicalViewModel(test.TestDoc, channelName, analysisService,
+                    // A model of its own, released once it has printed, so the module keeps the
+                    // model Analyse showed for Unload and Dispose to release.
+                    var plotModel = new GraphicalViewModel(test.TestDoc, channelName, analysisService,
                         m_eventAggregator, m_stringService);
                     // The subfolder is created before the view model prints, so the print always
                     // targets a folder that exists.
@@ -293,14 +293,14 @@ namespace Meltazo.Calibration.Valrevia.Vdi3341
                             Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
                     }
                     //First Create Print Path...
-                    m_vdiPlotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                    plotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                    plotModel.Dispose();
                 }
 
                 //Print Statistics Table...
                 if (selectedReportsKeys.Contains("StatisticsTableTitle")) {
-                    // This replaces the statistics model held by the module, so after printing,
-                    // VdiStatisticViewModel refers to the printed test.
-                    m_vdiStatisticViewModel = new StatisticsViewModel(test.TestDoc, channelName, analysisService,
+                    // Likewise, the statistics model Analyse showed stays in the module.
+                    var statisticViewModel = new StatisticsViewModel(test.TestDoc, channelName, analysisService,
                         m_eventAggregator, m_stringService);
                     if (
                          !Directory.Exists(Path.Combine(modulePrintPath,
@@ -309,7 +309,8 @@ namespace Meltazo.Calibration.Valrevia.Vdi3341
                             Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
                     }
                     //First Create Print Path...
-                    m_vdiStatisticViewModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                    statisticViewModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                    statisticViewModel.Dispose();
                 }
             }
         }
