@@ -256,12 +256,13 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617
                 analyser.MeasurementUnit = SettingsManager.Instance.GetMeasurementUnit(test.TestDoc.Channels[channelName], out dummy);
                 analyser.UnitService = m_unitService;
 
-                m_vdiPlotModel = new PlotViewModel(analyser.TestDocument.TestDoc, channelName, analyser, m_eventAggregator, m_stringService);
                 List<string> selectedPrintableReportNamesList = new List<string>(selectedPrintableReportNames.Keys);
 
                 if (selectedPrintableReportNamesList.Contains("GraphPlotTitle"))
                 {
-                    m_vdiPlotModel = new PlotViewModel(analyser.TestDocument.TestDoc, channelName, analyser, m_eventAggregator, m_stringService);
+                    // A model of its own, released once it has printed, so the module keeps the
+                    // model Analyse showed for Unload to release.
+                    var plotModel = new PlotViewModel(analyser.TestDocument.TestDoc, channelName, analyser, m_eventAggregator, m_stringService);
                     // Each selected page goes to a subfolder named after its integer value, as
                     // text. For example, a value of 3 writes the page to modulePrintPath\3.
                     // CreateDirectory is skipped if the folder already exists.
@@ -269,7 +270,8 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617
                     {
                         System.IO.Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
                     }
-                    this.m_vdiPlotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                    plotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                    plotModel.Dispose();
                 } 
             }
 
