@@ -280,24 +280,26 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617
                 analyser.Analyse(test, channelName);
                 if (selectedPrintableReportNamesList.Contains("GraphPlotTitle"))
                 {
-                    // The plot and statistics models are created only when their page is selected.
-                    // They replace any models held from the on-screen analysis, and the previous
-                    // ones are not disposed.
-                    m_vdiLinearPlotModel = new LinearPlotViewModel(test.TestDoc, channelName, analyser, m_eventAggregator, m_stringService);
+                    // The plot and statistics models are created only when their page is selected,
+                    // and released once printed, so the module keeps the models from the
+                    // on-screen analysis for Unload to release.
+                    var linearPlotModel = new LinearPlotViewModel(test.TestDoc, channelName, analyser, m_eventAggregator, m_stringService);
                     if (!System.IO.Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"]))))
                     {
                         System.IO.Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
                     }
-                    this.m_vdiLinearPlotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                    linearPlotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                    linearPlotModel.Dispose();
                 }
                 if (selectedPrintableReportNamesList.Contains("StatisticsTableTitle"))
                 {
-                    m_vdiStatisticViewModel = new StatisticsViewModel(test.TestDoc, channelName, analyser, m_eventAggregator, m_stringService);
+                    var statisticViewModel = new StatisticsViewModel(test.TestDoc, channelName, analyser, m_eventAggregator, m_stringService);
                     if (!System.IO.Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"]))))
                     {
                         System.IO.Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
                     }
-                    m_vdiStatisticViewModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                    statisticViewModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                    statisticViewModel.Dispose();
                 }
             }
 
@@ -305,14 +307,15 @@ namespace Meltazo.Calibration.Valrevia.Analysis.Vdi2617
             // outside the bidirectional check.
             if (selectedPrintableReportNamesList.Contains("TemplateAnalysis"))
             {
-                // A new template view model is built from the print test, replacing the one shown
-                // by Analyse.
-                m_templateAnalysisVM = new TemplateAnalysisViewModel(test, channelName, m_eventAggregator, m_container, Name);
+                // A template view model of its own is built from the print test and released
+                // once printed; the one shown by Analyse stays.
+                var templateAnalysisVM = new TemplateAnalysisViewModel(test, channelName, m_eventAggregator, m_container, Name);
                 if (!System.IO.Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TemplateAnalysis"]))))
                 {
                     System.IO.Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TemplateAnalysis"])));
                 }
-                m_templateAnalysisVM.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TemplateAnalysis"])));
+                templateAnalysisVM.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TemplateAnalysis"])));
+                templateAnalysisVM.Dispose();
             }
         }
         /// <summary>
