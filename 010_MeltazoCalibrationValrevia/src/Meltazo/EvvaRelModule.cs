@@ -327,8 +327,9 @@ namespace Meltazo.Calibration.Valrevia.Meltazo
                 MeltazoLinearAndAngularAnalysis renAna = new MeltazoLinearAndAngularAnalysis(m_stringService);
                 renAna.Analyse(test, channelName);
 
-                //Plot data
-                m_meltazoPlotModel = new EvvaRelPlotViewModel(test.TestDoc, channelName, renAna, m_eventAggregator, m_stringService);
+                //Plot data; a model of its own, released once printed, so the module keeps the one
+                // Analyse showed for Unload to release.
+                var plotModel = new EvvaRelPlotViewModel(test.TestDoc, channelName, renAna, m_eventAggregator, m_stringService);
                                
                 // The folder must exist before the view model prints into it.
                 if (!System.IO.Directory.Exists(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"]))))
@@ -336,7 +337,8 @@ namespace Meltazo.Calibration.Valrevia.Meltazo
                     System.IO.Directory.CreateDirectory(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
                 }
 
-                m_meltazoPlotModel.Print(System.IO.Path.Combine(modulePrintPath, Convert .ToString( selectedPrintableReportNames["GraphPlotTitle"])));
+                plotModel.Print(System.IO.Path.Combine(modulePrintPath, Convert .ToString( selectedPrintableReportNames["GraphPlotTitle"])));
+                plotModel.Dispose();
             }
 
             // Each report is analysed afresh from the test passed in, not from the state left by
@@ -347,7 +349,7 @@ namespace Meltazo.Calibration.Valrevia.Meltazo
                 MeltazoStatistics renStats = new MeltazoStatistics(m_stringService);
                 renStats.Analyse(test, channelName);
 
-                m_meltazoStatsModel = new MeltazoStatisticsViewModel(test.TestDoc, renStats, channelName, m_eventAggregator, m_stringService);
+                var statsModel = new MeltazoStatisticsViewModel(test.TestDoc, renStats, channelName, m_eventAggregator, m_stringService);
                
                 // The statistics report gets its own numbered folder, independent of the plot's.
                 if (!System.IO.Directory.Exists(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"]))))
@@ -355,7 +357,8 @@ namespace Meltazo.Calibration.Valrevia.Meltazo
                     System.IO.Directory.CreateDirectory(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
                 }
                 
-                m_meltazoStatsModel.Print(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                statsModel.Print(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                statsModel.Dispose();
             }
         }
 
