@@ -311,8 +311,9 @@ namespace Meltazo.Calibration.Valrevia.Meltazo
                 // works when Analyse has never been called for this test.
                 serv.Analyse(test, channelName);
 
-                //Create Meltazo plot model passing in analysis service
-                m_meltazoPlotModel = new EvvaRelPlotViewModel(serv.TestDocument.TestDoc, channelName, serv, m_eventAggregator, m_stringService);
+                //Create Meltazo plot model passing in analysis service; it is released once printed,
+                // so the module keeps the one Analyse showed for Unload to release.
+                var plotModel = new EvvaRelPlotViewModel(serv.TestDocument.TestDoc, channelName, serv, m_eventAggregator, m_stringService);
 
                 // Create directory if does not exist for current module
                 if (!Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"]))))
@@ -323,7 +324,8 @@ namespace Meltazo.Calibration.Valrevia.Meltazo
                 }
                 
                 // Print Meltazo plot model
-                m_meltazoPlotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                plotModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                plotModel.Dispose();
             }
 
             // Independent of the plot branch; either report can be printed alone, and with neither
@@ -335,7 +337,7 @@ namespace Meltazo.Calibration.Valrevia.Meltazo
                 stat.Analyse(test, channelName);
 
                 // Create Meltazo linear statistics model passing in analysis statistics
-                m_meltazoStatsModel = new MeltazoStatisticsViewModel(stat.TestDocument, stat, channelName, m_eventAggregator, m_stringService);
+                var statsModel = new MeltazoStatisticsViewModel(stat.TestDocument, stat, channelName, m_eventAggregator, m_stringService);
 
                 // Create directory if does not exist for current module
                 if (!Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"]))))
@@ -344,7 +346,8 @@ namespace Meltazo.Calibration.Valrevia.Meltazo
                 }
 
                 // Print Meltazo statistics model
-                m_meltazoStatsModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                statsModel.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                statsModel.Dispose();
             }
         }
 
