@@ -297,8 +297,9 @@ namespace Meltazo.Calibration.Analysis.Iso10360 {
 
             if (testSelected.Contains("GraphPlotTitle"))
             {
-                // Create the view model objects.
-                m_iso10360PlotModel = new Iso10360_GraphViewModel(test, channelName, m_eventAggregator, m_container, "ISO10360-1-2000", isoAnalyserService);
+                // Create the view model objects; each is released once printed, so the module keeps
+                // the ones Analyse showed for Unload to release.
+                var plotModel = new Iso10360_GraphViewModel(test, channelName, m_eventAggregator, m_container, "ISO10360-1-2000", isoAnalyserService);
 
                 // The folder is created only if it is missing, so printing twice into the same
                 // folder does not fail here.
@@ -307,19 +308,21 @@ namespace Meltazo.Calibration.Analysis.Iso10360 {
                     System.IO.Directory.CreateDirectory(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
                 }
 
-                m_iso10360PlotModel.Print(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                plotModel.Print(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["GraphPlotTitle"])));
+                plotModel.Dispose();
             }
 
             if (testSelected.Contains("StatisticsTableTitle"))
             {
-                m_iso10360StatisticViewModel = new Iso10360_Statistics_ViewModel(test.TestDoc, channelName, isoAnalyserService, m_eventAggregator, m_stringService);
+                var statisticViewModel = new Iso10360_Statistics_ViewModel(test.TestDoc, channelName, isoAnalyserService, m_eventAggregator, m_stringService);
 
                 if (!System.IO.Directory.Exists(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"]))))
                 {
                     System.IO.Directory.CreateDirectory(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
                 }
 
-                m_iso10360StatisticViewModel.Print(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                statisticViewModel.Print(System.IO.Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["StatisticsTableTitle"])));
+                statisticViewModel.Dispose();
             }
         }
 
