@@ -317,11 +317,14 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer
 
             if (printableReportNames.Contains("TestInformation"))
             {
-                m_testInfoVM = new TestInformationViewModel(test, m_container);
-                m_testInfoVM.BuildTestInformation();
+                // A view model of its own, released once printed, so the one the information view
+                // shows stays for Dispose to release.
+                var testInfoVM = new TestInformationViewModel(test, m_container);
+                testInfoVM.BuildTestInformation();
                 if (!Directory.Exists(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TestInformation"]))))
                     Directory.CreateDirectory(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TestInformation"])));
-                m_testInfoVM.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TestInformation"])));
+                testInfoVM.Print(Path.Combine(modulePrintPath, Convert.ToString(selectedPrintableReportNames["TestInformation"])));
+                testInfoVM.Dispose();
             }
             // Built whenever Print runs, even if no raw report is selected, because the plot and
             // statistics reports share this one instance.
