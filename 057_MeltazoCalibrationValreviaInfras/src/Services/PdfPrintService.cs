@@ -329,9 +329,8 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
             }
 
             // In non-virtual mode, the per-print temp folder named by printTime is removed unless
-            // a "Debug" value exists under the application key; that key has to exist, or a
-            // NullReferenceException is raised here.
-            if (!VirtualMode && Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Meltazo plc").OpenSubKey(applicationName).GetValue("Debug") == null)
+            // a "Debug" value exists under the application key; a missing key counts as no value.
+            if (!VirtualMode && Registry.GetValue(@"HKEY_CURRENT_USER\Software\Meltazo plc\" + applicationName, "Debug", null) == null)
             {
                 Directory.Delete(Path.Combine(Path.GetTempPath(), printTime), true);
             }
