@@ -460,7 +460,7 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
         /// <param name="path">Where to store the output.</param>
         public void Print(string path)
         {
-            //JIRA 5322: Printing freezes if no Test Document content
+            //Printing freezes if no Test Document content
             if (m_testDoc.TestDoc.Method.TargetInfo.NumberOfRuns == 0)
             {
                 throw new ArgumentException(m_stringService.GetString("ErrorViewTest"));
@@ -1075,7 +1075,7 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
         /// <param name="previewOnly">If true only show a print preview, if false directly print.</param>
         private void PrintDoc(bool previewOnly = false)
         {
-            //JIRA 5322: Printing freezes if no Test Document content
+            //Printing freezes if no Test Document content
             if (m_testDoc.TestDoc.Method.TargetInfo.NumberOfRuns == 0)
             {
                 throw new ArgumentException(m_stringService.GetString("NullTestDocumentMessage"));
