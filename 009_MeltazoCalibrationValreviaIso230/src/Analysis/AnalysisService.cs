@@ -324,13 +324,13 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.Analysis
             // both directions are processed, it spans the mean ± X·s bands of both.
             this.m_min_mean_plusXs[bi] = Math.Min(this.m_min_mean_plusXs[bi], this.m_min_mean_plusXs[up]);
             this.m_max_mean_plusXs[bi] = Math.Max(this.m_max_mean_plusXs[bi], this.m_max_mean_plusXs[up]);
-            var tmp = 2 * stdFwX;
+            var repeatability = 2 * stdFwX;
 
             // The one-way repeatability is 2·X·s. The largest value over the targets is kept,
             // together with the target where it occurs.
-            if (tmp > this.m_repeatability[up])
+            if (repeatability > this.m_repeatability[up])
             {
-                this.m_repeatability[up] = tmp;
+                this.m_repeatability[up] = repeatability;
                 repTargIndex[up] = targetPos;
             }
         }
@@ -346,11 +346,11 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.V1988.Analysis
             this.m_max_mean_plusXs[down] = Math.Max(this.m_max_mean_plusXs[down], meanBw + stdBwX);
             this.m_min_mean_plusXs[bi] = Math.Min(this.m_min_mean_plusXs[bi], this.m_min_mean_plusXs[down]);
             this.m_max_mean_plusXs[bi] = Math.Max(this.m_max_mean_plusXs[bi], this.m_max_mean_plusXs[down]);
-            var tmpss = 2 * stdBwX;
+            var repeatability = 2 * stdBwX;
 
-            if (tmpss > this.m_repeatability[down])
+            if (repeatability > this.m_repeatability[down])
             {
-                this.m_repeatability[down] = tmpss;
+                this.m_repeatability[down] = repeatability;
                 repTargIndex[down] = targetPos;
             }
         }
