@@ -745,8 +745,8 @@ namespace Meltazo.Calibration.Valrevia.Asme554.ViewModel
                     Text = m_stringService.GetSettingsCultureString("LblZeroLine")
                 };
 
-                Measurement temp2 = ((Measurement)m_test.Result.TestParameters["Zero_point_offset_position"]).ToUnit(m_targetUnit);
-                double value = temp2.Quantity;
+                Measurement zeroPointOffset = ((Measurement)m_test.Result.TestParameters["Zero_point_offset_position"]).ToUnit(m_targetUnit);
+                double value = zeroPointOffset.Quantity;
                 horizLineFstZ.X = value;
                 horizLineFstZ.Color = OxyColors.LightGray;
                 horizLineFstZ.Type = LineAnnotationType.Vertical;
