@@ -65,17 +65,17 @@ namespace Meltazo.Calibration.XLLaserSystem.DX10Sdk
         #region Properties
         public double AirTemperature
         {
-            get { return ((Reading)m_sensorReadingCol["AT"]).ValueOf; }
+            get { return m_sensorReadingCol["AT"].ValueOf; }
         }
 
         public double AirPressure
         {
-            get { return ((Reading)m_sensorReadingCol["AP"]).ValueOf; }
+            get { return m_sensorReadingCol["AP"].ValueOf; }
         }
 
         public double AirHumidity
         {
-            get { return ((Reading)m_sensorReadingCol["RH"]).ValueOf; }
+            get { return m_sensorReadingCol["RH"].ValueOf; }
         }
 
         public double AverageMaterialTemperature
@@ -92,12 +92,12 @@ namespace Meltazo.Calibration.XLLaserSystem.DX10Sdk
         /// </summary>
         private void UpdateCompensatorLocals()
         {
-            m_sensorReadingCol["AT"] = m_xcWeatherStation.AirTemperature as SensorReading;
-            m_sensorReadingCol["AP"] = m_xcWeatherStation.AirPressure as SensorReading;
-            m_sensorReadingCol["RH"] = m_xcWeatherStation.AirHumidity as SensorReading;
-            m_sensorReadingCol["MT1"] = m_xcWeatherStation.MaterialTemperature[0] as SensorReading;
-            m_sensorReadingCol["MT2"] = m_xcWeatherStation.MaterialTemperature[1] as SensorReading;
-            m_sensorReadingCol["MT3"] = m_xcWeatherStation.MaterialTemperature[2] as SensorReading;
+            m_sensorReadingCol["AT"] = m_xcWeatherStation.AirTemperature;
+            m_sensorReadingCol["AP"] = m_xcWeatherStation.AirPressure;
+            m_sensorReadingCol["RH"] = m_xcWeatherStation.AirHumidity;
+            m_sensorReadingCol["MT1"] = m_xcWeatherStation.MaterialTemperature[0];
+            m_sensorReadingCol["MT2"] = m_xcWeatherStation.MaterialTemperature[1];
+            m_sensorReadingCol["MT3"] = m_xcWeatherStation.MaterialTemperature[2];
         }
 
         /// <summary>
@@ -174,13 +174,13 @@ namespace Meltazo.Calibration.XLLaserSystem.DX10Sdk
         public double GetAirTemp(out ComSensorStatus status)
         {
             status = InternalSetSensorStatus(m_sensorReadingCol["AT"].SensorStatus);
-            return ((Reading)m_sensorReadingCol["AT"]).ValueOf;
+            return m_sensorReadingCol["AT"].ValueOf;
         }
 
         public double GetHumidity(out ComSensorStatus status)
         {
             status = InternalSetSensorStatus(m_sensorReadingCol["RH"].SensorStatus);
-            return ((Reading)m_sensorReadingCol["RH"]).ValueOf;
+            return m_sensorReadingCol["RH"].ValueOf;
         }
 
 
@@ -197,7 +197,7 @@ namespace Meltazo.Calibration.XLLaserSystem.DX10Sdk
 
             index--;
 
-            double tempReading = ((Reading)m_sensorReadingCol[materialTemperatureNames[index]]).ValueOf;
+            double tempReading = m_sensorReadingCol[materialTemperatureNames[index]].ValueOf;
             SensorStatus sensorStatus = m_sensorReadingCol[materialTemperatureNames[index]].SensorStatus;
             status = InternalSetSensorStatus(sensorStatus);
             return tempReading;
@@ -206,7 +206,7 @@ namespace Meltazo.Calibration.XLLaserSystem.DX10Sdk
         public double GetPressure(out ComSensorStatus status)
         {
             status = InternalSetSensorStatus(m_sensorReadingCol["AP"].SensorStatus);
-            return ((Reading)m_sensorReadingCol["AP"]).ValueOf;
+            return m_sensorReadingCol["AP"].ValueOf;
         }
 
         public void Dispose()
