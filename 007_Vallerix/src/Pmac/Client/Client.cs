@@ -61,7 +61,7 @@ namespace Vallerix.Pmac.Client
             // return 0 without calling the native library.
             if (mDeviceId != -1)
             {
-                res = ClientSocket.Close((int)mDeviceId);
+                res = ClientSocket.Close(mDeviceId);
 
                 Trace.TraceEvent(this.GetType().FullName, Client.version, TraceEventType.Verbose,
                     Client.baseId + 8, "Close ClientSocket device (" + mDeviceId + ")");
@@ -680,21 +680,21 @@ namespace Vallerix.Pmac.Client
 
                         switch (signalcodes[i])
                         {
-                            case (int)(0):
-                            case (int)(2):
+                            case 0:
+                            case 2:
                                 val = BitConverter.ToUInt32(response, offset);
                                 offset += 4;
                                 break;
-                            case (int)(1):
-                            case (int)(3):
+                            case 1:
+                            case 3:
                                 val = BitConverter.ToInt32(response, offset);
                                 offset += 4;
                                 break;
-                            case (int)(4):
+                            case 4:
                                 val = BitConverter.ToSingle(response, offset);
                                 offset += 4;
                                 break;
-                            case (int)(5):
+                            case 5:
                                 val = BitConverter.ToDouble(response, offset);
                                 offset += 8;
                                 break;
