@@ -333,7 +333,7 @@ namespace Meltazo.Calibration.Valrevia.Meltazo.Services
             {
                 analysisFeatures.Add(new FormattedReading
                 {
-                    Name = this.m_stringService.GetSettingsCultureString(aFeature.Name), FormattedValue = ((Measurement)aFeature.Value).ToUnit(unit).ToString(measurementRes, m_curCulture)
+                    Name = this.m_stringService.GetSettingsCultureString(aFeature.Name), FormattedValue = aFeature.Value.ToUnit(unit).ToString(measurementRes, m_curCulture)
                 });
             }
 
