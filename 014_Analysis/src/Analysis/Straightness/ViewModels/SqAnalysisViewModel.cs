@@ -700,7 +700,7 @@ namespace Analysis.Straightness.ViewModels
 
                 foreach (KeyValuePair<string, IAnalysisFeature> analysisFeature in analysisResults[numOfPrintRecords].Results)
                 {
-                    analysisFeatures.Add(new FormattedReading { Name = m_stringService.GetSettingsCultureString(analysisFeature.Key), FormattedValue = ((Measurement)analysisFeature.Value.Value).ToUnit(printUnit).ToString(m_mearurementPres, m_curCulture) });
+                    analysisFeatures.Add(new FormattedReading { Name = m_stringService.GetSettingsCultureString(analysisFeature.Key), FormattedValue = analysisFeature.Value.Value.ToUnit(printUnit).ToString(m_mearurementPres, m_curCulture) });
                 }
 
                 printModel.AnalysisFeatures = analysisFeatures;
@@ -730,7 +730,7 @@ namespace Analysis.Straightness.ViewModels
                 {
                     // Each feature is converted to the channel's straightness unit before being
                     // wrapped for display.
-                    var featureValue = ((Measurement)analysisFeature.Value).ToUnit(straightnessUnit);
+                    var featureValue = analysisFeature.Value.ToUnit(straightnessUnit);
                     var straightness = new AnalysisFeature(analysisFeature.Name, m_stringService.GetSettingsCultureString(analysisFeature.Name), straightnessUnit, featureValue.Quantity, featurePrec, m_curCulture)
                     {
                         MaxRunNumber = analysisFeature.MaxRunNumber,
