@@ -1070,7 +1070,7 @@ namespace Meltazo.Calibration.Valrevia.Vdi2617.ViewModel
         }
 
         /// <summary>
-        /// Print or print preview depending on the boolean prvOnly.
+        /// Print or print preview depending on the boolean previewOnly.
         /// </summary>
         /// <param name="previewOnly">If true only show a print preview, if false directly print.</param>
         private void PrintDoc(bool previewOnly = false)
