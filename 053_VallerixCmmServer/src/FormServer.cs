@@ -19,7 +19,7 @@ namespace Vallerix.Cmm.Server
     /// </summary>
     public class FormServer : System.Windows.Forms.Form
     {
-        private AboutBox1 aboutBox;
+        private AboutBox aboutBox;
         private NotifyIcon notifyIcon1;
         private ContextMenuStrip contextMenu1;
         private ToolStripMenuItem menuItem0;
@@ -90,7 +90,7 @@ namespace Vallerix.Cmm.Server
             InitializeComponent();
 
             ComponentResourceManager resources = new ComponentResourceManager(typeof(FormServer));
-            aboutBox = new AboutBox1();
+            aboutBox = new AboutBox();
 
             // just adding the sys tray
             components = new System.ComponentModel.Container();

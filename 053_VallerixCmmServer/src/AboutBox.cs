@@ -7,9 +7,9 @@ namespace Vallerix.Cmm.Server
     /// <summary>
     /// About window: product, version, copyright and description from the assembly attributes.
     /// </summary>
-    public class AboutBox1 : Form
+    public class AboutBox : Form
     {
-        public AboutBox1()
+        public AboutBox()
         {
             Text = "About " + AssemblyProduct;
             FormBorderStyle = FormBorderStyle.FixedDialog;
