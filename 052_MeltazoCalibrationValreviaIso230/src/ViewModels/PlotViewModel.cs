@@ -974,9 +974,9 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.ViewModels
                 {
                     foreach (ITestRun run in totalRuns)
                     {
-                        double temp5 = 
+                        double measuredError = 
                             run.ChannelMeasurements[this.ChannelName] [pointNum].Value.ValueOf.ToUnit(unit).Quantity;
-                        errorSeries.Points.Add(new OxyPlot.Series.ScatterPoint(targetPos, temp5));
+                        errorSeries.Points.Add(new OxyPlot.Series.ScatterPoint(targetPos, measuredError));
                     }
                 }
             }
