@@ -359,11 +359,11 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.Analysis
 
         private void AddAnalysisResultForRepeatibility(int up, int down, int bi, double[] repeatability, int[] repTargIndex)
         {
-            AnalysisFeature feature1 = new AnalysisFeature("RepeatabilityR", m_channelUnit, (double)repeatability[bi]) { MaxTargetNumber = repTargIndex[bi] };
+            AnalysisFeature feature1 = new AnalysisFeature("RepeatabilityR", m_channelUnit, repeatability[bi]) { MaxTargetNumber = repTargIndex[bi] };
             AnalysisResult.Results.Add("RepeatabilityR", feature1);
-            AnalysisFeature feature2 = new AnalysisFeature("RepeatabilityR +", m_channelUnit, (double)repeatability[up]) { MaxTargetNumber = repTargIndex[up] };
+            AnalysisFeature feature2 = new AnalysisFeature("RepeatabilityR +", m_channelUnit, repeatability[up]) { MaxTargetNumber = repTargIndex[up] };
             AnalysisResult.Results.Add("RepeatabilityR +", feature2);
-            AnalysisFeature feature3 = new AnalysisFeature("RepeatabilityR -", m_channelUnit, (double)repeatability[down]) { MaxTargetNumber = repTargIndex[down] };
+            AnalysisFeature feature3 = new AnalysisFeature("RepeatabilityR -", m_channelUnit, repeatability[down]) { MaxTargetNumber = repTargIndex[down] };
             AnalysisResult.Results.Add("RepeatabilityR -", feature3);
         }
 
@@ -377,9 +377,9 @@ namespace Meltazo.Calibration.Valrevia.Iso230.Part2.Analysis
             {
                 reversalB = Double.NaN;
             }
-            AnalysisFeature feature1 = new AnalysisFeature("LblReversal", m_channelUnit, (double)reversalB) { MaxTargetNumber = reversalTarg };
+            AnalysisFeature feature1 = new AnalysisFeature("LblReversal", m_channelUnit, reversalB) { MaxTargetNumber = reversalTarg };
             AnalysisResult.Results.Add("LblReversal", feature1);
-            AnalysisFeature feature2 = new AnalysisFeature("MeanReversal", m_channelUnit, (double)(sumReversal / numberOfTargets));
+            AnalysisFeature feature2 = new AnalysisFeature("MeanReversal", m_channelUnit, sumReversal / numberOfTargets);
             AnalysisResult.Results.Add("MeanReversal", feature2);
         }
 
