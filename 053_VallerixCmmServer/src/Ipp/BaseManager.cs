@@ -37,7 +37,7 @@ namespace Vallerix.Cmm.Server.Ipp
 
         Action<string, string> unloaded;
                                                        /// Manager to unload its resources
-        public void i_Unload() { var context = default(string); var name = default(string); OnUnload(ref name, ref context); if (context != (string)null && unloaded != null) unloaded(name, context); }
+        public void i_Unload() { var context = default(string); var name = default(string); OnUnload(ref name, ref context); if (context != null && unloaded != null) unloaded(name, context); }
                                                        /// Override this to release any resources held by the manager.
         protected virtual void OnUnload(ref string name, ref string context) { }
                                                        /// Event: Fired when manager has unloaded

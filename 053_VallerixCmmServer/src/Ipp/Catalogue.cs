@@ -1387,7 +1387,7 @@ namespace Vallerix.Cmm.Server.Ipp
 													double[] dvalues = (double[])data;
 													for (int i = 0; i < dvalues.Length; i++)
 													{
-														double o = (double)dvalues[i];
+														double o = dvalues[i];
 														lo.Add(o);
 													}
 													break;
@@ -1395,7 +1395,7 @@ namespace Vallerix.Cmm.Server.Ipp
 													int[] ivalues = (int[])data;
 													for (int i = 0; i < ivalues.Length; i++)
 													{
-														int o = (int)ivalues[i];
+														int o = ivalues[i];
 														lo.Add(o);
 													}
 													break;

@@ -825,7 +825,7 @@ namespace Vallerix.Cmm.Server.Ipp
                         // ARGEVENT. Adding 4 puts arrayIndex on the tag's last digit.
                         argKeywords[argCount] =
                             Tuple.Create<int, Type>(37, typeof(otherKeyType));
-                        argDoubles[argCount] = (int)evNumber;
+                        argDoubles[argCount] = evNumber;
                         arrayIndex += 4;
                         keySize = 0;
                     }
