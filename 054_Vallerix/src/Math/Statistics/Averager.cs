@@ -38,7 +38,7 @@ namespace Vallerix.Math.Statistics
 
             foreach (double x in Values)
             {
-                double aval = (double)x;
+                double aval = x;
                 Average += aval;
             }
             // Example: values 2, 4 and 9 give 15 / 3 = 5.
@@ -63,7 +63,7 @@ namespace Vallerix.Math.Statistics
 
                 foreach (double x in Values)
                 {
-                    double v = (double)x;
+                    double v = x;
                     if (v < min)
                         min = v;
                 }
@@ -79,7 +79,7 @@ namespace Vallerix.Math.Statistics
 
                 foreach (double x in Values)
                 {
-                    double v = (double)x;
+                    double v = x;
                     if (v > max)
                         max = v;
                 }

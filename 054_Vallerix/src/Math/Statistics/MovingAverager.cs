@@ -103,7 +103,7 @@ namespace Vallerix.Math.Statistics
 
             foreach (double x in _Values)
             {
-                double aval = (double)x;
+                double aval = x;
                 _Average += aval;
             }
             _Average /= (double)_Count;
@@ -125,7 +125,7 @@ namespace Vallerix.Math.Statistics
 
             foreach (double x in _Values)
             {
-                double aval = (double)x;
+                double aval = x;
                 sn += ((aval - _Average) * (aval - _Average));
             }
             // Squared deviations are divided by (Count - 1); e.g. values 1 and 3 give
@@ -147,7 +147,7 @@ namespace Vallerix.Math.Statistics
 
             foreach (double x in _Values)
             {
-                double v = (double)x;
+                double v = x;
                 if (v < min)
                     min = v;
                 if (v > max)
