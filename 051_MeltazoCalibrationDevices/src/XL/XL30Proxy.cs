@@ -159,7 +159,7 @@ namespace Meltazo.Calibration.Devices.XL
         {
             // The XL-30 sends payload 0x08 where the XL-80 sends 0x04 for the same command.
             byte[] payload = new byte[] { 0x08 };
-            m_commandInterface.SendDeviceDependentCommand(0x8000_0008, payload);
+            m_commandInterface.SendDeviceDependentCommand(XLCommandCodes.SET_STREAM, payload);
         }
 
         /// <summary>
@@ -169,7 +169,7 @@ namespace Meltazo.Calibration.Devices.XL
         {
             // The XL-30 sends payload 0x02 where the XL-80 sends 0x01 for the same command.
             byte[] payload = new byte[] { 0x02 };
-            m_commandInterface.SendDeviceDependentCommand(0x8000_0009, payload);
+            m_commandInterface.SendDeviceDependentCommand(XLCommandCodes.SET_CONFIGURE_FILTER, payload);
         }
 
         /// <summary>
@@ -234,7 +234,7 @@ namespace Meltazo.Calibration.Devices.XL
         /// </summary>
         public void ClearErrors()
         {
-            m_commandInterface.SendDeviceDependentCommand(0x8000_0011);
+            m_commandInterface.SendDeviceDependentCommand(XLCommandCodes.SET_CLEAR_ERRORS);
         }
 
         /// <summary>
@@ -333,7 +333,7 @@ namespace Meltazo.Calibration.Devices.XL
             m_firmwareVerison = new Version();
             m_pcbVersion = new Version();
 
-            m_commandInterface.SendDeviceDependentCommand(3);
+            m_commandInterface.SendDeviceDependentCommand(XLCommandCodes.GET_VERSION_INFO);
 
             byte[] info = new byte[8];
             m_commandInterface.ReadDeviceDependentResponse(info, 0, info.Length);
@@ -360,7 +360,7 @@ namespace Meltazo.Calibration.Devices.XL
         {
             // Parsed with the invariant culture, so the string must be in a culture-neutral date
             // form; a malformed string makes Parse throw FormatException.
-            return DateTime.Parse(m_device.GetString(4), CultureInfo.InvariantCulture);
+            return DateTime.Parse(m_device.GetString(XLStringDescriptorIndex.CalibrationDate), CultureInfo.InvariantCulture);
         }
 
         /// <summary>
@@ -369,7 +369,7 @@ namespace Meltazo.Calibration.Devices.XL
         /// <returns>The calibration organization.</returns>
         public string ReadCalibrationOrganization()
         {
-            return m_device.GetString(5);
+            return m_device.GetString(XLStringDescriptorIndex.CalibrationOrganization);
         }
 
         /// <summary>
@@ -378,7 +378,7 @@ namespace Meltazo.Calibration.Devices.XL
         /// <returns>The certificate number.</returns>
         public string ReadCertificateNumber()
         {
-            return m_device.GetString(6);
+            return m_device.GetString(XLStringDescriptorIndex.CertificateNumber);
         }
 
         /// <summary>

@@ -155,7 +155,7 @@ namespace Meltazo.Calibration.Devices.XL
         private void SetStream()
         {
             byte[] payload = new byte[] { 0x04 }; // Stream Continous Data
-            m_commandInterface.SendDeviceDependentCommand(0x8000_0008, payload);
+            m_commandInterface.SendDeviceDependentCommand(XLCommandCodes.SET_STREAM, payload);
         }
 
         /// <summary>
@@ -164,7 +164,7 @@ namespace Meltazo.Calibration.Devices.XL
         private void SetConfigureFilter()
         {
             byte[] payload = new byte[] { 0x01 }; // Synchronous Channels
-            m_commandInterface.SendDeviceDependentCommand(0x8000_0009, payload);
+            m_commandInterface.SendDeviceDependentCommand(XLCommandCodes.SET_CONFIGURE_FILTER, payload);
         }
 
         /// <summary>
@@ -228,7 +228,7 @@ namespace Meltazo.Calibration.Devices.XL
         /// </summary>
         public void ClearErrors()
         {
-            m_commandInterface.SendDeviceDependentCommand(0x8000_0011);
+            m_commandInterface.SendDeviceDependentCommand(XLCommandCodes.SET_CLEAR_ERRORS);
         }
 
         /// <summary>
@@ -325,7 +325,7 @@ namespace Meltazo.Calibration.Devices.XL
             m_firmwareVerison = new Version();
             m_pcbVersion = new Version();
 
-            m_commandInterface.SendDeviceDependentCommand(3);
+            m_commandInterface.SendDeviceDependentCommand(XLCommandCodes.GET_VERSION_INFO);
 
             byte[] info = new byte[8];
             m_commandInterface.ReadDeviceDependentResponse(info, 0, info.Length);
@@ -349,7 +349,7 @@ namespace Meltazo.Calibration.Devices.XL
         public DateTime ReadCalibrationDate()
         {
             // A string that is not a culture-neutral date makes Parse throw FormatException.
-            return DateTime.Parse(m_device.GetString(4), CultureInfo.InvariantCulture);
+            return DateTime.Parse(m_device.GetString(XLStringDescriptorIndex.CalibrationDate), CultureInfo.InvariantCulture);
         }
 
         /// <summary>
@@ -358,7 +358,7 @@ namespace Meltazo.Calibration.Devices.XL
         /// <returns>The calibration organization.</returns>
         public string ReadCalibrationOrganization()
         {
-            return m_device.GetString(5);
+            return m_device.GetString(XLStringDescriptorIndex.CalibrationOrganization);
         }
 
         /// <summary>
@@ -367,7 +367,7 @@ namespace Meltazo.Calibration.Devices.XL
         /// <returns>The certificate number.</returns>
         public string ReadCertificateNumber()
         {
-            return m_device.GetString(6);
+            return m_device.GetString(XLStringDescriptorIndex.CertificateNumber);
         }
 
         /// <summary>
