@@ -150,7 +150,7 @@ namespace Meltazo.Calibration.Devices.XC
             m_firmwareVerison = new Version();
             m_pcbVersion = new Version();
 
-            m_usbTmc.SendDeviceDependentCommand(0x03);
+            m_usbTmc.SendDeviceDependentCommand(XCCommandCodes.GET_VERSION_INFO);
 
             byte[] response = new byte[8];
             m_usbTmc.ReadDeviceDependentResponse(response, 0, response.Length);
@@ -172,33 +172,33 @@ namespace Meltazo.Calibration.Devices.XC
         {
             // The calibration date string is parsed with the invariant culture, so the machine's
             // locale setting does not affect it. An unparseable string throws FormatException.
-            return DateTime.Parse(m_device.GetString(4), CultureInfo.InvariantCulture);
+            return DateTime.Parse(m_device.GetString(XCStringDescriptorIndex.CalibrationDate), CultureInfo.InvariantCulture);
         }
 
         public string ReadCalibrationOrganization()
         {
-            return m_device.GetString(5);
+            return m_device.GetString(XCStringDescriptorIndex.CalibrationOrganization);
         }
 
         public string ReadCertificateNumber()
         {
-            return m_device.GetString(6);
+            return m_device.GetString(XCStringDescriptorIndex.CertificateNumber);
         }
 
         public RcuSensorUpdate ReadAirTemperature()
         {
-            return ReadRcuSensor(0x10);
+            return ReadRcuSensor(XCCommandCodes.GET_PORT_AT);
         }
 
         public RcuSensorUpdate ReadAirPressure()
         {
-            return ReadRcuSensor(0x14);
+            return ReadRcuSensor(XCCommandCodes.GET_PORT_AP);
         }
 
         public HumiditySensorUpdate ReadLocalHumidity()
         {
             byte[] buffer = new byte[20];
-            SendCommand(0x15, buffer);
+            SendCommand(XCCommandCodes.GET_PORT_RH, buffer);
             return HumiditySensorUpdateMarshaler.Unmarshal(buffer, 0);
         }
 
@@ -247,17 +247,17 @@ namespace Meltazo.Calibration.Devices.XC
 
         public RcuSensorUpdate ReadMaterialTemperature1()
         {
-            return ReadRcuSensor(0x11);
+            return ReadRcuSensor(XCCommandCodes.GET_PORT_MT1);
         }
 
         public RcuSensorUpdate ReadMaterialTemperature2()
         {
-            return ReadRcuSensor(0x12);
+            return ReadRcuSensor(XCCommandCodes.GET_PORT_MT2);
         }
 
         public RcuSensorUpdate ReadMaterialTemperature3()
         {
-            return ReadRcuSensor(0x13);
+            return ReadRcuSensor(XCCommandCodes.GET_PORT_MT3);
         }
 
         public void Dispose()
