@@ -362,7 +362,7 @@ namespace Meltazo.Calibration.Devices.XM
         /// <returns></returns>
         public string ReadReceiverSerialNumber()
         {
-            return this.m_device.GetString(8);
+            return this.m_device.GetString(XMStringDescriptorIndex.ReceiverSerialNumber);
         }
 
         /// <summary>
@@ -373,7 +373,7 @@ namespace Meltazo.Calibration.Devices.XM
         /// </returns>
         public string ReadReceiverBluetoothAddress()
         {
-            return this.m_device.GetString(7);
+            return this.m_device.GetString(XMStringDescriptorIndex.ReceiverAddress);
         }
 
         /// <summary>
@@ -381,7 +381,7 @@ namespace Meltazo.Calibration.Devices.XM
         /// </summary>
         public IReadOnlyList<double> ReadWavelengths()
         {
-            this.m_commandInterface.SendDeviceDependentCommand(0x06);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.GetWavelengths);
 
             var response = new byte[32];
             this.m_commandInterface.ReadDeviceDependentResponse(response, 0, 32);
@@ -389,7 +389,7 @@ namespace Meltazo.Calibration.Devices.XM
             var command = this.m_endianMarshaler.ToUInt32(response, 0);
             // Each response echoes the command code in its first four bytes. A mismatch is treated
             // as invalid data before any field is parsed.
-            if (command != 6)
+            if (command != XM60CommandCodes.GetWavelengths)
             {
                 throw new System.IO.InvalidDataException("invalid command response");
             }
@@ -411,7 +411,7 @@ namespace Meltazo.Calibration.Devices.XM
         /// </summary>
         public void ClearErrors()
         {
-            this.m_commandInterface.SendDeviceDependentCommand(0x80000014);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetClearErrors);
         }
 
         /// <summary>
@@ -419,7 +419,7 @@ namespace Meltazo.Calibration.Devices.XM
         /// </summary>
         public void Synchronize()
         {
-            this.m_commandInterface.SendDeviceDependentCommand(0x80000001);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetSynchronize);
         }
 
         /// <summary>
@@ -435,7 +435,7 @@ namespace Meltazo.Calibration.Devices.XM
 
             // force bits 0:1 to zero.
             value &= -4;
-            this.m_commandInterface.SendDeviceDependentCommand(0x80000012, this.m_endianMarshaler.GetBytes((UInt16)value));
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetServoLevel, this.m_endianMarshaler.GetBytes((UInt16)value));
         }
 
         /// <summary>
@@ -456,7 +456,7 @@ namespace Meltazo.Calibration.Devices.XM
             // The step was already checked to lie in -8192..8191, so after the shift it lies in
             // -32768..32764 and fits an Int16 exactly. For example, 8191 becomes 32764 and -8192
             // becomes -32768, with bits 0:1 clear.
-            this.m_commandInterface.SendDeviceDependentCommand(0x80000013, this.m_endianMarshaler.GetBytes((Int16)value));
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetServoStep, this.m_endianMarshaler.GetBytes((Int16)value));
         }
 
         /// <summary>
@@ -487,7 +487,7 @@ namespace Meltazo.Calibration.Devices.XM
             // mode word that ReadServoLevels decodes.
             byte disableTracking = (byte)(disableTracker ? 2 : 0);
 
-            this.m_commandInterface.SendDeviceDependentCommand(0x80000016, new byte[] { mode, disableTracking });
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetDiodeMode, new byte[] { mode, disableTracking });
         }
 
         /// <summary>
@@ -495,13 +495,13 @@ namespace Meltazo.Calibration.Devices.XM
         /// </summary>
         public DiodeServoParameters ReadServoLevels()
         {
-            this.m_commandInterface.SendDeviceDependentCommand(0x12);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.GetServoLevels);
 
             var response = new byte[12];
             this.m_commandInterface.ReadDeviceDependentResponse(response, 0, 12);
 
             var command = this.m_endianMarshaler.ToUInt32(response, 0);
-            if (command != 0x12)
+            if (command != XM60CommandCodes.GetServoLevels)
             {
                 throw new System.IO.InvalidDataException("invalid command response");
             }
@@ -539,7 +539,7 @@ namespace Meltazo.Calibration.Devices.XM
             // 16-bit gain follows it.
             bytes[0] = 0;
             System.Buffer.BlockCopy(this.m_endianMarshaler.GetBytes((UInt16)gain), 0, bytes, 1, 2);
-            this.m_commandInterface.SendDeviceDependentCommand(0x80000017, bytes);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetGain, bytes);
         }
 
         /// <summary>
@@ -556,7 +556,7 @@ namespace Meltazo.Calibration.Devices.XM
             var bytes = new byte[3];
             bytes[0] = 1;
             System.Buffer.BlockCopy(this.m_endianMarshaler.GetBytes((UInt16)gain), 0, bytes, 1, 2);
-            this.m_commandInterface.SendDeviceDependentCommand(0x80000017, bytes);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetGain, bytes);
         }
 
         /// <summary>
@@ -664,13 +664,13 @@ namespace Meltazo.Calibration.Devices.XM
         /// <returns></returns>
         public XM60Gains ReadGains()
         {
-            this.m_commandInterface.SendDeviceDependentCommand(0x17);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.GetGain);
 
             var response = new byte[8];
             this.m_commandInterface.ReadDeviceDependentResponse(response, 0, 8);
 
             var command = this.m_endianMarshaler.ToUInt32(response, 0);
-            if (command != 0x17)
+            if (command != XM60CommandCodes.GetGain)
             {
                 throw new System.IO.InvalidDataException("invalid command response");
             }
@@ -691,11 +691,11 @@ namespace Meltazo.Calibration.Devices.XM
         /// <returns></returns>
         public ReceiverFeatures ReadReceiverFeatures()
         {
-            this.m_commandInterface.SendDeviceDependentCommand(0x1A);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.GetReceiverFeatures);
 
             var response = new byte[8];
             this.m_commandInterface.ReadDeviceDependentResponse(response, 0, 8);
-            if (this.m_endianMarshaler.ToUInt32(response, 0) != 0x1A)
+            if (this.m_endianMarshaler.ToUInt32(response, 0) != XM60CommandCodes.GetReceiverFeatures)
             {
                 throw new InvalidDataException("invalid command response");
             }
@@ -723,17 +723,17 @@ namespace Meltazo.Calibration.Devices.XM
             var preGainValue = (features.IPreGainSource == ReceiverFeaturesSetting.Psd2) ? (byte)1 : (byte)0;
             var edgeValue = (features.EdgeSource == ReceiverFeaturesSetting.Psd2) ? (byte)1 : (byte)0;
 
-            this.m_commandInterface.SendDeviceDependentCommand(0x8000001A, new byte[] { preGainValue, edgeValue });
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetReceiverFeatures, new byte[] { preGainValue, edgeValue });
         }
 
         public void PowerOffReceiver()
         {
-            this.m_commandInterface.SendDeviceDependentCommand(0x8000001B, new byte[2] { 0, 0 });
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetReceiverPowerState, new byte[2] { 0, 0 });
         }
 
         public void PowerOnReceiver()
         {
-            this.m_commandInterface.SendDeviceDependentCommand(0x8000001B, new byte[2] { 1, 0 });
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetReceiverPowerState, new byte[2] { 1, 0 });
         }
 
         /// <summary>
@@ -741,7 +741,7 @@ namespace Meltazo.Calibration.Devices.XM
         /// </summary>
         public void ResetCounters()
         {
-            this.m_commandInterface.SendDeviceDependentCommand(0x80000011);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetResetPosition);
         }
 
         /// <summary>
@@ -752,13 +752,13 @@ namespace Meltazo.Calibration.Devices.XM
         {
             var info = new XM60ErrorInfo();
 
-            this.m_commandInterface.SendDeviceDependentCommand(0x05);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.GetLastError);
 
             var response = new byte[12];
             this.m_commandInterface.ReadDeviceDependentResponse(response, 0, 12);
 
             var command = this.m_endianMarshaler.ToUInt32(response, 0);
-            if (command != 0x05)
+            if (command != XM60CommandCodes.GetLastError)
             {
                 throw new System.IO.InvalidDataException("invalid command response");
             }
@@ -772,13 +772,13 @@ namespace Meltazo.Calibration.Devices.XM
 
         public InterferometerFilterConfiguration ReadFilterConfiguration()
         {
-            this.m_commandInterface.SendDeviceDependentCommand(0x09);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.GetConfigureFilter);
 
             var response = new byte[8];
             this.m_commandInterface.ReadDeviceDependentResponse(response, 0, 8);
 
             var command = this.m_endianMarshaler.ToUInt32(response, 0);
-            if (command != 0x09)
+            if (command != XM60CommandCodes.GetConfigureFilter)
             {
                 throw new InvalidDataException("invalid command response");
             }
@@ -799,19 +799,19 @@ namespace Meltazo.Calibration.Devices.XM
             // The 16-bit filter bits fill the first two bytes, and the upper two bytes stay zero.
             var bytes = new byte[4];
             System.Buffer.BlockCopy(this.m_endianMarshaler.GetBytes((UInt16)bits), 0, bytes, 0, 2);
-            this.m_commandInterface.SendDeviceDependentCommand(0x80000009, bytes);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetConfigureFilter, bytes);
         }
 
         public void EnableTriggerOut()
         {
             byte enabled = 1;
-            this.m_commandInterface.SendDeviceDependentCommand(0x80000015, new byte[] { enabled, 0, 0, 0 });
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetLaunchTriggerCommand, new byte[] { enabled, 0, 0, 0 });
         }
 
         public void DisableTriggerOut()
         {
             byte disabled = 0;
-            this.m_commandInterface.SendDeviceDependentCommand(0x80000015, new byte[] { disabled, 0, 0, 0 });
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.SetLaunchTriggerCommand, new byte[] { disabled, 0, 0, 0 });
         }
 
         /// <summary>
@@ -850,7 +850,7 @@ namespace Meltazo.Calibration.Devices.XM
             // The stored string is parsed with the invariant culture, so the result does not
             // depend on the machine's locale. A string that cannot be parsed throws
             // FormatException.
-            return DateTime.Parse(this.m_device.GetString(4), CultureInfo.InvariantCulture);
+            return DateTime.Parse(this.m_device.GetString(XMStringDescriptorIndex.CalibrationDate), CultureInfo.InvariantCulture);
         }
 
         /// <summary>
@@ -859,7 +859,7 @@ namespace Meltazo.Calibration.Devices.XM
         /// <returns></returns>
         public string ReadCalibrationOrganization()
         {
-            return this.m_device.GetString(5);
+            return this.m_device.GetString(XMStringDescriptorIndex.CalibrationOrganization);
         }
 
         /// <summary>
@@ -868,7 +868,7 @@ namespace Meltazo.Calibration.Devices.XM
         /// <returns></returns>
         public string ReadCertificateNumber()
         {
-            return this.m_device.GetString(6);
+            return this.m_device.GetString(XMStringDescriptorIndex.CertificateNumber);
         }
 
         /// <summary>
@@ -891,13 +891,13 @@ namespace Meltazo.Calibration.Devices.XM
         /// <returns></returns>
         public VersionInfoDictionary ReadVersionInfo()
         {
-            this.m_commandInterface.SendDeviceDependentCommand(0x04);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.GetVersion);
 
             var versions = new VersionInfoDictionary();
             var response = new byte[16];
             this.m_commandInterface.ReadDeviceDependentResponse(response, 0, 16);
 
-            if (this.m_endianMarshaler.ToUInt32(response, 0) != 4)
+            if (this.m_endianMarshaler.ToUInt32(response, 0) != XM60CommandCodes.GetVersion)
             {
                 throw new System.IO.InvalidDataException("Unexpected response from XM60");
             }
@@ -920,13 +920,13 @@ namespace Meltazo.Calibration.Devices.XM
         /// <returns></returns>
         public VersionInfoDictionary ReadReceiverVersionInfo()
         {
-            this.m_commandInterface.SendDeviceDependentCommand(0x19);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.GetReceiverVersion);
 
             var versions = new VersionInfoDictionary();
             var response = new byte[8];
             this.m_commandInterface.ReadDeviceDependentResponse(response, 0, 8);
 
-            if (this.m_endianMarshaler.ToUInt32(response, 0) != 25)
+            if (this.m_endianMarshaler.ToUInt32(response, 0) != XM60CommandCodes.GetReceiverVersion)
             {
                 throw new System.IO.InvalidDataException("Unexpected response from XM60");
             }
@@ -961,12 +961,12 @@ namespace Meltazo.Calibration.Devices.XM
 
         private ElapsedTimeRecord ReadElapsedTimeRecord()
         {
-            this.m_commandInterface.SendDeviceDependentCommand(0x3);
+            this.m_commandInterface.SendDeviceDependentCommand(XM60CommandCodes.GetUsageCommand);
 
             var response = new byte[16];
             this.m_commandInterface.ReadDeviceDependentResponse(response, 0, 16);
 
-            if (this.m_endianMarshaler.ToUInt32(response, 0) != 0x03)
+            if (this.m_endianMarshaler.ToUInt32(response, 0) != XM60CommandCodes.GetUsageCommand)
             {
                 throw new System.IO.InvalidDataException("invalid command response");
             }
