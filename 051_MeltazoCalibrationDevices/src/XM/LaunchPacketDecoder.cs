@@ -68,7 +68,7 @@ namespace Meltazo.Calibration.Devices.XM
 			Guard.ArgumentNotNull(packet, "packet");
 			// The size matches LaunchPacket.SizeOf, and every field offset must stay the same as
 			// in Deserialize so the two round-trip.
-			byte[] buffer = new byte[30];
+			byte[] buffer = new byte[LaunchPacket.SizeOf];
 			Buffer.BlockCopy(endianMarshaler.GetBytes(packet.AngleA), 0, buffer, 0, 2);
 			Buffer.BlockCopy(endianMarshaler.GetBytes(packet.MagnitudeA), 0, buffer, 2, 2);
 			Buffer.BlockCopy(endianMarshaler.GetBytes(packet.CountA), 0, buffer, 4, 4);

@@ -96,7 +96,7 @@ namespace Meltazo.Calibration.Devices.XM
 		{
 			Guard.ArgumentNotNull(endianMarshaler, "endianMarshaler");
 			Guard.ArgumentNotNull(packet, "packet");
-			byte[] buffer = new byte[26];
+			byte[] buffer = new byte[ReceiverPacket.SizeOf];
 			Buffer.BlockCopy(endianMarshaler.GetBytes(packet.X1), 0, buffer, 0, 2);
 			Buffer.BlockCopy(endianMarshaler.GetBytes(packet.X2), 0, buffer, 2, 2);
 			Buffer.BlockCopy(endianMarshaler.GetBytes(packet.Y1), 0, buffer, 4, 2);
