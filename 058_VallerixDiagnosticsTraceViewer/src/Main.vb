@@ -30,7 +30,7 @@ Public Class Main
     Public Const CHAR_LF As String = Chr(&HA)
     Public Const CHAR_BEL As String = Chr(&H7)
     
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         LabelBytesReceived.Text = ""
         Me.Text = Application.ProductName
     End Sub
@@ -120,7 +120,7 @@ Public Class Main
         
     End Sub
     
-    Private Sub Form1_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub Main_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         ' Unchecking runs the stop branch, which ends both threads and closes the socket before
         ' the form closes.
         If (CheckBoxEnabled.Checked) Then
