@@ -339,14 +339,14 @@ namespace Meltazo.Calibration.Devices.XL
             m_commandInterface.ReadDeviceDependentResponse(info, 0, info.Length);
             // Only bytes 4 to 7 of the 8-byte response are used: a 16-bit firmware word, then the
             // PCB byte and the FPGA byte.
-            ushort wordd = BitConverter.ToUInt16(info, 4);
+            ushort firmwareWord = BitConverter.ToUInt16(info, 4);
 
             // see XL-30 Ethernet Interface specification SG-07-1604 for decodation
-            int major = wordd & 0x00FF;
+            int major = firmwareWord & 0x00FF;
             // For example, a word of 0x2305 gives major 5, minor 3 and build 2, stored as
             // Version(2, 3, 5).
-            int minor = (wordd & 0x0F00) >> 8;
-            int build = (wordd & 0xF000) >> 12;
+            int minor = (firmwareWord & 0x0F00) >> 8;
+            int build = (firmwareWord & 0xF000) >> 12;
             m_firmwareVerison = new Version(build, minor, major);
             m_pcbVersion = new Version(info[6], 0);
             m_fpgaVersion = new Version(info[7], 0);
