@@ -1196,11 +1196,11 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
         /// </summary>
         private void RenderGraphPlot(bool restoreAxis = false)
         {
-            int r1 = this.m_plotModel.LineSize;
-            bool r2 = this.m_plotModel.BWMode;
-            bool r3 = this.m_plotModel.ShowGrid;
-            bool r4 = this.m_plotModel.ShowLegend;
-            bool r5 = this.m_plotModel.ShowExponentialScale;
+            int lineSize = this.m_plotModel.LineSize;
+            bool bwMode = this.m_plotModel.BWMode;
+            bool showGrid = this.m_plotModel.ShowGrid;
+            bool showLegend = this.m_plotModel.ShowLegend;
+            bool showExponentialScale = this.m_plotModel.ShowExponentialScale;
 
             // reset graph
             this.m_plotModel.Reset();
@@ -1253,11 +1253,11 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 }
             }
 
-            this.m_plotModel.LineSize = r1;
-            this.m_plotModel.BWMode = r2;
-            this.m_plotModel.ShowGrid = r3;
-            this.m_plotModel.ShowLegend = r4;
-            this.m_plotModel.ShowExponentialScale = r5;
+            this.m_plotModel.LineSize = lineSize;
+            this.m_plotModel.BWMode = bwMode;
+            this.m_plotModel.ShowGrid = showGrid;
+            this.m_plotModel.ShowLegend = showLegend;
+            this.m_plotModel.ShowExponentialScale = showExponentialScale;
 
             // Notifies both properties so the bound view picks up the rebuilt model.
             this.OnPropertyChanged(() => this.GraphData);
