@@ -69,9 +69,9 @@ Public Class NumericUpDown
         MyBase.OnTextBoxLostFocus(source, e)
     End Sub
 
-    Private d1 As Integer
+    Private m_CallCount As Integer
     Protected Overrides Sub OnTextBoxTextChanged(ByVal source As Object, ByVal e As EventArgs)
-        d1 += 1
+        m_CallCount += 1
         If ValueEditing Then
             MyBase.OnTextBoxTextChanged(source, e)
         Else
@@ -83,7 +83,7 @@ Public Class NumericUpDown
     End Sub
 
     Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
-        d1 += 1
+        m_CallCount += 1
         If e.KeyCode = Keys.Enter Then
             ValueCommitted = MyBase.Value
             TextCommitted = Me.Text
@@ -114,7 +114,7 @@ Public Class NumericUpDown
     End Sub
 
     Protected Overrides Sub OnLostFocus(ByVal e As EventArgs)
-        d1 += 1
+        m_CallCount += 1
         ValueCommitted = MyBase.Value
         TextCommitted = Me.Text
         ValueEditing = False
@@ -140,7 +140,7 @@ Public Class NumericUpDown
     End Sub
 
     Protected Overrides Sub OnValueChanged(ByVal e As EventArgs)
-        d1 += 1
+        m_CallCount += 1
         ' Changes made through the Value setter skip change highlighting and the ValueChanged
         ' event. Decimal places and limit color are still updated.
         If Not m_ProgValueChange Then
@@ -207,7 +207,7 @@ Public Class NumericUpDown
             Return MyBase.Value
         End Get
         Set(ByVal newValue As Decimal)
-            d1 += 1
+            m_CallCount += 1
             m_hasChanges = False
             m_InitialValue = newValue
             m_ProgValueChange = True
@@ -344,7 +344,7 @@ Public Class NumericUpDown
             Return m_ValueEditing
         End Get
         Set(ByVal newValue As Boolean)
-            d1 += 1
+            m_CallCount += 1
             ' Leaving editing restores m_TextColor, which may be the red limit color.
             If newValue <> m_ValueEditing Then
                 m_ValueEditing = newValue
@@ -362,7 +362,7 @@ Public Class NumericUpDown
             Return m_ValueCommitted
         End Get
         Set(ByVal newValue As Decimal)
-            d1 += 1
+            m_CallCount += 1
             m_ValueCommitted = newValue
         End Set
     End Property
@@ -372,7 +372,7 @@ Public Class NumericUpDown
             Return m_TextCommitted
         End Get
         Set(ByVal newText As String)
-            d1 += 1
+            m_CallCount += 1
             m_TextCommitted = newText
         End Set
     End Property
