@@ -196,7 +196,7 @@ namespace Meltazo.IO.Usb
             // Descriptor type 3 is the USB string descriptor; at index 0 it lists the supported
             // language IDs.
             request.DescriptorType  = 3;
-            request.DescriptorIndex = (Byte)0;
+            request.DescriptorIndex = 0;
             request.LanguageId      = 0;
 
             // Any length other than 4, including a device that lists no languages, throws
