@@ -168,7 +168,7 @@ namespace ErrorCompensation.ViewModels
 
             this.m_valErrors = new Dictionary<string, bool>();
 
-            this.TargUnit = SettingsManager.Instance.GetLocalTargetUnit(this.m_test.TestDoc as ITestDocument, out m_targetRes);
+            this.TargUnit = SettingsManager.Instance.GetLocalTargetUnit(this.m_test.TestDoc, out m_targetRes);
             
             this.ErrorUnit = SettingsManager.Instance.GetMeasurementUnit(this.m_test.TestDoc.Channels[channel], out m_measurementRes);
 
