@@ -14,8 +14,7 @@ Public Class PropertyGridLocalized
     Inherits PropertyGrid
     Protected Overrides ReadOnly Property DefaultTabType() As Type
         Get
-            Dim t As Type = GetType(PropertyTabLocalized)
-            Return t
+            Return GetType(PropertyTabLocalized)
         End Get
     End Property
 End Class
@@ -158,38 +157,28 @@ Public Class LocalizedPropertyDescriptor
     End Property
 
     Public Overrides Function CanResetValue(ByVal component As Object) As Boolean
-        Dim cmp As Boolean
-        cmp = pPropertyDescriptor.CanResetValue(component)
-        Return cmp
+        Return pPropertyDescriptor.CanResetValue(component)
     End Function
 
     Public Overrides ReadOnly Property ComponentType() As Type
         Get
-            Dim t As Type
-            t = pPropertyDescriptor.ComponentType
-            Return t
+            Return pPropertyDescriptor.ComponentType
         End Get
     End Property
 
     Public Overrides Function GetValue(ByVal component As Object) As Object
-        Dim obj As Object
-        obj = pPropertyDescriptor.GetValue(component)
-        Return obj
+        Return pPropertyDescriptor.GetValue(component)
     End Function
 
     Public Overrides ReadOnly Property IsReadOnly() As Boolean
         Get
-            Dim res As Boolean
-            res = pPropertyDescriptor.IsReadOnly
-            Return res
+            Return pPropertyDescriptor.IsReadOnly
         End Get
     End Property
 
     Public Overrides ReadOnly Property PropertyType() As Type
         Get
-            Dim res As Type
-            res = pPropertyDescriptor.PropertyType
-            Return res
+            Return pPropertyDescriptor.PropertyType
         End Get
     End Property
 
@@ -202,8 +191,6 @@ Public Class LocalizedPropertyDescriptor
     End Sub
 
     Public Overrides Function ShouldSerializeValue(ByVal component As Object) As Boolean
-        Dim cmp As Boolean
-        cmp = pPropertyDescriptor.ShouldSerializeValue(component)
-        Return cmp
+        Return pPropertyDescriptor.ShouldSerializeValue(component)
     End Function
 End Class
