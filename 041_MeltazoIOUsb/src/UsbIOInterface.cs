@@ -193,9 +193,8 @@ namespace Meltazo.IO.Usb
 
             UsbIODescriptorRequest request = new UsbIODescriptorRequest();
             request.Recipient       = UsbIORequestRecipient.Device;
-            // Descriptor type 3 is the USB string descriptor; at index 0 it lists the supported
-            // language IDs.
-            request.DescriptorType  = 3;
+            // The string descriptor at index 0 lists the supported language IDs.
+            request.DescriptorType  = StringDescriptorType;
             request.DescriptorIndex = 0;
             request.LanguageId      = 0;
 
