@@ -337,7 +337,7 @@ Public Class ListBox
             Return ListBox.RowHeight
         End If
 
-        g.DrawString(txt, New Font("Arial", 10, FontStyle.Regular), writeBrush, New RectangleF(5, y, Me.Width - 5, 18))
+        g.DrawString(txt, New Font("Arial", 10, FontStyle.Regular), writeBrush, New RectangleF(5, y, Me.Width - 5, ListBox.RowHeight))
         Return ListBox.RowHeight
     End Function
 
