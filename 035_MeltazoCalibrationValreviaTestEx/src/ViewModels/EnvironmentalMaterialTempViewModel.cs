@@ -531,9 +531,9 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 // Each reading is converted to the unit currently chosen in settings before
                 // rounding, so the table follows a change of temperature unit. The number of
                 // decimal places still comes from the channel's own unit.
-                var unit = m_test.TestDoc.Result.EnvironmentalLog[channelName][i].Value.ValueOf;
-                unit = unit.ToUnit(unitSymbol);
-                roundedDigit = unit.ToString(decimalPlaces, culture);
+                var reading = m_test.TestDoc.Result.EnvironmentalLog[channelName][i].Value.ValueOf;
+                reading = reading.ToUnit(unitSymbol);
+                roundedDigit = reading.ToString(decimalPlaces, culture);
                 // The time column keeps only the part of the settings date-time format from the
                 // first "H" or "h" onward, so each row shows the time of day without the date. For
                 // a format of "dd/MM/yyyy HH:mm:ss" the cell uses "HH:mm:ss". If the format has no
