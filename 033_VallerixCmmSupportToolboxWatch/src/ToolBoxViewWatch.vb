@@ -164,10 +164,10 @@ Public Class ToolBoxViewWatch
             Dim result As MsgBoxResult = MsgBox("The watch data list has some changes, do you want to save them?" & vbCrLf & _data_path, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, Service_Name)
             If result = MsgBoxResult.Yes Then SaveFile(_data_path)
         End If
-        Dim CmmItems(0) As String
-        CmmItems(0) = _data_path
+        Dim DataPath(0) As String
+        DataPath(0) = _data_path
         ' The path is stored even when it is empty, so an unsaved list reopens nothing.
-        ServiceSettings.Default.DataPath = CmmItems
+        ServiceSettings.Default.DataPath = DataPath
     End Sub
 
     Public Overrides Property Service_Enabled() As Boolean
