@@ -19,7 +19,7 @@ namespace Meltazo.IO.Usb
 
             // The request is sized once for 32 interfaces and reused by every SetConfiguration
             // call.
-            UsbIOConfigurationRequest request = new UsbIOConfigurationRequest(32);
+            UsbIOConfigurationRequest request = new UsbIOConfigurationRequest(UsbIOConfigurationRequest.MaxInterfaces);
 
             m_config = request;
             m_config.NbOfInterfaces = 0;
