@@ -60,7 +60,7 @@ namespace Meltazo.IO.Usb
 
         private int Send(int ioControlCode, object request, byte[] output)
         {
-            return UsbIORequests.Send((i, n, o, m) => m_control.Control(ioControlCode, i, n, o, m), request, output);
+            return UsbIORequests.Send((inBuffer, inSize, outBuffer, outSize) => m_control.Control(ioControlCode, inBuffer, inSize, outBuffer, outSize), request, output);
         }
     }
 }

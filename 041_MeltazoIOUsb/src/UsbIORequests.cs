@@ -76,7 +76,7 @@ namespace Meltazo.IO.Usb
 
         internal static int Send(SafeFileHandle handle, int ioControlCode, object request, byte[] output)
         {
-            return Send((i, n, o, m) => DeviceIOControl.Control(handle, ioControlCode, i, n, o, m), request, output);
+            return Send((inBuffer, inSize, outBuffer, outSize) => DeviceIOControl.Control(handle, ioControlCode, inBuffer, inSize, outBuffer, outSize), request, output);
         }
 
         internal static void BindEndpoint(SafeFileHandle handle, int endpointAddress)
