@@ -520,20 +520,20 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
 
         private void PopulateRunSelection(ITestDocument test)
         {
-            var temp = new List<string>();
+            var runNames = new List<string>();
 
             // add the "average" options in the combobox
-            temp.Add(m_stringService.GetString("AverageRuns"));
+            runNames.Add(m_stringService.GetString("AverageRuns"));
 
             // iterate through each run and add the string representation for that run, which is displayed to the user
             foreach (TestRun run in test.Result.Runs)
             {
                 string lblRun = m_stringService.GetSettingsCultureString("LblRuns");
 
-                temp.Add(run.ToString(lblRun));
+                runNames.Add(run.ToString(lblRun));
             }
 
-            this.m_runs = new ListCollectionView(temp);
+            this.m_runs = new ListCollectionView(runNames);
         }
 
         private void RemoveError(string key)
