@@ -857,13 +857,13 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                 targets = this.m_test.TestDoc.Method.TargetInfo.Targets;
             }
 
-            var temp = new List<string>();
+            var targetTexts = new List<string>();
             foreach (var orig in targets)
             {
-                temp.Add(orig.ToUnit(this.m_targetUnit).ToString(targRes, m_curCulture));
+                targetTexts.Add(orig.ToUnit(this.m_targetUnit).ToString(targRes, m_curCulture));
             }
 
-            data.Add(new DataViewColumn(this.GetFilteredName(this.m_stringService.GetSettingsCultureString("LblTargets")), temp, targRes));
+            data.Add(new DataViewColumn(this.GetFilteredName(this.m_stringService.GetSettingsCultureString("LblTargets")), targetTexts, targRes));
             var addActualPositions = this.CanAddActualPostion(targUnit, measuredUnit);
 
             // Relies on m_calibrationTestRuns having at least as many entries as Result.Runs, with
