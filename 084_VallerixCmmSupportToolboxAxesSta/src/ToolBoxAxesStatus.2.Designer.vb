@@ -1,4 +1,0 @@
-Partial Class ToolBoxAxesStatus
-    Inherits Vallerix.Cmm.Support.Services.ServiceUI
-
-End Class
