@@ -52,8 +52,8 @@ Public Class ReportStart
         If variables.ContainsKey(P1020) Then
             Dim Description As String
             ' Only the P1020 values "4" and "5" count as supported hardware.
-            If (DirectCast(variables.Item(P1020), String) = "4") _
-                Or (DirectCast(variables.Item(P1020), String) = "5") Then
+            If (variables.Item(P1020) = "4") _
+                Or (variables.Item(P1020) = "5") Then
 
                 Description = "This application will generate a report with important data for this configuration of controller and machine." & vbCrLf & vbCrLf
                 Description &= "The parameters used by the moves can be configured in the report settings window" & vbCrLf & vbCrLf
