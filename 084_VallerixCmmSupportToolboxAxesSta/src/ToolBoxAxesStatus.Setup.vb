@@ -73,7 +73,7 @@ Partial Public Class ToolBoxAxesStatus
         ' therefore attached once, and it is detached in FormClosing.
         AddHandler ServiceSettings.Default.PropertyChanged, AddressOf ToolBoxViewAxesSettings_PropertyChanged
         Me.Location = ServiceSettings.Default.ToolBoxAxesStatusLocation
-        Me.Text = CStr(Me.Service_Name)
+        Me.Text = Me.Service_Name
 
 
         Dim Prod As String = PRODUCT_NAME
