@@ -304,7 +304,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x1) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x1) == 0 ? false : true;
             }
         }
 
@@ -323,7 +323,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x800000) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x800000) == 0 ? false : true;
             }
         }
         public bool UseHumiditySensor
@@ -341,7 +341,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x4) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x4) == 0 ? false : true;
             }
         }
         public bool UseMaterialSensor
@@ -359,7 +359,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x10) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x10) == 0 ? false : true;
             }
         }
         public bool UseMaterialSensorII
@@ -377,7 +377,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x2000000) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x2000000) == 0 ? false : true;
             }
         }
         public bool UseMaterialSensorIII
@@ -395,7 +395,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x8000000) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x8000000) == 0 ? false : true;
             }
         }
         public bool VelocityMode
@@ -413,7 +413,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x40) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x40) == 0 ? false : true;
             }
         }
         /// <summary>
@@ -435,7 +435,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x100) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x100) == 0 ? false : true;
             }
         }
         /// <summary>
@@ -456,7 +456,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x1000) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x1000) == 0 ? false : true;
             }
         }
         public bool Units_Angular_ArcSec
@@ -474,7 +474,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x400) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x400) == 0 ? false : true;
             }
         }
         public bool Units_Straight_Imperial
@@ -492,7 +492,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x2000) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x2000) == 0 ? false : true;
             }
         }
         public bool Units_Temperature_Imperial
@@ -510,7 +510,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x8000) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x8000) == 0 ? false : true;
             }
         }
         public bool Units_AirPressure_Imperial
@@ -528,7 +528,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x20000) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x20000) == 0 ? false : true;
             }
         }
         public bool UseFilter
@@ -546,7 +546,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x80000) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x80000) == 0 ? false : true;
             }
         }
 
@@ -570,7 +570,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             }
             get
             {
-                return (EnvironmentValues.ControlSwitch & 0x400000) == 0 ? (bool)false : (bool)true;
+                return (EnvironmentValues.ControlSwitch & 0x400000) == 0 ? false : true;
             }
         }
 

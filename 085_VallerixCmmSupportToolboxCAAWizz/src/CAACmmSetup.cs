@@ -337,9 +337,9 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             // older values in the boxes.
             if (_ret == 0)
             {
-                tbToolOffsetX.Text = _offset[(int)0].ToString();
-                tbToolOffsetY.Text = _offset[(int)1].ToString();
-                tbToolOffsetZ.Text = _offset[(int)2].ToString();
+                tbToolOffsetX.Text = _offset[0].ToString();
+                tbToolOffsetY.Text = _offset[1].ToString();
+                tbToolOffsetZ.Text = _offset[2].ToString();
             }
             else
             {
