@@ -293,13 +293,13 @@ namespace Meltazo.IO.Usb
 
         public bool TermCharEnabled
         {
-            get { return (Boolean)m_termCharEnabled; }
+            get { return m_termCharEnabled; }
             set { m_termCharEnabled = value; }
         }
 
         public Byte TermChar
         {
-            get { return (Byte)m_termChar; }
+            get { return m_termChar; }
             set { m_termChar = value; }
         }
 
