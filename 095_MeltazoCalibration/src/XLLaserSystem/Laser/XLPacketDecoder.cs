@@ -800,7 +800,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
         // Bit 15 is the qualifier, bits 13 and 14 are the trigger kind, and bits 0 to 12 are the
         // time (0..8191).
         this.m_triggerKind = (XLTriggerKind)((v & 24576) >> 13);
-        this.m_triggerTime = (int)(v & 8191);
+        this.m_triggerTime = v & 8191;
 
         // Decode the 3 byte signed incremental
         this.m_incrementalCount = BitConverter.ToInt32(buffer, offset + 2);
