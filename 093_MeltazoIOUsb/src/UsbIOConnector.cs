@@ -36,7 +36,7 @@ public partial class UsbIOConnector : IDisposable
     {
         UsbIODevice device = null;
         IEnumerator<string> enumerator = null;
-        bool flag;
+        bool connected;
         IDisposable disposable;
         UsbIOException exception;
         string text;
@@ -47,8 +47,8 @@ public partial class UsbIOConnector : IDisposable
         exception = null;
         device = null;
         enumerator = this.GetAttachedDevices().GetEnumerator();
-        flag = false;
-        while (!flag && enumerator.MoveNext())
+        connected = false;
+        while (!connected && enumerator.MoveNext())
         {
             try
             {
@@ -75,10 +75,10 @@ public partial class UsbIOConnector : IDisposable
                         if (((serialNumber == null) || (serialNumber.Length == 0)) || (text == serialNumber))
                         {
                             device.AcquireDevice();
-                            // SafeAdd returns false when the path was added meanwhile; the flag
+                            // SafeAdd returns false when the path was added meanwhile; connected
                             // then stays false, finally disposes this instance and the search goes
                             // on.
-                            flag = this.SafeAdd(enumerator.Current, device);
+                            connected = this.SafeAdd(enumerator.Current, device);
                             Trace.Write("Connected to : ");
                             Trace.WriteLine(enumerator.Current);
                             // Notification registration happens on every successful connect, for
@@ -102,7 +102,7 @@ public partial class UsbIOConnector : IDisposable
             finally
             {
                 // Any device created but not kept is disposed before the next path is tried.
-                if ((!flag && (device != null)) && (disposable = device as IDisposable) != null)
+                if ((!connected && (device != null)) && (disposable = device as IDisposable) != null)
                 {
                     disposable.Dispose();
                     device = null;
