@@ -40,9 +40,9 @@ public partial class UsbIOConnector : IDisposable
         IDisposable disposable;
         UsbIOException exception;
         string text;
-        string str2;
+        string connectedSerialNumber;
         UsbIODevice device2 = null;
-        str2 = null;
+        connectedSerialNumber = null;
         text = null;
         exception = null;
         device = null;
@@ -61,8 +61,8 @@ public partial class UsbIOConnector : IDisposable
                         // opening the device twice.
                         if ((serialNumber != null) && (serialNumber.Length > 0))
                         {
-                            str2 = device2.GetSerialNumber();
-                            if (str2 == serialNumber)
+                            connectedSerialNumber = device2.GetSerialNumber();
+                            if (connectedSerialNumber == serialNumber)
                             {
                                 throw new InvalidOperationException();
                             }
