@@ -39,11 +39,11 @@ public partial class UsbIOConnector : IDisposable
         bool connected;
         IDisposable disposable;
         UsbIOException exception;
-        string text;
+        string deviceSerialNumber;
         string connectedSerialNumber;
         UsbIODevice device2 = null;
         connectedSerialNumber = null;
-        text = null;
+        deviceSerialNumber = null;
         exception = null;
         device = null;
         enumerator = this.GetAttachedDevices().GetEnumerator();
@@ -71,8 +71,8 @@ public partial class UsbIOConnector : IDisposable
                     else
                     {
                         device = this.m_deviceCreator(enumerator.Current);
-                        text = device.GetSerialNumber();
-                        if (((serialNumber == null) || (serialNumber.Length == 0)) || (text == serialNumber))
+                        deviceSerialNumber = device.GetSerialNumber();
+                        if (((serialNumber == null) || (serialNumber.Length == 0)) || (deviceSerialNumber == serialNumber))
                         {
                             device.AcquireDevice();
                             // SafeAdd returns false when the path was added meanwhile; connected
