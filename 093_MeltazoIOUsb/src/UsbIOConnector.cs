@@ -41,7 +41,7 @@ public partial class UsbIOConnector : IDisposable
         UsbIOException exception;
         string deviceSerialNumber;
         string connectedSerialNumber;
-        UsbIODevice device2 = null;
+        UsbIODevice connectedDevice = null;
         connectedSerialNumber = null;
         deviceSerialNumber = null;
         exception = null;
@@ -54,14 +54,14 @@ public partial class UsbIOConnector : IDisposable
             {
                 try
                 {
-                    device2 = null;
-                    if (this.SafeTryGetValue(enumerator.Current, out device2))
+                    connectedDevice = null;
+                    if (this.SafeTryGetValue(enumerator.Current, out connectedDevice))
                     {
                         // Asking for a serial that is already connected here throws instead of
                         // opening the device twice.
                         if ((serialNumber != null) && (serialNumber.Length > 0))
                         {
-                            connectedSerialNumber = device2.GetSerialNumber();
+                            connectedSerialNumber = connectedDevice.GetSerialNumber();
                             if (connectedSerialNumber == serialNumber)
                             {
                                 throw new InvalidOperationException();
