@@ -167,22 +167,22 @@ public partial class UsbIOConnector : IDisposable
     [return: MarshalAs(UnmanagedType.U1)]
     private bool SafeTryGetValue(string devPath, out UsbIODevice device)
     {
-        bool flag;
+        bool found;
         string key = null;
-        flag = false;
+        found = false;
         try
         {
             // Keys are lowercased with the invariant culture so paths that differ only in case
             // from the notification name still match.
             key = devPath.ToLower(CultureInfo.InvariantCulture);
             Monitor.Enter(this.m_connections);
-            flag = this.m_connections.TryGetValue(key, out device);
+            found = this.m_connections.TryGetValue(key, out device);
         }
         finally
         {
             Monitor.Exit(this.m_connections);
         }
-        return flag;
+        return found;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
