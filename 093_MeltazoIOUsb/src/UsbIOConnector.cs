@@ -218,7 +218,7 @@ public partial class UsbIOConnector : IDisposable
     private bool SafeRemove(string key)
     {
         bool result;
-        string str2 = null;
+        string lowerKey = null;
         if (key == null)
         {
             return false;
@@ -228,9 +228,9 @@ public partial class UsbIOConnector : IDisposable
             result = false;
             try
             {
-                str2 = key.ToLower(CultureInfo.InvariantCulture);
+                lowerKey = key.ToLower(CultureInfo.InvariantCulture);
                 Monitor.Enter(this.m_connections);
-                result = this.m_connections.Remove(str2);
+                result = this.m_connections.Remove(lowerKey);
                 // Device notifications are dropped once no connection remains; the next Connect
                 // registers again.
                 if (this.m_connections.Count == 0)
