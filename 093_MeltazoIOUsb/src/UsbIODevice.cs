@@ -247,9 +247,9 @@ public partial class UsbIODevice : IDisposable
     protected int Control(int ioControlCode, IntPtr inBuffer, int inBufferSize, IntPtr outBuffer, int outBufferSize)
     {
         DeviceStream m_devStream = null;
-        int num2;
+        int bytesReturned;
         IOException ex = null;
-        num2 = 0;
+        bytesReturned = 0;
         try
         {
             // Local copy, so a concurrent Close that nulls the field cannot swap the stream
@@ -259,22 +259,22 @@ public partial class UsbIODevice : IDisposable
             {
                 throw new InvalidOperationException("Device is closed.");
             }
-            num2 = m_devStream.Control(ioControlCode, inBuffer, inBufferSize, outBuffer, outBufferSize);
+            bytesReturned = m_devStream.Control(ioControlCode, inBuffer, inBufferSize, outBuffer, outBufferSize);
         }
         catch (IOException exception2)
         {
             ex = exception2;
             UsbIOException.ThrowUsbIOError(ex);
         }
-        return num2;
+        return bytesReturned;
     }
 
     protected int Control(int ioControlCode, IntPtr inBuffer, int inBufferSize)
     {
         DeviceStream m_devStream = null;
-        int num2;
+        int bytesReturned;
         IOException ex = null;
-        num2 = 0;
+        bytesReturned = 0;
         try
         {
             m_devStream = this.m_devStream;
@@ -282,22 +282,22 @@ public partial class UsbIODevice : IDisposable
             {
                 throw new InvalidOperationException("Device is closed.");
             }
-            num2 = m_devStream.Control(ioControlCode, inBuffer, inBufferSize);
+            bytesReturned = m_devStream.Control(ioControlCode, inBuffer, inBufferSize);
         }
         catch (IOException exception2)
         {
             ex = exception2;
             UsbIOException.ThrowUsbIOError(ex);
         }
-        return num2;
+        return bytesReturned;
     }
 
     protected int Control(int ioControlCode)
     {
         DeviceStream m_devStream = null;
-        int num2;
+        int bytesReturned;
         IOException ex = null;
-        num2 = 0;
+        bytesReturned = 0;
         try
         {
             m_devStream = this.m_devStream;
@@ -305,14 +305,14 @@ public partial class UsbIODevice : IDisposable
             {
                 throw new InvalidOperationException("Device is closed.");
             }
-            num2 = m_devStream.Control(ioControlCode);
+            bytesReturned = m_devStream.Control(ioControlCode);
         }
         catch (IOException exception2)
         {
             ex = exception2;
             UsbIOException.ThrowUsbIOError(ex);
         }
-        return num2;
+        return bytesReturned;
     }
 
     private static DeviceStream CreateDeviceStream(string devPath)
