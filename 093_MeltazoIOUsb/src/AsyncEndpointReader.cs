@@ -526,15 +526,15 @@ namespace Meltazo.IO.Usb
         /// </summary>
         private void SubmitBuffers()
         {
-            int buffer1;
+            int index;
             byte[] data = null;
             IAsyncResult asyncResult = null;
 
             // The queue order matches the list order, and the service loop waits in that order. If
             // BeginRead throws part way, the reads already queued remain for ClearPending.
-            for (buffer1 = 0; buffer1 < m_bufferList.Count; ++buffer1)
+            for (index = 0; index < m_bufferList.Count; ++index)
             {
-                data = m_bufferList[buffer1];
+                data = m_bufferList[index];
                 asyncResult = m_endpoint.BeginRead(data, 0, data.Length, null, data);
 
                 m_pending.Enqueue(asyncResult);
