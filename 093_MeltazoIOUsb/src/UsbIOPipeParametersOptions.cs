@@ -10,6 +10,6 @@ namespace Meltazo.IO.Usb
 	{
 		/// <summary>Short transfers are okay on IN (read) pipes.</summary>
 		/// <remarks><p>Reference: <b>USBD.h</b>, Flag <b>USBD_SHORT_TRANSFER_OK</b></p></remarks>
-		ShortTransferOk = unchecked( ( int ) 0x00010000 ),
+		ShortTransferOk = 0x00010000,
 	}
 }
