@@ -530,8 +530,8 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             string processName = "DX10Server";
 
             //Try to restart the process
-            System.Diagnostics.Process[] p1 = System.Diagnostics.Process.GetProcesses();
-            foreach (System.Diagnostics.Process p2 in p1)
+            System.Diagnostics.Process[] processes = System.Diagnostics.Process.GetProcesses();
+            foreach (System.Diagnostics.Process p2 in processes)
             {
                 string s1 = p2.ProcessName;
                 s1 = s1.ToLower();
