@@ -531,17 +531,17 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
 
             //Try to restart the process
             System.Diagnostics.Process[] processes = System.Diagnostics.Process.GetProcesses();
-            foreach (System.Diagnostics.Process p2 in processes)
+            foreach (System.Diagnostics.Process process in processes)
             {
-                string s1 = p2.ProcessName;
+                string s1 = process.ProcessName;
                 s1 = s1.ToLower();
                 // The name comparison is case-insensitive.
                 if (s1.CompareTo(processName.ToLower()) == 0)
                 {
                     // The executable path is captured before Kill, because the process's module
                     // information is not readable once it has exited.
-                    string s2 = p2.MainModule.FileName;
-                    p2.Kill();
+                    string s2 = process.MainModule.FileName;
+                    process.Kill();
                     // A short pause lets the old instance go away before the new one starts.
                     System.Threading.Thread.Sleep(100);
                     StartProcess(s2);
