@@ -533,10 +533,10 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
             System.Diagnostics.Process[] processes = System.Diagnostics.Process.GetProcesses();
             foreach (System.Diagnostics.Process process in processes)
             {
-                string s1 = process.ProcessName;
-                s1 = s1.ToLower();
+                string name = process.ProcessName;
+                name = name.ToLower();
                 // The name comparison is case-insensitive.
-                if (s1.CompareTo(processName.ToLower()) == 0)
+                if (name.CompareTo(processName.ToLower()) == 0)
                 {
                     // The executable path is captured before Kill, because the process's module
                     // information is not readable once it has exited.
