@@ -540,11 +540,11 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                 {
                     // The executable path is captured before Kill, because the process's module
                     // information is not readable once it has exited.
-                    string s2 = process.MainModule.FileName;
+                    string fileName = process.MainModule.FileName;
                     process.Kill();
                     // A short pause lets the old instance go away before the new one starts.
                     System.Threading.Thread.Sleep(100);
-                    StartProcess(s2);
+                    StartProcess(fileName);
 
                     isSuccess = true;
                     return isSuccess;
