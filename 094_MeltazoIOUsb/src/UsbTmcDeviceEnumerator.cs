@@ -73,7 +73,7 @@ namespace Meltazo.IO.Usb
 
         public virtual UsbTmcDevice Current
         {
-            get { return (UsbTmcDevice)m_device; }
+            get { return m_device; }
         }
 
         object IEnumerator.Current
