@@ -39,7 +39,7 @@ Public Class IpSetupGui
 
     End Sub
 
-    Private Sub Form1_Load(ByVal eventSender As System.Object, _
+    Private Sub IpSetupGui_Load(ByVal eventSender As System.Object, _
             ByVal eventArgs As System.EventArgs) _
             Handles Me.Load
 
