@@ -50,8 +50,8 @@ namespace Vallerix.Cmm.Server.Devices
 		}
 		public event Action<CALIB_RETURN_CODE, tCalibrationResult> o_Calibrated
 		{
-			add { onCalibResult1 += value; }
-			remove { onCalibResult1 -= value; }
+			add { onCalibrated += value; }
+			remove { onCalibrated -= value; }
 		}
 		public event Action<CALIB_RETURN_CODE, tCalibrationResult> o_Qualified
 		{

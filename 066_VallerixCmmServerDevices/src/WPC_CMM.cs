@@ -531,7 +531,7 @@ namespace Vallerix.Cmm.Server.Devices
 
         public void i_Calibrated(CALIB_RETURN_CODE status, tCalibrationResult result)
         {
-            if (onCalibResult1 == null)
+            if (onCalibrated == null)
             {
                 trace(true, "WPC_CMM.i_Calibrated", "problem in event setup!");
                 return;
@@ -543,7 +543,7 @@ namespace Vallerix.Cmm.Server.Devices
             m_CMDqueue.Clear();
             nElemInDMEqueue = 0;
 
-            onCalibResult1(status, result);
+            onCalibrated(status, result);
         }
 
         public void i_Qualified(CALIB_RETURN_CODE status, tCalibrationResult result)

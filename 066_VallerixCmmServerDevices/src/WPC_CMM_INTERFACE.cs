@@ -114,7 +114,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Action<Vallerix.Cmm.Server.Devices.Interface.CMM_CALIB_STATUS> onCalibStatus;
 		
-		private System.Action<Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE, Vallerix.Cmm.Server.Devices.Interface.tCalibrationResult> onCalibResult1;
+		private System.Action<Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE, Vallerix.Cmm.Server.Devices.Interface.tCalibrationResult> onCalibrated;
 		
 		private System.Action<Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE, Vallerix.Cmm.Server.Devices.Interface.tCalibrationResult> onCalibResult2;
 		
