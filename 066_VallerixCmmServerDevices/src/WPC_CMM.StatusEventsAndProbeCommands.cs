@@ -55,8 +55,8 @@ namespace Vallerix.Cmm.Server.Devices
 		}
 		public event Action<CALIB_RETURN_CODE, tCalibrationResult> o_Qualified
 		{
-			add { onCalibResult2 += value; }
-			remove { onCalibResult2 -= value; }
+			add { onQualified += value; }
+			remove { onQualified -= value; }
 		}
 		public event Action<CALIB_RETURN_CODE, tCalibrationResult> o_Validated
 		{

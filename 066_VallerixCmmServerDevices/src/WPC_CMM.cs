@@ -548,7 +548,7 @@ namespace Vallerix.Cmm.Server.Devices
 
         public void i_Qualified(CALIB_RETURN_CODE status, tCalibrationResult result)
         {
-            if (onCalibResult2 == null)
+            if (onQualified == null)
             {
                 trace(true, "WPC_CMM.i_Qualified", "problem in event setup!");
                 return;
@@ -557,7 +557,7 @@ namespace Vallerix.Cmm.Server.Devices
             m_CMDqueue.Clear();
             nElemInDMEqueue = 0;
 
-            onCalibResult2(status, result);
+            onQualified(status, result);
         }
 
         public void i_Validated(CALIB_RETURN_CODE status, tCalibrationResult result)

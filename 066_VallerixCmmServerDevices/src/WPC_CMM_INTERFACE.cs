@@ -116,7 +116,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Action<Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE, Vallerix.Cmm.Server.Devices.Interface.tCalibrationResult> onCalibrated;
 		
-		private System.Action<Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE, Vallerix.Cmm.Server.Devices.Interface.tCalibrationResult> onCalibResult2;
+		private System.Action<Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE, Vallerix.Cmm.Server.Devices.Interface.tCalibrationResult> onQualified;
 		
 		private System.Action<Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE, Vallerix.Cmm.Server.Devices.Interface.tCalibrationResult> onCalibResult3;
 		
