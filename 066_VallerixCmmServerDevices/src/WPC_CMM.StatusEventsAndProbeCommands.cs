@@ -60,8 +60,8 @@ namespace Vallerix.Cmm.Server.Devices
 		}
 		public event Action<CALIB_RETURN_CODE, tCalibrationResult> o_Validated
 		{
-			add { onCalibResult3 += value; }
-			remove { onCalibResult3 -= value; }
+			add { onValidated += value; }
+			remove { onValidated -= value; }
 		}
 		#endregion
 		#region WPC Command Methods

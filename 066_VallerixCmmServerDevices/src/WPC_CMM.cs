@@ -562,7 +562,7 @@ namespace Vallerix.Cmm.Server.Devices
 
         public void i_Validated(CALIB_RETURN_CODE status, tCalibrationResult result)
         {
-            if (onCalibResult3 == null)
+            if (onValidated == null)
             {
                 trace(true, "WPC_CMM.i_Validated", "problem in event setup!");
                 return;
@@ -571,7 +571,7 @@ namespace Vallerix.Cmm.Server.Devices
             m_CMDqueue.Clear();
             nElemInDMEqueue = 0;
 
-            onCalibResult3(status, result);
+            onValidated(status, result);
         }
 
         public void i_ExecutedISO10360Test(ISO10360_RETURN_CODE status, tISO10360Result result)

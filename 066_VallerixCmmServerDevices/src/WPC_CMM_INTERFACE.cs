@@ -118,7 +118,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Action<Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE, Vallerix.Cmm.Server.Devices.Interface.tCalibrationResult> onQualified;
 		
-		private System.Action<Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE, Vallerix.Cmm.Server.Devices.Interface.tCalibrationResult> onCalibResult3;
+		private System.Action<Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE, Vallerix.Cmm.Server.Devices.Interface.tCalibrationResult> onValidated;
 		
 		private System.Action<Vallerix.Cmm.Server.Devices.Interface.CMM_ALIGN_STATUS, Vallerix.Cmm.Server.Devices.Interface.PH_ERROR> onAlignStatus;
 		
