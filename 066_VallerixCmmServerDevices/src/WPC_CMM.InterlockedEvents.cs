@@ -282,13 +282,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Func<string, int> x;
-                Func<string, int> y = this.cmcCommandHandler;
+                Func<string, int> y = this.cmcRequestUserInput;
 
                 do
                 {
                     x = y;
                     Func<string, int> z = (Func<string, int>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Func<string, int>>(ref this.cmcCommandHandler, z, x);
+                    y = Interlocked.CompareExchange<Func<string, int>>(ref this.cmcRequestUserInput, z, x);
                 }
                 while (y != x);
             }
@@ -296,13 +296,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Func<string, int> x;
-                Func<string, int> y = this.cmcCommandHandler;
+                Func<string, int> y = this.cmcRequestUserInput;
 
                 do
                 {
                     x = y;
                     Func<string, int> z = (Func<string, int>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Func<string, int>>(ref this.cmcCommandHandler, z, x);
+                    y = Interlocked.CompareExchange<Func<string, int>>(ref this.cmcRequestUserInput, z, x);
                 }
                 while (y != x);
             }

@@ -650,14 +650,14 @@ namespace Vallerix.Cmm.Server.Devices
 
         public int i_RequestUserInput(string msg)
         {
-            if (cmcCommandHandler == null)
+            if (cmcRequestUserInput == null)
             {
                 trace(true, "WPC_CMM.i_RequestUserInput", "problem in event setup!");
                 // -1 is returned as the user's answer when no handler is set.
                 return -1;
             }
 
-            return cmcCommandHandler(msg);
+            return cmcRequestUserInput(msg);
         }
 
         public void i_Merged(int tag, CALIB_RETURN_CODE status, tProbePoint[] pts)

@@ -134,7 +134,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Action<Vallerix.Cmm.Server.Devices.Interface.ZRZ_STATUS> onZrzStatus;
 		
-		private System.Func<string, int> cmcCommandHandler;
+		private System.Func<string, int> cmcRequestUserInput;
 		
 		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcResponseHandler1;
 		
