@@ -318,13 +318,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Func<tResponse> x;
-                Func<tResponse> y = this.cmcResponseHandler1;
+                Func<tResponse> y = this.cmcStartSession;
 
                 do
                 {
                     x = y;
                     Func<tResponse> z = (Func<tResponse>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.cmcResponseHandler1, z, x);
+                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.cmcStartSession, z, x);
                 }
                 while (y != x);
             }
@@ -332,13 +332,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Func<tResponse> x;
-                Func<tResponse> y = this.cmcResponseHandler1;
+                Func<tResponse> y = this.cmcStartSession;
 
                 do
                 {
                     x = y;
                     Func<tResponse> z = (Func<tResponse>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.cmcResponseHandler1, z, x);
+                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.cmcStartSession, z, x);
                 }
                 while (y != x);
             }

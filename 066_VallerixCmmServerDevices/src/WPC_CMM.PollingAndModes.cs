@@ -207,7 +207,7 @@ namespace Vallerix.Cmm.Server.Devices
 
             // Every event this loop raises must be subscribed, because they are called without
             // further null checks.
-            if ((cmcResponseHandler1 == null) || (onPositionChanged == null) || (onCalibStatus == null) || (onCmmError == null) || (onCmmModeChanged == null) ||
+            if ((cmcStartSession == null) || (onPositionChanged == null) || (onCalibStatus == null) || (onCmmError == null) || (onCmmModeChanged == null) ||
                 (cmcGetXtdStatus == null) || (onHomeStatus == null))
             {
                 trace(true, "WPC_CMM Polling Timer", " problem in event setup!");

@@ -136,7 +136,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Func<string, int> cmcRequestUserInput;
 		
-		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcResponseHandler1;
+		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcStartSession;
 		
 		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcResponseHandler2;
 		

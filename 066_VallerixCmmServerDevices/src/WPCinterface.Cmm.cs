@@ -30,7 +30,7 @@ namespace Vallerix.Cmm.Server.Devices
             // this is the first event handle that needs to be registered in the order of
             // initialization as mandated by the Controller - check!
 
-            if ((cmcResponseHandler1 == null)||
+            if ((cmcStartSession == null)||
                 (cmcResponseHandler2 == null)||
                 (cmcTwoStringHandler == null)||
                 (cmcGetProp == null)||
@@ -60,7 +60,7 @@ namespace Vallerix.Cmm.Server.Devices
             // Only the four session events are passed to the connection setup. m_CmmInit is set
             // straight from its result, so a failure here leaves the object uninitialised and
             // CmmInit can be called again.
-            m_CmmInit = wpcInterface.wpcInit(ref m_cmmConf, cmcResponseHandler1, cmcResponseHandler2, cmcTwoStringHandler, cmcGetProp);
+            m_CmmInit = wpcInterface.wpcInit(ref m_cmmConf, cmcStartSession, cmcResponseHandler2, cmcTwoStringHandler, cmcGetProp);
 
             if (!m_CmmInit)
             {
