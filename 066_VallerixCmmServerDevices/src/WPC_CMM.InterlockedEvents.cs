@@ -352,13 +352,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Func<tResponse> x;
-                Func<tResponse> y = this.cmcResponseHandler2;
+                Func<tResponse> y = this.cmcEndSession;
 
                 do
                 {
                     x = y;
                     Func<tResponse> z = (Func<tResponse>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.cmcResponseHandler2, z, x);
+                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.cmcEndSession, z, x);
                 }
                 while (y != x);
             }
@@ -366,13 +366,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Func<tResponse> x;
-                Func<tResponse> y = this.cmcResponseHandler2;
+                Func<tResponse> y = this.cmcEndSession;
 
                 do
                 {
                     x = y;
                     Func<tResponse> z = (Func<tResponse>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.cmcResponseHandler2, z, x);
+                    y = Interlocked.CompareExchange<Func<tResponse>>(ref this.cmcEndSession, z, x);
                 }
                 while (y != x);
             }

@@ -138,7 +138,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcStartSession;
 		
-		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcResponseHandler2;
+		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcEndSession;
 		
 		private System.Func<string, string, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcTwoStringHandler;
 		

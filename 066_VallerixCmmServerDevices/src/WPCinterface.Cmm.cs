@@ -31,7 +31,7 @@ namespace Vallerix.Cmm.Server.Devices
             // initialization as mandated by the Controller - check!
 
             if ((cmcStartSession == null)||
-                (cmcResponseHandler2 == null)||
+                (cmcEndSession == null)||
                 (cmcTwoStringHandler == null)||
                 (cmcGetProp == null)||
                 (cmcGetStatus == null)||
@@ -60,7 +60,7 @@ namespace Vallerix.Cmm.Server.Devices
             // Only the four session events are passed to the connection setup. m_CmmInit is set
             // straight from its result, so a failure here leaves the object uninitialised and
             // CmmInit can be called again.
-            m_CmmInit = wpcInterface.wpcInit(ref m_cmmConf, cmcStartSession, cmcResponseHandler2, cmcTwoStringHandler, cmcGetProp);
+            m_CmmInit = wpcInterface.wpcInit(ref m_cmmConf, cmcStartSession, cmcEndSession, cmcTwoStringHandler, cmcGetProp);
 
             if (!m_CmmInit)
             {
@@ -250,7 +250,7 @@ namespace Vallerix.Cmm.Server.Devices
             // most events are not used so we need to check just a few and any of them can cause the linkage 
             // problem but none of them is more critical than others ...
 
-            if (cmcResponseHandler2 == null)
+            if (cmcEndSession == null)
             {
                 trace(true, "WPC_CMM.CmmClose", "problem in event setup!");
                 return RETURN_CODE.SERVER_ERROR;
@@ -304,7 +304,7 @@ namespace Vallerix.Cmm.Server.Devices
             // Final events call - end test session
             // this is the first event handle that needs to be called in the order of
             // initialization as mandated by the Controller - if this one fails, others fail as well
-            if (cmcResponseHandler2().Code < 0)
+            if (cmcEndSession().Code < 0)
             {
                 trace(true, "WPC_CMM.CmmClose", "problem in event setup!");
             }
