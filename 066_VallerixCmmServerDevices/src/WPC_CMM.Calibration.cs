@@ -48,7 +48,7 @@ namespace Vallerix.Cmm.Server.Devices
             // check all interfaces are setup
             if( cmcGetStatus == null || 
                 validateHandler == null ||
-                cmcTwoStringHandler == null)
+                cmcSetProp == null)
             {
                 trace(true, title, "problem in event setup!");
                 return RETURN_CODE.FAILED;
@@ -503,7 +503,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// <returns></returns>
         private RETURN_CODE CmmSetProp(string name, string value)
         {
-            if (cmcTwoStringHandler == null)
+            if (cmcSetProp == null)
             {
                 trace(true, "WPC_CMM.CmmSetProp", "problem in event setup!");
                 return RETURN_CODE.FAILED;
@@ -515,7 +515,7 @@ namespace Vallerix.Cmm.Server.Devices
                 return RETURN_CODE.CMM_NOT_INITIALIZED;
             }
 
-            if (!wpcInterface.wpcSetProp(name, value, cmcTwoStringHandler))
+            if (!wpcInterface.wpcSetProp(name, value, cmcSetProp))
             {
                 return RETURN_CODE.CMM_ERR;
             }

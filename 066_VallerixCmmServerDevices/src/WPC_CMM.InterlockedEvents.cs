@@ -391,13 +391,13 @@ namespace Vallerix.Cmm.Server.Devices
                 // the "this." prefix is what selects the field here and in the other property
                 // accessors below; dropping it would compare and swap a local instead of the
                 // stored handler list.
-                Func<string, string, tResponse> y = this.cmcTwoStringHandler;
+                Func<string, string, tResponse> y = this.cmcSetProp;
 
                 do
                 {
                     x = y;
                     Func<string, string, tResponse> z = (Func<string, string, tResponse>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Func<string, string, tResponse>>(ref this.cmcTwoStringHandler, z, x);
+                    y = Interlocked.CompareExchange<Func<string, string, tResponse>>(ref this.cmcSetProp, z, x);
                 }
                 while (y != x);
             }
@@ -405,13 +405,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Func<string, string, tResponse> x;
-                Func<string, string, tResponse> y = this.cmcTwoStringHandler;
+                Func<string, string, tResponse> y = this.cmcSetProp;
 
                 do
                 {
                     x = y;
                     Func<string, string, tResponse> z = (Func<string, string, tResponse>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Func<string, string, tResponse>>(ref this.cmcTwoStringHandler, z, x);
+                    y = Interlocked.CompareExchange<Func<string, string, tResponse>>(ref this.cmcSetProp, z, x);
                 }
                 while (y != x);
             }

@@ -140,7 +140,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcEndSession;
 		
-		private System.Func<string, string, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcTwoStringHandler;
+		private System.Func<string, string, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcSetProp;
 		
 		private Vallerix.Cmm.Server.Devices.Interface.d_Cmc_GetProp cmcGetProp;
 		

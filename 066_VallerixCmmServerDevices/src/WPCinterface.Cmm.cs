@@ -32,7 +32,7 @@ namespace Vallerix.Cmm.Server.Devices
 
             if ((cmcStartSession == null)||
                 (cmcEndSession == null)||
-                (cmcTwoStringHandler == null)||
+                (cmcSetProp == null)||
                 (cmcGetProp == null)||
                 (cmcGetStatus == null)||
                 (onHomeStatus == null)||
@@ -60,7 +60,7 @@ namespace Vallerix.Cmm.Server.Devices
             // Only the four session events are passed to the connection setup. m_CmmInit is set
             // straight from its result, so a failure here leaves the object uninitialised and
             // CmmInit can be called again.
-            m_CmmInit = wpcInterface.wpcInit(ref m_cmmConf, cmcStartSession, cmcEndSession, cmcTwoStringHandler, cmcGetProp);
+            m_CmmInit = wpcInterface.wpcInit(ref m_cmmConf, cmcStartSession, cmcEndSession, cmcSetProp, cmcGetProp);
 
             if (!m_CmmInit)
             {
@@ -450,7 +450,7 @@ namespace Vallerix.Cmm.Server.Devices
 
             #region Check setup
             // o_Cmc_Send is used below but is not part of this check.
-            if ((cmcGetStatus == null)||(calibrateHandler1 == null)||(calibrateHandler2 == null)||(cmcTwoStringHandler == null))
+            if ((cmcGetStatus == null)||(calibrateHandler1 == null)||(calibrateHandler2 == null)||(cmcSetProp == null))
 			{
                 trace(true, source, "problem in event setup!");
 				return RETURN_CODE.SERVER_ERROR;
