@@ -630,13 +630,13 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Func<bool, tResponse> x;
-                Func<bool, tResponse> y = this.cmcBoolHandler1;
+                Func<bool, tResponse> y = this.cmcProbeSetEnabled;
 
                 do
                 {
                     x = y;
                     Func<bool, tResponse> z = (Func<bool, tResponse>)Delegate.Combine(x, value);
-                    y = Interlocked.CompareExchange<Func<bool, tResponse>>(ref this.cmcBoolHandler1, z, x);
+                    y = Interlocked.CompareExchange<Func<bool, tResponse>>(ref this.cmcProbeSetEnabled, z, x);
                 }
                 while (y != x);
             }
@@ -644,13 +644,13 @@ namespace Vallerix.Cmm.Server.Devices
             remove
             {
                 Func<bool, tResponse> x;
-                Func<bool, tResponse> y = this.cmcBoolHandler1;
+                Func<bool, tResponse> y = this.cmcProbeSetEnabled;
 
                 do
                 {
                     x = y;
                     Func<bool, tResponse> z = (Func<bool, tResponse>)Delegate.Remove(x, value);
-                    y = Interlocked.CompareExchange<Func<bool, tResponse>>(ref this.cmcBoolHandler1, z, x);
+                    y = Interlocked.CompareExchange<Func<bool, tResponse>>(ref this.cmcProbeSetEnabled, z, x);
                 }
                 while (y != x);
             }

@@ -406,7 +406,7 @@ namespace Vallerix.Cmm.Server.Devices
         public RETURN_CODE wpcSetCmmMode(SERVER_CMM_MODE Mode, CMM_MODES wpcMode)
         {
             tCmcStatus status = new tCmcStatus();
-            if ((cmcGetStatus == null) || (cmcBoolHandler1 == null))
+            if ((cmcGetStatus == null) || (cmcProbeSetEnabled == null))
             {
                 trace(true, "WPC_CMM wpcSetCmmMode", "problem in event setup!");
                 return RETURN_CODE.RET_PARAMETER_INVALID;
@@ -475,7 +475,7 @@ namespace Vallerix.Cmm.Server.Devices
                     // it alone.
                     if (m_Tools.IsOpticalTool(m_ActiveTool.Tool) == false)
                     {
-                        cmcBoolHandler1(true);
+                        cmcProbeSetEnabled(true);
                         trace(true, "WPC_CMM wpcSetCmmMode", "Probe enabled!");
                     }
                     m_AutoEnabled = false;
@@ -491,7 +491,7 @@ namespace Vallerix.Cmm.Server.Devices
                     m_ActiveProbe = getActiveProbe();
                     if (m_Tools.IsOpticalTool(m_ActiveTool.Tool) == false)
                     {
-                        cmcBoolHandler1(true);
+                        cmcProbeSetEnabled(true);
                         trace(true, "WPC_CMM wpcSetCmmMode", "Probe enabled!");
                     }
                     m_JoystickEnabled = true;

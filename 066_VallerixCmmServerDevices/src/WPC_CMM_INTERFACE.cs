@@ -154,7 +154,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Func<Vallerix.Cmm.Driver.Interface.v400.CMM_MODES, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcSetMode;
 		
-		private System.Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcBoolHandler1;
+		private System.Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcProbeSetEnabled;
 		
 		private Vallerix.Cmm.Server.Devices.Interface.d_Cmc_Probe_GetDesiredDeflection cmcProbeGetDesiredDeflection;
 		
