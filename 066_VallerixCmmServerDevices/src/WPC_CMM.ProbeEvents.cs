@@ -22,7 +22,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// For Func-typed events with several subscribers, invoking the event returns only the last
         /// handler's tResponse. The results from earlier handlers are discarded.
         /// </summary>
-        public event Func<double, tResponse> o_Probe_SetDesiredDeflection { add { cmcProbeDoubleHandler1 += value; } remove { cmcProbeDoubleHandler1 -= value; } }
+        public event Func<double, tResponse> o_Probe_SetDesiredDeflection { add { cmcProbeSetDesiredDeflection += value; } remove { cmcProbeSetDesiredDeflection -= value; } }
         public event Func<tDeflection, tResponse> o_Probe_SetMaximumDeflection { add { cmcProbeSetDeflection += value; } remove { cmcProbeSetDeflection -= value; } }
         public event Func<double, tResponse> o_Probe_SetMinimumDeflectionForMeas { add { cmcProbeDoubleHandler2 += value; } remove { cmcProbeDoubleHandler2 -= value; } }
         public event Func<tMatrix, tResponse> o_Probe_SetCalibrationMatrix { add { cmcProbeSetCalibrationMatrix += value; } remove { cmcProbeSetCalibrationMatrix -= value; } }

@@ -774,16 +774,16 @@ namespace Vallerix.Cmm.Server.Devices
 
         public RETURN_CODE i_SetDesiredDeflection(double deflection)
         {
-            if (cmcProbeDoubleHandler1 == null)
+            if (cmcProbeSetDesiredDeflection == null)
             {
                 trace(true, "WPC_CMM.i_SetDesiredDeflection", "problem in event setup!");
                 return RETURN_CODE.CALIBRATION_ERROR;
             }
 
-            tResponse rep = cmcProbeDoubleHandler1(deflection);
+            tResponse rep = cmcProbeSetDesiredDeflection(deflection);
             if (rep.Code != RETURN_CODES.RC_OK)
             {
-                trace(true, "WPC_CMM.i_SetDesiredDeflection", "cmcProbeDoubleHandler1 Error=" + rep.Code + "!");
+                trace(true, "WPC_CMM.i_SetDesiredDeflection", "cmcProbeSetDesiredDeflection Error=" + rep.Code + "!");
                 return RETURN_CODE.SERVER_ERROR;
             }
             // The local scanning deflection is updated only after the probe accepts the value, so

@@ -162,7 +162,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private Vallerix.Cmm.Server.Devices.Interface.d_Cmc_Probe_GetMaximumDeflection cmcProbeGetMaximumDeflection;
 		
-		private System.Func<double, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcProbeDoubleHandler1;
+		private System.Func<double, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcProbeSetDesiredDeflection;
 		
 		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tDeflection, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcProbeSetDeflection;
 		
