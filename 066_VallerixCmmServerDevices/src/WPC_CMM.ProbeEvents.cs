@@ -24,7 +24,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// </summary>
         public event Func<double, tResponse> o_Probe_SetDesiredDeflection { add { cmcProbeSetDesiredDeflection += value; } remove { cmcProbeSetDesiredDeflection -= value; } }
         public event Func<tDeflection, tResponse> o_Probe_SetMaximumDeflection { add { cmcProbeSetDeflection += value; } remove { cmcProbeSetDeflection -= value; } }
-        public event Func<double, tResponse> o_Probe_SetMinimumDeflectionForMeas { add { cmcProbeDoubleHandler2 += value; } remove { cmcProbeDoubleHandler2 -= value; } }
+        public event Func<double, tResponse> o_Probe_SetMinimumDeflectionForMeas { add { cmcProbeSetMinimumDeflectionForMeas += value; } remove { cmcProbeSetMinimumDeflectionForMeas -= value; } }
         public event Func<tMatrix, tResponse> o_Probe_SetCalibrationMatrix { add { cmcProbeSetCalibrationMatrix += value; } remove { cmcProbeSetCalibrationMatrix -= value; } }
         public event d_Cmc_Probe_GetCalibrationMatrix o_Probe_GetCalibrationMatrix { add { cmcProbeGetCalibrationMatrix += value; } remove { cmcProbeGetCalibrationMatrix -= value; } }
         public event Func<bool, tResponse> o_Probe_SetZeroDeflectionProbePointsEnabled { add { cmcBoolHandler2 += value; } remove { cmcBoolHandler2 -= value; } }

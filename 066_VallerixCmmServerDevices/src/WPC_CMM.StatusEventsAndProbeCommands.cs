@@ -87,12 +87,12 @@ namespace Vallerix.Cmm.Server.Devices
 
 		public RETURN_CODE i_SetMinimumDeflectionForMeas(double deflection)
 		{
-			if (cmcProbeDoubleHandler2 == null)
+			if (cmcProbeSetMinimumDeflectionForMeas == null)
 			{
 				trace(true, "WPC_CMM.i_SetMinimumDeflectionForMeas", "problem in event setup!");
 				return RETURN_CODE.RC_SERVER_EVENTS_ERROR;
 			}
-			tResponse result = cmcProbeDoubleHandler2(deflection);
+			tResponse result = cmcProbeSetMinimumDeflectionForMeas(deflection);
 
 			if (result.Code != RETURN_CODES.RC_OK)
 			{

@@ -166,7 +166,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tDeflection, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcProbeSetDeflection;
 		
-		private System.Func<double, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcProbeDoubleHandler2;
+		private System.Func<double, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcProbeSetMinimumDeflectionForMeas;
 		
 		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tMatrix, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcProbeSetCalibrationMatrix;
 		
