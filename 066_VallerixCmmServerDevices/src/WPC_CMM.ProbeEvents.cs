@@ -27,7 +27,7 @@ namespace Vallerix.Cmm.Server.Devices
         public event Func<double, tResponse> o_Probe_SetMinimumDeflectionForMeas { add { cmcProbeSetMinimumDeflectionForMeas += value; } remove { cmcProbeSetMinimumDeflectionForMeas -= value; } }
         public event Func<tMatrix, tResponse> o_Probe_SetCalibrationMatrix { add { cmcProbeSetCalibrationMatrix += value; } remove { cmcProbeSetCalibrationMatrix -= value; } }
         public event d_Cmc_Probe_GetCalibrationMatrix o_Probe_GetCalibrationMatrix { add { cmcProbeGetCalibrationMatrix += value; } remove { cmcProbeGetCalibrationMatrix -= value; } }
-        public event Func<bool, tResponse> o_Probe_SetZeroDeflectionProbePointsEnabled { add { cmcBoolHandler2 += value; } remove { cmcBoolHandler2 -= value; } }
+        public event Func<bool, tResponse> o_Probe_SetZeroDeflectionProbePointsEnabled { add { cmcProbeSetZeroDeflectionProbePointsEnabled += value; } remove { cmcProbeSetZeroDeflectionProbePointsEnabled -= value; } }
         public event d_Cmc_Probe_GetZeroDeflectionOffset o_Probe_GetZeroDeflectionOffset { add { cmcProbeGetZeroDeflectionOffset += value; } remove { cmcProbeGetZeroDeflectionOffset -= value; } }
         public event d_Cmc_Controller_Send o_Controller_Send { add { cmcControllerSend += value; } remove { cmcControllerSend -= value; } }
         public event d_Cmc_SetMoves o_SetMoves { add { cmcSetMoves += value; } remove { cmcSetMoves -= value; } }

@@ -172,12 +172,12 @@ namespace Vallerix.Cmm.Server.Devices
 		}
 		public RETURN_CODE i_SetZeroDeflectionProbePointsEnabled(bool value)
 		{
-			if (cmcBoolHandler2 == null)
+			if (cmcProbeSetZeroDeflectionProbePointsEnabled == null)
 			{
 				trace(true, "WPC_CMM.i_SetSetZeroDeflectionProbePointsEnabled", "problem in event setup!");
 				return RETURN_CODE.RC_SERVER_EVENTS_ERROR;
 			}
-			tResponse result = cmcBoolHandler2(value);
+			tResponse result = cmcProbeSetZeroDeflectionProbePointsEnabled(value);
 
 			if (result.Code != RETURN_CODES.RC_OK)
 			{

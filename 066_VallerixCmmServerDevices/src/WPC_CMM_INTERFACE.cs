@@ -172,7 +172,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private Vallerix.Cmm.Server.Devices.Interface.d_Cmc_Probe_GetCalibrationMatrix cmcProbeGetCalibrationMatrix;
 		
-		private System.Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcBoolHandler2;
+		private System.Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcProbeSetZeroDeflectionProbePointsEnabled;
 
 		private Vallerix.Cmm.Server.Devices.Interface.d_Cmc_Probe_GetZeroDeflectionOffset cmcProbeGetZeroDeflectionOffset;
 
