@@ -731,13 +731,13 @@ namespace Vallerix.Cmm.Server.Devices
             if (m_currCMMERR == CMM_ERROR.CMM_ERROR_LINE_DOWN)
                 return false;
 
-            if (cmcBoolHandler3 == null)
+            if (cmcSetMovesBufferLocked == null)
             {
                 trace(true, "WPC_CMM.CmmSetMovesBufferLocked", "problem in event setup!");
                 return false;
             }
 
-            if (!wpcInterface.wpcSetMovesBufferLocked(value, cmcBoolHandler3))
+            if (!wpcInterface.wpcSetMovesBufferLocked(value, cmcSetMovesBufferLocked))
             {
                 trace(true, "WPC_CMM.CmmSendMovesBufferLocked", "problem communicating!");
                 return false;

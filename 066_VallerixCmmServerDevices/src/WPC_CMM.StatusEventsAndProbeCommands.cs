@@ -217,12 +217,12 @@ namespace Vallerix.Cmm.Server.Devices
 		#endregion `HOME_PROBE methods
 		public RETURN_CODE i_SetMovesBufferLocked(bool value)
 		{
-			if (cmcBoolHandler3 == null)
+			if (cmcSetMovesBufferLocked == null)
 			{
 				trace(true, "WPC_CMM.i_SetMovesBufferLocked", "problem in event setup!");
 				return RETURN_CODE.RC_SERVER_EVENTS_ERROR;
 			}
-			tResponse result = cmcBoolHandler3(value);
+			tResponse result = cmcSetMovesBufferLocked(value);
 
 			if (result.Code != RETURN_CODES.RC_OK)
 			{

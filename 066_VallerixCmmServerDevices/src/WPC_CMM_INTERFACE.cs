@@ -180,7 +180,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private Vallerix.Cmm.Server.Devices.Interface.d_Cmc_SetMoves cmcSetMoves;
 
-		private System.Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcBoolHandler3;
+		private System.Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcSetMovesBufferLocked;
 
 		private System.Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcBoolHandler4;
 		
