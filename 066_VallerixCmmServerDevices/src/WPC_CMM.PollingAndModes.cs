@@ -751,13 +751,13 @@ namespace Vallerix.Cmm.Server.Devices
             if (m_currCMMERR == CMM_ERROR.CMM_ERROR_LINE_DOWN)
                 return false;
 
-            if (cmcBoolHandler4 == null)
+            if (cmcSetEndOfSequence == null)
             {
                 trace(true, "WPC_CMM.CmmSetEndOfSequence", "problem in event setup!");
                 return false;
             }
 
-            if (!wpcInterface.wpcSetEndOfSequence(value, cmcBoolHandler4))
+            if (!wpcInterface.wpcSetEndOfSequence(value, cmcSetEndOfSequence))
             {
                 trace(true, "WPC_CMM.CmmSetEndOfSequence", "problem communicating!");
                 return false;

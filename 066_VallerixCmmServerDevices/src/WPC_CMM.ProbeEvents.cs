@@ -32,7 +32,7 @@ namespace Vallerix.Cmm.Server.Devices
         public event d_Cmc_Controller_Send o_Controller_Send { add { cmcControllerSend += value; } remove { cmcControllerSend -= value; } }
         public event d_Cmc_SetMoves o_SetMoves { add { cmcSetMoves += value; } remove { cmcSetMoves -= value; } }
         public event Func<bool, tResponse> o_SetMovesBufferLocked { add { cmcSetMovesBufferLocked += value; } remove { cmcSetMovesBufferLocked -= value; } }
-        public event Func<bool, tResponse> o_SetEndOfSequence { add { cmcBoolHandler4 += value; } remove { cmcBoolHandler4 -= value; } }
+        public event Func<bool, tResponse> o_SetEndOfSequence { add { cmcSetEndOfSequence += value; } remove { cmcSetEndOfSequence -= value; } }
         public event d_Cmc_GetProbePoints o_GetProbePoints { add { cmcGetProbePoints += value; } remove { cmcGetProbePoints -= value; } }
         public event d_Cmc_OpticalGetProbePoints o_OpticalGetProbePoints { add { cmcOpticalGetProbePoints += value; } remove { cmcOpticalGetProbePoints -= value; } }
         public event d_Cmc_OpticalGetStatus o_OpticalGetStatus { add { cmcOpticalGetStatus += value; } remove { cmcOpticalGetStatus -= value; } }

@@ -182,7 +182,7 @@ namespace Vallerix.Cmm.Server.Devices
 
 		private System.Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcSetMovesBufferLocked;
 
-		private System.Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcBoolHandler4;
+		private System.Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcSetEndOfSequence;
 		
 		private Vallerix.Cmm.Server.Devices.Interface.d_Cmc_GetProbePoints cmcGetProbePoints;
 		
