@@ -632,7 +632,7 @@ namespace Vallerix.Cmm.Server.Devices
         private bool EnableOpticalMeasurement(bool value)
         {
             Driver.Interface.v400.tResponse nret;
-            if (cmcResponseHandler3 == null || cmcResponseHandler4 == null || cmcResponseHandler5 == null || cmcOpticalGetStatus == null)
+            if (cmcOpticalClearBuffer == null || cmcResponseHandler4 == null || cmcResponseHandler5 == null || cmcOpticalGetStatus == null)
             {
                 string strMsg = "WPC_CMM EnableOpticalMeasurement: problem in event setup!";
                 Trace.TraceEvent(source, version, System.Diagnostics.TraceEventType.Verbose, baseId, strMsg);
@@ -642,7 +642,7 @@ namespace Vallerix.Cmm.Server.Devices
             if (value)
             {
                 // The result of ax is overwritten by ay, so only a failure of ay is detected.
-                nret = cmcResponseHandler3();
+                nret = cmcOpticalClearBuffer();
                 nret = cmcResponseHandler4();
 
                 if (nret.Code < 0)

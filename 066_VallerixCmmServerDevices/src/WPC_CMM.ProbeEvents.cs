@@ -40,7 +40,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// These take no arguments, so a handler can only report its outcome through the returned
         /// tResponse.
         /// </summary>
-        public event Func<tResponse> o_OpticalClearBuffer { add { cmcResponseHandler3 += value; } remove { cmcResponseHandler3 -= value; } }
+        public event Func<tResponse> o_OpticalClearBuffer { add { cmcOpticalClearBuffer += value; } remove { cmcOpticalClearBuffer -= value; } }
         public event Func<tResponse> o_OpticalStartDataAcquisition { add { cmcResponseHandler4 += value; } remove { cmcResponseHandler4 -= value; } }
     }
 

@@ -190,7 +190,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private Vallerix.Cmm.Server.Devices.Interface.d_Cmc_OpticalGetStatus cmcOpticalGetStatus;
 		
-		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcResponseHandler3;
+		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcOpticalClearBuffer;
 
 		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcResponseHandler4;
 		
