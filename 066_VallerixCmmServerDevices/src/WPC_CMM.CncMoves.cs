@@ -632,7 +632,7 @@ namespace Vallerix.Cmm.Server.Devices
         private bool EnableOpticalMeasurement(bool value)
         {
             Driver.Interface.v400.tResponse nret;
-            if (cmcOpticalClearBuffer == null || cmcResponseHandler4 == null || cmcResponseHandler5 == null || cmcOpticalGetStatus == null)
+            if (cmcOpticalClearBuffer == null || cmcOpticalStartDataAcquisition == null || cmcResponseHandler5 == null || cmcOpticalGetStatus == null)
             {
                 string strMsg = "WPC_CMM EnableOpticalMeasurement: problem in event setup!";
                 Trace.TraceEvent(source, version, System.Diagnostics.TraceEventType.Verbose, baseId, strMsg);
@@ -643,7 +643,7 @@ namespace Vallerix.Cmm.Server.Devices
             {
                 // The result of ax is overwritten by ay, so only a failure of ay is detected.
                 nret = cmcOpticalClearBuffer();
-                nret = cmcResponseHandler4();
+                nret = cmcOpticalStartDataAcquisition();
 
                 if (nret.Code < 0)
                 {

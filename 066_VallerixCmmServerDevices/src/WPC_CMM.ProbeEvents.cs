@@ -41,7 +41,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// tResponse.
         /// </summary>
         public event Func<tResponse> o_OpticalClearBuffer { add { cmcOpticalClearBuffer += value; } remove { cmcOpticalClearBuffer -= value; } }
-        public event Func<tResponse> o_OpticalStartDataAcquisition { add { cmcResponseHandler4 += value; } remove { cmcResponseHandler4 -= value; } }
+        public event Func<tResponse> o_OpticalStartDataAcquisition { add { cmcOpticalStartDataAcquisition += value; } remove { cmcOpticalStartDataAcquisition -= value; } }
     }
 
 }

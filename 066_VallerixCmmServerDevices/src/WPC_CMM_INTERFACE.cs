@@ -192,7 +192,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcOpticalClearBuffer;
 
-		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcResponseHandler4;
+		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcOpticalStartDataAcquisition;
 		
 		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcResponseHandler5;
 		
