@@ -632,7 +632,7 @@ namespace Vallerix.Cmm.Server.Devices
         private bool EnableOpticalMeasurement(bool value)
         {
             Driver.Interface.v400.tResponse nret;
-            if (cmcOpticalClearBuffer == null || cmcOpticalStartDataAcquisition == null || cmcResponseHandler5 == null || cmcOpticalGetStatus == null)
+            if (cmcOpticalClearBuffer == null || cmcOpticalStartDataAcquisition == null || cmcOpticalStopDataAcquisition == null || cmcOpticalGetStatus == null)
             {
                 string strMsg = "WPC_CMM EnableOpticalMeasurement: problem in event setup!";
                 Trace.TraceEvent(source, version, System.Diagnostics.TraceEventType.Verbose, baseId, strMsg);
@@ -677,7 +677,7 @@ namespace Vallerix.Cmm.Server.Devices
             }
             else
             {
-                nret = cmcResponseHandler5();
+                nret = cmcOpticalStopDataAcquisition();
 
                 if (nret.Code < 0)
                 {

@@ -194,7 +194,7 @@ namespace Vallerix.Cmm.Server.Devices
 
 		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcOpticalStartDataAcquisition;
 		
-		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcResponseHandler5;
+		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcOpticalStopDataAcquisition;
 		
 		private System.Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcBoolHandler5;
 
