@@ -10,7 +10,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// check before invoking.
         /// </summary>
         public event Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> o_OpticalStopDataAcquisition { add { cmcOpticalStopDataAcquisition += value; } remove { cmcOpticalStopDataAcquisition -= value; } }
-        public event Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> o_OpticalSetTriggersEnabled { add { cmcBoolHandler5 += value; } remove { cmcBoolHandler5 -= value; } }
+        public event Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> o_OpticalSetTriggersEnabled { add { cmcOpticalSetTriggersEnabled += value; } remove { cmcOpticalSetTriggersEnabled -= value; } }
 
         public event Vallerix.Cmm.Server.Devices.Interface.d_Cmc_ProbeHead_Send o_ProbeHeadSend { add { cmcProbeHeadSend += value; } remove { cmcProbeHeadSend -= value; } }
         /// <summary>

@@ -704,7 +704,7 @@ namespace Vallerix.Cmm.Server.Devices
         public bool SetOpticalProbeEnabled(bool value)
         {
             Driver.Interface.v400.tResponse nret;
-            if (cmcOpticalGetStatus == null || cmcBoolHandler5 == null)
+            if (cmcOpticalGetStatus == null || cmcOpticalSetTriggersEnabled == null)
             {
                 string strMsg = "WPC_CMM EnableOpticalMeasurement: problem in event setup!";
                 Trace.TraceEvent(source, version, System.Diagnostics.TraceEventType.Verbose, baseId, strMsg);
@@ -732,7 +732,7 @@ namespace Vallerix.Cmm.Server.Devices
                 }
             }
 
-            nret = cmcBoolHandler5(value);
+            nret = cmcOpticalSetTriggersEnabled(value);
 
             if (nret.Code < 0)
             {

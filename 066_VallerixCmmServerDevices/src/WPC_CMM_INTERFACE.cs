@@ -196,7 +196,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Func<Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcOpticalStopDataAcquisition;
 		
-		private System.Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcBoolHandler5;
+		private System.Func<bool, Vallerix.Cmm.Driver.Interface.v400.tResponse> cmcOpticalSetTriggersEnabled;
 
 		private Vallerix.Cmm.Server.Devices.Interface.d_Cmc_ProbeHead_Send cmcProbeHeadSend;
 
