@@ -17,7 +17,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// Calibrate and Qualify share the same signature, so a handler written for one can be
         /// attached to the other without a compile error.
         /// </summary>
-        public event Func<Vallerix.Cmm.Server.Devices.Interface.tCalibrationConfig, Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.tCmcPosition, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> o_Calibrate { add { calibrateHandler1 += value; } remove { calibrateHandler1 -= value; } }
+        public event Func<Vallerix.Cmm.Server.Devices.Interface.tCalibrationConfig, Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.tCmcPosition, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> o_Calibrate { add { calibrateHandler += value; } remove { calibrateHandler -= value; } }
         public event Func<Vallerix.Cmm.Server.Devices.Interface.tCalibrationConfig, Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.tCmcPosition, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> o_Qualify { add { calibrateHandler2 += value; } remove { calibrateHandler2 -= value; } }
         public event Func<Vallerix.Cmm.Server.Devices.Interface.tValidationConfig, Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.tCmcPosition, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> o_Validate { add { validateHandler += value; } remove { validateHandler -= value; } }
         public event Func<Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> o_SetTool { add { toolCalibHandler += value; } remove { toolCalibHandler -= value; } }

@@ -450,7 +450,7 @@ namespace Vallerix.Cmm.Server.Devices
 
             #region Check setup
             // o_Cmc_Send is used below but is not part of this check.
-            if ((cmcGetStatus == null)||(calibrateHandler1 == null)||(calibrateHandler2 == null)||(cmcSetProp == null))
+            if ((cmcGetStatus == null)||(calibrateHandler == null)||(calibrateHandler2 == null)||(cmcSetProp == null))
 			{
                 trace(true, source, "problem in event setup!");
 				return RETURN_CODE.SERVER_ERROR;
@@ -517,7 +517,7 @@ namespace Vallerix.Cmm.Server.Devices
             
             if (!qualify)
 			{
-				calibrateHandler1(
+				calibrateHandler(
                     config,
 					new tTool
 					{
