@@ -202,7 +202,7 @@ namespace Vallerix.Cmm.Server.Devices
 
 		private System.Func<Vallerix.Cmm.Server.Devices.Interface.tCalibrationConfig, Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.tCmcPosition, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> calibrateHandler;
 		
-		private System.Func<Vallerix.Cmm.Server.Devices.Interface.tCalibrationConfig, Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.tCmcPosition, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> calibrateHandler2;
+		private System.Func<Vallerix.Cmm.Server.Devices.Interface.tCalibrationConfig, Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.tCmcPosition, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> qualifyHandler;
 		
 		private System.Func<Vallerix.Cmm.Server.Devices.Interface.tValidationConfig, Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.tCmcPosition, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> validateHandler;
 		

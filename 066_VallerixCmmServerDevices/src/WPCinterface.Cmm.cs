@@ -450,7 +450,7 @@ namespace Vallerix.Cmm.Server.Devices
 
             #region Check setup
             // o_Cmc_Send is used below but is not part of this check.
-            if ((cmcGetStatus == null)||(calibrateHandler == null)||(calibrateHandler2 == null)||(cmcSetProp == null))
+            if ((cmcGetStatus == null)||(calibrateHandler == null)||(qualifyHandler == null)||(cmcSetProp == null))
 			{
                 trace(true, source, "problem in event setup!");
 				return RETURN_CODE.SERVER_ERROR;
@@ -548,7 +548,7 @@ namespace Vallerix.Cmm.Server.Devices
                     return RETURN_CODE.CMC_BUSY;
                 }
 
-				calibrateHandler2(
+				qualifyHandler(
                     config,
 					new tTool
 					{
