@@ -217,9 +217,9 @@ namespace Vallerix.Cmm.Server.Devices
 
         public void i_Start()
         {
-            if (actionHandler1 != null)
+            if (onStart != null)
             {
-                actionHandler1();
+                onStart();
             }
         }
 

@@ -228,7 +228,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Func<Vallerix.Cmm.Server.Devices.Interface.tZRZConfig, Vallerix.Cmm.Server.Devices.Interface.tTool, Vallerix.Cmm.Server.Devices.Interface.tCmcPosition, Vallerix.Cmm.Server.Devices.Interface.ZRZ_RETURN_CODE> zrzHandler;
 		
-		private System.Action actionHandler1;
+		private System.Action onStart;
 		
 		private System.Action actionHandler2;
 		

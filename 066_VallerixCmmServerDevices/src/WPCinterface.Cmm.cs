@@ -16,7 +16,7 @@ namespace Vallerix.Cmm.Server.Devices
         public event Func<tISO10360Config, tTool, tCmcPosition, ISO10360_RETURN_CODE> o_ExecuteISO10360Test { add { iso10360Handler += value; } remove { iso10360Handler -= value; } }
 		public event Func<tZRZConfig, tTool, tCmcPosition, ZRZ_RETURN_CODE> o_ExecuteZRZTest { add { zrzHandler += value; } remove { zrzHandler -= value; } }
 
-        public event Action o_Start { add { actionHandler1 += value; } remove { actionHandler1 -= value; } }
+        public event Action o_Start { add { onStart += value; } remove { onStart -= value; } }
         public event Action o_Stop { add { actionHandler2 += value; } remove { actionHandler2 -= value; } }
 
 		/// <summary>
