@@ -227,9 +227,9 @@ namespace Vallerix.Cmm.Server.Devices
         {
             CmmClose();
 
-            if (actionHandler2 != null)
+            if (onStop != null)
             {
-                actionHandler2();
+                onStop();
             }
         }
 

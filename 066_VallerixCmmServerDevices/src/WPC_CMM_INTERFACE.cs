@@ -230,7 +230,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Action onStart;
 		
-		private System.Action actionHandler2;
+		private System.Action onStop;
 		
 		private bool last_isMoving = false;
 		private int delay_isMoving = 0;

@@ -17,7 +17,7 @@ namespace Vallerix.Cmm.Server.Devices
 		public event Func<tZRZConfig, tTool, tCmcPosition, ZRZ_RETURN_CODE> o_ExecuteZRZTest { add { zrzHandler += value; } remove { zrzHandler -= value; } }
 
         public event Action o_Start { add { onStart += value; } remove { onStart -= value; } }
-        public event Action o_Stop { add { actionHandler2 += value; } remove { actionHandler2 -= value; } }
+        public event Action o_Stop { add { onStop += value; } remove { onStop -= value; } }
 
 		/// <summary>
 		/// Initialises the controller session, probe head, tools and status polling. Returns false
