@@ -13,7 +13,7 @@ namespace Vallerix.Cmm.Server.Devices
 
         /// <summary>
         /// Event with explicit accessors so that subscribing and unsubscribing from several threads
-        /// needs no lock. The handler list lives in field l, and the field is replaced as a whole,
+        /// needs no lock. The handler list lives in field onAlignStatus, and the field is replaced as a whole,
         /// never changed in place.
         /// </summary>
         public event Action<CMM_ALIGN_STATUS, PH_ERROR> o_AlignStatus
@@ -66,7 +66,7 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Same lock-free add and remove scheme as o_AlignStatus, on field m.
+        /// Same lock-free add and remove scheme as o_AlignStatus, on field onAlignment.
         /// </summary>
         public event Action<tAlignment> o_ActualAlignment
         {
@@ -100,7 +100,7 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Same scheme on field n. Subscribers run in the order they were added, whenever the field
+        /// Same scheme on field onAbortStatus. Subscribers run in the order they were added, whenever the field
         /// is invoked.
         /// </summary>
         public event Action<CMM_ABORT_STATUS> o_Aborted
@@ -135,7 +135,7 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Same scheme on field o. The return code and the result travel together in a single
+        /// Same scheme on field onIso10360Result. The return code and the result travel together in a single
         /// invocation.
         /// </summary>
         public event Action<ISO10360_RETURN_CODE, tISO10360Result> o_ExecutedISO10360Test
@@ -170,7 +170,7 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Same scheme on field p, for test progress updates.
+        /// Same scheme on field onIso10360Status, for test progress updates.
         /// </summary>
         public event Action<ISO10360_STATUS> o_ISO10360TestStatus
         {
@@ -206,7 +206,7 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Same scheme on field q.
+        /// Same scheme on field onZrzResult.
         /// </summary>
         public event Action<ZRZ_RETURN_CODE, tZRZResult> o_ExecutedZRZTest
         {
@@ -240,7 +240,7 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Same scheme on field r.
+        /// Same scheme on field onZrzStatus.
         /// </summary>
         public event Action<ZRZ_STATUS> o_ZRZTestStatus
         {
@@ -345,7 +345,7 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Same scheme on field w. Only the last subscriber's tResponse is seen.
+        /// Same scheme on field cmcEndSession. Only the last subscriber's tResponse is seen.
         /// </summary>
         public event Func<tResponse> o_EndSession
         {
@@ -387,10 +387,6 @@ namespace Vallerix.Cmm.Server.Devices
             add
             {
                 Func<string, string, tResponse> x;
-                // The locals x, y and z share names with the fields this.x, this.y and this.z, so
-                // the "this." prefix is what selects the field here and in the other property
-                // accessors below; dropping it would compare and swap a local instead of the
-                // stored handler list.
                 Func<string, string, tResponse> y = this.cmcSetProp;
 
                 do
@@ -453,7 +449,7 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Same scheme on field z; here the local z is the candidate list and this.z is the field.
+        /// Same scheme on field cmcEnumProp.
         /// </summary>
         public event d_Cmc_EnumProp o_EnumProp
         {
@@ -487,7 +483,7 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Same scheme on field aa.
+        /// Same scheme on field cmcEnumAllProp.
         /// </summary>
         public event d_Cmc_EnumAllProp o_EnumAllProp
         {
@@ -520,7 +516,7 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Same scheme on field ab.
+        /// Same scheme on field cmcGetXtdStatus.
         /// </summary>
         public event d_Cmc_GetXtdStatus o_GetXtdStatus
         {
@@ -554,7 +550,7 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Same scheme on field ac.
+        /// Same scheme on field cmcGetStatus.
         /// </summary>
         public event d_Cmc_GetStatus o_GetStatus
         {
@@ -588,7 +584,7 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Same scheme on field ad. When several handlers are attached, only the last one's
+        /// Same scheme on field cmcSetMode. When several handlers are attached, only the last one's
         /// response to a mode change is returned.
         /// </summary>
         public event Func<CMM_MODES, tResponse> o_SetMode
@@ -623,7 +619,7 @@ namespace Vallerix.Cmm.Server.Devices
         }
 
         /// <summary>
-        /// Same scheme on field ae. The bool is passed unchanged to every handler.
+        /// Same scheme on field cmcProbeSetEnabled. The bool is passed unchanged to every handler.
         /// </summary>
         public event Func<bool, tResponse> o_Probe_SetEnabled
         {
