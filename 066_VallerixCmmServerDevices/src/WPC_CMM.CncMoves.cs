@@ -590,7 +590,7 @@ namespace Vallerix.Cmm.Server.Devices
                 // The latest 7 machine points are held back. For example, with 100 machine points
                 // the mark is 93, and only laser points with TS below 93 are merged now. This
                 // compares timestamps with a point count.
-                int cmmPointsDelayMark = (int)(m_LaserData.cmmData.Count - delayPointCount);
+                int cmmPointsDelayMark = m_LaserData.cmmData.Count - delayPointCount;
                 
                 int mergeIndex = -1;
 
