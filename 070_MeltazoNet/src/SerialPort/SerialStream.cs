@@ -627,7 +627,7 @@ namespace Meltazo.Net.SerialPort
             Overlapped.Free(pOverlapped);
             if (errorCode == 0)
             {
-                RaiseCommEvents(*(uint*)m_pEventMask);
+                RaiseCommEvents(*m_pEventMask);
                 if (m_eventLoopTerminator.WaitOne(0, true))
                 {
                     if (!m_eventLoopTerminated.Set())
