@@ -16,12 +16,12 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI
         /// <summary>Expand ratio property</summary>
         public static readonly DependencyProperty ExpandRatioProperty =
             DependencyProperty.Register("ExpandRatio",
-            typeof(double), typeof(CustomExpander), new PropertyMetadata((double)0.0));
+            typeof(double), typeof(CustomExpander), new PropertyMetadata(0.0));
 
         /// <summary>ExpandCornerRadius property</summary>
         public static readonly DependencyProperty ExpanderCornerRadiusProperty =
             DependencyProperty.Register("ExpanderCornerRadius",
-            typeof(double), typeof(CustomExpander), new PropertyMetadata((double)0.0));
+            typeof(double), typeof(CustomExpander), new PropertyMetadata(0.0));
 
         /// <summary>
         /// Constructor for project side panel expander

@@ -25,7 +25,7 @@ namespace Meltazo.Calibration.Valrevia.Presentation.UI.Controls
             dataGrid1.UnselectAllCells();
             // The grid's copy may put several formats on the clipboard; reading back the text and
             // setting it again leaves only Unicode text.
-            string result = (string)Clipboard.GetText(TextDataFormat.UnicodeText);
+            string result = Clipboard.GetText(TextDataFormat.UnicodeText);
             Clipboard.Clear();
             Clipboard.SetText(result);
         }    
