@@ -38,9 +38,9 @@ namespace Dalnerel.Tangram
             // 1 -> La máquina no está conectada al controlador -> Las CMM funcionan en modo simulación
             int connection_type_number = communication.Connection.Type == (int)Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Types.Rs232 ? 1 : 0;
             // Se coge del interface de comunicación la dirección IP
-            string ip_controller = ((Ethernet)communication.Connection.Ethernet).IP;
+            string ip_controller = communication.Connection.Ethernet.IP;
             // Se coge del interface de comunicación el puerto de comunicación 
-            string port_controller = ((Rs232)communication.Connection.Rs232).Port.Replace("COM", "");
+            string port_controller = communication.Connection.Rs232.Port.Replace("COM", "");
             // Tipo de cabezal
             string type_head_connection = "0";
             // Controlador del cabezal

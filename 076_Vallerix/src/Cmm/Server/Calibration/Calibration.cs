@@ -858,7 +858,7 @@ namespace Vallerix.Cmm.Server.Calibration
             {
                 rCMMFrame[i] = new CMMFrameWRP();
                 // Frame indices start at 1, so machine position i is passed as index i + 1.
-                rCMMFrame[i].Component0 = (int)(i + 1);
+                rCMMFrame[i].Component0 = i + 1;
                 rCMMFrame[i].Component1 = md.cmmPoints[i].X;
                 rCMMFrame[i].Component2 = md.cmmPoints[i].Y;
                 rCMMFrame[i].Component3 = md.cmmPoints[i].Z;
@@ -1412,7 +1412,7 @@ namespace Vallerix.Cmm.Server.Calibration
                 for (int i = 0; i < md.cmmPoints.Length; i++)
                 {
                     rCMMFrame[i] = new CMMFrameWRP();
-                    rCMMFrame[i].Component0 = (int)(i + 1);
+                    rCMMFrame[i].Component0 = i + 1;
                     rCMMFrame[i].Component1 = md.cmmPoints[i].X;
                     rCMMFrame[i].Component2 = md.cmmPoints[i].Y;
                     rCMMFrame[i].Component3 = md.cmmPoints[i].Z;

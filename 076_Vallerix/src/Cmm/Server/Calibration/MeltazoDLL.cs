@@ -69,12 +69,12 @@ namespace Vallerix.Cmm.Server.Calibration
 
                 for(int i = 0; i < points.Count; i++)
                 {
-                    array.SetValue(points[i].Direction.i, (int)0, i);
-                    array.SetValue(points[i].Direction.j, (int)1, i);
-                    array.SetValue(points[i].Direction.k, (int)2, i);
-                    array.SetValue(points[i].Location.x, (int)3, i);
-                    array.SetValue(points[i].Location.y, (int)4, i);
-                    array.SetValue(points[i].Location.z, (int)5, i);
+                    array.SetValue(points[i].Direction.i, 0, i);
+                    array.SetValue(points[i].Direction.j, 1, i);
+                    array.SetValue(points[i].Direction.k, 2, i);
+                    array.SetValue(points[i].Location.x, 3, i);
+                    array.SetValue(points[i].Location.y, 4, i);
+                    array.SetValue(points[i].Location.z, 5, i);
                 }
 
                 //Do the Optimization

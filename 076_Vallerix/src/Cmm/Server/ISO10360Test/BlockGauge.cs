@@ -122,7 +122,7 @@ namespace Vallerix.Cmm.Server.ISO10360Test
         {
             // Returns a copy of the gauge's Z axis, so changing the result cannot alter
             // CoordinateSystem.
-            return (Vector3d)CoordinateSystem.Zaxis.Copy();
+            return CoordinateSystem.Zaxis.Copy();
         }
 
         /// <summary>
