@@ -84,9 +84,9 @@ namespace ClassMT
 
             if (PRIRONOR != null)
             {
-                MessageAnswer TangramOUT = (MessageAnswer)retValue; 
+                MessageAnswer TangramOUT = retValue; 
                 PRIRONOR.Raise_OnMessage(messageID, prompt, title, buttons, icon, out TangramOUT, out handled);
-                retValue = (Tangram.MessageAnswer)TangramOUT;
+                retValue = TangramOUT;
             }        
         }
          
