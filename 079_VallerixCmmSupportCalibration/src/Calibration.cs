@@ -1448,7 +1448,7 @@ namespace Vallerix.Cmm.Support.Calibration
 
         private void AbortCalibration()
         {
-            RETURN_CODE ret = (RETURN_CODE)CmcServer.i_Abort();
+            RETURN_CODE ret = CmcServer.i_Abort();
             if (ret != RETURN_CODE.INF_NO_ERROR)
             {
                 ShowMessage("Failed to abort!");
@@ -1554,11 +1554,11 @@ namespace Vallerix.Cmm.Support.Calibration
                 // follows the selected type.
                 if (pl >= 1600 && pl < 1603 && TalkCmc.Controller.SendQueryInt("P1470") == 1)
                 {
-                    retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_GetDefaultMatrix(CMM_PROBE_TYPE.PROBE_TYPE_EAGLE_SCAN, ref pcDefault);
+                    retCode = CmcServer.i_GetDefaultMatrix(CMM_PROBE_TYPE.PROBE_TYPE_EAGLE_SCAN, ref pcDefault);
                 }
                 else
                 {
-                    retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_GetDefaultMatrix(_tool.ModuleType, ref pcDefault);
+                    retCode = CmcServer.i_GetDefaultMatrix(_tool.ModuleType, ref pcDefault);
                 }
 
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
@@ -1574,7 +1574,7 @@ namespace Vallerix.Cmm.Support.Calibration
                     this._alignment.B += 90;
 
                 pcRotated = Vallerix.Cmm.Server.Devices.Interface.tPolynomialCoefficients.Empty();
-                retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_TransformMatrix(_tool.ModuleType, pcDefault, _mount, _alignment, ref pcRotated);
+                retCode = CmcServer.i_TransformMatrix(_tool.ModuleType, pcDefault, _mount, _alignment, ref pcRotated);
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 {
                     ShowMessage("Failed to get rotated matrix! (" + retCode + ")");
@@ -1593,7 +1593,7 @@ namespace Vallerix.Cmm.Support.Calibration
             }
 
             Vallerix.Cmm.Server.Devices.Interface.tVector vector = new Vallerix.Cmm.Server.Devices.Interface.tVector();
-            retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_TransformVector(_tool.PrimaryDirection, _mount, _alignment, ref vector);
+            retCode = CmcServer.i_TransformVector(_tool.PrimaryDirection, _mount, _alignment, ref vector);
             if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
             {
                 ShowMessage("Failed to get rotated vector! (" + retCode + ")");
@@ -1612,7 +1612,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 this._tool.SecondaryDirection.K = 0;
 
                 vector = new Vallerix.Cmm.Server.Devices.Interface.tVector();
-                retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_TransformVector(_tool.SecondaryDirection, _mount, _alignment, ref vector);
+                retCode = CmcServer.i_TransformVector(_tool.SecondaryDirection, _mount, _alignment, ref vector);
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 {
                     ShowMessage("Failed to get rotated vector! (" + retCode + ")");
@@ -1676,15 +1676,15 @@ namespace Vallerix.Cmm.Support.Calibration
 
             // A failure of i_SetTool or i_AlignTool is only shown. i_Calibrate still runs
             // afterwards.
-            ret = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_SetTool(_tool);
+            ret = CmcServer.i_SetTool(_tool);
             if (ret != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 ShowMessage("Failed to set tool! (" + ret + ")");
 
-            ret = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_AlignTool(_alignment);
+            ret = CmcServer.i_AlignTool(_alignment);
             if (ret != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 ShowMessage("Failed to align tool! (" + ret + ")");
 
-            ret = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_Calibrate(_calib);
+            ret = CmcServer.i_Calibrate(_calib);
             if (ret != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
             {
                 ShowMessage("Calibrate failed! (" + ret + ")");
@@ -1824,7 +1824,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 pcDefault = Vallerix.Cmm.Server.Devices.Interface.tPolynomialCoefficients.Empty();
                 // Here the default matrix always follows the module type. The P781/P1470 choice
                 // made in Calibrate is not repeated.
-                retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_GetDefaultMatrix(_tool.ModuleType, ref pcDefault);
+                retCode = CmcServer.i_GetDefaultMatrix(_tool.ModuleType, ref pcDefault);
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 {
                     ShowMessage("Failed to get default matrix! (" + retCode + ")");
@@ -1840,7 +1840,7 @@ namespace Vallerix.Cmm.Support.Calibration
                     this._alignment.B += 90;
 
                 pcRotated = Vallerix.Cmm.Server.Devices.Interface.tPolynomialCoefficients.Empty();
-                retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_TransformMatrix(_tool.ModuleType, pcDefault, _mount, _alignment, ref pcRotated);
+                retCode = CmcServer.i_TransformMatrix(_tool.ModuleType, pcDefault, _mount, _alignment, ref pcRotated);
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 {
                     ShowMessage("Failed to get rotated matrix! (" + retCode + ")");
@@ -1872,7 +1872,7 @@ namespace Vallerix.Cmm.Support.Calibration
             }
 
             Vallerix.Cmm.Server.Devices.Interface.tVector vector = new Vallerix.Cmm.Server.Devices.Interface.tVector();
-            retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_TransformVector(_tool.PrimaryDirection, _mount, _alignment, ref vector);
+            retCode = CmcServer.i_TransformVector(_tool.PrimaryDirection, _mount, _alignment, ref vector);
             if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
             {
                 ShowMessage("Failed to get rotated vector! (" + retCode + ")");
@@ -1888,7 +1888,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 this._tool.SecondaryDirection.K = 0;
 
                 vector = new Vallerix.Cmm.Server.Devices.Interface.tVector();
-                retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_TransformVector(_tool.SecondaryDirection, _mount, _alignment, ref vector);
+                retCode = CmcServer.i_TransformVector(_tool.SecondaryDirection, _mount, _alignment, ref vector);
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 {
                     ShowMessage("Failed to get rotated vector! (" + retCode + ")");
@@ -1898,11 +1898,11 @@ namespace Vallerix.Cmm.Support.Calibration
                 this._tool.SecondaryDirection = vector;
             }
 
-            retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_SetTool(_tool);
+            retCode = CmcServer.i_SetTool(_tool);
             if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 ShowMessage("Failed to update tool!");
 
-            retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_AlignTool(_alignment);
+            retCode = CmcServer.i_AlignTool(_alignment);
             if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 ShowMessage("Failed to align tool! (" + retCode + ")");
             #endregion
@@ -1930,7 +1930,7 @@ namespace Vallerix.Cmm.Support.Calibration
             btnQualify.Enabled = false;
             btnValidate.Enabled = false;
 
-            retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_Qualify(_calib);
+            retCode = CmcServer.i_Qualify(_calib);
             if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
             {
                 ShowMessage("Qualify failed! (" + retCode + ")");
@@ -2072,7 +2072,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 this._tool.SecondaryDirection.K = 0;
 
                 Vallerix.Cmm.Server.Devices.Interface.tVector vector = new Vallerix.Cmm.Server.Devices.Interface.tVector();
-                retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_TransformVector(_tool.SecondaryDirection, _mount, _alignment, ref vector);
+                retCode = CmcServer.i_TransformVector(_tool.SecondaryDirection, _mount, _alignment, ref vector);
                 if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 {
                     ShowMessage("Failed to get rotated vector! (" + retCode + ")");
@@ -2083,11 +2083,11 @@ namespace Vallerix.Cmm.Support.Calibration
                 this._tool.SecondaryDirection = vector;
             }
 
-            retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_SetTool(_tool);
+            retCode = CmcServer.i_SetTool(_tool);
             if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 ShowMessage("Failed to update tool!");
 
-            retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_AlignTool(_alignment);
+            retCode = CmcServer.i_AlignTool(_alignment);
             if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
                 ShowMessage("Failed to align tool! (" + retCode + ")");
 
@@ -2097,7 +2097,7 @@ namespace Vallerix.Cmm.Support.Calibration
             btnCalibrate.Enabled = false;
             btnQualify.Enabled = false;
             btnValidate.Enabled = false;
-            retCode = (Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE)CmcServer.i_Qualify(_calib);
+            retCode = CmcServer.i_Qualify(_calib);
             if (retCode != Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE.INF_NO_ERROR)
             {
                 ShowMessage("Qualify failed! (" + retCode + ")");
