@@ -12,7 +12,7 @@ namespace ClassMT
     /// </summary>
     internal sealed class TangramEvents_SinkHelper : ITangramEvents
     {
-        private CMT PRIRONOR;
+        private CMT _cmt;
         private ExecStatus _ExecStatus;
 
         internal ExecStatus ExecStatus
@@ -23,7 +23,7 @@ namespace ClassMT
 
         public TangramEvents_SinkHelper(CMT locMT)
         {
-            PRIRONOR = locMT;
+            _cmt = locMT;
         }                
 
 
@@ -45,29 +45,29 @@ namespace ClassMT
             // instance is attached.
             _ExecStatus = ExecStatus.esEnded;
 
-            if (PRIRONOR != null)
+            if (_cmt != null)
             {
-                PRIRONOR.EndProgramError = errCode;
-                PRIRONOR.Raise_OnEndOfProgram(OkStatus, DBPath, inspectionID, errCode);
+                _cmt.EndProgramError = errCode;
+                _cmt.Raise_OnEndOfProgram(OkStatus, DBPath, inspectionID, errCode);
             }
         }
 
         void ITangramEvents.OnExecutionProgress(int Index, int Step, int StepCount)
         {
-            if (PRIRONOR != null)
-                PRIRONOR.Raise_OnExecutionProgress(Index, Step, StepCount);
+            if (_cmt != null)
+                _cmt.Raise_OnExecutionProgress(Index, Step, StepCount);
         }
 
         void ITangramEvents.OnExecutionStarted(string DBPath)
         {
             _ExecStatus = ExecStatus.esStarted;
 
-            if (PRIRONOR != null)
+            if (_cmt != null)
             {
                 // Clearing the stored error at start keeps a code from the previous run from being
                 // read while this run is in progress.
-                PRIRONOR.EndProgramError = 0;
-                PRIRONOR.Raise_OnExecutionStarted(DBPath);
+                _cmt.EndProgramError = 0;
+                _cmt.Raise_OnExecutionStarted(DBPath);
             }
         }
 
@@ -82,10 +82,10 @@ namespace ClassMT
             retValue = 0;
             handled = false;
 
-            if (PRIRONOR != null)
+            if (_cmt != null)
             {
                 MessageAnswer TangramOUT = retValue; 
-                PRIRONOR.Raise_OnMessage(messageID, prompt, title, buttons, icon, out TangramOUT, out handled);
+                _cmt.Raise_OnMessage(messageID, prompt, title, buttons, icon, out TangramOUT, out handled);
                 retValue = TangramOUT;
             }        
         }
