@@ -415,7 +415,7 @@ namespace Vallerix.Cmm.Server.Devices
                     {
                         this.cmcGetStatus(ref sts);
                         System.Threading.Thread.Sleep(PASSIVE_MODE_TIME_FACTOR);
-                        if (sw.ElapsedMilliseconds > 3000)
+                        if (sw.ElapsedMilliseconds > CHANGE_M949_TIMEOUT)
                         {
                             trace(true, "WPC_CMM.CmmSetMode", "timeout changing mode!");
                             return RETURN_CODE.CMM_TIMEOUT;

@@ -533,7 +533,7 @@ namespace Vallerix.Cmm.Server.Devices
             bool suc = false;
             sw.Start();
             tCmcStatus status = new tCmcStatus();
-            while ((sw.ElapsedMilliseconds < 3000) && (!suc))
+            while ((sw.ElapsedMilliseconds < CHANGE_M949_TIMEOUT) && (!suc))
             {
                 cmcGetStatus(ref status);
                 if (status.ModeNumber == mod)

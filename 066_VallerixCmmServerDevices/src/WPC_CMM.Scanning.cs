@@ -634,7 +634,7 @@ namespace Vallerix.Cmm.Server.Devices
             {
                 cmcGetStatus(ref wpcStatus);
                 Thread.Sleep(PASSIVE_MODE_TIME_FACTOR);
-                if (sw.ElapsedMilliseconds > 3000)
+                if (sw.ElapsedMilliseconds > CHANGE_M949_TIMEOUT)
                 {
                     trace(true, "WPC_SCAN.setScanMode", "timeout changing mode!");
                     return false;
