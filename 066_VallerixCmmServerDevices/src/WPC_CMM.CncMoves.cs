@@ -246,7 +246,7 @@ namespace Vallerix.Cmm.Server.Devices
             }
             else
             {
-                m_TimeFactor = m_cmmConf.connection == WPC_CONNECTION.CONN_RS232 ? 3 : 1;
+                m_TimeFactor = m_cmmConf.connection == WPC_CONNECTION.CONN_RS232 ? RS232_ADDITIONAL_TIME_FACTOR : 1;
             }
         }
 

@@ -72,7 +72,7 @@ namespace Vallerix.Cmm.Server.Devices
             // is 3 for CONN_RS232 and 1 otherwise.
             if (m_cmmConf.connection == WPC_CONNECTION.CONN_RS232)
             {
-                m_TimeFactor = 3;
+                m_TimeFactor = RS232_ADDITIONAL_TIME_FACTOR;
             }
             else
             {
