@@ -203,7 +203,7 @@ namespace Vallerix.Cmm.Server.Devices
             tCmcStatus status = new tCmcStatus();
             tCmcXtdStatus statusxtd = new tCmcXtdStatus();
             // Position is reported on every fourth pass only, as mod counts down 3, 2, 1, 0.
-            int mod = 3;
+            int mod = ACT_POS_RATE;
 
             // Every event this loop raises must be subscribed, because they are called without
             // further null checks.
@@ -331,7 +331,7 @@ namespace Vallerix.Cmm.Server.Devices
                         onPositionChanged(m_currPOS);
                     }
 
-                    mod = 3;
+                    mod = ACT_POS_RATE;
                 }
                 else
                     mod--;
