@@ -27,7 +27,7 @@ namespace Vallerix.Cmm.Server.Devices
         /// Abort reports a RETURN_CODE while the calibration hooks report CALIB_RETURN_CODE, so
         /// their results are not interchangeable.
         /// </summary>
-        public event Func<Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE> o_Abort { add { returnCodeHandler += value; } remove { returnCodeHandler -= value; } }
+        public event Func<Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE> o_Abort { add { abortHandler += value; } remove { abortHandler -= value; } }
 
         public event Vallerix.Cmm.Server.Calibration.d_TransformDeflection o_TransformDeflection { add { transformDeflection += value; } remove { transformDeflection -= value; } }
         public event Vallerix.Cmm.Server.Calibration.d_TransformPoints o_TransformPoints { add { transformPoints += value; } remove { transformPoints -= value; } }

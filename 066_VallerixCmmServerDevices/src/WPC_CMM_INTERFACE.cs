@@ -212,7 +212,7 @@ namespace Vallerix.Cmm.Server.Devices
 		
 		private System.Func<int, Vallerix.Cmm.Driver.Interface.v400.tProbePoint[], bool, Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE> calibPointsHandler;
 		
-		private System.Func<Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE> returnCodeHandler;
+		private System.Func<Vallerix.Cmm.Server.Devices.Interface.RETURN_CODE> abortHandler;
 		
 		private Vallerix.Cmm.Server.Calibration.d_TransformDeflection transformDeflection;
 		

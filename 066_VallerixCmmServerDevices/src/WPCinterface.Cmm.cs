@@ -401,7 +401,7 @@ namespace Vallerix.Cmm.Server.Devices
         private RETURN_CODE CmmAbortCalib()
         {
             #region Check setup
-            if (returnCodeHandler == null)
+            if (abortHandler == null)
             {
                 trace(true, "WPC_CMM.CmmAbortCalib", "problem in event setup!");
                 return RETURN_CODE.SERVER_ERROR;
@@ -428,7 +428,7 @@ namespace Vallerix.Cmm.Server.Devices
                 return RETURN_CODE.CMC_NOT_INITIALIZED;
             }
 
-            returnCodeHandler();
+            abortHandler();
 
             m_CalibInProgress = false;
             m_currCalibSTS = CMM_CALIB_STATUS.CMM_CALIB_STS_ABORTED;
