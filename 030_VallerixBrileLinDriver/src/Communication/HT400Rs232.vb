@@ -325,7 +325,7 @@ Namespace Communication
             CommEventEnabled = True
 
             ' The configured ReadTimeout is used as the quiet time for draining stale input.
-            Return _OnSend(command, Nothing, CType(pConfiguration, Vallerix.Cmm.Server.Interface.Properties.Base.Rs232.Rs232).ReadTimeout)
+            Return _OnSend(command, Nothing, pConfiguration.ReadTimeout)
         End Function
 
         Protected Overrides Function OnSend(ByVal command As String, ByRef response As String) As Boolean
@@ -333,7 +333,7 @@ Namespace Communication
             ' _qbuffer.
             CommEventEnabled = False
 
-            Dim returnValue = _OnSend(command, response, CType(pConfiguration, Vallerix.Cmm.Server.Interface.Properties.Base.Rs232.Rs232).ReadTimeout)
+            Dim returnValue = _OnSend(command, response, pConfiguration.ReadTimeout)
 
             CommEventEnabled = True
 

@@ -184,7 +184,7 @@ Friend Class PH10Ethernet
             If (Me.client.IsConnected) Then Me.Close()
 
             ' connect
-            Me.client.Start(CType(pConfiguration, Vallerix.Cmm.Server.Interface.Properties.Base.Ethernet.Ethernet).IP, CType(pConfiguration, Vallerix.Cmm.Server.Interface.Properties.Base.Ethernet.Ethernet).Port)
+            Me.client.Start(pConfiguration.IP, pConfiguration.Port)
 
 
             'comm stop control
