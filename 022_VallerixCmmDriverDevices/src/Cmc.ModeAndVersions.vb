@@ -633,15 +633,15 @@ Partial Public Class Cmc
                         ' bits 11 to 15, hour in bits 6 to 10, and minute in bits 0 to 5. For
                         ' example, val 1186053 = (1<<20)+(2<<16)+(3<<11)+(4<<6)+5 gives "0001.0203
                         ' 04:05".
-                        year = CType((val >> 20), Integer)
-                        val = val - CType((year << 20), Integer)
-                        month = CType((val >> 16), Integer)
-                        val = val - CType((month << 16), Integer)
-                        day = CType((val >> 11), Integer)
-                        val = val - CType((day << 11), Integer)
-                        hour = CType((val >> 6), Integer)
-                        val = val - CType((hour << 6), Integer)
-                        minute = CType(val, Integer)
+                        year = val >> 20
+                        val = val - (year << 20)
+                        month = val >> 16
+                        val = val - (month << 16)
+                        day = val >> 11
+                        val = val - (day << 11)
+                        hour = val >> 6
+                        val = val - (hour << 6)
+                        minute = val
                         cmd = year.ToString("0000") + "." + month.ToString("00") + day.ToString("00") + " " + hour.ToString("00") + ":" + minute.ToString("00")
                     End If
                 Else
@@ -704,15 +704,15 @@ Partial Public Class Cmc
                     ' 16 to 19, day in bits 11 to 15, hour in bits 6 to 10, and minute in bits 0
                     ' to 5.
                     If val > 0 Then
-                        year = CType((val >> 20), Integer)
-                        val = val - CType((year << 20), Integer)
-                        month = CType((val >> 16), Integer)
-                        val = val - CType((month << 16), Integer)
-                        day = CType((val >> 11), Integer)
-                        val = val - CType((day << 11), Integer)
-                        hour = CType((val >> 6), Integer)
-                        val = val - CType((hour << 6), Integer)
-                        minute = CType(val, Integer)
+                        year = val >> 20
+                        val = val - (year << 20)
+                        month = val >> 16
+                        val = val - (month << 16)
+                        day = val >> 11
+                        val = val - (day << 11)
+                        hour = val >> 6
+                        val = val - (hour << 6)
+                        minute = val
                         cmd = year.ToString("0000") + "." + month.ToString("00") + day.ToString("00") + " " + hour.ToString("00") + ":" + minute.ToString("00")
                     End If
                 Else
