@@ -363,7 +363,7 @@ Partial Public Class Cmc
             Dim dummy As Double
             Dim val As Boolean
             If ctx_updateforced Then
-                If Controller.CpuType >= 3 Then
+                If Controller.CpuType >= PmacTypes.TURBO1 Then
                     dummy = Controller.SendQuery("M1044")
                     ' This test is inverted: M1044=1 means the board is absent. Controllers with
                     ' CpuType below 3 always report no board.
@@ -389,7 +389,7 @@ Partial Public Class Cmc
             Dim dummy As Double
             Dim val As Boolean
             If ctx_updateforced Then
-                If Controller.CpuType >= 3 Then
+                If Controller.CpuType >= PmacTypes.TURBO1 Then
                     ' Any nonzero P1770 counts as fitted.
                     dummy = Controller.SendQuery("P1770")
                     If dummy = 0 Then
@@ -415,7 +415,7 @@ Partial Public Class Cmc
             Dim dummy As Double
             Dim val As Boolean
             If ctx_updateforced Then
-                If Controller.CpuType >= 3 Then
+                If Controller.CpuType >= PmacTypes.TURBO1 Then
                     dummy = Controller.SendQuery("P1772")
                     If dummy = 0 Then
                         val = False
@@ -440,7 +440,7 @@ Partial Public Class Cmc
             Dim dummy As Double
             Dim val As Boolean
             If ctx_updateforced Then
-                If Controller.CpuType >= 3 Then
+                If Controller.CpuType >= PmacTypes.TURBO1 Then
                     dummy = Controller.SendQuery("P1201")
                     If dummy = 0 Then
                         val = False
@@ -534,7 +534,7 @@ Partial Public Class Cmc
             Dim cmd As Double
             If ctx_updateforced Then
                 ' The Svn number exists only on CpuType 6. Other CPUs report 0.
-                If Controller.CpuType = 6 Then
+                If Controller.CpuType = PmacTypes.PPMAC Then
                     cmd = Controller.SendQuery("M1990")
                 Else
                     cmd = 0
@@ -557,12 +557,12 @@ Partial Public Class Cmc
             If ctx_updateforced Then
                 ' CpuType 6 reads the version from I/O space with a minor part of 0. CpuType 3 to
                 ' 5 reads it from memory. Older CPUs report 0.0.
-                If Controller.CpuType = 6 Then
+                If Controller.CpuType = PmacTypes.PPMAC Then
                     g = Controller.SendQuery("u.io:$E00028.0.16")
                     k = 0
                     cmd = New NiosVersion(g, k)
                 Else
-                    If Controller.CpuType >= 3 Then
+                    If Controller.CpuType >= PmacTypes.TURBO1 Then
                         cmd = New NiosVersion(Controller.SendQuery("RX:$060FF1"), 0)
                     Else
                         cmd = New NiosVersion(0, 0)
@@ -587,7 +587,7 @@ Partial Public Class Cmc
             Dim k As Double
             If ctx_updateforced Then
                 ' The application version exists only on CpuType 6. Other CPUs report 0.0.
-                If Controller.CpuType = 6 Then
+                If Controller.CpuType = PmacTypes.PPMAC Then
                     g = Controller.SendQuery("M1995")
                     k = Controller.SendQuery("M1997")
                     cmd = New NiosVersion(g, k)
@@ -612,9 +612,9 @@ Partial Public Class Cmc
             Dim cmd As String
             If ctx_updateforced Then
                 ' CpuType 6 has no NIOS compile date here, so the result is "".
-                If Controller.CpuType = 6 Then
+                If Controller.CpuType = PmacTypes.PPMAC Then
                     combo = 0
-                ElseIf Controller.CpuType >= 3 Then
+                ElseIf Controller.CpuType >= PmacTypes.TURBO1 Then
                     combo = Controller.SendQuery("RL:$0600D1")
                 Else
                     combo = 0
@@ -665,7 +665,7 @@ Partial Public Class Cmc
             Dim g As Double
             Dim k As Double
             If ctx_updateforced Then
-                If Controller.CpuType = 6 Then
+                If Controller.CpuType = PmacTypes.PPMAC Then
                     g = Controller.SendQuery("u.io:$E00000.0.32")
                     k = Controller.SendQuery("u.io:$E00008.0.32")
                     cmd = New FpgaVersion(g, k)
@@ -690,7 +690,7 @@ Partial Public Class Cmc
             If ctx_updateforced Then
                 ' Only CpuType 6 reports an FPGA version and compile date. Other CPUs give zeros
                 ' and "".
-                If Controller.CpuType = 6 Then
+                If Controller.CpuType = PmacTypes.PPMAC Then
                     combo = Controller.SendQuery("u.io:$E00004.0.32")
                 Else
                     combo = 0
@@ -734,12 +734,12 @@ Partial Public Class Cmc
         ' version of 0 is reported as "None".
         If SoftwareVersion = 0 Then
             Return "None"
-        ElseIf Controller.CpuType = 6 Then
+        ElseIf Controller.CpuType = PmacTypes.PPMAC Then
             ' Invariant culture keeps "." as the decimal separator. Only CpuType 6 includes the
             ' Svn number in parentheses, and CpuType 3 and above show seven decimals instead of
             ' four.
             Return String.Format(NumberFormatInfo.InvariantInfo, "V {0:F7} ({2}) {1:F4} {3}", SoftwareVersion, SoftwareDate, SoftwareSvn, System.Enum.GetName(GetType(AppTypes), SoftwareApp))
-        ElseIf Controller.CpuType >= 3 Then
+        ElseIf Controller.CpuType >= PmacTypes.TURBO1 Then
             Return String.Format(NumberFormatInfo.InvariantInfo, "V {0:F7} {1:F4} {2}", SoftwareVersion, SoftwareDate, System.Enum.GetName(GetType(AppTypes), SoftwareApp))
         Else
             Return String.Format(NumberFormatInfo.InvariantInfo, "V {0:F4} {1:F4} {2}", SoftwareVersion, SoftwareDate, System.Enum.GetName(GetType(AppTypes), SoftwareApp))

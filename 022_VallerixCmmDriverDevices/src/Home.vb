@@ -120,12 +120,12 @@ Public Class Home
         Get
             ' Below CpuType 3 the variable is not read: the getter returns 0, the default of
             ' its type, and the setter does nothing.
-            If _controller.CpuType >= 3 Then
+            If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 Return CShort(SendQueryInt("P2012"))
             End If
         End Get
         Set(ByVal value As Short)
-            If _controller.CpuType >= 3 Then
+            If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 SendAssignment("P2012", CInt(value))
             End If
         End Set
@@ -274,12 +274,12 @@ end0:           Return ReturnValue
         Get
             ' Same CpuType 3 gate as Z2HomeDirection. Older controllers read 0 and ignore
             ' writes for the Z2 and R moves and offsets.
-            If _controller.CpuType >= 3 Then
+            If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 Return SendQueryInt("P2013")
             End If
         End Get
         Set(ByVal value As Double)
-            If _controller.CpuType >= 3 Then
+            If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 SendAssignment("P2013", value)
             End If
         End Set
@@ -291,12 +291,12 @@ end0:           Return ReturnValue
     ''' <remarks></remarks>
     Public Property PostMoveR() As Double
         Get
-            If _controller.CpuType >= 3 Then
+            If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 Return SendQueryInt("P2001")
             End If
         End Get
         Set(ByVal value As Double)
-            If _controller.CpuType >= 3 Then
+            If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 SendAssignment("P2001", value)
             End If
         End Set
@@ -352,12 +352,12 @@ end0:           Return ReturnValue
     ''' <remarks></remarks>
     Public Property OffsetZ2() As Double
         Get
-            If _controller.CpuType >= 3 Then
+            If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 Return SendQueryInt("P2011")
             End If
         End Get
         Set(ByVal value As Double)
-            If _controller.CpuType >= 3 Then
+            If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 SendAssignment("P2011", value)
             End If
         End Set
@@ -369,12 +369,12 @@ end0:           Return ReturnValue
     ''' <remarks></remarks>
     Public Property OffsetR() As Double
         Get
-            If _controller.CpuType >= 3 Then
+            If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 Return SendQueryInt("P2000")
             End If
         End Get
         Set(ByVal value As Double)
-            If _controller.CpuType >= 3 Then
+            If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 SendAssignment("P2000", value)
             End If
         End Set

@@ -593,37 +593,37 @@ Public Class Scan : Inherits CmcHelper
         Get
             ' When CpuType is below 3, Q2151 is never queried and 0 is returned. The setter
             ' also does nothing in that case.
-            If Controller.CpuType >= 3 Then
+            If Controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 Return SendQuery("Q2151")
             Else : Return 0
             End If
         End Get
         Set(ByVal value As Double)
-            If Controller.CpuType >= 3 Then SendAssignment("Q2151", value)
+            If Controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then SendAssignment("Q2151", value)
         End Set
     End Property
     Public Property Ks2() As Double
         Get
-            If Controller.CpuType >= 3 Then
+            If Controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 ' Same CpuType rule as Kp2: returns 0 and ignores writes below 3.
                 Return SendQuery("Q2152")
             Else : Return 0
             End If
         End Get
         Set(ByVal value As Double)
-            If Controller.CpuType >= 3 Then SendAssignment("Q2152", value)
+            If Controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then SendAssignment("Q2152", value)
         End Set
     End Property
     Public Property Kd2() As Double
         Get
-            If Controller.CpuType >= 3 Then
+            If Controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
                 ' Same CpuType rule as Kp2: returns 0 and ignores writes below 3.
                 Return SendQuery("Q2153")
             Else : Return 0
             End If
         End Get
         Set(ByVal value As Double)
-            If Controller.CpuType >= 3 Then SendAssignment("Q2153", value)
+            If Controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then SendAssignment("Q2153", value)
         End Set
     End Property
 
