@@ -41,7 +41,7 @@ Public Class MemoryMap
         Get
             If _controller.CpuType = PmacTypes.PPMAC Then
                 Return PmacPowerMotorRegisters
-            ElseIf _controller.CpuType > 2 Then
+            ElseIf _controller.CpuType > PmacTypes.PMACUL Then
                 Return PmacTurboMotorRegisters
             Else
                 ' Every CpuType of 2 or lower ends up here, zero and negative values included.
@@ -160,7 +160,7 @@ Public Class MemoryMap
             adr.AddressType = PmacAddressTypes.L
             ' Only reached for non-PPMAC CPUs; the boundary must match the split in
             ' MotorRegisters.
-            If (_controller.CpuType > 2) Then
+            If (_controller.CpuType > PmacTypes.PMACUL) Then
                 adr.Address = 24576 + number
             Else
                 adr.Address = 4096 + number
@@ -180,7 +180,7 @@ Public Class MemoryMap
             Dim adr As New MemoryPmacAddress
 
             adr.AddressType = PmacAddressTypes.Y
-            If (_controller.CpuType > 2) Then
+            If (_controller.CpuType > PmacTypes.PMACUL) Then
                 adr.Address = 16384 + number
             Else
                 adr.Address = 48128 + number
@@ -203,7 +203,7 @@ Public Class MemoryMap
             Dim adr As New MemoryPmacAddress
 
             adr.AddressType = PmacAddressTypes.L
-            If (_controller.CpuType > 2) Then
+            If (_controller.CpuType > PmacTypes.PMACUL) Then
                 ' &H8000 is 32768; the other bases in this class are written in decimal.
                 adr.Address = &H8000 + number
             Else
