@@ -475,7 +475,7 @@ Partial Public Class Cmc
       Connect = Me.Controller.Communication.Device.Open
       ' Device type 0 leaves _gecActive unchanged. Otherwise it is true only when CAAStatus
       ' returns 0.
-      If Me.Controller.Communication.Device.Type <> 0 Then
+      If Me.Controller.Communication.Device.Type <> BrileLin.Driver.Communication.DeviceTypes.SerialPort Then
         _gecActive = (Me.Controller.Communication.Device.CAAStatus() = 0)
       End If
     Catch exGec As BrileLin.Driver.Communication.Exception
