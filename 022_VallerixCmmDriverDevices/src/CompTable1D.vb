@@ -68,11 +68,11 @@ Public Class CompTable1D
         Dim pmacres As Double = 16.0 'acc. to Manual for pmac1
 
         Corrections = New List(Of Integer)()
-        Dim temp1 As Integer
+        Dim positiveSideIndex As Integer
         ' Grid points above zero come first. The last sample, at endCoord, is handled below
         ' because it may lie off the grid.
-        For temp1 = som_neg + 1 To corr.Count - 2
-            Corrections.Add(CInt(System.Math.Round(((corr(temp1) - table_zero_Sinc) / scaleResSource * pmacres), 0)))
+        For positiveSideIndex = som_neg + 1 To corr.Count - 2
+            Corrections.Add(CInt(System.Math.Round(((corr(positiveSideIndex) - table_zero_Sinc) / scaleResSource * pmacres), 0)))
         Next
 
         ' endCoord off the grid: the slope between the last grid point and endCoord is
