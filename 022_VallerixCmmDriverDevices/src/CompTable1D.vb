@@ -101,13 +101,13 @@ Public Class CompTable1D
             Corrections.Add(CInt(System.Math.Round(((corr(0) - table_zero_Sinc) / scaleResSource * pmacres), 0)))
         End If
 
-        Dim temp4000 As Integer
+        Dim negativeSideIndex As Integer
         ' The negative side follows in ascending order and ends with the zero sample. The
         ' table therefore starts one step above zero and wraps round. With a nonzero endCoord
         ' it holds corr.Count entries, and dimension must match that count for ToPMACFormat to
         ' accept it.
-        For temp4000 = 1 To som_neg
-            Corrections.Add(CInt(System.Math.Round(((corr(temp4000) - table_zero_Sinc) / scaleResSource * pmacres), 0)))
+        For negativeSideIndex = 1 To som_neg
+            Corrections.Add(CInt(System.Math.Round(((corr(negativeSideIndex) - table_zero_Sinc) / scaleResSource * pmacres), 0)))
         Next
 
     End Sub
