@@ -32,11 +32,10 @@ Namespace IO
             Dim curPin As Pin
 
             ' menu tab
-            Dim menutab1 As Plug = New Plug
             ' The plug is filled through IPlug. menutab is pointed at a new Plug at the start
             ' of each connector block, so pins added afterwards never land in the previous
             ' connector.
-            Dim menutab As IPlug = CType(menutab1, IPlug)
+            Dim menutab As IPlug = New Plug
             menutab.Name = "Optional X51"
             menutab.Key = "X51"
             ' Each plug needs its own new Pins collection before the first pin is added; it
@@ -115,8 +114,7 @@ Namespace IO
             i.PlugCollection.Add(menutab.Name, menutab)
 
             ' menu tab
-            Dim menutab2 As Plug = New Plug
-            menutab = CType(menutab2, IPlug)
+            menutab = New Plug
             menutab.Name = "Optional"
             menutab.Key = "O"
             menutab.PinsCollection = New Pins
@@ -360,8 +358,7 @@ Namespace IO
             i.PlugCollection.Add(menutab.Name, menutab)
 
             ' menu tab
-            Dim menutab6 As Plug = New Plug
-            menutab = CType(menutab6, IPlug)
+            menutab = New Plug
             ' On the Emergency plug, the axis limit contacts read M841, M842 and M843 for X, Y
             ' and Z, on pins 4, 17 and 5. Every input here has InvertSwVariable set to Nothing
             ' and ValueHwLowLevel set to 1.
@@ -501,8 +498,7 @@ Namespace IO
             ' menu tab
             i.PlugCollection.Add(menutab.Name, menutab)
             ' menu tab
-            Dim menutab7 As Plug = New Plug
-            menutab = CType(menutab7, IPlug)
+            menutab = New Plug
             menutab.Name = "Joystick"
             menutab.Key = "J"
             menutab.PinsCollection = New Pins
@@ -600,8 +596,7 @@ Namespace IO
             ' menu tab
             i.PlugCollection.Add(menutab.Name, menutab)
             ' menu tab
-            Dim menutab3E1 As Plug = New Plug
-            menutab = CType(menutab3E1, IPlug)
+            menutab = New Plug
             menutab.Name = "EXE 1"
             menutab.Key = "E1"
             menutab.PinsCollection = New Pins
@@ -699,8 +694,7 @@ Namespace IO
             ' menu tab
             i.PlugCollection.Add(menutab.Name, menutab)
             ' menu tab
-            Dim menutab3 As Plug = New Plug
-            menutab = CType(menutab3, IPlug)
+            menutab = New Plug
             menutab.Name = "EXE 2"
             menutab.Key = "E2"
             menutab.PinsCollection = New Pins
@@ -789,8 +783,7 @@ Namespace IO
             ' menu tab
             i.PlugCollection.Add(menutab.Name, menutab)
             ' menu tab
-            Dim menutab3E3 As Plug = New Plug
-            menutab = CType(menutab3E3, IPlug)
+            menutab = New Plug
             menutab.Name = "EXE 3"
             menutab.Key = "E3"
             menutab.PinsCollection = New Pins
@@ -883,8 +876,7 @@ Namespace IO
             ' menu tab
             i.PlugCollection.Add(menutab.Name, menutab)
             ' menu tab
-            Dim menutab4 As Plug = New Plug
-            menutab = CType(menutab4, IPlug)
+            menutab = New Plug
             menutab.Name = "EXE 4"
             menutab.Key = "E4"
             menutab.PinsCollection = New Pins
@@ -982,8 +974,7 @@ Namespace IO
             ' be worked out from the channel number and have to be written out as they are.
             If swapp = Services.AppTypes.Main Then
                 ' menu tab
-                Dim menutab4E5 As Plug = New Plug
-                menutab = CType(menutab4E5, IPlug)
+                menutab = New Plug
                 menutab.Name = "EXE 5"
                 menutab.Key = "E5"
                 menutab.PinsCollection = New Pins
@@ -1080,8 +1071,7 @@ Namespace IO
             End If
 
             ' menu tab
-            Dim menutab9998 As Plug = New Plug
-            menutab = CType(menutab9998, IPlug)
+            menutab = New Plug
             ' On the 8 IN / 8 OUT plug, inputs In 1 to In 8 sit on pins 1, 2, 4, 5, 7, 8, 10
             ' and 11 and read M138 to M145. Outputs Out 1 to Out 8 sit on pins 14 to 18, 20,
             ' 21 and 23 and use M130 to M137. In n reads M(137+n) and Out n uses M(129+n), so
@@ -1369,8 +1359,7 @@ Namespace IO
             ' menu tab
             i.PlugCollection.Add(menutab.Name, menutab)
             ' pics //////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////////
-            Dim menutab6b As Plug = New Plug
-            menutab = CType(menutab6b, IPlug)
+            menutab = New Plug
             ' Most PICS entries are outputs with separate hardware and software addresses. For
             ' EMERG, PPOFF, ERROR and HALT the software address is the hardware address plus
             ' 8, so M988 pairs with M996 and M984 with M992. PDAMP (M985 with M915) and LED
