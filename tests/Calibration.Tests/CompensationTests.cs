@@ -20,7 +20,7 @@ namespace Calibration.Tests
       // Standard air has a refractive index of about 1.000271 for a HeNe laser.
       double n = HeNeVacuumUm / edlen.NtpLambda;
       Assert.InRange(n, 1.000270, 1.000272);
-      Assert.Equal(edlen.NtpLambda, edlen.Calculate2(20, 101325, Edlen.GetPartialPressureOfWaterVapor(50, 20)), 12);
+      Assert.Equal(edlen.NtpLambda, edlen.CalculateFromPartialPressure(20, 101325, Edlen.GetPartialPressureOfWaterVapor(50, 20)), 12);
       // Higher pressure makes the air denser and the wavelength shorter; warmer air the reverse.
       Assert.True(edlen.Calculate(20, 102325, 50) < edlen.NtpLambda);
       Assert.True(edlen.Calculate(25, 101325, 50) > edlen.NtpLambda);

@@ -42,7 +42,7 @@ namespace Meltazo.Calibration.Compensation
 			// micrometres; zero gives infinity.
 			m_kdSqSigma = 1.0 / (vacuumWavelengthInUm * vacuumWavelengthInUm);
 			// Dispersion term evaluated once per wavelength; it depends only on the wavelength, so
-			// Calculate2 reuses it for every air condition.
+			// CalculateFromPartialPressure reuses it for every air condition.
 			m_kdNS = 8342.54 + 2406147.0 / (130.0 - m_kdSqSigma) + 15998.0 / (38.9 - m_kdSqSigma);
 			// Scaled by 1e-8 so it becomes the refractivity (n - 1) of standard dry air.
 			m_kdNS = m_kdNS / 100000000.0;
@@ -132,7 +132,7 @@ namespace Meltazo.Calibration.Compensation
 		public double Calculate(double airTemp, double pressure, double humidity)
 		{
 			double dPpwv = GetPartialPressureOfWaterVapor(humidity, airTemp);
-			return Calculate2(airTemp, pressure, dPpwv);
+			return CalculateFromPartialPressure(airTemp, pressure, dPpwv);
 		}
 
 		/// <summary>
@@ -142,7 +142,7 @@ namespace Meltazo.Calibration.Compensation
 		/// <param name="pressure">Atmospheric pressure in Pascals.</param>
 		/// <param name="partialPressureWaterVapor"> The partial pressure of water vapor in Pascals</param>
 		/// <returns>The calculated wavelength</returns>
-		public double Calculate2(double airTemp, double pressure, double partialPressureWaterVapor)
+		public double CalculateFromPartialPressure(double airTemp, double pressure, double partialPressureWaterVapor)
 		{
 
 			// Temperature correction of the dry air density term; pressure is in pascals and

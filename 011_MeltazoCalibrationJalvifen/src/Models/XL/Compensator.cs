@@ -20,7 +20,7 @@ namespace Meltazo.Calibration.Jalvifen.Models.XL
         public void UpdateAirCompensation(double airTemperature, double airPressure, double partialPressureOfWaterVapor)
         {
             var compensator = new Edlen(VacuumWavelength);
-            double lambda = compensator.Calculate2( airTemperature, airPressure,partialPressureOfWaterVapor);
+            double lambda = compensator.CalculateFromPartialPressure( airTemperature, airPressure,partialPressureOfWaterVapor);
             // A NaN result leaves the previous Lambda in place.
             if (!double.IsNaN(lambda))
             {

@@ -314,9 +314,9 @@ namespace Meltazo.Calibration.Jalvifen.Models.XM60
 			Edlen edlenA = new Edlen( m_xm60.VacuumWavelengths[0] * 1e6 );
 			Edlen edlenB = new Edlen( m_xm60.VacuumWavelengths[1] * 1e6 );
 			Edlen edlenC = new Edlen( m_xm60.VacuumWavelengths[2] * 1e6 );
-			double lambdaA = edlenA.Calculate2( effectiveAirTemperature, effectiveAirPressure, effectivePartialPressure );
-			double lambdaB = edlenB.Calculate2( effectiveAirTemperature, effectiveAirPressure, effectivePartialPressure );
-			double lambdaC = edlenC.Calculate2( effectiveAirTemperature, effectiveAirPressure, effectivePartialPressure );
+			double lambdaA = edlenA.CalculateFromPartialPressure( effectiveAirTemperature, effectiveAirPressure, effectivePartialPressure );
+			double lambdaB = edlenB.CalculateFromPartialPressure( effectiveAirTemperature, effectiveAirPressure, effectivePartialPressure );
+			double lambdaC = edlenC.CalculateFromPartialPressure( effectiveAirTemperature, effectiveAirPressure, effectivePartialPressure );
 
 			m_xm60.Lambdas = new XM60Lambdas
 			{

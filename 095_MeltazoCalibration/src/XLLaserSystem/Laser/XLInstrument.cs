@@ -298,7 +298,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
             }
 
             // calculate the wavelength based on the current environment conditions
-            double lambda = m_edlen.Calculate2(
+            double lambda = m_edlen.CalculateFromPartialPressure(
                             record.AirTemperature.ValueOf,
                             record.AirPressure.ValueOf,
                             record.PartialPressureOfWaterVapor.ValueOf);
