@@ -11,29 +11,29 @@ namespace Vallerix.Cmm.Server.Devices.Interface
 	/// Sends a raw command string to the controller; the reply comes back through the ref string,
 	/// so the caller passes in a string variable to receive it.
 	/// </summary>
-	public delegate tResponse d_Cmc_Controller_Send(string item1, ref string item2);
-	public delegate tResponse d_Cmc_EnumAllProp(string item1, ref tProperty[] item2);
-	public delegate tResponse d_Cmc_EnumProp(string item1, ref tProperty[] item2);
+	public delegate tResponse d_Cmc_Controller_Send(string command, ref string response);
+	public delegate tResponse d_Cmc_EnumAllProp(string name, ref tProperty[] props);
+	public delegate tResponse d_Cmc_EnumProp(string name, ref tProperty[] props);
 	/// <summary>
 	/// Caller supplies the array; count is ref so that the number of points actually delivered can
 	/// differ from the array length.
 	/// </summary>
 	public delegate tResponse d_Cmc_GetProbePoints(ref tProbePoint[] pts, ref int count);
-	public delegate tResponse d_Cmc_GetProp(string item1, ref string item2);
-	public delegate tResponse d_Cmc_GetStatus(ref tCmcStatus item1);
-	public delegate tResponse d_Cmc_GetXtdStatus(ref tCmcStatus item1, ref tCmcXtdStatus item2);
+	public delegate tResponse d_Cmc_GetProp(string name, ref string value);
+	public delegate tResponse d_Cmc_GetStatus(ref tCmcStatus status);
+	public delegate tResponse d_Cmc_GetXtdStatus(ref tCmcStatus status, ref tCmcXtdStatus statusxtd);
 	/// <summary>
 	/// The max values bound what may be written into pps; numLines and numPoints report what was
 	/// filled, and fifoCount reports the queue depth.
 	/// </summary>
 	public delegate tResponse d_Cmc_OpticalGetProbePoints(ref tLineScanPoint[] pps, int maxNumLines, ref int numLines, int MaxNumPoints, ref int numPoints, ref int fifoCount);
-	public delegate tResponse d_Cmc_OpticalGetStatus(ref tLineScanStatus iem1);
-	public delegate tResponse d_Cmc_ProbeHead_Send(string item1, ref string item2);
-	public delegate tResponse d_Cmc_Probe_GetActualDeflection(ref tDeflection item1);
-	public delegate tResponse d_Cmc_Probe_GetCalibrationMatrix(ref tMatrix item1);
-	public delegate tResponse d_Cmc_Probe_GetDesiredDeflection(ref double item1);
-	public delegate tResponse d_Cmc_Probe_GetMaximumDeflection(ref tDeflection item1);
-	public delegate tResponse d_Cmc_Probe_GetZeroDeflectionOffset(ref tDeflection item1);
+	public delegate tResponse d_Cmc_OpticalGetStatus(ref tLineScanStatus status);
+	public delegate tResponse d_Cmc_ProbeHead_Send(string command, ref string response);
+	public delegate tResponse d_Cmc_Probe_GetActualDeflection(ref tDeflection deflection);
+	public delegate tResponse d_Cmc_Probe_GetCalibrationMatrix(ref tMatrix matrix);
+	public delegate tResponse d_Cmc_Probe_GetDesiredDeflection(ref double deflection);
+	public delegate tResponse d_Cmc_Probe_GetMaximumDeflection(ref tDeflection deflection);
+	public delegate tResponse d_Cmc_Probe_GetZeroDeflectionOffset(ref tDeflection offset);
 	/// <summary>
 	/// The array and count are both passed by ref, so count can come back different from the value
 	/// that went in.
