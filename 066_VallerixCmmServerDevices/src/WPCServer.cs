@@ -321,34 +321,34 @@ namespace Vallerix.Cmm.Server.Devices
             return m_CalibrationServer.i_SetTool(arg);
         }
         /// <summary>
-        /// item1 must not be null, because its Length is logged.
+        /// uncompensatedPoints must not be null, because its Length is logged.
         /// </summary>
-        private CALIB_RETURN_CODE m_CalibrationServer_i_TransformPoints(Driver.Interface.v400.tProbePoint[] item1, ref Driver.Interface.v400.tProbePoint[] item2)
+        private CALIB_RETURN_CODE m_CalibrationServer_i_TransformPoints(Driver.Interface.v400.tProbePoint[] uncompensatedPoints, ref Driver.Interface.v400.tProbePoint[] compensatedPoints)
         {
-            trace(true, "WPCServer.i_TransformPoints", "COUNT=" + item1.Length);
-            return m_CalibrationServer.i_TransformPoints(item1, ref item2);
+            trace(true, "WPCServer.i_TransformPoints", "COUNT=" + uncompensatedPoints.Length);
+            return m_CalibrationServer.i_TransformPoints(uncompensatedPoints, ref compensatedPoints);
         }
 
-        private CALIB_RETURN_CODE m_CalibrationServer_i_TransformDeflection(Driver.Interface.v400.tDeflection item1, ref tCmcPosition item2)
+        private CALIB_RETURN_CODE m_CalibrationServer_i_TransformDeflection(Driver.Interface.v400.tDeflection deflection, ref tCmcPosition correction)
         {
-            trace(true, "WPCServer.i_TransformDeflection", "DEFL=(" + item1.P + "," + item1.Q + "," + item1.R + ")");
-            return m_CalibrationServer.i_TransformDeflection(item1, ref item2); 
+            trace(true, "WPCServer.i_TransformDeflection", "DEFL=(" + deflection.P + "," + deflection.Q + "," + deflection.R + ")");
+            return m_CalibrationServer.i_TransformDeflection(deflection, ref correction); 
         }
 
-        private CALIB_RETURN_CODE m_CalibrationServer_i_TransformVector(tVector item1, tProbeMount item2, tAlignment item3, ref tVector item4)
+        private CALIB_RETURN_CODE m_CalibrationServer_i_TransformVector(tVector inDirection, tProbeMount mount, tAlignment alignment, ref tVector outDirection)
         {
             trace(true, "WPCServer.i_TransformVector", "");
-            return m_CalibrationServer.i_TransformVector(item1,item2,item3, ref item4);
+            return m_CalibrationServer.i_TransformVector(inDirection,mount,alignment, ref outDirection);
         }
-        private CALIB_RETURN_CODE m_CalibrationServer_i_TransformMatrix(CMM_PROBE_TYPE item0, tPolynomialCoefficients item1, tProbeMount item2, tAlignment item3, ref tPolynomialCoefficients item4)
+        private CALIB_RETURN_CODE m_CalibrationServer_i_TransformMatrix(CMM_PROBE_TYPE moduleType, tPolynomialCoefficients inMatrix, tProbeMount mount, tAlignment alignment, ref tPolynomialCoefficients outMatrix)
         {
             trace(true, "WPCServer.i_TransformMatrix", "");
-            return m_CalibrationServer.i_TransformMatrix(item0,item1, item2, item3, ref item4);
+            return m_CalibrationServer.i_TransformMatrix(moduleType,inMatrix, mount, alignment, ref outMatrix);
         }
-        private CALIB_RETURN_CODE m_CalibrationServer_i_GetDefaultMatrix(CMM_PROBE_TYPE item1, ref tPolynomialCoefficients item2)
+        private CALIB_RETURN_CODE m_CalibrationServer_i_GetDefaultMatrix(CMM_PROBE_TYPE moduleType, ref tPolynomialCoefficients defaultMatrix)
         {
-            trace(true, "WPCServer.i_GetDefaultMatrix", "PROBE=" + item1.ToString());
-            return m_CalibrationServer.i_GetDefaultMatrix(item1, ref item2);
+            trace(true, "WPCServer.i_GetDefaultMatrix", "PROBE=" + moduleType.ToString());
+            return m_CalibrationServer.i_GetDefaultMatrix(moduleType, ref defaultMatrix);
         }
 
 
@@ -450,15 +450,15 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.i_SetProp", "NAME=" + arg1 + " VALUE=" + arg2);
             return m_CmmServer.i_SetProp(arg1, arg2);
         }
-        private RETURN_CODE m_CmmServer_i_GetProp(string item1, ref string item2)
+        private RETURN_CODE m_CmmServer_i_GetProp(string name, ref string value)
         {
-            trace(true, "WPCServer.i_GetProp", "NAME=" + item1);
-            return m_CmmServer.i_GetProp(item1, ref item2);
+            trace(true, "WPCServer.i_GetProp", "NAME=" + name);
+            return m_CmmServer.i_GetProp(name, ref value);
         }
-        private RETURN_CODE m_CmmServer_i_GetDesiredDeflection(ref double item1)
+        private RETURN_CODE m_CmmServer_i_GetDesiredDeflection(ref double deflection)
         {
             trace(true, "WPCServer.i_GetDesiredDeflection", "()");
-            return m_CmmServer.i_GetDesiredDeflection(ref item1);
+            return m_CmmServer.i_GetDesiredDeflection(ref deflection);
         }
         private RETURN_CODE m_CmmServer_i_SetDesiredDeflection(double arg)
         {
@@ -471,16 +471,16 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.i_SetMinimumDeflectionForMeas", "VALUE=" + arg);
             return m_CmmServer.i_SetMinimumDeflectionForMeas(arg);
         }
-        private RETURN_CODE m_CmmServer_i_GetActualDeflection(ref Driver.Interface.v400.tDeflection item1)
+        private RETURN_CODE m_CmmServer_i_GetActualDeflection(ref Driver.Interface.v400.tDeflection deflection)
         {
             trace(true, "WPCServer.i_GetActualDeflection", "()");
-            return m_CmmServer.i_GetActualDeflection(ref item1);
+            return m_CmmServer.i_GetActualDeflection(ref deflection);
         }
 
-        private RETURN_CODE m_CmmServer_i_GetCalibrationMatrix(ref Driver.Interface.v400.tMatrix item1)
+        private RETURN_CODE m_CmmServer_i_GetCalibrationMatrix(ref Driver.Interface.v400.tMatrix matrix)
         {
             trace(true, "WPCServer.i_GetCalibrationMatrix", "()");
-            return m_CmmServer.i_GetCalibrationMatrix(ref item1);
+            return m_CmmServer.i_GetCalibrationMatrix(ref matrix);
         }
         private RETURN_CODE m_CmmServer_i_SetCalibrationMatrix(Driver.Interface.v400.tMatrix arg)
         {
@@ -508,10 +508,10 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.i_SetMovesBufferLocked", "VALUE=" + arg);
             return m_CmmServer.i_SetMovesBufferLocked(arg);
         }
-        private RETURN_CODE m_CmmServer_i_HomeProbe(ref Driver.Interface.v400.tDeflection item1)
+        private RETURN_CODE m_CmmServer_i_HomeProbe(ref Driver.Interface.v400.tDeflection offsets)
         {
             trace(true, "WPCServer.i_HomeProbe", "()");
-            return m_CmmServer.i_HomeProbe(ref item1);
+            return m_CmmServer.i_HomeProbe(ref offsets);
         }
         private RETURN_CODE m_CmmServer_i_SetScanRetractDistance(double arg)
         {
@@ -549,30 +549,30 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.o_SetProp", "NAME=" + arg1 + ", VALUE=" + arg2);
             return m_CmmDriver.SetProp(arg1,arg2);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_GetProp(string item1, ref string item2)
+        private Driver.Interface.v400.tResponse m_CmmDriver_GetProp(string name, ref string value)
         {
-            trace(true, "WPCServer.o_GetProp", "VALUE=" + item1);
-            return m_CmmDriver.GetProp(item1, ref item2);
+            trace(true, "WPCServer.o_GetProp", "VALUE=" + name);
+            return m_CmmDriver.GetProp(name, ref value);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_EnumProp(string item1, ref Driver.Interface.v400.tProperty[] item2)
+        private Driver.Interface.v400.tResponse m_CmmDriver_EnumProp(string name, ref Driver.Interface.v400.tProperty[] props)
         {
-            trace(true, "WPCServer.o_EnumProp", "VALUE=" + item1);
-            return m_CmmDriver.EnumProp(item1, ref item2); 
+            trace(true, "WPCServer.o_EnumProp", "VALUE=" + name);
+            return m_CmmDriver.EnumProp(name, ref props); 
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_EnumAllProp(string item1, ref Driver.Interface.v400.tProperty[] item2)
+        private Driver.Interface.v400.tResponse m_CmmDriver_EnumAllProp(string name, ref Driver.Interface.v400.tProperty[] props)
         {
-            trace(true, "WPCServer.o_EnumAllProp", "VALUE=" + item1);
-            return m_CmmDriver.EnumAllProp(item1, ref item2);
+            trace(true, "WPCServer.o_EnumAllProp", "VALUE=" + name);
+            return m_CmmDriver.EnumAllProp(name, ref props);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_GetXtdStatus(ref Driver.Interface.v400.tCmcStatus item1, ref Driver.Interface.v400.tCmcXtdStatus item2)
+        private Driver.Interface.v400.tResponse m_CmmDriver_GetXtdStatus(ref Driver.Interface.v400.tCmcStatus status, ref Driver.Interface.v400.tCmcXtdStatus statusxtd)
         {
             trace(true, "WPCServer.o_GetXtdStatus", "()");
-            return m_CmmDriver.GetXtdStatus(ref item1, ref item2); 
+            return m_CmmDriver.GetXtdStatus(ref status, ref statusxtd); 
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_GetStatus(ref Driver.Interface.v400.tCmcStatus item1)
+        private Driver.Interface.v400.tResponse m_CmmDriver_GetStatus(ref Driver.Interface.v400.tCmcStatus status)
         {
             trace(true, "WPCServer.o_GetStatus", "()");
-            return m_CmmDriver.GetStatus(ref item1); 
+            return m_CmmDriver.GetStatus(ref status); 
         }
         private Driver.Interface.v400.tResponse m_CmmDriver_SetMode(Driver.Interface.v400.CMM_MODES arg)
         {
@@ -584,20 +584,20 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.o_Probe_SetEnabled", "VALUE=" + arg);
             return m_CmmDriver.Probe.SetEnabled(arg);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetDesiredDeflection(ref double item1)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetDesiredDeflection(ref double deflection)
         {
             trace(true, "WPCServer.o_Probe_GetDesiredDeflection", "()");
-            return m_CmmDriver.Probe.GetDesiredDeflection(ref item1);
+            return m_CmmDriver.Probe.GetDesiredDeflection(ref deflection);
         }
         private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_SetDesiredDeflection(double arg)
         {
             trace(true, "WPCServer.o_Probe_SetDesiredDeflection", "VALUE=" + arg);
             return m_CmmDriver.Probe.SetDesiredDeflection(arg);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetMaximumDeflection(ref Driver.Interface.v400.tDeflection item1)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetMaximumDeflection(ref Driver.Interface.v400.tDeflection deflection)
         {
             trace(true, "WPCServer.o_Probe_GetMaximumDeflection", "()");
-            return m_CmmDriver.Probe.GetMaximumDeflection(ref item1);
+            return m_CmmDriver.Probe.GetMaximumDeflection(ref deflection);
         }
         private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_SetMaximumDeflection(Driver.Interface.v400.tDeflection arg)
         {
@@ -609,10 +609,10 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.o_Probe_SetMinimumDeflectionForMeas", "VALUE=" + arg);
             return m_CmmDriver.Probe.SetMinimumDeflectionForMeas(arg);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetActualDeflection(ref Driver.Interface.v400.tDeflection item1)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetActualDeflection(ref Driver.Interface.v400.tDeflection deflection)
         {
             trace(true, "WPCServer.o_Probe_GetActualDeflection", "()");
-            return m_CmmDriver.Probe.GetActualDeflection(ref item1);
+            return m_CmmDriver.Probe.GetActualDeflection(ref deflection);
         }
 
         private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_SetCalibrationMatrix(Driver.Interface.v400.tMatrix arg)
@@ -629,10 +629,10 @@ namespace Vallerix.Cmm.Server.Devices
                                                                 + arg.Z3 + ")");
             return m_CmmDriver.Probe.SetCalibrationMatrix(arg);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetCalibrationMatrix(ref Driver.Interface.v400.tMatrix item1)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetCalibrationMatrix(ref Driver.Interface.v400.tMatrix matrix)
         {
             trace(true, "WPCServer.o_Probe_GetCalibrationMatrix", "()");
-            return m_CmmDriver.Probe.GetCalibrationMatrix(ref item1);
+            return m_CmmDriver.Probe.GetCalibrationMatrix(ref matrix);
         }
       
 
@@ -641,15 +641,15 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.o_Probe_SetZeroDeflectionProbePointEnabled", "VALUE=" + arg);
             return m_CmmDriver.Probe.SetZeroDeflectionProbePointEnabled(arg);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetZeroDeflectionOffset(ref Driver.Interface.v400.tDeflection item1)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetZeroDeflectionOffset(ref Driver.Interface.v400.tDeflection offset)
         {
             trace(true, "WPCServer.o_Probe_GetZeroDeflectionOffset", "()");
-            return m_CmmDriver.Probe.GetZeroDeflectionOffset(ref item1);
+            return m_CmmDriver.Probe.GetZeroDeflectionOffset(ref offset);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_Controller_Send(string item1, ref string item2)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_Controller_Send(string command, ref string response)
         {
-            trace(true, "WPCServer.o_Controller_Send", "VALUE=" + item1);
-            return m_CmmDriver.Controller.Send(item1, ref item2);
+            trace(true, "WPCServer.o_Controller_Send", "VALUE=" + command);
+            return m_CmmDriver.Controller.Send(command, ref response);
         }
         /// <summary>
         /// This logs the array length, not count, so the logged COUNT can differ from the number of
@@ -680,10 +680,10 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.o_OpticalGetProbePoints", "()");
             return m_CmmDriver.Optical.GetProbePoints(ref pps, maxNumLines, ref numLines, maxNumPoints, ref numPoints, ref fifoCount);             
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_OpticalGetStatus(ref Driver.Interface.v400.tLineScanStatus item1)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_OpticalGetStatus(ref Driver.Interface.v400.tLineScanStatus status)
         {
             trace(true, "WPCServer.o_OpticalGetStatus", "()");
-            return m_CmmDriver.Optical.GetStatus(ref item1);            
+            return m_CmmDriver.Optical.GetStatus(ref status);            
         }
         private Driver.Interface.v400.tResponse m_CmmDriver_o_OpticalClearBuffer()
         {
@@ -705,10 +705,10 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.o_OpticalSetTriggersEnabled", "VALUE=" + arg);
             return m_CmmDriver.Optical.SetTriggersEnabled(arg);            
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_ProbeHeadSend(string item1, ref string item2)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_ProbeHeadSend(string command, ref string response)
         {
-            trace(true, "WPCServer.o_ProbeHead_Send", "VALUE=" + item1);
-            return m_CmmDriver.ProbeHead.Send(item1, ref item2);  
+            trace(true, "WPCServer.o_ProbeHead_Send", "VALUE=" + command);
+            return m_CmmDriver.ProbeHead.Send(command, ref response);  
         }
 
 
