@@ -279,20 +279,20 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.i_Stop", "()");
             m_CalibrationServer.i_Stop();
         }
-        private CALIB_RETURN_CODE m_CalibrationServer_i_Calibrate(tCalibrationConfig arg1, tTool arg2, tCmcPosition arg4)
+        private CALIB_RETURN_CODE m_CalibrationServer_i_Calibrate(tCalibrationConfig config, tTool tool, tCmcPosition currpos)
         {
-            trace(true, "WPCServer.i_Calibrate", " CALIBID=" + arg1.CalibID);
-            return m_CalibrationServer.i_Calibrate(arg1, arg2, arg4);
+            trace(true, "WPCServer.i_Calibrate", " CALIBID=" + config.CalibID);
+            return m_CalibrationServer.i_Calibrate(config, tool, currpos);
         }
-        private CALIB_RETURN_CODE m_CalibrationServer_i_Qualify(tCalibrationConfig arg1, tTool arg2, tCmcPosition arg4)
+        private CALIB_RETURN_CODE m_CalibrationServer_i_Qualify(tCalibrationConfig config, tTool tool, tCmcPosition currpos)
         {
-            trace(true, "WPCServer.i_Qualify", " CALIBID=" + arg1.CalibID);
-            return m_CalibrationServer.i_Qualify(arg1, arg2, arg4);
+            trace(true, "WPCServer.i_Qualify", " CALIBID=" + config.CalibID);
+            return m_CalibrationServer.i_Qualify(config, tool, currpos);
         }
-        private CALIB_RETURN_CODE m_CalibrationServer_i_Validate(tValidationConfig arg1, tTool arg2, tCmcPosition arg4)
+        private CALIB_RETURN_CODE m_CalibrationServer_i_Validate(tValidationConfig config, tTool tool, tCmcPosition currpos)
         {
-            trace(true, "WPCServer.i_Validate", " CALIBID=" + arg1.CalibID);
-            return m_CalibrationServer.i_Validate(arg1, arg2, arg4);
+            trace(true, "WPCServer.i_Validate", " CALIBID=" + config.CalibID);
+            return m_CalibrationServer.i_Validate(config, tool, currpos);
         }
         /// <summary>
         /// This result is overwritten by the measurement server's abort result when o_Abort
@@ -303,22 +303,22 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.i_Abort", "()");
             return m_CalibrationServer.i_Abort();
         }
-        private CALIB_RETURN_CODE m_CalibrationServer_i_CompensatePoints(int arg1, Driver.Interface.v400.tProbePoint[] arg2, bool arg3)
+        private CALIB_RETURN_CODE m_CalibrationServer_i_CompensatePoints(int tag, Driver.Interface.v400.tProbePoint[] pts, bool measComplete)
         {
-            // arg2 must not be null, because its Length is read for the log before forwarding.
-            trace(true, "WPCServer.i_CompensatePoints", "TAG=" + arg1 + " CMM_COUNT=" + arg2.Length + " MEAS_CMPL=" + arg3);
-            return m_CalibrationServer.i_CompensatePoints(arg1, arg2, arg3);
+            // pts must not be null, because its Length is read for the log before forwarding.
+            trace(true, "WPCServer.i_CompensatePoints", "TAG=" + tag + " CMM_COUNT=" + pts.Length + " MEAS_CMPL=" + measComplete);
+            return m_CalibrationServer.i_CompensatePoints(tag, pts, measComplete);
         }
-        private CALIB_RETURN_CODE m_CalibrationServer_i_Merge(int arg1, Driver.Interface.v400.tProbePoint[] arg2, Driver.Interface.v400.tLineScanPoint[] arg3, bool arg4)
+        private CALIB_RETURN_CODE m_CalibrationServer_i_Merge(int tag, Driver.Interface.v400.tProbePoint[] pp, Driver.Interface.v400.tLineScanPoint[] lsp, bool measComplete)
         {
             // Both arrays must be non-null, because their Lengths are logged.
-            trace(true, "WPCServer.i_Merge", "TAG=" + arg1 + " CMM_COUNT=" + arg2.Length + " LAS_COUNT=" + arg3.Length + " MEAS_CMPL=" + arg4);
-            return m_CalibrationServer.i_Merge(arg1, arg2, arg3, arg4);
+            trace(true, "WPCServer.i_Merge", "TAG=" + tag + " CMM_COUNT=" + pp.Length + " LAS_COUNT=" + lsp.Length + " MEAS_CMPL=" + measComplete);
+            return m_CalibrationServer.i_Merge(tag, pp, lsp, measComplete);
         }
-        private CALIB_RETURN_CODE m_CalibrationServer_i_SetTool(tTool arg)
+        private CALIB_RETURN_CODE m_CalibrationServer_i_SetTool(tTool tool)
         {
-            trace(true, "WPCServer.i_SetTool", "TOOL=" + arg.ModuleType.ToString());
-            return m_CalibrationServer.i_SetTool(arg);
+            trace(true, "WPCServer.i_SetTool", "TOOL=" + tool.ModuleType.ToString());
+            return m_CalibrationServer.i_SetTool(tool);
         }
         /// <summary>
         /// uncompensatedPoints must not be null, because its Length is logged.
@@ -353,102 +353,102 @@ namespace Vallerix.Cmm.Server.Devices
 
 
         #endregion
-        private void m_CmmServer_i_Aborted(CMM_ABORT_STATUS obj)
+        private void m_CmmServer_i_Aborted(CMM_ABORT_STATUS status)
         {
-            trace(true, "WPCServer.i_Aborted", "STS=" + obj.ToString());
-            m_CmmServer.i_Aborted(obj);
+            trace(true, "WPCServer.i_Aborted", "STS=" + status.ToString());
+            m_CmmServer.i_Aborted(status);
         }
-        private void m_CmmServer_i_Calibrated(CALIB_RETURN_CODE arg1, tCalibrationResult arg2)
+        private void m_CmmServer_i_Calibrated(CALIB_RETURN_CODE status, tCalibrationResult result)
         {
-            trace(true, "WPCServer.i_Calibrated", "RET=" + arg1.ToString() + " CALIBID=" + arg2.CalibID + " SIGMA=" +arg2.SigmaValue);
-            m_CmmServer.i_Calibrated(arg1, arg2);
+            trace(true, "WPCServer.i_Calibrated", "RET=" + status.ToString() + " CALIBID=" + result.CalibID + " SIGMA=" +result.SigmaValue);
+            m_CmmServer.i_Calibrated(status, result);
         }
-        private void m_CmmServer_i_Qualified(CALIB_RETURN_CODE arg1, tCalibrationResult arg2)
+        private void m_CmmServer_i_Qualified(CALIB_RETURN_CODE status, tCalibrationResult result)
         {
-            trace(true, "WPCServer.i_Qualified", "RET=" + arg1.ToString() + " CALIBID=" + arg2.CalibID + " SIGMA=" + arg2.SigmaValue);
-            m_CmmServer.i_Qualified(arg1, arg2);
+            trace(true, "WPCServer.i_Qualified", "RET=" + status.ToString() + " CALIBID=" + result.CalibID + " SIGMA=" + result.SigmaValue);
+            m_CmmServer.i_Qualified(status, result);
         }
-        private void m_CmmServer_i_Validated(CALIB_RETURN_CODE arg1, tCalibrationResult arg2)
+        private void m_CmmServer_i_Validated(CALIB_RETURN_CODE status, tCalibrationResult result)
         {
-            trace(true, "WPCServer.i_Validated", "RET=" + arg1.ToString() + " CALIBID=" + arg2.CalibID + " SIGMA=" + arg2.SigmaValue);
-            m_CmmServer.i_Validated(arg1, arg2);
+            trace(true, "WPCServer.i_Validated", "RET=" + status.ToString() + " CALIBID=" + result.CalibID + " SIGMA=" + result.SigmaValue);
+            m_CmmServer.i_Validated(status, result);
         }
-        private void m_CmmServer_i_CalibStatus(CMM_CALIB_STATUS obj)
+        private void m_CmmServer_i_CalibStatus(CMM_CALIB_STATUS status)
         {
-            trace(true, "WPCServer.i_CalibStatus", "STS=" + obj.ToString());
-            m_CmmServer.i_CalibStatus(obj);
+            trace(true, "WPCServer.i_CalibStatus", "STS=" + status.ToString());
+            m_CmmServer.i_CalibStatus(status);
         }
-        private void m_CmmServer_i_ExecutedISO10360Test(ISO10360_RETURN_CODE arg1, tISO10360Result arg2)
+        private void m_CmmServer_i_ExecutedISO10360Test(ISO10360_RETURN_CODE status, tISO10360Result result)
         {
-            trace(true, "WPCServer.i_ExecutedISO10360Test", "RET=" + arg1.ToString());
-            m_CmmServer.i_ExecutedISO10360Test(arg1,arg2);
+            trace(true, "WPCServer.i_ExecutedISO10360Test", "RET=" + status.ToString());
+            m_CmmServer.i_ExecutedISO10360Test(status,result);
         }
-        private void m_CmmServer_i_ISO10360TestStatus(ISO10360_STATUS obj)
+        private void m_CmmServer_i_ISO10360TestStatus(ISO10360_STATUS status)
         {
-            trace(true, "WPCServer.i_ISO10360TestStatus", "STS=" + obj.ToString());
-            m_CmmServer.i_ISO10360TestStatus(obj);
+            trace(true, "WPCServer.i_ISO10360TestStatus", "STS=" + status.ToString());
+            m_CmmServer.i_ISO10360TestStatus(status);
         }
           
-        private void m_CmmServer_i_ExecutedZRZTest(ZRZ_RETURN_CODE arg1, tZRZResult arg2)
+        private void m_CmmServer_i_ExecutedZRZTest(ZRZ_RETURN_CODE status, tZRZResult result)
         {
-            trace(true, "WPCServer.i_ExecutedZRZTest", "RET=" + arg1.ToString());
-            m_CmmServer.i_ExecutedZRZTest(arg1,arg2);
+            trace(true, "WPCServer.i_ExecutedZRZTest", "RET=" + status.ToString());
+            m_CmmServer.i_ExecutedZRZTest(status,result);
         }
-        private void m_CmmServer_i_ZRZTestStatus(ZRZ_STATUS obj)
+        private void m_CmmServer_i_ZRZTestStatus(ZRZ_STATUS status)
         {
-            trace(true, "WPCServer.i_ZRZTestStatus", "STS=" + obj.ToString());
-            m_CmmServer.i_ZRZTestStatus(obj);
-        }
-
-        private int m_CmmServer_i_RequestUserInput(string arg)
-        {
-            // arg must not be null, because ToString is called on it for the log.
-            trace(true, "WPCServer.i_RequestUserInput", "STS=" + arg.ToString());
-            return m_CmmServer.i_RequestUserInput(arg);
+            trace(true, "WPCServer.i_ZRZTestStatus", "STS=" + status.ToString());
+            m_CmmServer.i_ZRZTestStatus(status);
         }
 
-        private void m_CmmServer_i_CompensatedPoints(int arg1, CALIB_RETURN_CODE arg2, Driver.Interface.v400.tProbePoint[] arg3)
+        private int m_CmmServer_i_RequestUserInput(string msg)
         {
-            // arg3 must not be null. Unlike i_Merged, there is no null guard here.
-            trace(true, "WPCServer.i_CompensatedPoints", "TAG=" + arg1 + " RET=(" + arg2 + " COUNT=" + arg3.Length);
-            m_CmmServer.i_CompensatedPoints(arg1, arg2, arg3);
+            // msg must not be null, because ToString is called on it for the log.
+            trace(true, "WPCServer.i_RequestUserInput", "STS=" + msg.ToString());
+            return m_CmmServer.i_RequestUserInput(msg);
         }
-        private void m_CmmServer_i_Merged(int arg1, CALIB_RETURN_CODE arg2, Driver.Interface.v400.tProbePoint[] arg3)
+
+        private void m_CmmServer_i_CompensatedPoints(int tag, CALIB_RETURN_CODE status, Driver.Interface.v400.tProbePoint[] pps)
+        {
+            // pps must not be null. Unlike i_Merged, there is no null guard here.
+            trace(true, "WPCServer.i_CompensatedPoints", "TAG=" + tag + " RET=(" + status + " COUNT=" + pps.Length);
+            m_CmmServer.i_CompensatedPoints(tag, status, pps);
+        }
+        private void m_CmmServer_i_Merged(int tag, CALIB_RETURN_CODE status, Driver.Interface.v400.tProbePoint[] pts)
         {
             // A null point array is logged as NULL instead of failing, so merge results without
             // points still reach m_CmmServer.
-            trace(true, "WPCServer.i_Merged", "TAG=" + arg1 + " RET=(" + arg2 + " COUNT=" + ((arg3 == null) ? "NULL" : arg3.Length.ToString()));
-            m_CmmServer.i_Merged(arg1, arg2, arg3);
+            trace(true, "WPCServer.i_Merged", "TAG=" + tag + " RET=(" + status + " COUNT=" + ((pts == null) ? "NULL" : pts.Length.ToString()));
+            m_CmmServer.i_Merged(tag, status, pts);
         }
 
 
-        private RETURN_CODE m_CmmServer_i_GoTo(int arg1, tCmcPosition arg2)
+        private RETURN_CODE m_CmmServer_i_GoTo(int tag, tCmcPosition pt)
         {
-            trace(true, "WPCServer.i_GoTo", "TAG=" + arg1 + " POINT=(" + arg2.X + "," + arg2.Y + "," + arg2.Z + ")");
-            return m_CmmServer.i_GoTo(arg1, arg2);
+            trace(true, "WPCServer.i_GoTo", "TAG=" + tag + " POINT=(" + pt.X + "," + pt.Y + "," + pt.Z + ")");
+            return m_CmmServer.i_GoTo(tag, pt);
         }
 
-        private RETURN_CODE m_CmmServer_i_GoToOnCircle(int arg1, tCmcPosition arg2, tCmcPosition arg3, tCmcPosition arg4)
+        private RETURN_CODE m_CmmServer_i_GoToOnCircle(int tag, tCmcPosition targetPosition, tCmcPosition circularCenter, tCmcPosition circularPlaneNormalVector)
         {
-            trace(true, "WPCServer.i_GoToOnCircle", "TAG=" + arg1 + " POINT=(" + arg2.X + "," + arg2.Y + "," + arg2.Z + ") CIRCULAR_CENTER=(" + arg3.X + "," + arg3.Y + "," + arg3.Z + ") CIRCULAR_NORMAL=(" + arg4.X + "," + arg4.Y + "," + arg4.Z + ")");
-            return m_CmmServer.i_GoToOnCircle(arg1, arg2, arg3, arg4);
+            trace(true, "WPCServer.i_GoToOnCircle", "TAG=" + tag + " POINT=(" + targetPosition.X + "," + targetPosition.Y + "," + targetPosition.Z + ") CIRCULAR_CENTER=(" + circularCenter.X + "," + circularCenter.Y + "," + circularCenter.Z + ") CIRCULAR_NORMAL=(" + circularPlaneNormalVector.X + "," + circularPlaneNormalVector.Y + "," + circularPlaneNormalVector.Z + ")");
+            return m_CmmServer.i_GoToOnCircle(tag, targetPosition, circularCenter, circularPlaneNormalVector);
         }
 
-        private RETURN_CODE m_CmmServer_i_PtMeas(int arg1, tCmcPosition arg2)
+        private RETURN_CODE m_CmmServer_i_PtMeas(int tag, tCmcPosition pt)
         {
-            trace(true, "WPCServer.i_PtMeas", "TAG=" + arg1 + " POSITION=(" + arg2.X + "," + arg2.Y + "," + arg2.Z + ")");
-            return m_CmmServer.i_PtMeas(arg1, arg2);
+            trace(true, "WPCServer.i_PtMeas", "TAG=" + tag + " POSITION=(" + pt.X + "," + pt.Y + "," + pt.Z + ")");
+            return m_CmmServer.i_PtMeas(tag, pt);
         }
 
-        private RETURN_CODE m_CmmServer_i_EnableUser(bool arg1, bool arg2)
+        private RETURN_CODE m_CmmServer_i_EnableUser(bool value, bool force)
         {
-            trace(true, "WPCServer.i_EnableUser", "VALUE=" + arg1 + " FORCE=" + arg2);
-            return m_CmmServer.i_EnableUser(arg1, arg2);
+            trace(true, "WPCServer.i_EnableUser", "VALUE=" + value + " FORCE=" + force);
+            return m_CmmServer.i_EnableUser(value, force);
         }
-        private RETURN_CODE m_CmmServer_i_SetProp(string arg1, string arg2)
+        private RETURN_CODE m_CmmServer_i_SetProp(string name, string value)
         {
-            trace(true, "WPCServer.i_SetProp", "NAME=" + arg1 + " VALUE=" + arg2);
-            return m_CmmServer.i_SetProp(arg1, arg2);
+            trace(true, "WPCServer.i_SetProp", "NAME=" + name + " VALUE=" + value);
+            return m_CmmServer.i_SetProp(name, value);
         }
         private RETURN_CODE m_CmmServer_i_GetProp(string name, ref string value)
         {
@@ -460,16 +460,16 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.i_GetDesiredDeflection", "()");
             return m_CmmServer.i_GetDesiredDeflection(ref deflection);
         }
-        private RETURN_CODE m_CmmServer_i_SetDesiredDeflection(double arg)
+        private RETURN_CODE m_CmmServer_i_SetDesiredDeflection(double deflection)
         {
-            trace(true, "WPCServer.i_SetDesiredDeflection", "VALUE=" + arg);
-            return m_CmmServer.i_SetDesiredDeflection(arg);
+            trace(true, "WPCServer.i_SetDesiredDeflection", "VALUE=" + deflection);
+            return m_CmmServer.i_SetDesiredDeflection(deflection);
         }
 
-        private RETURN_CODE m_CmmServer_i_SetMinimumDeflectionForMeas(double arg)
+        private RETURN_CODE m_CmmServer_i_SetMinimumDeflectionForMeas(double deflection)
         {
-            trace(true, "WPCServer.i_SetMinimumDeflectionForMeas", "VALUE=" + arg);
-            return m_CmmServer.i_SetMinimumDeflectionForMeas(arg);
+            trace(true, "WPCServer.i_SetMinimumDeflectionForMeas", "VALUE=" + deflection);
+            return m_CmmServer.i_SetMinimumDeflectionForMeas(deflection);
         }
         private RETURN_CODE m_CmmServer_i_GetActualDeflection(ref Driver.Interface.v400.tDeflection deflection)
         {
@@ -482,55 +482,55 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.i_GetCalibrationMatrix", "()");
             return m_CmmServer.i_GetCalibrationMatrix(ref matrix);
         }
-        private RETURN_CODE m_CmmServer_i_SetCalibrationMatrix(Driver.Interface.v400.tMatrix arg)
+        private RETURN_CODE m_CmmServer_i_SetCalibrationMatrix(Driver.Interface.v400.tMatrix matrix)
         {
             trace(true, "WPCServer.i_SetCalibrationMatrix", "MATRIX=("
-                                                                + arg.X1 + ","
-                                                                + arg.X2 + ","
-                                                                + arg.X3 + ","
-                                                                + arg.Y1 + ","
-                                                                + arg.Y2 + ","
-                                                                + arg.Y3 + ","
-                                                                + arg.Z1 + ","
-                                                                + arg.Z2 + ","
-                                                                + arg.Z3 + ")");
-            return m_CmmServer.i_SetCalibrationMatrix(arg);
+                                                                + matrix.X1 + ","
+                                                                + matrix.X2 + ","
+                                                                + matrix.X3 + ","
+                                                                + matrix.Y1 + ","
+                                                                + matrix.Y2 + ","
+                                                                + matrix.Y3 + ","
+                                                                + matrix.Z1 + ","
+                                                                + matrix.Z2 + ","
+                                                                + matrix.Z3 + ")");
+            return m_CmmServer.i_SetCalibrationMatrix(matrix);
         }
       
 
-        private RETURN_CODE m_CmmServer_i_SetZeroDeflectionProbePointsEnabled(bool arg)
+        private RETURN_CODE m_CmmServer_i_SetZeroDeflectionProbePointsEnabled(bool value)
         {
-            trace(true, "WPCServer.i_SetZeroDeflectionProbePointsEnabled", "VALUE=" + arg);
-            return m_CmmServer.i_SetZeroDeflectionProbePointsEnabled(arg);
+            trace(true, "WPCServer.i_SetZeroDeflectionProbePointsEnabled", "VALUE=" + value);
+            return m_CmmServer.i_SetZeroDeflectionProbePointsEnabled(value);
         }
-        private RETURN_CODE m_CmmServer_i_SetMovesBufferLocked(bool arg)
+        private RETURN_CODE m_CmmServer_i_SetMovesBufferLocked(bool value)
         {
-            trace(true, "WPCServer.i_SetMovesBufferLocked", "VALUE=" + arg);
-            return m_CmmServer.i_SetMovesBufferLocked(arg);
+            trace(true, "WPCServer.i_SetMovesBufferLocked", "VALUE=" + value);
+            return m_CmmServer.i_SetMovesBufferLocked(value);
         }
         private RETURN_CODE m_CmmServer_i_HomeProbe(ref Driver.Interface.v400.tDeflection offsets)
         {
             trace(true, "WPCServer.i_HomeProbe", "()");
             return m_CmmServer.i_HomeProbe(ref offsets);
         }
-        private RETURN_CODE m_CmmServer_i_SetScanRetractDistance(double arg)
+        private RETURN_CODE m_CmmServer_i_SetScanRetractDistance(double distance)
         {
-            trace(true, "WPCServer.i_SetScanRetractDistance", "VALUE=" + arg);
-            return m_CmmServer.i_SetScanRetractDistance(arg);
+            trace(true, "WPCServer.i_SetScanRetractDistance", "VALUE=" + distance);
+            return m_CmmServer.i_SetScanRetractDistance(distance);
         }
 
-        private RETURN_CODE m_CmmServer_i_ScanOnCurve(int arg1, tScanCurve arg2)
+        private RETURN_CODE m_CmmServer_i_ScanOnCurve(int tag, tScanCurve scanData)
         {
             // pointPath must hold at least one point, because the log reads its last element at
             // Count-1.
-            trace(true, "WPCServer.i_ScanOnCurve", "TAG=" + arg1 + " PTSCOUNT=" + arg2.pointPath.Count + " END_POINT=(" + arg2.pointPath[arg2.pointPath.Count-1].point.X + "," + arg2.pointPath[arg2.pointPath.Count-1].point.Y + "+" + arg2.pointPath[arg2.pointPath.Count-1].point.Z + ")");
-            return m_CmmServer.i_ScanOnCurve(arg1, arg2);
+            trace(true, "WPCServer.i_ScanOnCurve", "TAG=" + tag + " PTSCOUNT=" + scanData.pointPath.Count + " END_POINT=(" + scanData.pointPath[scanData.pointPath.Count-1].point.X + "," + scanData.pointPath[scanData.pointPath.Count-1].point.Y + "+" + scanData.pointPath[scanData.pointPath.Count-1].point.Z + ")");
+            return m_CmmServer.i_ScanOnCurve(tag, scanData);
         }
 
-        private RETURN_CODE m_CmmServer_i_ScanOnPoint(int arg1, tCmcPosition arg2)
+        private RETURN_CODE m_CmmServer_i_ScanOnPoint(int tag, tCmcPosition targetPosition)
         {
-            trace(true, "WPCServer.i_ScanOnPoint", "TAG=" + arg1 + " POSITION=(" + arg2.X + "," + arg2.Y + "," + arg2.Z + ")");
-            return m_CmmServer.i_ScanOnPoint(arg1, arg2);
+            trace(true, "WPCServer.i_ScanOnPoint", "TAG=" + tag + " POSITION=(" + targetPosition.X + "," + targetPosition.Y + "," + targetPosition.Z + ")");
+            return m_CmmServer.i_ScanOnPoint(tag, targetPosition);
         }
         #region Drivers
         private Driver.Interface.v400.tResponse m_CmmDriver_o_StartSession()
@@ -544,10 +544,10 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.o_EndSession", "()");
             return m_CmmDriver.EndSession();
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_SetProp(string arg1,string arg2)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_SetProp(string name,string value)
         {
-            trace(true, "WPCServer.o_SetProp", "NAME=" + arg1 + ", VALUE=" + arg2);
-            return m_CmmDriver.SetProp(arg1,arg2);
+            trace(true, "WPCServer.o_SetProp", "NAME=" + name + ", VALUE=" + value);
+            return m_CmmDriver.SetProp(name,value);
         }
         private Driver.Interface.v400.tResponse m_CmmDriver_GetProp(string name, ref string value)
         {
@@ -574,40 +574,40 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.o_GetStatus", "()");
             return m_CmmDriver.GetStatus(ref status); 
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_SetMode(Driver.Interface.v400.CMM_MODES arg)
+        private Driver.Interface.v400.tResponse m_CmmDriver_SetMode(Driver.Interface.v400.CMM_MODES modeNumber)
         {
-            trace(true, "WPCServer.o_SetMode", "VALUE=" + arg);
-            return m_CmmDriver.SetMode(arg);
+            trace(true, "WPCServer.o_SetMode", "VALUE=" + modeNumber);
+            return m_CmmDriver.SetMode(modeNumber);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_SetEnabled(bool arg)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_SetEnabled(bool flag)
         {
-            trace(true, "WPCServer.o_Probe_SetEnabled", "VALUE=" + arg);
-            return m_CmmDriver.Probe.SetEnabled(arg);
+            trace(true, "WPCServer.o_Probe_SetEnabled", "VALUE=" + flag);
+            return m_CmmDriver.Probe.SetEnabled(flag);
         }
         private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetDesiredDeflection(ref double deflection)
         {
             trace(true, "WPCServer.o_Probe_GetDesiredDeflection", "()");
             return m_CmmDriver.Probe.GetDesiredDeflection(ref deflection);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_SetDesiredDeflection(double arg)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_SetDesiredDeflection(double deflection)
         {
-            trace(true, "WPCServer.o_Probe_SetDesiredDeflection", "VALUE=" + arg);
-            return m_CmmDriver.Probe.SetDesiredDeflection(arg);
+            trace(true, "WPCServer.o_Probe_SetDesiredDeflection", "VALUE=" + deflection);
+            return m_CmmDriver.Probe.SetDesiredDeflection(deflection);
         }
         private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetMaximumDeflection(ref Driver.Interface.v400.tDeflection deflection)
         {
             trace(true, "WPCServer.o_Probe_GetMaximumDeflection", "()");
             return m_CmmDriver.Probe.GetMaximumDeflection(ref deflection);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_SetMaximumDeflection(Driver.Interface.v400.tDeflection arg)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_SetMaximumDeflection(Driver.Interface.v400.tDeflection deflection)
         {
-            trace(true, "WPCServer.o_Probe_SetMaximumDeflection", "VALUE=" + arg);
-            return m_CmmDriver.Probe.SetMaximumDeflection(arg);
+            trace(true, "WPCServer.o_Probe_SetMaximumDeflection", "VALUE=" + deflection);
+            return m_CmmDriver.Probe.SetMaximumDeflection(deflection);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_Probe_SetMinimumDeflectionForMeas(double arg)
+        private Driver.Interface.v400.tResponse m_CmmDriver_Probe_SetMinimumDeflectionForMeas(double deflection)
         {
-            trace(true, "WPCServer.o_Probe_SetMinimumDeflectionForMeas", "VALUE=" + arg);
-            return m_CmmDriver.Probe.SetMinimumDeflectionForMeas(arg);
+            trace(true, "WPCServer.o_Probe_SetMinimumDeflectionForMeas", "VALUE=" + deflection);
+            return m_CmmDriver.Probe.SetMinimumDeflectionForMeas(deflection);
         }
         private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetActualDeflection(ref Driver.Interface.v400.tDeflection deflection)
         {
@@ -615,19 +615,19 @@ namespace Vallerix.Cmm.Server.Devices
             return m_CmmDriver.Probe.GetActualDeflection(ref deflection);
         }
 
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_SetCalibrationMatrix(Driver.Interface.v400.tMatrix arg)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_SetCalibrationMatrix(Driver.Interface.v400.tMatrix matrix)
         {
             trace(true, "WPCServer.o_Probe_SetCalibrationMatrix", "MATRIX=("
-                                                                + arg.X1 + ","
-                                                                + arg.X2 + ","
-                                                                + arg.X3 + ","
-                                                                + arg.Y1 + ","
-                                                                + arg.Y2 + ","
-                                                                + arg.Y3 + ","
-                                                                + arg.Z1 + ","
-                                                                + arg.Z2 + ","
-                                                                + arg.Z3 + ")");
-            return m_CmmDriver.Probe.SetCalibrationMatrix(arg);
+                                                                + matrix.X1 + ","
+                                                                + matrix.X2 + ","
+                                                                + matrix.X3 + ","
+                                                                + matrix.Y1 + ","
+                                                                + matrix.Y2 + ","
+                                                                + matrix.Y3 + ","
+                                                                + matrix.Z1 + ","
+                                                                + matrix.Z2 + ","
+                                                                + matrix.Z3 + ")");
+            return m_CmmDriver.Probe.SetCalibrationMatrix(matrix);
         }
         private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetCalibrationMatrix(ref Driver.Interface.v400.tMatrix matrix)
         {
@@ -636,10 +636,10 @@ namespace Vallerix.Cmm.Server.Devices
         }
       
 
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_SetZeroDeflectionProbePointEnabled(bool arg)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_SetZeroDeflectionProbePointEnabled(bool flag)
         {
-            trace(true, "WPCServer.o_Probe_SetZeroDeflectionProbePointEnabled", "VALUE=" + arg);
-            return m_CmmDriver.Probe.SetZeroDeflectionProbePointEnabled(arg);
+            trace(true, "WPCServer.o_Probe_SetZeroDeflectionProbePointEnabled", "VALUE=" + flag);
+            return m_CmmDriver.Probe.SetZeroDeflectionProbePointEnabled(flag);
         }
         private Driver.Interface.v400.tResponse m_CmmDriver_o_Probe_GetZeroDeflectionOffset(ref Driver.Interface.v400.tDeflection offset)
         {
@@ -660,15 +660,15 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.o_SetMoves", "COUNT=" + pts.Length);
             return m_CmmDriver.SetMoves(ref pts, ref count);  
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_SetMovesBufferLocked(bool arg)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_SetMovesBufferLocked(bool flag)
         {
-            trace(true, "WPCServer.o_SetMovesBufferLocked", "VALUE=" + arg);
-            return m_CmmDriver.SetMovesBufferLocked(arg);
+            trace(true, "WPCServer.o_SetMovesBufferLocked", "VALUE=" + flag);
+            return m_CmmDriver.SetMovesBufferLocked(flag);
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_SetEndOfSequence(bool arg)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_SetEndOfSequence(bool flag)
         {
-            trace(true, "WPCServer.o_SetEndOfSequence", "VALUE=" + arg);
-            return m_CmmDriver.SetEndOfSequence(arg);
+            trace(true, "WPCServer.o_SetEndOfSequence", "VALUE=" + flag);
+            return m_CmmDriver.SetEndOfSequence(flag);
         }
         private Driver.Interface.v400.tResponse m_CmmDriver_o_GetProbePoints(ref Driver.Interface.v400.tProbePoint[] pts,ref int count)
         {
@@ -700,10 +700,10 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.o_OpticalStopDataAcquisition", "()");
             return m_CmmDriver.Optical.StopDataAcquisition();            
         }
-        private Driver.Interface.v400.tResponse m_CmmDriver_o_OpticalSetTriggersEnabled(bool arg)
+        private Driver.Interface.v400.tResponse m_CmmDriver_o_OpticalSetTriggersEnabled(bool value)
         {
-            trace(true, "WPCServer.o_OpticalSetTriggersEnabled", "VALUE=" + arg);
-            return m_CmmDriver.Optical.SetTriggersEnabled(arg);            
+            trace(true, "WPCServer.o_OpticalSetTriggersEnabled", "VALUE=" + value);
+            return m_CmmDriver.Optical.SetTriggersEnabled(value);            
         }
         private Driver.Interface.v400.tResponse m_CmmDriver_o_ProbeHeadSend(string command, ref string response)
         {
@@ -714,163 +714,163 @@ namespace Vallerix.Cmm.Server.Devices
 
         #endregion
 
-        private void m_CmmServer_o_ActualAlignment(tAlignment obj)
+        private void m_CmmServer_o_ActualAlignment(tAlignment alignment)
         {
-            trace(true, "WPCServer.o_ActualAlignment", "ALIGNMENT=(" + obj.A + "," + obj.B + "," + obj.C + ")");
+            trace(true, "WPCServer.o_ActualAlignment", "ALIGNMENT=(" + alignment.A + "," + alignment.B + "," + alignment.C + ")");
             // The null check skips raising when no client subscribed. The other relays follow the
             // same pattern.
             if (o_ActualAlignment != null)
             {
-                o_ActualAlignment(obj);
+                o_ActualAlignment(alignment);
             }
         }
-        private void m_CmmServer_o_Aborted(CMM_ABORT_STATUS obj)
+        private void m_CmmServer_o_Aborted(CMM_ABORT_STATUS status)
         {
-            trace(true, "WPCServer.o_Aborted", "STATUS=" + obj.ToString());
+            trace(true, "WPCServer.o_Aborted", "STATUS=" + status.ToString());
             if (o_Aborted != null)
             {
-                o_Aborted(obj);
+                o_Aborted(status);
             }
         }
-        private void m_CmmServer_o_AlignStatus(CMM_ALIGN_STATUS obj, PH_ERROR phErr)
+        private void m_CmmServer_o_AlignStatus(CMM_ALIGN_STATUS status, PH_ERROR phErr)
         {
-            trace(true, "WPCServer.o_AlignStatus", "STS=" + obj.ToString() + " ERR=" + phErr.ToString());
+            trace(true, "WPCServer.o_AlignStatus", "STS=" + status.ToString() + " ERR=" + phErr.ToString());
             if (o_AlignStatus != null)
             {
-                o_AlignStatus(obj, phErr);
+                o_AlignStatus(status, phErr);
             }
         }
         /// <summary>
-        /// arg1 must not be null, because ToString is called on it for the log.
+        /// msg must not be null, because ToString is called on it for the log.
         /// </summary>
-        private int m_CmmServer_o_RequestUserInput(string arg1)
+        private int m_CmmServer_o_RequestUserInput(string msg)
         {
-            trace(true, "WPCServer.o_RequestUserInput", "ARG=" + arg1.ToString());
+            trace(true, "WPCServer.o_RequestUserInput", "ARG=" + msg.ToString());
             if (o_RequestUserInput != null)
             {
-                return o_RequestUserInput(arg1);
+                return o_RequestUserInput(msg);
             }
             // With no subscriber, the caller gets -1 instead of a user answer.
             return -1;
         }
-        private void m_CmmServer_o_ISO10360TestStatus(ISO10360_STATUS arg1)
+        private void m_CmmServer_o_ISO10360TestStatus(ISO10360_STATUS status)
         {
-            trace(true, "WPCServer.o_ISO10360TestStatus", "STS=" + arg1.ToString());
+            trace(true, "WPCServer.o_ISO10360TestStatus", "STS=" + status.ToString());
             if (o_ISO10360TestStatus != null)
             {
-                o_ISO10360TestStatus(arg1);
+                o_ISO10360TestStatus(status);
             }
         }
-        private void m_CmmServer_o_ExecutedISO10360Test(ISO10360_RETURN_CODE arg1, tISO10360Result arg2)
+        private void m_CmmServer_o_ExecutedISO10360Test(ISO10360_RETURN_CODE status, tISO10360Result result)
         {
-            trace(true, "WPCServer.o_ExecutedISO10360", "RET=" + arg1.ToString());
+            trace(true, "WPCServer.o_ExecutedISO10360", "RET=" + status.ToString());
             if (o_ExecutedISO10360Test != null)
             {
-                o_ExecutedISO10360Test(arg1,arg2);
+                o_ExecutedISO10360Test(status,result);
             }
         }
-        private void m_CmmServer_o_ZRZTestStatus(ZRZ_STATUS arg1)
+        private void m_CmmServer_o_ZRZTestStatus(ZRZ_STATUS status)
         {
-            trace(true, "WPCServer.o_ZRZTestStatus", "STS=" + arg1.ToString());
+            trace(true, "WPCServer.o_ZRZTestStatus", "STS=" + status.ToString());
             if (o_ZRZTestStatus != null)
             {
-                o_ZRZTestStatus(arg1);
+                o_ZRZTestStatus(status);
             }
         }
-        private void m_CmmServer_o_ExecutedZRZTest(ZRZ_RETURN_CODE arg1, tZRZResult arg2)
+        private void m_CmmServer_o_ExecutedZRZTest(ZRZ_RETURN_CODE status, tZRZResult result)
         {
-            trace(true, "WPCServer.o_ExecutedZRZ", "RET=" + arg1.ToString());
+            trace(true, "WPCServer.o_ExecutedZRZ", "RET=" + status.ToString());
             if (o_ExecutedZRZTest != null)
             {
-                o_ExecutedZRZTest(arg1, arg2);
+                o_ExecutedZRZTest(status, result);
             }
         }
-        private void m_CmmServer_o_Validated(CALIB_RETURN_CODE arg1, tCalibrationResult arg2)
+        private void m_CmmServer_o_Validated(CALIB_RETURN_CODE sts, tCalibrationResult result)
         {
-            trace(true, "WPCServer.o_Validated", "RET=" + arg1.ToString() + " CALIB_ID=" + arg2.CalibID);
+            trace(true, "WPCServer.o_Validated", "RET=" + sts.ToString() + " CALIB_ID=" + result.CalibID);
             if (o_Validated != null)
             {
-                o_Validated(arg1, arg2);
+                o_Validated(sts, result);
             }
         }
-        private void m_CmmServer_o_Qualified(CALIB_RETURN_CODE sts, tCalibrationResult obj)
+        private void m_CmmServer_o_Qualified(CALIB_RETURN_CODE sts, tCalibrationResult result)
         {
-            trace(true, "WPCServer.o_Qualified", "RET=" + sts.ToString() + " CALIB_ID=" + obj.CalibID);
+            trace(true, "WPCServer.o_Qualified", "RET=" + sts.ToString() + " CALIB_ID=" + result.CalibID);
             if (o_Qualified != null)
             {
-                o_Qualified(sts, obj);
+                o_Qualified(sts, result);
             }
         }
 
-        private void m_CmmServer_o_Calibrated(CALIB_RETURN_CODE sts, tCalibrationResult obj)
+        private void m_CmmServer_o_Calibrated(CALIB_RETURN_CODE sts, tCalibrationResult result)
         {
-            trace(true, "WPCServer.o_Calibrated", "RET=" + sts.ToString() + " CALIB_ID=" + obj.CalibID);
+            trace(true, "WPCServer.o_Calibrated", "RET=" + sts.ToString() + " CALIB_ID=" + result.CalibID);
             if (o_Calibrated != null)
             {
-                o_Calibrated(sts, obj);
+                o_Calibrated(sts, result);
             }
         }
-        private void m_CmmServer_o_CalibStatus(CMM_CALIB_STATUS obj)
+        private void m_CmmServer_o_CalibStatus(CMM_CALIB_STATUS status)
         {
-            trace(true, "WPCServer.o_CalibStatus", "STS=" + obj.ToString());
+            trace(true, "WPCServer.o_CalibStatus", "STS=" + status.ToString());
             if (o_CalibStatus != null)
             {
-                o_CalibStatus(obj);
+                o_CalibStatus(status);
             }
         }
 
-        private void m_CmmServer_o_PtMeas(int arg1, MEAS_STATUS arg2, Driver.Interface.v400.tProbePoint[] arg3)
+        private void m_CmmServer_o_PtMeas(int tag, MEAS_STATUS status, Driver.Interface.v400.tProbePoint[] pts)
         {
             // A null point array is logged as COUNT=0 and still relayed unchanged.
-            trace(true, "WPCServer.o_PtMeas", "TAG=" + arg1.ToString() + " STS=" + arg2.ToString() + " COUNT=" + ((arg3 == null) ? 0 : arg3.Length));
+            trace(true, "WPCServer.o_PtMeas", "TAG=" + tag.ToString() + " STS=" + status.ToString() + " COUNT=" + ((pts == null) ? 0 : pts.Length));
             if (o_PtMeas != null)
             {
-                o_PtMeas(arg1,arg2, arg3);
+                o_PtMeas(tag,status, pts);
             }
         }
 
-        private void m_CmmServer_o_GoTo(int arg1, EOM_STATUS arg2, tCmcPosition arg3)
+        private void m_CmmServer_o_GoTo(int tag, EOM_STATUS status, tCmcPosition pt)
         {
-            trace(true, "WPCServer.o_GoTo", "TAG=" + arg1.ToString() + " STS=" + arg2.ToString() + " POINT=(" + arg3.X + "," + arg3.Y + "," + arg3.Z + ")");
+            trace(true, "WPCServer.o_GoTo", "TAG=" + tag.ToString() + " STS=" + status.ToString() + " POINT=(" + pt.X + "," + pt.Y + "," + pt.Z + ")");
             if (o_GoTo != null)
             {
-                o_GoTo(arg1, arg2, arg3);
+                o_GoTo(tag, status, pt);
             }
         }
-        private void m_CmmServer_o_HomeStatus(CMM_HOME_STATUS obj)
+        private void m_CmmServer_o_HomeStatus(CMM_HOME_STATUS status)
         {
-            trace(true, "WPCServer.o_HomeStatus", "STS=" + obj.ToString());
+            trace(true, "WPCServer.o_HomeStatus", "STS=" + status.ToString());
             if (o_HomeStatus != null)
             {
-                o_HomeStatus(obj);
+                o_HomeStatus(status);
             }
         }
-        private void m_CmmServer_o_Error(CMM_ERROR obj)
+        private void m_CmmServer_o_Error(CMM_ERROR error)
         {
-            trace(true, "WPCServer.o_Error", "ERR=" + obj.ToString());
+            trace(true, "WPCServer.o_Error", "ERR=" + error.ToString());
             if (o_Error != null)
             {
-                o_Error(obj);
+                o_Error(error);
             }
         }
 
         /// <summary>
         /// This is the only client relay that writes no trace line.
         /// </summary>
-        private void m_CmmServer_o_ActualPosition(tCmcPosition obj)
+        private void m_CmmServer_o_ActualPosition(tCmcPosition position)
         {
             if (o_ActualPosition != null)
             {
-                o_ActualPosition(obj);
+                o_ActualPosition(position);
             }
         }
 
-        private void m_CmmServer_o_ModeChanged(Driver.Interface.v400.CMM_MODES obj)
+        private void m_CmmServer_o_ModeChanged(Driver.Interface.v400.CMM_MODES mode)
         {
-            trace(true, "WPCServer.o_ModeChanged", "MODE=" + obj.ToString());
+            trace(true, "WPCServer.o_ModeChanged", "MODE=" + mode.ToString());
             if (o_ModeChanged != null)
             {
-                o_ModeChanged(obj);
+                o_ModeChanged(mode);
             }
         }
         #endregion
@@ -1085,15 +1085,15 @@ namespace Vallerix.Cmm.Server.Devices
             trace(true, "WPCServer.i_Abort", "()");
             return m_MeasurementServer.i_Abort();
         }
-        private ISO10360_RETURN_CODE m_MeasurementServer_i_ExecuteISO10360Test(tISO10360Config arg1,tTool arg2,tCmcPosition arg3)
+        private ISO10360_RETURN_CODE m_MeasurementServer_i_ExecuteISO10360Test(tISO10360Config config,tTool tool,tCmcPosition currpos)
         {
             trace(true, "WPCServer.i_ExecuteISO10360Test", "()");
-            return m_MeasurementServer.i_ExecuteISO10360Test(arg1,arg2,arg3);
+            return m_MeasurementServer.i_ExecuteISO10360Test(config,tool,currpos);
         }
-        private ZRZ_RETURN_CODE m_MeasurementServer_i_ExecuteZRZTest(tZRZConfig arg1, tTool arg2,tCmcPosition arg3)
+        private ZRZ_RETURN_CODE m_MeasurementServer_i_ExecuteZRZTest(tZRZConfig config, tTool tool,tCmcPosition currpos)
         {
             trace(true, "WPCServer.i_ExecuteZRZTest", "()");
-            return m_MeasurementServer.i_ExecuteZRZTest(arg1,arg2,arg3);            
+            return m_MeasurementServer.i_ExecuteZRZTest(config,tool,currpos);            
         }
         #endregion
         #region Support
