@@ -365,27 +365,27 @@ namespace Vallerix.Cmm.Server.Ipp
       }
     }
 
-    private void evtm_o_EnqE(Response obj)
+    private void evtm_o_EnqE(Response r)
     {
       if (o_EnqE != null)
       {
-        o_EnqE(obj);
+        o_EnqE(r);
       }      
     }
 
-    private void em_o_Error(string obj)
+    private void em_o_Error(string err)
     {
       if (o_Error != null)
       {
-        o_Error(obj);
+        o_Error(err);
       }
     }
 
-    private void cm_o_Execute(Transaction obj)
+    private void cm_o_Execute(Transaction t)
     {
       if (o_Execute != null)
       {
-        o_Execute(obj);
+        o_Execute(t);
       }
     }
 
@@ -476,42 +476,42 @@ namespace Vallerix.Cmm.Server.Ipp
     /// are attached to a Func event, C# multicast invocation returns only the value of the last one
     /// added.
     /// </summary>
-    private RETURN_CODE wpcm_o_WpcQualify(tCalibrationConfig arg)
+    private RETURN_CODE wpcm_o_WpcQualify(tCalibrationConfig config)
     {
       RETURN_CODE res = RETURN_CODE.rcUnspecified;
       if (o_WpcQualify != null)
       {
-        res = o_WpcQualify(arg);
+        res = o_WpcQualify(config);
       }
       return res;
     }
 
-    private RETURN_CODE wpcm_o_WpcCalibrate(tCalibrationConfig arg)
+    private RETURN_CODE wpcm_o_WpcCalibrate(tCalibrationConfig config)
     {
       RETURN_CODE res = RETURN_CODE.rcUnspecified;
       if (o_WpcCalibrate != null)
       {
-        res = o_WpcCalibrate(arg);
+        res = o_WpcCalibrate(config);
       }
       return res;
     }
 
-    private RETURN_CODE wpcm_o_WpcPtMeas(int arg1, tCmcPosition arg2)
+    private RETURN_CODE wpcm_o_WpcPtMeas(int tag, tCmcPosition pt)
     {
       RETURN_CODE res = RETURN_CODE.rcUnspecified;
       if (o_WpcPtMeas != null)
       {
-        res = o_WpcPtMeas(arg1, arg2);
+        res = o_WpcPtMeas(tag, pt);
       }
       return res;
     }
 
-    private RETURN_CODE wpcm_o_WpcGoTo(int arg1, tCmcPosition arg2)
+    private RETURN_CODE wpcm_o_WpcGoTo(int tag, tCmcPosition pt)
     {
       RETURN_CODE res = RETURN_CODE.rcUnspecified;
       if (o_WpcGoTo != null)
       {
-        res = o_WpcGoTo(arg1, arg2);
+        res = o_WpcGoTo(tag, pt);
       }
       return res;
     }
@@ -528,12 +528,12 @@ namespace Vallerix.Cmm.Server.Ipp
 
     
 
-    private RETURN_CODE wpcm_o_WpcSetMode(CMM_MODES arg)
+    private RETURN_CODE wpcm_o_WpcSetMode(CMM_MODES modeID)
     {
       RETURN_CODE res = RETURN_CODE.rcUnspecified;
       if (o_WpcSetMode != null)
       {
-        res = o_WpcSetMode(arg) ;
+        res = o_WpcSetMode(modeID) ;
       }
       return res;
     }
@@ -572,22 +572,22 @@ namespace Vallerix.Cmm.Server.Ipp
       return res;
     }
 
-    private RETURN_CODE wpcm_o_WpcAlignTool(tAlignment arg)
+    private RETURN_CODE wpcm_o_WpcAlignTool(tAlignment alignment)
     {
       RETURN_CODE res = RETURN_CODE.rcUnspecified;
       if (o_WpcAlignTool != null)
       {
-        res =  o_WpcAlignTool(arg);
+        res =  o_WpcAlignTool(alignment);
       }
       return res;
     }
 
-    private RETURN_CODE wpcm_o_WpcSetTool(tTool arg)
+    private RETURN_CODE wpcm_o_WpcSetTool(tTool tool)
     {
       RETURN_CODE res = RETURN_CODE.rcUnspecified;
       if (o_WpcSetTool != null)
       {
-        res = o_WpcSetTool(arg);
+        res = o_WpcSetTool(tool);
       }
       return res;
     }
@@ -596,52 +596,52 @@ namespace Vallerix.Cmm.Server.Ipp
     /// The ref argument is passed straight through, so whatever the host handler writes into it
     /// reaches wpcm. Without a handler it comes back unchanged and the result is rcUnspecified.
     /// </summary>
-    private RETURN_CODE wpcm_o_WpcGetProp(string arg1, ref string arg2)
+    private RETURN_CODE wpcm_o_WpcGetProp(string name, ref string value)
     {
       RETURN_CODE res = RETURN_CODE.rcUnspecified;
       if (o_WpcGetProp != null)
       {
-        res = o_WpcGetProp(arg1, ref arg2);
+        res = o_WpcGetProp(name, ref value);
       }
       return res;
     }
 
-    private RETURN_CODE wpcm_o_WpcEnumAllProp(string arg1, ref tProperty[] arg2)
+    private RETURN_CODE wpcm_o_WpcEnumAllProp(string name, ref tProperty[] props)
     {
       RETURN_CODE res = RETURN_CODE.rcUnspecified;
       if (o_WpcEnumAllProp != null)
       {
-        res = o_WpcEnumAllProp(arg1, ref arg2);
+        res = o_WpcEnumAllProp(name, ref props);
       }
       return res;
     }
 
-    private RETURN_CODE wpcm_o_WpcEnumProp(string arg1, ref tProperty[] arg2)
+    private RETURN_CODE wpcm_o_WpcEnumProp(string name, ref tProperty[] props)
     {
       RETURN_CODE res = RETURN_CODE.rcUnspecified;
       if (o_WpcEnumProp != null)
       {
-        res = o_WpcEnumProp(arg1, ref arg2);
+        res = o_WpcEnumProp(name, ref props);
       }
       return res;
     }
 
-    private RETURN_CODE wpcm_o_WpcSetProp(string arg1, string arg2)
+    private RETURN_CODE wpcm_o_WpcSetProp(string name, string value)
     {
       RETURN_CODE res = RETURN_CODE.rcUnspecified;
       if (o_WpcSetProp != null)
       {
-        res = o_WpcSetProp(arg1, arg2);
+        res = o_WpcSetProp(name, value);
       }
       return res;
     }
 
-    private RETURN_CODE wpcm_o_WpcControllerSend(string arg1, ref string arg2)
+    private RETURN_CODE wpcm_o_WpcControllerSend(string request, ref string response)
     {
       RETURN_CODE res = RETURN_CODE.rcUnspecified;
       if (o_WpcControllerSend != null)
       {
-        res = o_WpcControllerSend(arg1, ref arg2);
+        res = o_WpcControllerSend(request, ref response);
       }
       return res;
     }
