@@ -57,11 +57,11 @@ namespace Vallerix.Cmm.Server.Ipp
         }
 
 
-        RETURN_CODE s_o_WpcQualify(tCalibrationConfig arg)
+        RETURN_CODE s_o_WpcQualify(tCalibrationConfig config)
         {
             if (o_WpcQualify != null)
             {
-                return o_WpcQualify(arg);
+                return o_WpcQualify(config);
             }
             else
             {
@@ -71,11 +71,11 @@ namespace Vallerix.Cmm.Server.Ipp
             }
         }
 
-        RETURN_CODE s_o_WpcCalibrate(tCalibrationConfig arg)
+        RETURN_CODE s_o_WpcCalibrate(tCalibrationConfig config)
         {
             if (o_WpcCalibrate != null)
             {
-                return o_WpcCalibrate(arg);
+                return o_WpcCalibrate(config);
             }
             else
             {
@@ -83,11 +83,11 @@ namespace Vallerix.Cmm.Server.Ipp
             }
         }
 
-        RETURN_CODE s_o_WpcPtMeas(int arg1, tCmcPosition arg2)
+        RETURN_CODE s_o_WpcPtMeas(int tag, tCmcPosition pt)
         {
             if (o_WpcPtMeas != null)
             {
-                return o_WpcPtMeas(arg1, arg2);
+                return o_WpcPtMeas(tag, pt);
             }
             else
             {
@@ -95,11 +95,11 @@ namespace Vallerix.Cmm.Server.Ipp
             }
         }
 
-        RETURN_CODE s_o_WpcGoTo(int arg1, tCmcPosition arg2)
+        RETURN_CODE s_o_WpcGoTo(int tag, tCmcPosition pt)
         {
             if (o_WpcGoTo != null)
             {
-                return o_WpcGoTo(arg1, arg2);
+                return o_WpcGoTo(tag, pt);
             }
             else
             {
@@ -119,11 +119,11 @@ namespace Vallerix.Cmm.Server.Ipp
             }
         }
 
-        RETURN_CODE s_o_WpcSetMode(CMM_MODES arg)
+        RETURN_CODE s_o_WpcSetMode(CMM_MODES modeID)
         {
             if (o_WpcSetMode != null)
             {
-                return o_WpcSetMode(arg);
+                return o_WpcSetMode(modeID);
             }
             else
             {
@@ -172,11 +172,11 @@ namespace Vallerix.Cmm.Server.Ipp
 
         }
 
-        RETURN_CODE s_o_WpcAlignTool(tAlignment arg)
+        RETURN_CODE s_o_WpcAlignTool(tAlignment alignment)
         {
             if (o_WpcAlignTool != null)
             {
-                return o_WpcAlignTool(arg);
+                return o_WpcAlignTool(alignment);
             }
             else
             {
@@ -184,11 +184,11 @@ namespace Vallerix.Cmm.Server.Ipp
             }
         }
 
-        RETURN_CODE s_o_WpcSetTool(tTool arg)
+        RETURN_CODE s_o_WpcSetTool(tTool tool)
         {
             if (o_WpcSetTool != null)
             {
-                return o_WpcSetTool(arg);
+                return o_WpcSetTool(tool);
             }
             else
             {
@@ -198,13 +198,13 @@ namespace Vallerix.Cmm.Server.Ipp
 
         /// <summary>
         /// The ref is passed on unchanged, so whatever the subscriber writes reaches the server's
-        /// caller; with no subscriber arg2 keeps the value it came in with.
+        /// caller; with no subscriber value keeps what it came in with.
         /// </summary>
-        RETURN_CODE s_o_WpcGetProp(string arg1, ref string arg2)
+        RETURN_CODE s_o_WpcGetProp(string name, ref string value)
         {
             if (o_WpcGetProp != null)
             {
-                return o_WpcGetProp(arg1, ref arg2);
+                return o_WpcGetProp(name, ref value);
             }
             else
             {
@@ -216,11 +216,11 @@ namespace Vallerix.Cmm.Server.Ipp
         /// EnumAllProp and EnumProp have the same signature and differ only in which subscriber
         /// answers.
         /// </summary>
-        RETURN_CODE s_o_WpcEnumAllProp(string arg1, ref tProperty[] arg2)
+        RETURN_CODE s_o_WpcEnumAllProp(string name, ref tProperty[] props)
         {
             if (o_WpcEnumAllProp != null)
             {
-                return o_WpcEnumAllProp(arg1, ref arg2);
+                return o_WpcEnumAllProp(name, ref props);
             }
             else
             {
@@ -228,11 +228,11 @@ namespace Vallerix.Cmm.Server.Ipp
             }
         }
 
-        RETURN_CODE s_o_WpcEnumProp(string arg1, ref tProperty[] arg2)
+        RETURN_CODE s_o_WpcEnumProp(string name, ref tProperty[] props)
         {
             if (o_WpcEnumProp != null)
             {
-                return o_WpcEnumProp(arg1, ref arg2);
+                return o_WpcEnumProp(name, ref props);
             }
             else
             {
@@ -240,11 +240,11 @@ namespace Vallerix.Cmm.Server.Ipp
             }
         }
 
-        RETURN_CODE s_o_WpcSetProp(string arg1, string arg2)
+        RETURN_CODE s_o_WpcSetProp(string name, string value)
         {
             if (o_WpcSetProp != null)
             {
-                return o_WpcSetProp(arg1, arg2);
+                return o_WpcSetProp(name, value);
             }
             else
             {
@@ -252,11 +252,11 @@ namespace Vallerix.Cmm.Server.Ipp
             }
         }
 
-        RETURN_CODE s_o_WpcControllerSend(string arg1, ref string arg2)
+        RETURN_CODE s_o_WpcControllerSend(string request, ref string response)
         {
             if (o_WpcControllerSend != null)
             {
-                return o_WpcControllerSend(arg1, ref arg2);
+                return o_WpcControllerSend(request, ref response);
             }
             else
             {
