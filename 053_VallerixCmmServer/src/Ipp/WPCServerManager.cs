@@ -1970,14 +1970,14 @@ namespace Vallerix.Cmm.Server.Ipp
         }
 
 
-        private LastErrorType DoCalibrate(tCalibrationConfig arg)
+        private LastErrorType DoCalibrate(tCalibrationConfig calibrationConfig)
         {
             if (bInitDone == false)
                 return LastErrorType.InitNeverDone;
 
             if (o_WpcCalibrate != null)
             {
-                RETURN_CODE e = o_WpcCalibrate(arg);
+                RETURN_CODE e = o_WpcCalibrate(calibrationConfig);
                 if (e != RETURN_CODE.RETURN_OK)
                 {
                     return LastErrorType.UnableToDoCalibrate;
@@ -2081,14 +2081,14 @@ namespace Vallerix.Cmm.Server.Ipp
         }
 
 
-        private LastErrorType DoQualify(tCalibrationConfig arg)
+        private LastErrorType DoQualify(tCalibrationConfig calibrationConfig)
         {
             if (bInitDone == false)
                 return LastErrorType.InitNeverDone;
 
             if (o_WpcQualify != null)
             {
-                RETURN_CODE e = o_WpcQualify(arg);
+                RETURN_CODE e = o_WpcQualify(calibrationConfig);
                 if (e != RETURN_CODE.RETURN_OK)
                 {
                     return LastErrorType.UnableToDoQualify;
@@ -2230,14 +2230,14 @@ namespace Vallerix.Cmm.Server.Ipp
             }
         }
 
-        private LastErrorType DoAlign(tAlignment arg)
+        private LastErrorType DoAlign(tAlignment alignment)
         {
             if (bInitDone == false)
                 return LastErrorType.InitNeverDone;
 
             if (o_WpcAlignTool != null)
             {
-                RETURN_CODE e = o_WpcAlignTool(arg);
+                RETURN_CODE e = o_WpcAlignTool(alignment);
                 if (e != RETURN_CODE.RETURN_OK)
                 {
                     return LastErrorType.GenericDrvError;
