@@ -461,25 +461,25 @@ namespace Vallerix.Cmm.Server
 		/// Exceptions from error handlers are swallowed rather than reported, because reporting
 		/// them here would recurse into this same method.
 		/// </summary>
-		private void server_o_Error(String obj)
+		private void server_o_Error(String err)
 			{
-			Trace.TraceEvent(source, version, TraceEventType.Verbose, 0, "->o_Server_Error(" + obj + ")");
+			Trace.TraceEvent(source, version, TraceEventType.Verbose, 0, "->o_Server_Error(" + err + ")");
 			if (o_Server_Error != null)
 				{
 				try
-					{ o_Server_Error(obj); }
+					{ o_Server_Error(err); }
 				catch (Exception)
 					{ }
 				}
 			}
 
-		private void server_o_Status(String obj)
+		private void server_o_Status(String sts)
 			{
-			Trace.TraceEvent(source, version, TraceEventType.Verbose, 0, "->o_Server_Status(" + obj + ")");
+			Trace.TraceEvent(source, version, TraceEventType.Verbose, 0, "->o_Server_Status(" + sts + ")");
 			if (o_Server_Status != null)
 				{
 				try
-					{ o_Server_Status(obj); }
+					{ o_Server_Status(sts); }
 				catch (Exception exc)
 					{ 
 					server_o_Error("An error ocurred while triggering event: o_Server_Status" + " Exception: " + exc.Message);
@@ -487,13 +487,13 @@ namespace Vallerix.Cmm.Server
 				}
 			}
 
-		private void server_o_Message(String obj)
+		private void server_o_Message(String msg)
 			{
-			Trace.TraceEvent(source, version, TraceEventType.Verbose, 0, "->o_Server_Message(" + obj + ")");
+			Trace.TraceEvent(source, version, TraceEventType.Verbose, 0, "->o_Server_Message(" + msg + ")");
 			if (o_Server_Message != null)
 				{
 				try
-					{ o_Server_Message(obj); }
+					{ o_Server_Message(msg); }
 				catch (Exception exc)
 					{ 
 					server_o_Error("An error ocurred while triggering event: o_Server_Message" + " Exception: " + exc.Message);
@@ -501,13 +501,13 @@ namespace Vallerix.Cmm.Server
 				}
 			}
 
-		private void server_o_ActualPosition(double arg1, double arg2, double arg3)
+		private void server_o_ActualPosition(double x, double y, double z)
 			{
-			Trace.TraceEvent(source, version, TraceEventType.Verbose, 0, "->o_Server_ActualPosition("+arg1+", "+arg2+", "+arg3+")");
+			Trace.TraceEvent(source, version, TraceEventType.Verbose, 0, "->o_Server_ActualPosition("+x+", "+y+", "+z+")");
 			if (o_Server_ActualPosition != null)
 				{
 				try
-					{ o_Server_ActualPosition(arg1, arg2, arg3); }
+					{ o_Server_ActualPosition(x, y, z); }
 				catch (Exception exc)
 					{ 
 					server_o_Error("An error ocurred while triggering event: o_Server_ActualPosition" + " Exception: " + exc.Message);
@@ -657,81 +657,81 @@ namespace Vallerix.Cmm.Server
 		
 		// WPCServer...
 
-		private void wpc_s_o_Aborted(CMM_ABORT_STATUS obj) 
+		private void wpc_s_o_Aborted(CMM_ABORT_STATUS sts) 
 			{
 			// Unlike the IServer events, these re-raise without a try/catch, so an exception from
 			// a COM subscriber propagates back into WPCServer's raising code.
-			if (o_Aborted != null) o_Aborted(obj);
+			if (o_Aborted != null) o_Aborted(sts);
 			}
 
-		private void wpc_s_o_Qualified(CALIB_RETURN_CODE arg1, tCalibrationResult arg2)
+		private void wpc_s_o_Qualified(CALIB_RETURN_CODE ret, tCalibrationResult res)
 			{
-			if (o_Qualified != null) o_Qualified(arg1, arg2);
+			if (o_Qualified != null) o_Qualified(ret, res);
 			}
 
-		private void wpc_s_o_Calibrated(CALIB_RETURN_CODE arg1, tCalibrationResult arg2)
+		private void wpc_s_o_Calibrated(CALIB_RETURN_CODE ret, tCalibrationResult res)
 			{
-			if (o_Calibrated != null) o_Calibrated(arg1, arg2);
+			if (o_Calibrated != null) o_Calibrated(ret, res);
 			}
 
-        private void wpc_s_o_Validated(CALIB_RETURN_CODE arg1, tCalibrationResult arg2)
+        private void wpc_s_o_Validated(CALIB_RETURN_CODE ret, tCalibrationResult res)
             {
-            if (o_Validated != null) o_Validated(arg1, arg2);
+            if (o_Validated != null) o_Validated(ret, res);
             }
 
-		private void wpc_s_o_AlignStatus(CMM_ALIGN_STATUS arg1, PH_ERROR arg2)
+		private void wpc_s_o_AlignStatus(CMM_ALIGN_STATUS sts, PH_ERROR err)
 			{
-			if (o_AlignStatus!= null) o_AlignStatus(arg1, arg2);
+			if (o_AlignStatus!= null) o_AlignStatus(sts, err);
 			}
 
-		private void wpc_s_o_PtMeas(int arg1, MEAS_STATUS arg2, tProbePoint[] arg3)
+		private void wpc_s_o_PtMeas(int tag, MEAS_STATUS sts, tProbePoint[] pts)
 			{
-			if (o_PtMeas != null) o_PtMeas(arg1, arg2, arg3);
+			if (o_PtMeas != null) o_PtMeas(tag, sts, pts);
 			}
 
-		private void wpc_s_o_ModeChanged(CMM_MODES obj)
+		private void wpc_s_o_ModeChanged(CMM_MODES mod)
 			{
-			if (o_ModeChanged != null) o_ModeChanged(obj);
+			if (o_ModeChanged != null) o_ModeChanged(mod);
 			}
 
-		private void wpc_s_o_HomeStatus(CMM_HOME_STATUS obj)
+		private void wpc_s_o_HomeStatus(CMM_HOME_STATUS sts)
 			{
-			if (o_HomeStatus != null) o_HomeStatus(obj);
+			if (o_HomeStatus != null) o_HomeStatus(sts);
 			}
 
-		private void wpc_s_o_GoTo(int arg1, EOM_STATUS arg2, tCmcPosition arg3)
+		private void wpc_s_o_GoTo(int tag, EOM_STATUS sts, tCmcPosition pt)
 			{
-			if (o_GoTo != null) o_GoTo(arg1, arg2, arg3);
+			if (o_GoTo != null) o_GoTo(tag, sts, pt);
 			}
 
-		private void wpc_s_o_Error(CMM_ERROR obj)
+		private void wpc_s_o_Error(CMM_ERROR err)
 			{
-			if (o_Error != null) o_Error(obj);
+			if (o_Error != null) o_Error(err);
 			}
 
-		private void wpc_s_o_ActualPosition(tCmcPosition obj)
+		private void wpc_s_o_ActualPosition(tCmcPosition pos)
 			{
-			if (o_ActualPosition != null) o_ActualPosition(obj);
+			if (o_ActualPosition != null) o_ActualPosition(pos);
 			}
 
-		private void wpc_s_o_ActualAlignment(tAlignment obj)
+		private void wpc_s_o_ActualAlignment(tAlignment alg)
 			{
-			if (o_ActualAlignment != null) o_ActualAlignment(obj);
+			if (o_ActualAlignment != null) o_ActualAlignment(alg);
 			}
 
-		private void wpc_s_o_CalibStatus(CMM_CALIB_STATUS obj)
+		private void wpc_s_o_CalibStatus(CMM_CALIB_STATUS sts)
 			{
-			if (o_CalibStatus != null) o_CalibStatus(obj);
+			if (o_CalibStatus != null) o_CalibStatus(sts);
 			}
 
-		private void wpc_s_o_ISO10360TestStatus(ISO10360_STATUS obj)
+		private void wpc_s_o_ISO10360TestStatus(ISO10360_STATUS sts)
 			{
-			if (o_ISO10360TestStatus != null) o_ISO10360TestStatus(obj);
+			if (o_ISO10360TestStatus != null) o_ISO10360TestStatus(sts);
 			}
 
-		private void wpc_s_o_ZRZTestStatus(ZRZ_STATUS obj)
+		private void wpc_s_o_ZRZTestStatus(ZRZ_STATUS sts)
 			{
-			if (o_ZRZTestStatus != null) o_ZRZTestStatus(obj);
+			if (o_ZRZTestStatus != null) o_ZRZTestStatus(sts);
 			}
 
 		// HandTerminal
