@@ -246,10 +246,10 @@ namespace Vallerix.Cmm.Server.Calibration {
     /// Abort notifications are traced and then relayed. If the host has no subscriber, the
     /// notification is dropped silently.
     /// </summary>
-    private void m_CalibrationDriver_o_Aborted(CMM_ABORT_STATUS obj) {
-      this.traceIO("o_Aborted", "STS=" + obj);
+    private void m_CalibrationDriver_o_Aborted(CMM_ABORT_STATUS status) {
+      this.traceIO("o_Aborted", "STS=" + status);
       if (this.m_CalibrationDriver_o_AbortedEvent != null) {
-        m_CalibrationDriver_o_AbortedEvent(obj);
+        m_CalibrationDriver_o_AbortedEvent(status);
       }
     }
 
@@ -262,10 +262,10 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Action<CALIB_RETURN_CODE, tCalibrationResult> m_Calibration_o_CalibratedEvent;
-    private void m_CalibrationDriver_o_Calibrated(CALIB_RETURN_CODE arg1, tCalibrationResult arg2) {
-      this.traceIO("o_Calibrated", "RET=" + arg1 + " CalibID=" + arg2.CalibID);
+    private void m_CalibrationDriver_o_Calibrated(CALIB_RETURN_CODE status, tCalibrationResult result) {
+      this.traceIO("o_Calibrated", "RET=" + status + " CalibID=" + result.CalibID);
       if (this.m_Calibration_o_CalibratedEvent != null) {
-        m_Calibration_o_CalibratedEvent(arg1, arg2);
+        m_Calibration_o_CalibratedEvent(status, result);
       }
     }
 
@@ -278,10 +278,10 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Action<CALIB_RETURN_CODE, tCalibrationResult> m_Calibration_o_QualifiedEvent;
-    private void m_CalibrationDriver_o_Qualified(CALIB_RETURN_CODE arg1, tCalibrationResult arg2) {
-      this.traceIO("o_Qualified", "RET=" + arg1 + " CalibID=" + arg2.CalibID);
+    private void m_CalibrationDriver_o_Qualified(CALIB_RETURN_CODE status, tCalibrationResult result) {
+      this.traceIO("o_Qualified", "RET=" + status + " CalibID=" + result.CalibID);
       if (this.m_Calibration_o_QualifiedEvent != null) {
-        m_Calibration_o_QualifiedEvent(arg1, arg2);
+        m_Calibration_o_QualifiedEvent(status, result);
       }
     }
 
@@ -294,10 +294,10 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Action<CALIB_RETURN_CODE, tCalibrationResult> m_Calibration_o_ValidatedEvent;
-    private void m_Calibration_o_Validated(CALIB_RETURN_CODE arg1, tCalibrationResult arg2) {
-      this.traceIO("o_Validated", "RET=" + arg1 + " CalibID=" + arg2.CalibID);
+    private void m_Calibration_o_Validated(CALIB_RETURN_CODE status, tCalibrationResult result) {
+      this.traceIO("o_Validated", "RET=" + status + " CalibID=" + result.CalibID);
       if (this.m_Calibration_o_ValidatedEvent != null) {
-        m_Calibration_o_ValidatedEvent(arg1, arg2);
+        m_Calibration_o_ValidatedEvent(status, result);
       }
     }
 
@@ -313,10 +313,10 @@ namespace Vallerix.Cmm.Server.Calibration {
     /// <summary>
     /// A null point array is traced as a count of 0 and is still passed on as null to subscribers.
     /// </summary>
-    private void m_CalibrationDriver_o_CompensatedPoints(int tag, CALIB_RETURN_CODE arg1, Driver.Interface.v400.tProbePoint[] arg2) {
-      this.traceIO("o_CompensatedPoints", "TAG=" + tag + " RET=" + arg1 + " COUNT=" + (arg2 != null ? arg2.Length.ToString() : "0"));
+    private void m_CalibrationDriver_o_CompensatedPoints(int tag, CALIB_RETURN_CODE status, Driver.Interface.v400.tProbePoint[] pps) {
+      this.traceIO("o_CompensatedPoints", "TAG=" + tag + " RET=" + status + " COUNT=" + (pps != null ? pps.Length.ToString() : "0"));
       if (this.o_CompensatedPointsEvent != null) {
-        this.o_CompensatedPointsEvent(tag, arg1, arg2);
+        this.o_CompensatedPointsEvent(tag, status, pps);
       }
     }
 
@@ -333,10 +333,10 @@ namespace Vallerix.Cmm.Server.Calibration {
     /// In this handler a null array is traced as NULL, unlike the compensated-points handler, and
     /// it is still relayed as null.
     /// </summary>
-    private void m_CalibrationDriver_o_Merged(int arg1, CALIB_RETURN_CODE arg2, Driver.Interface.v400.tProbePoint[] arg3) {
-      this.traceIO("o_Merged", "TAG=" + arg1 + " RET=" + arg2 + " COUNT=" + (arg3 != null ? arg3.Length.ToString() : "NULL"));
+    private void m_CalibrationDriver_o_Merged(int tag, CALIB_RETURN_CODE status, Driver.Interface.v400.tProbePoint[] pts) {
+      this.traceIO("o_Merged", "TAG=" + tag + " RET=" + status + " COUNT=" + (pts != null ? pts.Length.ToString() : "NULL"));
       if (this.m_CalibrationDriver_o_MergedEvent != null) {
-        this.m_CalibrationDriver_o_MergedEvent(arg1, arg2, arg3);
+        this.m_CalibrationDriver_o_MergedEvent(tag, status, pts);
       }
     }
 
@@ -349,10 +349,10 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Action<CMM_CALIB_STATUS> m_CalibrationDriver_o_CalibStatusEvent;
-    private void m_CalibrationDriver_o_CalibStatus(CMM_CALIB_STATUS obj) {
-      this.traceIO("o_CalibStatus", "STS=" + obj);
+    private void m_CalibrationDriver_o_CalibStatus(CMM_CALIB_STATUS status) {
+      this.traceIO("o_CalibStatus", "STS=" + status);
       if (this.m_CalibrationDriver_o_CalibStatusEvent != null) {
-        this.m_CalibrationDriver_o_CalibStatusEvent(obj);
+        this.m_CalibrationDriver_o_CalibStatusEvent(status);
       }
     }
 
@@ -373,10 +373,10 @@ namespace Vallerix.Cmm.Server.Calibration {
     /// If the host has not subscribed, the engine receives COM_NOT_IMPLEMENTED instead of a motion
     /// result. The engine must therefore treat that code as "no host motion available".
     /// </summary>
-    private RETURN_CODE m_CalibrationDriver_o_GoTo(int arg1, tCmcPosition arg2) {
-      this.traceIO("o_GoTo", "TAG=" + arg1 + " POS=" + arg2.X + "\t" + arg2.Y + "\t" + arg2.Z);
+    private RETURN_CODE m_CalibrationDriver_o_GoTo(int tag, tCmcPosition pt) {
+      this.traceIO("o_GoTo", "TAG=" + tag + " POS=" + pt.X + "\t" + pt.Y + "\t" + pt.Z);
       if (this.m_CalibrationDriver_o_GoToEvent != null) {
-        return this.m_CalibrationDriver_o_GoToEvent(arg1, arg2);
+        return this.m_CalibrationDriver_o_GoToEvent(tag, pt);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -391,13 +391,13 @@ namespace Vallerix.Cmm.Server.Calibration {
     }
     private event Func<int, tCmcPosition, tCmcPosition, tCmcPosition, RETURN_CODE> m_Calibration_o_GoToOnCircleEvent;
     /// <summary>
-    /// arg2 is traced as the position, arg3 as the centre and arg4 as the normal, in the order the
-    /// engine passes them.
+    /// targetPosition is traced as the position, circularCenter as the centre and
+    /// circularPlaneNormalVector as the normal, in the order the engine passes them.
     /// </summary>
-    private RETURN_CODE m_Calibration_o_GoToOnCircle(int arg1, tCmcPosition arg2, tCmcPosition arg3, tCmcPosition arg4) {
-      this.traceIO("o_GoToOnCircle", "TAG=" + arg1 + " POS=" + arg2.X + "\t" + arg2.Y + "\t" + arg2.Z + "\tCEN=" + arg3.X + "\t" + arg3.Y + "\t" + arg3.Z + "\tNRM=" + arg4.X + "\t" + arg4.Y + "\t" + arg4.Z);
+    private RETURN_CODE m_Calibration_o_GoToOnCircle(int tag, tCmcPosition targetPosition, tCmcPosition circularCenter, tCmcPosition circularPlaneNormalVector) {
+      this.traceIO("o_GoToOnCircle", "TAG=" + tag + " POS=" + targetPosition.X + "\t" + targetPosition.Y + "\t" + targetPosition.Z + "\tCEN=" + circularCenter.X + "\t" + circularCenter.Y + "\t" + circularCenter.Z + "\tNRM=" + circularPlaneNormalVector.X + "\t" + circularPlaneNormalVector.Y + "\t" + circularPlaneNormalVector.Z);
       if (this.m_Calibration_o_GoToOnCircleEvent != null) {
-        return this.m_Calibration_o_GoToOnCircleEvent(arg1, arg2, arg3, arg4);
+        return this.m_Calibration_o_GoToOnCircleEvent(tag, targetPosition, circularCenter, circularPlaneNormalVector);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -411,10 +411,10 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Func<int, tCmcPosition, RETURN_CODE> m_CalibrationDriver_o_PtMeasEvent;
-    private RETURN_CODE m_CalibrationDriver_o_PtMeas(int arg1, tCmcPosition arg2) {
-      this.traceIO("o_PtMeas", "TAG=" + arg1 + " POS=" + arg2.X + "\t" + arg2.Y + "\t" + arg2.Z);
+    private RETURN_CODE m_CalibrationDriver_o_PtMeas(int tag, tCmcPosition pt) {
+      this.traceIO("o_PtMeas", "TAG=" + tag + " POS=" + pt.X + "\t" + pt.Y + "\t" + pt.Z);
       if (this.m_CalibrationDriver_o_PtMeasEvent != null) {
-        return this.m_CalibrationDriver_o_PtMeasEvent(arg1, arg2);
+        return this.m_CalibrationDriver_o_PtMeasEvent(tag, pt);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -428,10 +428,10 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Func<bool, bool, RETURN_CODE> m_CalibrationDriver_o_EnableUserEvent;
-    private RETURN_CODE m_CalibrationDriver_o_EnableUser(bool arg1, bool arg2) {
-      this.traceIO("o_EnableUser", arg1 + " " + arg2);
+    private RETURN_CODE m_CalibrationDriver_o_EnableUser(bool value, bool force) {
+      this.traceIO("o_EnableUser", value + " " + force);
       if (this.m_CalibrationDriver_o_EnableUserEvent != null) {
-        return this.m_CalibrationDriver_o_EnableUserEvent(arg1, arg2);
+        return this.m_CalibrationDriver_o_EnableUserEvent(value, force);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -445,10 +445,10 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Func<string, string, RETURN_CODE> m_Calibration_o_SetPropEvent;
-    private RETURN_CODE m_Calibration_o_SetProp(string arg1, string arg2) {
-      this.traceIO("o_SetProp", arg1 + " " + arg2);
+    private RETURN_CODE m_Calibration_o_SetProp(string name, string value) {
+      this.traceIO("o_SetProp", name + " " + value);
       if (this.m_Calibration_o_SetPropEvent != null) {
-        return this.m_Calibration_o_SetPropEvent(arg1, arg2);
+        return this.m_Calibration_o_SetPropEvent(name, value);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -463,13 +463,13 @@ namespace Vallerix.Cmm.Server.Calibration {
     }
     private event d_GetProp m_Calibration_o_GetPropEvent;
     /// <summary>
-    /// arg2 is passed by ref, so a value the host writes into it reaches the engine. With no
-    /// subscriber, arg2 is returned as it came in.
+    /// value is passed by ref, so a value the host writes into it reaches the engine. With no
+    /// subscriber, value is returned as it came in.
     /// </summary>
-    private RETURN_CODE m_Calibration_o_GetProp(string arg1, ref string arg2) {
-      this.traceIO("o_GetProp", arg1);
+    private RETURN_CODE m_Calibration_o_GetProp(string name, ref string value) {
+      this.traceIO("o_GetProp", name);
       if (m_Calibration_o_GetPropEvent != null) {
-        return this.m_Calibration_o_GetPropEvent(arg1, ref arg2);
+        return this.m_Calibration_o_GetPropEvent(name, ref value);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -483,10 +483,10 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Func<int, RETURN_CODE> m_Calibration_o_SetModeEvent;
-    private RETURN_CODE m_Calibration_o_SetMode(int arg) {
-      this.traceIO("o_SetMode", arg.ToString());
+    private RETURN_CODE m_Calibration_o_SetMode(int modeID) {
+      this.traceIO("o_SetMode", modeID.ToString());
       if (this.m_Calibration_o_SetModeEvent != null) {
-        return this.m_Calibration_o_SetModeEvent(arg);
+        return this.m_Calibration_o_SetModeEvent(modeID);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -504,10 +504,10 @@ namespace Vallerix.Cmm.Server.Calibration {
     /// The host's subscriber fills in the ref deflection. With no subscriber, the engine gets
     /// COM_NOT_IMPLEMENTED and its value is unchanged.
     /// </summary>
-    private RETURN_CODE m_Calibration_o_Probe_GetDesiredDeflection(ref double arg) {
+    private RETURN_CODE m_Calibration_o_Probe_GetDesiredDeflection(ref double deflection) {
       this.traceIO("o_Probe_GetDesiredDeflection", "()");
       if (m_Calibration_o_Probe_GetDesiredDeflectionEvent != null) {
-        return this.m_Calibration_o_Probe_GetDesiredDeflectionEvent(ref arg);
+        return this.m_Calibration_o_Probe_GetDesiredDeflectionEvent(ref deflection);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -525,10 +525,10 @@ namespace Vallerix.Cmm.Server.Calibration {
     /// The actual deflection is filled in by the host through the ref argument. With no subscriber,
     /// it stays unchanged.
     /// </summary>
-    private RETURN_CODE m_Calibration_o_Probe_GetActualDeflection(ref Driver.Interface.v400.tDeflection arg) {
+    private RETURN_CODE m_Calibration_o_Probe_GetActualDeflection(ref Driver.Interface.v400.tDeflection deflection) {
       this.traceIO("o_Probe_GetActualDeflection", "()");
       if (m_Calibration_o_Probe_GetActualDeflectionEvent != null) {
-        return this.m_Calibration_o_Probe_GetActualDeflectionEvent(ref arg);
+        return this.m_Calibration_o_Probe_GetActualDeflectionEvent(ref deflection);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -542,10 +542,10 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Func<double, RETURN_CODE> m_Calibration_o_Probe_SetDesiredDeflectionEvent;
-    private RETURN_CODE m_Calibration_o_Probe_SetDesiredDeflection(double arg) {
-      this.traceIO("o_Probe_SetDesiredDeflection", arg.ToString());
+    private RETURN_CODE m_Calibration_o_Probe_SetDesiredDeflection(double deflection) {
+      this.traceIO("o_Probe_SetDesiredDeflection", deflection.ToString());
       if (this.m_Calibration_o_Probe_SetDesiredDeflectionEvent != null) {
-        return this.m_Calibration_o_Probe_SetDesiredDeflectionEvent(arg);
+        return this.m_Calibration_o_Probe_SetDesiredDeflectionEvent(deflection);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -559,10 +559,10 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Func<double, RETURN_CODE> m_Calibration_o_Probe_SetMinimumDeflectionForMeasEvent;
-    private RETURN_CODE m_Calibration_o_Probe_SetMinimumDeflectionForMeas(double arg) {
-      this.traceIO("o_Probe_SetMinimumDeflectionForMeas", arg.ToString());
+    private RETURN_CODE m_Calibration_o_Probe_SetMinimumDeflectionForMeas(double deflection) {
+      this.traceIO("o_Probe_SetMinimumDeflectionForMeas", deflection.ToString());
       if (this.m_Calibration_o_Probe_SetMinimumDeflectionForMeasEvent != null) {
-        return this.m_Calibration_o_Probe_SetMinimumDeflectionForMeasEvent(arg);
+        return this.m_Calibration_o_Probe_SetMinimumDeflectionForMeasEvent(deflection);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -577,13 +577,13 @@ namespace Vallerix.Cmm.Server.Calibration {
     }
     private event d_Probe_GetCalibrationMatrix m_Calibration_o_Probe_GetCalibrationMatrixEvent;
     /// <summary>
-    /// The host writes the calibration matrix into arg. The engine keeps its own copy of arg unless
+    /// The host writes the calibration matrix into the ref matrix. The engine keeps its own copy of it unless
     /// a subscriber returns a new one.
     /// </summary>
-    private RETURN_CODE m_Calibration_o_Probe_GetCalibrationMatrix(ref Driver.Interface.v400.tMatrix arg) {
+    private RETURN_CODE m_Calibration_o_Probe_GetCalibrationMatrix(ref Driver.Interface.v400.tMatrix matrix) {
       this.traceIO("o_Probe_GetCalibrationMatrix", "()");
       if (m_Calibration_o_Probe_GetCalibrationMatrixEvent != null) {
-        return this.m_Calibration_o_Probe_GetCalibrationMatrixEvent(ref arg);
+        return this.m_Calibration_o_Probe_GetCalibrationMatrixEvent(ref matrix);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -597,12 +597,12 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Func<Driver.Interface.v400.tMatrix, RETURN_CODE> m_Calibration_o_Probe_SetCalibrationMatrixEvent;
-    private RETURN_CODE m_Calibration_o_Probe_SetCalibrationMatrix(Driver.Interface.v400.tMatrix arg) {
+    private RETURN_CODE m_Calibration_o_Probe_SetCalibrationMatrix(Driver.Interface.v400.tMatrix matrix) {
       // All nine matrix entries are traced row by row, X1 to Z3.
-      this.traceIO("o_Probe_SetCalibrationMatrix", String.Concat(arg.X1, "\t", arg.X2, "\t", arg.X3, "\t", arg.Y1, "\t", arg.Y2, "\t", arg.Y3, "\t", arg.Z1, "\t", arg.Z2, "\t", arg.Z3));
+      this.traceIO("o_Probe_SetCalibrationMatrix", String.Concat(matrix.X1, "\t", matrix.X2, "\t", matrix.X3, "\t", matrix.Y1, "\t", matrix.Y2, "\t", matrix.Y3, "\t", matrix.Z1, "\t", matrix.Z2, "\t", matrix.Z3));
 
       if (this.m_Calibration_o_Probe_SetCalibrationMatrixEvent != null) {
-        return this.m_Calibration_o_Probe_SetCalibrationMatrixEvent(arg);
+        return this.m_Calibration_o_Probe_SetCalibrationMatrixEvent(matrix);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -616,10 +616,10 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Func<bool, RETURN_CODE> m_Calibration_o_Probe_SetZeroDeflectionProbePointsEnabledEvent;
-    private RETURN_CODE m_Calibration_o_Probe_SetZeroDeflectionProbePointsEnabled(bool arg) {
-      this.traceIO("o_Probe_SetZeroDeflectionProbePointsEnabled", arg.ToString());
+    private RETURN_CODE m_Calibration_o_Probe_SetZeroDeflectionProbePointsEnabled(bool value) {
+      this.traceIO("o_Probe_SetZeroDeflectionProbePointsEnabled", value.ToString());
       if (this.m_Calibration_o_Probe_SetZeroDeflectionProbePointsEnabledEvent != null) {
-        return this.m_Calibration_o_Probe_SetZeroDeflectionProbePointsEnabledEvent(arg);
+        return this.m_Calibration_o_Probe_SetZeroDeflectionProbePointsEnabledEvent(value);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -633,10 +633,10 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Func<bool, RETURN_CODE> m_Calibration_o_SetMovesBufferLockedEvent;
-    private RETURN_CODE m_Calibration_o_SetMovesBufferLocked(bool arg) {
-      this.traceIO("o_SetMovesBufferLocked", arg.ToString());
+    private RETURN_CODE m_Calibration_o_SetMovesBufferLocked(bool value) {
+      this.traceIO("o_SetMovesBufferLocked", value.ToString());
       if (this.m_Calibration_o_SetMovesBufferLockedEvent != null) {
-        return this.m_Calibration_o_SetMovesBufferLockedEvent(arg);
+        return this.m_Calibration_o_SetMovesBufferLockedEvent(value);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -654,10 +654,10 @@ namespace Vallerix.Cmm.Server.Calibration {
     /// The homing result comes back through the ref deflection, which stays unchanged when nobody
     /// has subscribed.
     /// </summary>
-    private RETURN_CODE m_Calibration_o_HomeProbe(ref Driver.Interface.v400.tDeflection arg) {
+    private RETURN_CODE m_Calibration_o_HomeProbe(ref Driver.Interface.v400.tDeflection homeOffset) {
       this.traceIO("o_HomeProbe", "()");
       if (m_Calibration_o_HomeProbeEvent != null) {
-        return this.m_Calibration_o_HomeProbeEvent(ref arg);
+        return this.m_Calibration_o_HomeProbeEvent(ref homeOffset);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -671,10 +671,10 @@ namespace Vallerix.Cmm.Server.Calibration {
       }
     }
     private event Func<double, RETURN_CODE> m_Calibration_o_SetScanRetractDistanceEvent;
-    private RETURN_CODE m_Calibration_o_SetScanRetractDistance(double arg) {
-      this.traceIO("o_SetScanRetractDistance", arg.ToString());
+    private RETURN_CODE m_Calibration_o_SetScanRetractDistance(double distance) {
+      this.traceIO("o_SetScanRetractDistance", distance.ToString());
       if (this.m_Calibration_o_SetScanRetractDistanceEvent != null) {
-        return this.m_Calibration_o_SetScanRetractDistanceEvent(arg);
+        return this.m_Calibration_o_SetScanRetractDistanceEvent(distance);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -689,18 +689,18 @@ namespace Vallerix.Cmm.Server.Calibration {
     }
     private event Func<Int32, tScanCurve, RETURN_CODE> m_Calibration_o_ScanOnCurveEvent;
     /// <summary>
-    /// arg2.pointPath must not be null, because the foreach reads it before the call is forwarded.
+    /// scanData.pointPath must not be null, because the foreach reads it before the call is forwarded.
     /// The trace text puts one line per curve point after a "#tag=" header. For example, with two
     /// points it holds three lines.
     /// </summary>
-    private RETURN_CODE m_Calibration_o_ScanOnCurve(int arg1, tScanCurve arg2) {
-      string message = "#tag=" + arg1.ToString() + "\n";
-      foreach (tScanCurvePoint scp in arg2.pointPath) {
+    private RETURN_CODE m_Calibration_o_ScanOnCurve(int tag, tScanCurve scanData) {
+      string message = "#tag=" + tag.ToString() + "\n";
+      foreach (tScanCurvePoint scp in scanData.pointPath) {
         message += scp.point.X + "\t" + scp.point.Y + "\t" + scp.point.Z + "\n";
       }
       this.traceIO("o_ScanOnCurve", message);
       if (this.m_Calibration_o_ScanOnCurveEvent != null) {
-        return this.m_Calibration_o_ScanOnCurveEvent(arg1, arg2);
+        return this.m_Calibration_o_ScanOnCurveEvent(tag, scanData);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
@@ -718,10 +718,10 @@ namespace Vallerix.Cmm.Server.Calibration {
     /// The target position is relayed unchanged. The tag lets the host match its reply to the
     /// engine's request.
     /// </summary>
-    private RETURN_CODE m_Calibration_o_ScanOnPoint(int arg1, tCmcPosition arg2) {
-      this.traceIO("o_ScanOnPoint", "tag=" + arg1 + " targetPos=" + arg2.X + "\t" + arg2.Y + "\t" + arg2.Z);
+    private RETURN_CODE m_Calibration_o_ScanOnPoint(int tag, tCmcPosition targetPosition) {
+      this.traceIO("o_ScanOnPoint", "tag=" + tag + " targetPos=" + targetPosition.X + "\t" + targetPosition.Y + "\t" + targetPosition.Z);
       if (this.m_Calibration_o_ScanOnPointEvent != null) {
-        return this.m_Calibration_o_ScanOnPointEvent(arg1, arg2);
+        return this.m_Calibration_o_ScanOnPointEvent(tag, targetPosition);
       }
       return RETURN_CODE.COM_NOT_IMPLEMENTED;
     }
