@@ -155,11 +155,11 @@ namespace Vallerix.Cmm.Server.ISO10360Test
         /// Clears the flag before notifying, so a handler that calls i_Abort again sees no test in
         /// progress and gets no error back.
         /// </summary>
-        void m_ISO10360Test_o_Aborted(CMM_ABORT_STATUS obj)
+        void m_ISO10360Test_o_Aborted(CMM_ABORT_STATUS status)
         {
             m_ISO10360TestInProgress = false;
             if (o_Aborted != null)
-                o_Aborted(obj);
+                o_Aborted(status);
         }
 
         public ISO10360_RETURN_CODE i_ExecuteISO10360Test(tISO10360Config config, tTool tool, tCmcPosition currpos)
@@ -176,27 +176,27 @@ namespace Vallerix.Cmm.Server.ISO10360Test
         /// Clears the flag before forwarding the result, so the caller may start the next test from
         /// its handler.
         /// </summary>
-        void m_ISO10360Test_o_ExecutedISO10360(ISO10360_RETURN_CODE arg1, tISO10360Result arg2)
+        void m_ISO10360Test_o_ExecutedISO10360(ISO10360_RETURN_CODE status, tISO10360Result result)
         {
             m_ISO10360TestInProgress = false;
             if (o_ExecutedISO10360Test != null)
-                o_ExecutedISO10360Test(arg1, arg2);
+                o_ExecutedISO10360Test(status, result);
         }
 
-        void m_ISO10360Test_o_IsoTestStatus(ISO10360_STATUS obj)
+        void m_ISO10360Test_o_IsoTestStatus(ISO10360_STATUS status)
         {
             if (o_ISO10360TestStatus != null)
-                o_ISO10360TestStatus(obj);
+                o_ISO10360TestStatus(status);
         }
 
         /// <summary>
         /// With no subscriber to answer, -1 is returned as the user's answer so the test is never
         /// left waiting.
         /// </summary>
-        int m_ISO10360Test_o_RequestUserInput(string arg)
+        int m_ISO10360Test_o_RequestUserInput(string msg)
         {
             if(o_RequestUserInput!=null)
-                return o_RequestUserInput(arg);
+                return o_RequestUserInput(msg);
             return -1;
         }
 
@@ -205,31 +205,31 @@ namespace Vallerix.Cmm.Server.ISO10360Test
         /// attached, a communication error is reported so the test sees the request fail instead of
         /// silently succeeding.
         /// </summary>
-        RETURN_CODE m_ISO10360Test_o_SetMovesBufferLocked(bool arg)
+        RETURN_CODE m_ISO10360Test_o_SetMovesBufferLocked(bool value)
         {
             if (o_SetMovesBufferLocked != null)
-                return o_SetMovesBufferLocked(arg);
+                return o_SetMovesBufferLocked(value);
             return RETURN_CODE.CMM_COMMUNICATION_ERROR;
         }
 
-        RETURN_CODE m_ISO10360Test_o_EnableUser(bool arg1, bool arg2)
+        RETURN_CODE m_ISO10360Test_o_EnableUser(bool value, bool force)
         {
             if (o_EnableUser != null)
-                return o_EnableUser(arg1, arg2);
+                return o_EnableUser(value, force);
             return RETURN_CODE.CMM_COMMUNICATION_ERROR;
         }
 
-        RETURN_CODE m_ISO10360Test_o_PtMeas(int arg1, tCmcPosition arg2)
+        RETURN_CODE m_ISO10360Test_o_PtMeas(int tag, tCmcPosition pt)
         {
             if (o_PtMeas != null)
-                return o_PtMeas(arg1, arg2);
+                return o_PtMeas(tag, pt);
             return RETURN_CODE.CMM_COMMUNICATION_ERROR;
         }
 
-        RETURN_CODE m_ISO10360Test_o_GoTo(int arg1, tCmcPosition arg2)
+        RETURN_CODE m_ISO10360Test_o_GoTo(int tag, tCmcPosition pt)
         {
             if (o_GoTo != null)
-                return o_GoTo(arg1, arg2);
+                return o_GoTo(tag, pt);
             return RETURN_CODE.CMM_COMMUNICATION_ERROR;
         }
 
@@ -237,11 +237,11 @@ namespace Vallerix.Cmm.Server.ISO10360Test
         /// Both tests report aborts through the same o_Aborted event, so the caller cannot tell
         /// from the event which test stopped.
         /// </summary>
-        void m_ZRZTest_o_Aborted(CMM_ABORT_STATUS obj)
+        void m_ZRZTest_o_Aborted(CMM_ABORT_STATUS status)
         {
             m_ZRZTestInProgress = false;
             if (o_Aborted != null)
-                o_Aborted(obj);
+                o_Aborted(status);
         }
 
         public ZRZ_RETURN_CODE i_ExecuteZRZTest(tZRZConfig config, tTool tool, tCmcPosition currpos)
@@ -257,51 +257,51 @@ namespace Vallerix.Cmm.Server.ISO10360Test
         /// <summary>
         /// Clears the flag before the result is forwarded, as for the standard test.
         /// </summary>
-        void m_ZRZTest_o_ExecutedZRZ(ZRZ_RETURN_CODE arg1, tZRZResult arg2)
+        void m_ZRZTest_o_ExecutedZRZ(ZRZ_RETURN_CODE status, tZRZResult result)
         {
             m_ZRZTestInProgress = false;
             if (o_ExecutedZRZTest != null)
-                o_ExecutedZRZTest(arg1, arg2);
+                o_ExecutedZRZTest(status, result);
         }
 
-        void m_ZRZTest_o_IsoTestStatus(ZRZ_STATUS obj)
+        void m_ZRZTest_o_IsoTestStatus(ZRZ_STATUS status)
         {
             if (o_ZRZTestStatus != null)
-                o_ZRZTestStatus(obj);
+                o_ZRZTestStatus(status);
         }
 
-        int m_ZRZTest_o_RequestUserInput(string arg)
+        int m_ZRZTest_o_RequestUserInput(string msg)
         {
             if (o_RequestUserInput != null)
-                return o_RequestUserInput(arg);
+                return o_RequestUserInput(msg);
             return -1;
         }
 
-        RETURN_CODE m_ZRZTest_o_SetMovesBufferLocked(bool arg)
+        RETURN_CODE m_ZRZTest_o_SetMovesBufferLocked(bool value)
         {
             if (o_SetMovesBufferLocked != null)
-                return o_SetMovesBufferLocked(arg);
+                return o_SetMovesBufferLocked(value);
             return RETURN_CODE.CMM_COMMUNICATION_ERROR;
         }
 
-        RETURN_CODE m_ZRZTest_o_EnableUser(bool arg1, bool arg2)
+        RETURN_CODE m_ZRZTest_o_EnableUser(bool value, bool force)
         {
             if (o_EnableUser != null)
-                return o_EnableUser(arg1, arg2);
+                return o_EnableUser(value, force);
             return RETURN_CODE.CMM_COMMUNICATION_ERROR;
         }
 
-        RETURN_CODE m_ZRZTest_o_PtMeas(int arg1, tCmcPosition arg2)
+        RETURN_CODE m_ZRZTest_o_PtMeas(int tag, tCmcPosition pt)
         {
             if (o_PtMeas != null)
-                return o_PtMeas(arg1, arg2);
+                return o_PtMeas(tag, pt);
             return RETURN_CODE.CMM_COMMUNICATION_ERROR;
         }
 
-        RETURN_CODE m_ZRZTest_o_GoTo(int arg1, tCmcPosition arg2)
+        RETURN_CODE m_ZRZTest_o_GoTo(int tag, tCmcPosition pt)
         {
             if (o_GoTo != null)
-                return o_GoTo(arg1, arg2);
+                return o_GoTo(tag, pt);
             return RETURN_CODE.CMM_COMMUNICATION_ERROR;
         }
 
