@@ -1293,10 +1293,10 @@ namespace Vallerix.Cmm.Support.Calibration
         #region Events
         
         private void CmcServer_o_AlignStatus(
-            Vallerix.Cmm.Server.Devices.Interface.CMM_ALIGN_STATUS arg1,
-            Vallerix.Cmm.Server.Devices.Interface.PH_ERROR arg2)
+            Vallerix.Cmm.Server.Devices.Interface.CMM_ALIGN_STATUS status,
+            Vallerix.Cmm.Server.Devices.Interface.PH_ERROR error)
         {
-            if (arg1 == Vallerix.Cmm.Server.Devices.Interface.CMM_ALIGN_STATUS.CAS_FINISHED)
+            if (status == Vallerix.Cmm.Server.Devices.Interface.CMM_ALIGN_STATUS.CAS_FINISHED)
             {
                 // Blocks the event thread for 500 ms before switching to Align mode.
                 System.Threading.Thread.Sleep(500);
@@ -1304,14 +1304,14 @@ namespace Vallerix.Cmm.Support.Calibration
             }
         }
 
-        private void CmcServer_o_HomeStatus(Vallerix.Cmm.Server.Devices.Interface.CMM_HOME_STATUS obj)
+        private void CmcServer_o_HomeStatus(Vallerix.Cmm.Server.Devices.Interface.CMM_HOME_STATUS status)
         {
-            _IsHomed = obj;
+            _IsHomed = status;
         }
 
-        private void cmmServer_o_ActualAlignment(Vallerix.Cmm.Server.Devices.Interface.tAlignment obj)
+        private void cmmServer_o_ActualAlignment(Vallerix.Cmm.Server.Devices.Interface.tAlignment alignment)
         {
-            _CurrentAlignment = obj;
+            _CurrentAlignment = alignment;
             // Invoke waits until the UI thread has applied the values.
             this.Invoke(new MethodInvoker(() =>
             {
@@ -1699,11 +1699,11 @@ namespace Vallerix.Cmm.Support.Calibration
             }
         }
 
-        private void cmmServer_o_Calibrated(Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE arg1, Vallerix.Cmm.Server.Devices.Interface.tCalibrationResult calibrationResult)
+        private void cmmServer_o_Calibrated(Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE returnCode, Vallerix.Cmm.Server.Devices.Interface.tCalibrationResult calibrationResult)
         {
             // Passive mode is restored for every outcome, including abort and failure.
             CmcServer.SetPassiveMode(true);
-            switch (arg1)
+            switch (returnCode)
             {
                 case Vallerix.Cmm.Server.Devices.Interface.CALIB_RETURN_CODE.CAL_CALIBRATION_SUCCESS:
                     this.Invoke(new MethodInvoker(() =>
@@ -1766,7 +1766,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 default:
                     this.Invoke(new MethodInvoker(() =>
                     {
-                        ShowMessage("Calibration error: " + arg1);
+                        ShowMessage("Calibration error: " + returnCode);
                     }));
                     break;
             }
@@ -1945,10 +1945,10 @@ namespace Vallerix.Cmm.Support.Calibration
             }
         }
         
-        private void cmmServer_o_Qualified(CALIB_RETURN_CODE arg1, tCalibrationResult calibrationResult)
+        private void cmmServer_o_Qualified(CALIB_RETURN_CODE returnCode, tCalibrationResult calibrationResult)
         {
             CmcServer.SetPassiveMode(true);
-            switch (arg1)
+            switch (returnCode)
             {
                 case CALIB_RETURN_CODE.CAL_CALIBRATION_SUCCESS:
                     this.Invoke(new MethodInvoker(() =>
@@ -2032,7 +2032,7 @@ namespace Vallerix.Cmm.Support.Calibration
                 default:
                     this.Invoke(new MethodInvoker(() =>
                     {
-                        ShowMessage("Calibration error: " + arg1);
+                        ShowMessage("Calibration error: " + returnCode);
                     }));
                     break;
             }
