@@ -213,7 +213,7 @@ Partial Public Class MacroDefinitions
 #End Region
 
     ''' <summary>
-    ''' Reads one macro per CR+LF line. Text after ';' is a comment. Characters before the first
+    ''' Reads one macro per CR+LF or LF line. Text after ';' is a comment. Characters before the first
     ''' space, tab, '=' or ',' form the command; later non-separator characters are upper-cased into
     ''' the variable. For example, "Probe1 = p12 ; x" gives the command "Probe1" and the variable
     ''' "P12", listed as "Probe1 (P12)".
@@ -228,11 +228,14 @@ Partial Public Class MacroDefinitions
 
         If File.Exists(path) Then
             FileOpen(1, path, OpenMode.Input)
-            line = InputString(1, LOF(1))
-            FileClose(1)
+            Try
+                line = InputString(1, LOF(1))
+            Finally
+                FileClose(1)
+            End Try
 
             Dim lines() As String
-            lines = Split(line, vbCrLf)
+            lines = Split(line, vbLf)
 
             If lines.Length > 0 Then
                 Me.useMacros = True
@@ -248,7 +251,7 @@ Partial Public Class MacroDefinitions
                         If charc = ";"c Then Exit For 'comments implementation
                         If charc = " "c Or charc = vbTab Or charc = "="c Or charc = ","c Then
                             firstcmd = True
-                        ElseIf charc <> Chr(13) Or charc <> Chr(10) Then
+                        ElseIf charc <> Chr(13) And charc <> Chr(10) Then
                             If firstcmd Then
                                 var = var & UCase(charc)
                             Else
@@ -292,12 +295,14 @@ Partial Public Class MacroDefinitions
                         macro = New Macro(cmd, var)
                         ' The key is the lower-cased display string, so entries differing only in
                         ' case count as duplicates and the first one kept wins.
-                        If Not (Me._macros.ContainsKey(macro.ToString.ToLower)) Then
-                            Me._macros.Add(macro.ToString.ToLower, macro)
-                            ' This runs on the worker thread, so display strings are collected
-                            ' here and added to the list by bLoad_Click after the thread ends.
-                            Me.loadFile_macrostrings.Add(macro.ToString)
-                        End If
+                        SyncLock Me._macros
+                            If Not (Me._macros.ContainsKey(macro.ToString.ToLower)) Then
+                                Me._macros.Add(macro.ToString.ToLower, macro)
+                                ' This runs on the worker thread, so display strings are collected
+                                ' here and added to the list by bLoad_Click after the thread ends.
+                                Me.loadFile_macrostrings.Add(macro.ToString)
+                            End If
+                        End SyncLock
                     End If
 
                     ' The cancel flag is checked after each line, so entries already parsed stay
@@ -319,21 +324,26 @@ Partial Public Class MacroDefinitions
     ''' Removed list items are display strings, so the dictionary key is their lower-cased form.
     ''' </summary>
     Private Sub ListMacros_Changed(ByVal sender As Object, ByVal e As ListEventArgs)
-        For Each macro As String In e.Items
-            ' Removal from _macrostrings is also guarded here, which keeps both collections in
-            ' step.
-            If _macros.ContainsKey(macro.ToLower) Then
-                Me._macros.Remove(macro.ToLower)
-                Me._macrostrings.Remove(macro)
-            End If
-        Next
+        SyncLock Me._macros
+            For Each macro As String In e.Items
+                ' Removal from _macrostrings is also guarded here, which keeps both collections in
+                ' step.
+                If _macros.ContainsKey(macro.ToLower) Then
+                    Me._macros.Remove(macro.ToLower)
+                    Me._macrostrings.Remove(macro)
+                End If
+            Next
+        End SyncLock
     End Sub
 
     Private Sub bClear_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles bClear.Click
         ' The dictionary, the string collection and the list box must all be cleared together, or
         ' they fall out of step.
-        Me._macros.Clear()
-        Me._macrostrings.Clear()
+        SyncLock Me._macros
+            Me._macros.Clear()
+            Me._macrostrings.Clear()
+            Me.loadFile_macrostrings.Clear()
+        End SyncLock
         Me.lbMacros.Items.Clear()
         Me.lbMacros.Refresh()
     End Sub
