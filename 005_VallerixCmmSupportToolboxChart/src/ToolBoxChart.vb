@@ -202,7 +202,7 @@ Public Class ToolBoxChart
         End If
 
 
-        If TabControlCharts.SelectedTab.Controls(0) IsNot Nothing Then
+        If TabControlCharts.SelectedTab IsNot Nothing AndAlso TabControlCharts.SelectedTab.Controls(0) IsNot Nothing Then
             dc = CType(TabControlCharts.SelectedTab.Controls(0), DataChart)
             If dc IsNot Nothing Then
                 Dim slist As New List(Of LineChartSeries)
