@@ -143,10 +143,10 @@ Public Class LEDsSettings
         n = 0
         For i = 0 To UBound(datajunk)
             If InStr(1, datajunk(i), "=") <> 0 Then
-                ' The name ends at the first "=", but the value starts after the last "=" and has
-                ' all double quotes removed. For example, K="a=b" gives name K and value b".
+                ' The name ends at the first "=", and the value is the rest of the line with
+                ' all double quotes removed. For example, K="a=b" gives name K and value a=b.
                 dataname = Strings.Left(datajunk(i), InStr(1, datajunk(i), "=") - 1)
-                Dim datavalue As String = Strings.Right(datajunk(i), Len(datajunk(i)) - InStrRev(datajunk(i), "=")).Replace("""", "")
+                Dim datavalue As String = Mid(datajunk(i), InStr(1, datajunk(i), "=") + 1).Replace("""", "")
                 If dataname = "desc" Then
                     desc = datavalue
                     ' Shrinking by one keeps the array length equal to the number of stored
