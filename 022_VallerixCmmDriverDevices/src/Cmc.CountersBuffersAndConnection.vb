@@ -548,8 +548,11 @@ Partial Public Class Cmc
   ''' <param name="path"></param>
   Public Sub DownloadFile(ByVal path As String)
     Dim sr As New StreamReader(path)
-    Me.DownloadFile(sr.BaseStream)
-    sr.Close()
+    Try
+      Me.DownloadFile(sr.BaseStream)
+    Finally
+      sr.Close()
+    End Try
   End Sub
   ''' <summary>
   ''' The stream is sent in chunks kept below the device write buffer size. It must support Length
