@@ -298,6 +298,7 @@ Partial Public Class Cmc
                 Me.Controller.Send("##1")
                 retVal = Controller.Send("" & Chr(6))
                 rs = Split(retVal)
+                ReDim Preserve rs(3)
                 Me.Controller.Send("##0")
                 fd = Val(rs(0))
                 fe = Val(rs(1))
