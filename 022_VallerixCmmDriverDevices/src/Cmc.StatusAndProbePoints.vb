@@ -677,26 +677,27 @@ Partial Public Class Cmc
             '    probe points more or equal to 1
             If (prbpts_mp_pa > 0 Or defrcpj = 1) And pointstabrcp = 0 Then
                 mppts = Nothing
+                If defrcpj = 1 Then
+                    ' Steps the read address back one whole point so that the point flagged by
+                    ' defrcpj is read along with the rest. Before the buffer start it goes to the
+                    ' last slot of the ring.
+                    mp_MP_address = mp_MP_address - Me.ppb_PP_Size
+                    If mp_MP_address < Me.ppb_Start_Address Then mp_MP_address = Me.ppb_Start_Address + Me.ppb_Length - Me.ppb_PP_Size
+                End If
                 ' The probe point buffer is a ring. This counts the whole points left between
                 ' the read address and the buffer end. For example, start 1009, length 90,
                 ' address 1063 and size 9 give (1009+90-1063)/9 = 4 slots. With 6 points
                 ' waiting, the first read takes 4*9 = 36 words from 1063, and the second read
                 ' takes the other 2 from the buffer start.
                 mp_MP_Size_rcp = CInt((Me.ppb_Start_Address + Me.ppb_Length - mp_MP_address) / Me.ppb_PP_Size)
-                If prbpts_mp_pa > mp_MP_Size_rcp Then
+                If prbpts_mp_pa + defrcpj > mp_MP_Size_rcp Then
                     'cogemos todos los q haya en la estructura 
                     mppts = Controller.Send("RL" & mp_MP_address & "," & mp_MP_Size_rcp * Me.ppb_PP_Size)
-                    mp_MP_Size = prbpts_mp_pa - mp_MP_Size_rcp
+                    mp_MP_Size = prbpts_mp_pa + defrcpj - mp_MP_Size_rcp
                     mp_MP_address = Me.ppb_Start_Address
                 Else
                     'cogemos todos los que hay
-                    mp_MP_Size = prbpts_mp_pa
-                End If
-                If defrcpj = 1 Then
-                    mp_MP_Size = mp_MP_Size + defrcpj
-                    ' Steps the read address back one whole point so that the point flagged by
-                    ' defrcpj is read along with the rest.
-                    mp_MP_address = mp_MP_address - Me.ppb_PP_Size
+                    mp_MP_Size = prbpts_mp_pa + defrcpj
                 End If
                 ' This same command line also assigns P539 the count that was read. The buffer
                 ' read above only runs while P539 is 0.
@@ -742,11 +743,13 @@ Partial Public Class Cmc
 
         ret = Controller.Communication.Device.GetProbePoints(numberPoints)
         If ret > 0 Then
-            ' Unlike the slow path, every point's R is passed to ConvertFromRevs without
-            ' checking P360.
+            ' As in the slow path, R is passed to ConvertFromRevs only when P360 is 1.
+            Dim revsFlag As Int32 = Controller.SendQueryInt("P360")
             For Each p As tProbePoint In numberPoints
                 Dim Points As New ProbePoint(p)
-                Me.ConvertFromRevs(Points.R)
+                If revsFlag = 1 Then
+                    Me.ConvertFromRevs(Points.R)
+                End If
                 probepoints.Add(Points)
             Next
             Return True
