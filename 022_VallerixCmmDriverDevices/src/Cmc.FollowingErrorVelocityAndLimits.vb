@@ -55,8 +55,8 @@ Partial Public Class Cmc
         End If
 
         If p1009 = 1 Then
-            du = "inc"
-            eu = "inc"
+            du = "deg"
+            eu = "deg"
         Else
             du = ""
             eu = ""
