@@ -104,13 +104,7 @@ Partial Public Class Cmc
                     result = HardwareLimitConfigurations.Unknown
                 End If
             Else
-                ' From above 30 up to 30.28 only P260 and P291 are read. On that range index
-                ' can reach at most 2, so HomeFlag is never reported.
-                If Me.SoftwareVersion > 30 Then
-                    values = Me.Controller.SendQuery("P260", "P291")
-                Else
-                    values = Me.Controller.SendQuery("P260", "P291", "P685")
-                End If
+                values = Me.Controller.SendQuery("P260", "P291", "P685")
 
                 ' counter is the 1-based position of the flag. index keeps the first flag
                 ' found set, and a second set flag marks a conflict. Example: P260=0 and
