@@ -354,7 +354,7 @@ Partial Public Class Cmc
     End Sub
 
     Private Sub ph_CommunicationClosed(ByVal sender As Vallerix.BrileLin.Driver.Communication.IDevice, ByVal e As EventArgs)
-        RaiseEvent CommunicationClosed(Me, e)
+        RaiseEvent PHCommunicationClosed(Me, e)
     End Sub
 
     Private Sub ht_CommunicationOpened(ByVal sender As Vallerix.BrileLin.Driver.Communication.IDevice, ByVal e As EventArgs)
@@ -362,7 +362,7 @@ Partial Public Class Cmc
     End Sub
 
     Private Sub ht_CommunicationClosed(ByVal sender As Vallerix.BrileLin.Driver.Communication.IDevice, ByVal e As EventArgs)
-        RaiseEvent CommunicationClosed(Me, e)
+        RaiseEvent HTCommunicationClosed(Me, e)
     End Sub
 
 #End Region
