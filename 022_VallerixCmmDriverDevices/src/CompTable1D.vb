@@ -291,11 +291,11 @@ Public Class CompTable1D
                 map(entrycount_inx, 1) = corr(1) * conv
             ElseIf System.Math.Abs(coord_max) < tablebasepoint Then
                 map(entrycount_inx, 0) = coord_min
-                map(entrycount_inx, 1) = ((coord_min + dstep * neg_entries) / dstep * (corr(2) - corr(1)))
+                map(entrycount_inx, 1) = ((coord_min + dstep * neg_entries) / dstep * (corr(1) - corr(0)))
                 map(entrycount_inx, 1) = corr(0) + map(entrycount_inx, 1)
                 map(entrycount_inx, 1) = (map(entrycount_inx, 1) * conv)
                 entrycount_inx += 1
-                map(entrycount_inx, 0) = coord_min + dstep
+                map(entrycount_inx, 0) = -dstep
                 map(entrycount_inx, 1) = (corr(1) * conv)
                 entrycount_inx += 1
                 map(entrycount_inx, 0) = coord_max
