@@ -275,7 +275,7 @@ end0:           Return ReturnValue
             ' Same CpuType 3 gate as Z2HomeDirection. Older controllers read 0 and ignore
             ' writes for the Z2 and R moves and offsets.
             If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
-                Return SendQueryInt("P2013")
+                Return SendQuery("P2013")
             End If
         End Get
         Set(ByVal value As Double)
@@ -292,7 +292,7 @@ end0:           Return ReturnValue
     Public Property PostMoveR() As Double
         Get
             If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
-                Return SendQueryInt("P2001")
+                Return SendQuery("P2001")
             End If
         End Get
         Set(ByVal value As Double)
@@ -353,7 +353,7 @@ end0:           Return ReturnValue
     Public Property OffsetZ2() As Double
         Get
             If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
-                Return SendQueryInt("P2011")
+                Return SendQuery("P2011")
             End If
         End Get
         Set(ByVal value As Double)
@@ -370,7 +370,7 @@ end0:           Return ReturnValue
     Public Property OffsetR() As Double
         Get
             If _controller.CpuType >= BrileLin.Driver.PmacTypes.TURBO1 Then
-                Return SendQueryInt("P2000")
+                Return SendQuery("P2000")
             End If
         End Get
         Set(ByVal value As Double)
