@@ -345,6 +345,7 @@ Namespace IO
             curItem.Plug = curPlug.Name
             curItem.Key = ItemBase.GetKey(curPlug.Key, curPin.Number, curItem.Name)
             curPin.Item = curItem
+            curPlug.PinsCollection.Add(curPin.Number, curPin)
             ''pin in plug'''
             curPin = New Pin
             curPin.Number = 14
