@@ -461,6 +461,7 @@ Partial Public Class IOs
         item.Plug = plugObj.Name
         item.Key = ItemBase.GetKey(plugObj.Key, pinObj.Number, item.Name)
         pinObj.Item = item
+        plugObj.PinsCollection.Add(pinObj.Number, pinObj)
 
         pinObj = New Pin
         pinObj.Number = 4
@@ -525,6 +526,7 @@ Partial Public Class IOs
         item.Plug = plugObj.Name
         item.Key = ItemBase.GetKey(plugObj.Key, pinObj.Number, item.Name)
         pinObj.Item = item
+        plugObj.PinsCollection.Add(pinObj.Number, pinObj)
 
         pinObj = New Pin
         pinObj.Number = 14
@@ -988,7 +990,7 @@ Partial Public Class IOs
         item.Name = "Readhead LimitP 4"
         item.Type = "NPN Input, TTL Level"
         item.ValueHwVariable = "M3416"
-        item.ValueHwVariable = "P1264"
+        item.ValueSwVariable = "P1264"
         item.InvertSwVariable = "P1268"
         item.InvertHwVariable = "M2963"
         item.Pin = pinObj.Number
