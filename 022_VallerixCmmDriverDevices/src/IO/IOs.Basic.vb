@@ -388,6 +388,8 @@ Partial Public Class IOs
                 .Pin = aPin.Number, _
                 .Plug = ptS.Name}
             iTem.Key = ItemBase.GetKey(ptS.Key, aPin.Number, iTem.Name)
+            aPin.Item = iTem
+            ptS.PinsCollection.Add(aPin.Number, aPin)
             iTem = New Output(controller) With { _
                 .Name = "Enable Emerg in 2", _
                 .Type = "Internal", _
@@ -397,8 +399,6 @@ Partial Public Class IOs
                 .Pin = aPin.Number, _
                 .Plug = ptS.Name}
             iTem.Key = ItemBase.GetKey(ptS.Key, aPin.Number, iTem.Name)
-            aPin.Item = iTem
-            ptS.PinsCollection.Add(aPin.Number, aPin)
         End If
 
 
