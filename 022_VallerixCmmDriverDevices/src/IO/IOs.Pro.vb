@@ -565,6 +565,8 @@ Namespace IO
                 item.Pin = curPin.Number
                 item.Plug = menutab.Name
                 item.Key = ItemBase.GetKey(menutab.Key, curPin.Number, item.Name)
+                curPin.Item = item
+                menutab.PinsCollection.Add(curPin.Number, curPin)
 
                 item = New Output(controller)
                 item.Name = "Enable Emerg in 2"
@@ -575,8 +577,6 @@ Namespace IO
                 item.Pin = curPin.Number
                 item.Plug = menutab.Name
                 item.Key = ItemBase.GetKey(menutab.Key, curPin.Number, item.Name)
-                curPin.Item = item
-                menutab.PinsCollection.Add(curPin.Number, curPin)
             End If
 
             curPin = New Pin()
