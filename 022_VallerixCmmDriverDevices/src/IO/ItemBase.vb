@@ -151,15 +151,15 @@ Namespace IO
                 ' another item already holds the key, this logs and throws. A Nothing value throws
                 ' on ToUpper.
                 If Not value.ToUpper = _key Then
+                    If _items.ContainsKey(value.ToUpper) Then
+                        Trace.TraceEvent(Me.GetType.FullName, Cmc.version, TraceEventType.Error, Cmc.baseId + 60, "Can not add DataItem to Collection, name (key) already exists: " & value.ToUpper)
+                        Throw New Exception("Can not add DataItem to Collection, name (key) already exists: " & value.ToUpper)
+                    End If
                     If Not _key Is Nothing AndAlso _items.ContainsKey(_key) Then
                         _items.Remove(_key)
                     End If
                     _key = value.ToUpper
 
-                    If _items.ContainsKey(_key) Then
-                        Trace.TraceEvent(Me.GetType.FullName, Cmc.version, TraceEventType.Error, Cmc.baseId + 60, "Can not add DataItem to Collection, name (key) already exists: " & _key)
-                        Throw New Exception("Can not add DataItem to Collection, name (key) already exists: " & _key)
-                    End If
                     _items.Add(_key, Me)
                 End If
             End Set
