@@ -26,7 +26,7 @@ Public Class MovePoint
         _mp.Val03 = CDbl(r2) / scale
         ' Only the low 12 bits of r3 carry the move type.
         _mp.Type = r3 And 4095
-        _mp.MoveID = CInt(r3 / 4095)
+        _mp.MoveID = r3 >> 12
         _mp.Val04 = CDbl(r4) / scale
         _mp.Val11 = CDbl(r5) / scale
         ' r6 is a plain count and is not divided by scale.
@@ -288,6 +288,7 @@ Public Class MovePoint
         "Z rotation" & vbTab & _
         "X rotation target" & vbTab & _
         "Y rotation target" & vbTab & _
+        "Z rotation target" & vbTab & _
         "Puncture count"
     End Function
 
