@@ -138,8 +138,12 @@ Public Class OptMilling
     Public ReadOnly Property SpindleTachoVoltage() As Double
         Get
             ' Raw M3406 divided by the scale, for example 500 / 50 = 10. With no usable scale the
-            ' divisor is -1, which returns the raw value with its sign flipped.
-            Return SendQuery("M3406") / SpindleTachoFactorBuffered
+            ' voltage is unknown and NaN is returned.
+            Dim factor As Double = SpindleTachoFactorBuffered
+            If factor = -1 Then
+                Return Double.NaN
+            End If
+            Return SendQuery("M3406") / factor
         End Get
     End Property
 
