@@ -259,7 +259,7 @@ Public Class ProbePoint : Implements IProbePoint
             .I = r3
             .J = r4
             .K = r5
-            .MoveID = CInt(r9 / &HFFFF)
+            .MoveID = (r9 >> 16) And &HFFFF
             ' Keeps only the low 16 bits of r9, so &H12345 gives PointID &H2345.
             .PointID = r9 And &HFFFF
             .TimeStamp = r10
