@@ -320,9 +320,9 @@ Public Class Scan : Inherits CmcHelper
         ' the old pair of triples.
         GetSurfaceDirection(ni, nj, nk)
         ' calibrated coordinate
-        Pvx = sx - ni
-        Pvy = sy - nj
-        Pvz = sz - nk
+        Pvx = sx + ni
+        Pvy = sy + nj
+        Pvz = sz + nk
         SendAssignment("P150", Pvx)
         SendAssignment("P151", Pvy)
         SendAssignment("P152", Pvz)
@@ -456,6 +456,8 @@ Public Class Scan : Inherits CmcHelper
         ' |vn| times the sine of the angle between them.
         Dim vRotAxe As Vallerix.Math.Geometry.Vector3d = v0.Cross(vn)
         vRotAxe.Normalize()
+        ' A normal along -Z has no unique axis; any axis perpendicular to Z turns Z onto it.
+        If (vRotAxe.Norm = 0) And (vn.Z < 0) Then vRotAxe = New Vallerix.Math.Geometry.Vector3d(1, 0, 0)
         Dim Angle As Double = v0.AngleTo(vn)
         ' When either the angle or the axis norm is zero, ea keeps its incoming value. For
         ' example, vn = (0, 0, 1) gives angle 0 and leaves the angles at zero.
