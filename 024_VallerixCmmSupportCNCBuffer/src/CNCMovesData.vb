@@ -111,7 +111,7 @@ Public Class CNCMovesData
         For Each r In table.Rows
             Dim i As Integer
             For i = 0 To table.Columns.Count - 1
-                sb.Append(r.Item(i).ToString)
+                sb.Append(Convert.ToString(r.Item(i), System.Globalization.CultureInfo.InvariantCulture))
                 ' A row ends with a line break after its last column instead of ";", e.g.
                 ' "1;7;0.5;...;0" for 14 fields.
                 sb.Append(CType(IIf(i = table.Columns.Count - 1, ControlChars.NewLine, ";"), String))
