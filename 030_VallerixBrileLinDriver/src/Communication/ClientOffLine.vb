@@ -110,10 +110,10 @@ Friend Class ClientOffLine
         Dim byteData As Byte
         Dim c As String
         Dim responseStr As String = Nothing
-        ' plc_state is local to one call. An OPEN PLC … CLOSE sequence is therefore only followed
-        ' inside a single data buffer. WriteBuffer passes each CR-separated line separately, so a
-        ' program opened on one line is closed again on the next.
-        Dim plc_state As PLCstates
+        ' plc_state is carried over between calls in _plc_state, so an OPEN PLC … CLOSE sequence
+        ' is followed across buffers. WriteBuffer passes each CR-separated line separately, and a
+        ' call that starts with a program open collects its text as a program line.
+        Dim plc_state As PLCstates = _plc_state
         ' Set by "$" so that hex letters count as part of a value or argument.
         Dim isPlC4 As Boolean
         Dim parserState As ParserStates
@@ -123,6 +123,9 @@ Friend Class ClientOffLine
         Dim index As Integer = 0
         Dim dataLength As Integer = 0
         parserState = ParserStates.START_NEW_COMMAND
+        If plc_state = PLCstates.OPEN_PLC Then
+            parserState = ParserStates.COMMAND_PROGRAM
+        End If
         Dim command As String = Nothing
         If Not data Is Nothing Then
             Trace.TraceData(source, version, TraceEventType.Verbose, baseId + 2, data)
@@ -551,6 +554,7 @@ Friend Class ClientOffLine
                         End If
                 End Select
             End If
+            _plc_state = plc_state
             ' Every reply ends with ACK, including an error reply such as BEL "ERR003" CR ACK.
             ' resp(0) therefore always exists.
             responseStr = responseStr & Chr(6)
@@ -645,6 +649,7 @@ Friend Class ClientOffLine
     ''' </summary>
     Public Shared baseId As Integer = 0
     Private Shared _IsConnected As Boolean = False
+    Private Shared _plc_state As PLCstates = PLCstates.CLOSED
     ''' <summary>
     ''' ACK ends every reply, and BEL marks an error reply.
     ''' </summary>
@@ -874,7 +879,7 @@ Friend Class ClientOffLine
             ' Returning Nothing adds nothing to the reply, so a malformed range answers silently.
             Return Nothing
         End Try
-        processed_cmd = Nothing
+        processed_cmd = ""
         Trace.TraceEvent(source, version, TraceEventType.Verbose, baseId + 10, "ClientOffLine ProcessQueries(" & cmd & ")")
         For index As Integer = variable_limit_low To variable_limit_high
             buff = variable_type + index.ToString
