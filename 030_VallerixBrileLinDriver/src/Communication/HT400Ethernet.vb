@@ -392,7 +392,11 @@ Namespace Communication
             Me.CommEventEnabled = False
 
             ' While this runs the reader starts no new pass, so incoming data stays in the client.
-            Dim bRet As Boolean = Me._OnSend(command, response, Me.pConfiguration.ReadTimeout)
+            ' Taking the reader's lock waits for a pass already running to finish.
+            Dim bRet As Boolean
+            SyncLock (Me._qbuffer_lock)
+                bRet = Me._OnSend(command, response, Me.pConfiguration.ReadTimeout)
+            End SyncLock
 
             Me.CommEventEnabled = True
             Return bRet
@@ -412,7 +416,10 @@ Namespace Communication
 
             ' timeWaitAck replaces the configured ReadTimeout as the quiet time used to drain old
             ' input.
-            Dim bRet As Boolean = Me._OnSend(command, response, timeWaitAck)
+            Dim bRet As Boolean
+            SyncLock (Me._qbuffer_lock)
+                bRet = Me._OnSend(command, response, timeWaitAck)
+            End SyncLock
 
             Me.CommEventEnabled = True
             Return bRet
@@ -558,6 +565,7 @@ Namespace Communication
             End If
 
             client.Stop()
+            Return True
         End Function
 
 #End Region
