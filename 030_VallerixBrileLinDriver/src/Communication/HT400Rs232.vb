@@ -142,10 +142,10 @@ Namespace Communication
                                 'Cut 4 LOW, CUT 4 always sends :$I <CR>
                                 RaiseEvent CommunicationEvent(Me, New DataEventArgs(_sbuffer.Substring(0, 5)))
                                 _sbuffer = _sbuffer.Remove(0, 5)
-                            ElseIf _sbuffer.StartsWith(":$K") And _sbuffer.Length >= 4 Then
+                            ElseIf _sbuffer.StartsWith(":$K") And _sbuffer.Length >= 12 Then
                                 'Keystroke sends :$K+00+10,1<CR>
-                                RaiseEvent CommunicationEvent(Me, New DataEventArgs(_sbuffer.Substring(0, 4)))
-                                _sbuffer = _sbuffer.Remove(0, 4)
+                                RaiseEvent CommunicationEvent(Me, New DataEventArgs(_sbuffer.Substring(0, 12)))
+                                _sbuffer = _sbuffer.Remove(0, 12)
                             ElseIf _sbuffer.StartsWith(":$LX") And _sbuffer.Length >= 15 Then
                                 'XZT
                                 RaiseEvent CommunicationEvent(Me, New DataEventArgs(_sbuffer.Substring(0, 15)))
@@ -197,8 +197,8 @@ Namespace Communication
                                 _sbuffer = _sbuffer.Remove(0, 6)
                             ElseIf _sbuffer.StartsWith(":$S") And _sbuffer.Length >= 6 Then
                                 'STOP or KEYSTROKE S
-                                If _sbuffer.Substring(3, 1) <> "H" Then
-                                    'not :$SH0<cr>, treat as stop
+                                If _sbuffer.Substring(3, 1) <> "H" AndAlso _sbuffer.Substring(3, 1) <> " " Then
+                                    'not :$SH0<cr> or :$S message, treat as stop
                                     RaiseEvent CommunicationEvent(Me, New DataEventArgs(_sbuffer.Substring(0, 6)))
                                     _sbuffer = _sbuffer.Remove(0, 6)
                                 End If
@@ -463,6 +463,7 @@ Namespace Communication
             End If
 
             MsCommClose()
+            Return True
         End Function
 
         Public Overrides Function ToString() As String
