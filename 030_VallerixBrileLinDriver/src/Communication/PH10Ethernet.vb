@@ -77,7 +77,7 @@ Friend Class PH10Ethernet
         Do
             If (_commEventEnabled) Then
                 SyncLock _qbuffer_lock
-                    While (client.BytesToRead > 0)
+                    While (_commEventEnabled AndAlso client.BytesToRead > 0)
                         bBuffer = client.Input
                         For Each received In bBuffer
                             ' "X", XON (17) and XOFF (19) are reported at once as single-character
@@ -295,6 +295,7 @@ Friend Class PH10Ethernet
 
                 Dim cmdTimeout As New System.Diagnostics.Stopwatch
                 Dim ack As String
+                SyncLock _qbuffer_lock
                 ' remove $ or ACK
                 If (client.BytesToRead <> 0) Then
                     ack = ""
@@ -314,6 +315,7 @@ Friend Class PH10Ethernet
                 End If
 
                 client.Output(Text.Encoding.ASCII.GetBytes(command))
+                End SyncLock
                 ' reset buffer
 
                 If Not Me.CommEventEnabled Then
@@ -471,7 +473,7 @@ Friend Class PH10Ethernet
 
         Me.client.Stop()
 
-        Return Nothing
+        Return True
     End Function
 
 #End Region
