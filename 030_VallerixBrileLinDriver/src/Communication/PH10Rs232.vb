@@ -313,6 +313,7 @@ Namespace Communication
                             Else
                                 response = ""
                             End If
+                            _qbuffer.Clear()
 
                         End SyncLock
 
@@ -399,6 +400,7 @@ Namespace Communication
             End If
 
             MsCommClose()
+            Return True
 
         End Function
 
