@@ -308,6 +308,7 @@ Partial Friend Class PmacEthernet
                         ' BEL (7) marks a command the controller rejected. The method will return
                         ' False but still sends the remaining commands. ACK (6) is dropped, and
                         ' every other byte, CR included, stays in the reply.
+                        If (buf Is Nothing) Then buf = New Byte() {}
                         For Each by In buf
                             Select Case by
                                 Case 7
@@ -1268,8 +1269,9 @@ Partial Friend Class PmacEthernet
             isReentrant = True
 
             ' The offset is sent only when CAAStatus returns 0. Any other status sends nothing,
-            ' logs nothing and returns 0, the same value a success gives.
-            If (client.CAAStatus() = 0) Then
+            ' logs nothing and returns that status, so it differs from a success.
+            lret = client.CAAStatus()
+            If (lret = 0) Then
 
                 lret = client.CAASetToolOffset(to_in)
                 If (lret < 0) Then
@@ -1308,8 +1310,9 @@ Partial Friend Class PmacEthernet
             isReentrant = True
 
             ' The same status rule applies here. With a non-zero status, to_out is left as the
-            ' caller passed it and 0 comes back.
-            If (client.CAAStatus() = 0) Then
+            ' caller passed it and the status comes back.
+            lret = client.CAAStatus()
+            If (lret = 0) Then
 
                 lret = client.CAAGetToolOffset(to_out)
                 If (lret < 0) Then
