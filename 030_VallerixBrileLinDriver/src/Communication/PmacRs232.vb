@@ -96,9 +96,9 @@ Namespace Communication
                                 response = Replace(response, ChrW(6), "")
 
                                 ' Val gives 0 for an empty or non-numeric reply. The write below
-                                ' happens only when the read value differs from the configured
+                                ' happens only when the read value differs from the requested
                                 ' protocol.
-                                If Val(response) <> pConfiguration.Protocol Then
+                                If Val(response) <> value Then
                                     Select Case value
                                         ' Mapping used for I3: PMAC2=0, PMAC3=1, PMAC5=2, PMAC6=3.
                                         Case Vallerix.Cmm.Server.Interface.Properties.Configuration.Devices.Controller.Connection.Rs232.Protocols.P0
@@ -123,6 +123,7 @@ Namespace Communication
                                 Else
                                     'OK'
                                 End If
+                                pConfiguration.Protocol = value
                             Else
                                 Trace.TraceData([GetType].FullName, Controller.version, TraceEventType.Error, Controller.baseId + 102, _
                                                 "Could not read I3 (I/O Handshake Control) value", "Sent:", command, "Received:", response)
@@ -184,8 +185,8 @@ Namespace Communication
                                 response = Replace(response, ChrW(6), "")
 
                                 ' The write is sent only when the controller's I1 differs from the
-                                ' configured mode.
-                                If Val(response) <> pConfiguration.SerialPortMode Then
+                                ' requested mode.
+                                If Val(response) <> value Then
                                     Select Case value
                                         ' Mapping used for I1: the four modes map to 0 to 3 in the
                                         ' order listed.
@@ -211,6 +212,7 @@ Namespace Communication
                                 Else
                                     'OK'
                                 End If
+                                pConfiguration.SerialPortMode = value
                             Else
                                 Trace.TraceData([GetType].FullName, Controller.version, TraceEventType.Error, Controller.baseId + 102, _
                                                 "Could not read I1 (Serial Port Mode) value", "Sent:", command, "Received:", response)
@@ -934,6 +936,7 @@ Namespace Communication
         Protected Overrides Function OnClose() As Boolean
 
             MsCommClose()
+            Return Not Me.IsOpen
 
         End Function
 
