@@ -167,11 +167,12 @@ Namespace Communication
                 SyncLock pMsCommInputBuffer.SyncRoot
                     ' ReadByte runs inside the lock. It can block up to ReadTimeout (500 ms), and
                     ' MSCommInput and MsCommBytesToRead wait for that time too.
-                    input = pMsComm.ReadByte()
-                    pMsCommInputBuffer.Enqueue(input)
+                    Do
+                        input = pMsComm.ReadByte()
+                        pMsCommInputBuffer.Enqueue(input)
+                        Trace.TraceData(Me.GetType().FullName, Controller.version, TraceEventType.Verbose, Controller.baseId + 1, input)
+                    Loop While pMsComm.BytesToRead > 0
                 End SyncLock
-
-                Trace.TraceData(Me.GetType().FullName, Controller.version, TraceEventType.Verbose, Controller.baseId + 1, input)
             Catch ex As Exception
                 Trace.TraceData(Me.GetType().FullName, Controller.version, TraceEventType.Error, Controller.baseId + 2, ex)
             End Try
