@@ -111,6 +111,11 @@ Public Class DataBaseItem : Implements IDataItem, IComparable
 
             If value <> _key Then
 
+                If dis.ContainsKey(value) Then
+                    Diagnostics.Trace.TraceEvent(Me.GetType.FullName, Controller.version, TraceEventType.Error, Controller.baseId + 600, "Can not add DataItem to Collection, name (key) already exists: " & value)
+                    Throw New Exception("Can not add DataItem to Collection, name (key) already exists: " & value)
+                End If
+
                 If _key IsNot Nothing Then
 
                     If dis.ContainsKey(_key) Then
@@ -122,12 +127,7 @@ Public Class DataBaseItem : Implements IDataItem, IComparable
                 OnChange_Key(value)
                 _key = value
 
-                If dis.ContainsKey(_key) Then
-                    Diagnostics.Trace.TraceEvent(Me.GetType.FullName, Controller.version, TraceEventType.Error, Controller.baseId + 600, "Can not add DataItem to Collection, name (key) already exists: " & _key)
-                    Throw New Exception("Can not add DataItem to Collection, name (key) already exists: " & _key)
-                Else
-                    dis.Add(_key, Me)
-                End If
+                dis.Add(_key, Me)
 
             End If
         End Set
