@@ -88,10 +88,14 @@ Imports System.Diagnostics
             Return Me._name
         End Get
         Set(ByVal Value As String)
-            ' The old key is removed before the new one is checked, so renaming to the current
-            ' name does nothing. Renaming to a taken name logs and throws after the old entry
-            ' is gone.
+            ' The new key is checked before the old one is removed, so renaming to the current
+            ' name does nothing. Renaming to a taken name logs and throws while the old entry
+            ' stays in place.
             If Value <> Me._name Then
+                If dis.ContainsKey(Value) Then
+                    Vallerix.Diagnostics.Trace.TraceEvent(Me.GetType.FullName, Controller.version, TraceEventType.Error, Controller.baseId + 600, "Can not add DataSource to Collection, name (key) already exists: " & Value)
+                    Throw New Exception("Can not add DataSource to Collection, name (key) already exists: " & Value)
+                End If
                 ' A source built without a name has no entry yet, so its first assignment only
                 ' adds one.
                 If Not IsNothing(Me._name) AndAlso dis.ContainsKey(Me._name) Then
@@ -102,12 +106,7 @@ Imports System.Diagnostics
                 ' _name and the new name as its argument.
                 Me.OnChange_Name(Value)
                 Me._name = Value
-                If dis.ContainsKey(Me._name) Then
-                    Vallerix.Diagnostics.Trace.TraceEvent(Me.GetType.FullName, Controller.version, TraceEventType.Error, Controller.baseId + 600, "Can not add DataSource to Collection, name (key) already exists: " & Me._name)
-                    Throw New Exception("Can not add DataSource to Collection, name (key) already exists: " & Me._name)
-                Else
-                    dis.Add(Me._name, Me)
-                End If
+                dis.Add(Me._name, Me)
             End If
         End Set
     End Property
@@ -159,7 +158,7 @@ Imports System.Diagnostics
     Public Function CompareTo(ByVal obj As Object) As Integer Implements IComparable.CompareTo
         ' Objects of the same type, or types one inheritance step apart, compare by name.
         ' Anything else compares by ToString.
-        If obj.GetType Is Me.GetType Or obj.GetType.BaseType Is Me.GetType Or obj.GetType Is Me.GetType.BaseType Or obj.GetType.BaseType Is Me.GetType.BaseType Then
+        If (obj.GetType Is Me.GetType Or obj.GetType.BaseType Is Me.GetType Or obj.GetType Is Me.GetType.BaseType Or obj.GetType.BaseType Is Me.GetType.BaseType) AndAlso TypeOf obj Is DataBaseSource Then
             Dim s As DataBaseSource = CType(obj, DataBaseSource)
             Return Me._name.CompareTo(s.Name)
         Else
