@@ -535,7 +535,9 @@ Public Class DataGathering
                         Case DataGatheringStates.STARTED
                         Case DataGatheringStates.STOPPED
                             'upload
-                            If Not gthread_startUpload Is Nothing Then
+                            If _gather_cancel_upload Then
+                                SetState(DataGatheringStates.IDLE)
+                            ElseIf Not gthread_startUpload Is Nothing Then
                                 ' If startUpload returns False, the state stays STOPPED and the
                                 ' callback is asked again on the next pass, about every
                                 ' millisecond, until it returns True.
@@ -987,6 +989,7 @@ Public Class DataGathering
                             End If
                         End If
 
+                        dmi = Nothing
                     Next
                     If Not dmi Is Nothing Then
                         If Not dmisCalc.Remove(dmi.Key) Then
@@ -1087,6 +1090,8 @@ Public Class DataGathering
                                 'no need for a new thread
                                 If _singleshot Then
                                     Me.UploadData()
+                                    If Not wthread_upload_ex Is Nothing Then Throw wthread_upload_ex
+                                    If Not wthread_upload_return Then Exit Do
                                 Else
                                     ' Outside continuous mode the upload runs on a worker thread,
                                     ' so the abort delegate can be polled with progress every 10
@@ -1131,6 +1136,8 @@ Public Class DataGathering
                                 ' ret_data_double becomes the same list object that UploadDataFast
                                 ' fills, not a copy.
                                 UploadDataFast()
+                                If Not wthread_upload_ex Is Nothing Then Throw wthread_upload_ex
+                                If Not wthread_upload_return Then Exit Do
                                 ret_data_double = wthread_upload_return_data_double
                             End If
 
@@ -1574,7 +1581,7 @@ Public Class DataGathering
                 d = 0
                 n = Period * _servoTime
             End If
-            Do While q.Count > 1 And Not wthread_cancel
+            Do While q.Count > 0 And Not wthread_cancel
                 wthread_progress = 100 * (ii - q.Count) / ii
                 If _singleshot Then
                     d = _sample
