@@ -46,6 +46,7 @@ Public Class DataGatheringItem
                 Case PmacAddressTypes.Y, PmacAddressTypes.X
                     bstring = data.Substring(0, 6)
                     dataUInteger = Convert.ToUInt32(bstring, 16)
+                    val = dataUInteger
                     With Source.PmacAddress
                         If .CountBits <> 0 Then
                             ' Example: CountBits 4 and StartBit 8 give mask &HF << 8 = &HF00,
