@@ -257,15 +257,8 @@ Public Class DataItemSet
                     End With
                 Else
                     With source
-                        Add(.Name, _
-                            .Offset, _
-                            .Factor, _
-                            .YUnits, _
-                            .XUnits, _
-                            sortIndex, _
-                            visible, _
-                            hide, _
-                            color)
+                        AddDataBaseSource(.Name, .Offset, .Factor, .YUnits, .XUnits)
+                        AddDataBaseItem(.Name, sortIndex, visible, hide, color)
                     End With
                 End If
             Else
@@ -283,7 +276,7 @@ Public Class DataItemSet
                 item = DataBaseItem.DataItems(key)
                 item.Dispose()
             End If
-            Remove(key)
+            Remove(source_name)
         End If
     End Sub
 
@@ -705,7 +698,9 @@ Public Class DataItemSet
                     item.Dispose()
                 Next
                 MyBase.Clear()
-                DataItemSets.Remove(Name)
+                If DataItemSets.ContainsKey(Name) AndAlso DataItemSets(Name) Is Me Then
+                    DataItemSets.Remove(Name)
+                End If
 
             End If
         End If
