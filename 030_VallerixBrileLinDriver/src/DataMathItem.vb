@@ -113,7 +113,7 @@ Public Class DataMathItem
                 If Not f1points Is Nothing Then DoFFT(f1points, dataPoints)
                 If Not f2points Is Nothing Then
                     DoFFT(f2points, f2DataPoints)
-                    If f2DataPoints.Count > 0 Then
+                    If f2DataPoints.Count > 0 And f2DataPoints.Count >= dataPoints.Count Then
                         For i = 0 To dataPoints.Count - 1
                             dataPoints(i) = New PointF(dataPoints(i).X, dataPoints(i).Y - f2DataPoints(i).Y)
                         Next
