@@ -634,8 +634,8 @@ Public Class MemoryMap
             ''' <summary> X:56+(m12-1)*60										H3B:Notch filter D2 gain </summary>
             Public ReadOnly Property H3B_X_Notch_filter_D2_gain(ByVal motor As Short) As MemoryPmacAddress
                 Get
-                    ' Resolves to the same X word as H3A_X_Filter_result, 58 + (motor - 1) * 60.
-                    Return New MemoryPmacAddress(PmacAddressTypes.X, 58 + (motor - 1) * 60)
+                    ' Resolves to the X word at offset 59, 59 + (motor - 1) * 60.
+                    Return New MemoryPmacAddress(PmacAddressTypes.X, 59 + (motor - 1) * 60)
                 End Get
             End Property
 
