@@ -92,7 +92,7 @@ Public Structure MemoryPmacAddress
                         ret.Signed = False
                     End If
 
-                ElseIf Integer.TryParse(str.Substring(0, 1), pos) Then
+                ElseIf Integer.TryParse(str.TrimStart().Substring(0, 1), pos) Then
                     ' Two fields where the second begins with a digit: start bit and count,
                     ' unsigned. An empty second field throws from Substring.
                     ret.StartBit = Integer.Parse(st2)
