@@ -350,8 +350,8 @@ Namespace Global.Vallerix.Services
       If Not dispatching Then
         dispatching = True
         Try
-          ' Reads the stored flag, so Service_TimerDisabledForced does not stop dispatching here.
-          If (_timerEnabled) Then
+          ' Reads the property, so Service_TimerDisabledForced stops dispatching here.
+          If (Service_TimerEnabled) Then
             ' A negative time, the base default of -1, disables dispatching.
             If Service_DispatchThreadTime >= 0 Then
               If t Is Nothing Then
@@ -399,7 +399,7 @@ Namespace Global.Vallerix.Services
         Next
         Service_OnUnload(configs)
         Dim settings As Object = Service_Settings
-        If Not settings Is Nothing AndAlso settings.GetType Is GetType(System.Configuration.ApplicationSettingsBase) Then
+        If Not settings Is Nothing AndAlso TypeOf settings Is System.Configuration.ApplicationSettingsBase Then
           settings.Save()
         End If
       End If
