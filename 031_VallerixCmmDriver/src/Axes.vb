@@ -6,9 +6,7 @@ Namespace Vallerix.Cmm.Driver
     ''' Keyed by axis number, so the collection holds at most one Axis per axis; COM clients bind to
     ''' the ids below.
     ''' </summary>
-    <ClassInterface(ClassInterfaceType.None), _
-   Guid(Axes.ClassId), _
-   ComClass(ClassId, InterfaceId, EventsId)> _
+    <ComClass(Axes.ClassId, Axes.InterfaceId, Axes.EventsId)> _
     Public Class Axes
         Inherits Dictionary(Of CmcAxes, Axis)
 
