@@ -53,7 +53,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P100=" & value)
+            Send("P100=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
