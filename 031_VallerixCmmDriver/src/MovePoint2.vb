@@ -48,7 +48,7 @@ Namespace Vallerix.Cmm.Driver
     MyBase._z = r2 / scale
     ' The move type sits in the low 12 bits of register 3.
     pType = r3 And 4095
-    pMoveID = CInt(r3 / 65535)
+    pMoveID = (r3 >> 16) And 65535
     pR = r4 / scale
     pVelocity = r5 / scale
     ' The puncture count is a plain count, so it is not divided by scale, and ToRegisters32Int
