@@ -17,7 +17,11 @@ Public Class OptErrorMap
       ErrorMapSelect = Not (Val(Send("P954")) = 0)
     End Get
     Set(ByVal Value As Boolean)
-      Send("P954=" & Value)
+      If Not Value Then
+        Send("P954=0")
+      ElseIf Val(Send("P954")) = 0 Then
+        Send("P954=1")
+      End If
     End Set
   End Property
   Public Property ErrorMapNumSelect() As Double
