@@ -85,9 +85,8 @@ Namespace Vallerix.Cmm.Driver
       PHSSemapore = Not (Val(Send("M873")) = 0)
     End Get
     Set(ByVal value As Boolean)
-      ' CStr of a Boolean sends the text True or False, not the 1 or 0 that the Options flags
-      ' write.
-      Send("M873=" + CStr(value))
+      ' The flag is sent as 1 or 0, as the Options flags write.
+      Send("M873=" + CStr(IIf(value, 1, 0)))
     End Set
   End Property
   Public Property PHSMoveTimeExt() As Boolean
@@ -95,7 +94,7 @@ Namespace Vallerix.Cmm.Driver
       PHSMoveTimeExt = Not (Val(Send("P982")) = 0)
     End Get
     Set(ByVal value As Boolean)
-      Send("P982=" + CStr(value))
+      Send("P982=" + CStr(IIf(value, 1, 0)))
     End Set
   End Property
 End Class
