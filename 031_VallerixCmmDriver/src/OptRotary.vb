@@ -69,7 +69,7 @@ Public Class OptRotary
             Return Val(Send("P361"))
         End Get
         Set(ByVal Value As Double)
-            Send("P361=" & Value)
+            Send("P361=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
