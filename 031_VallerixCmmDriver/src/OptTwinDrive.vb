@@ -108,7 +108,7 @@ Public Class OptTwinDrive
         End Get
         Set(ByVal Value As Boolean)
 
-            Send("P465=" & Value)
+            Send("P465=" & If(Value, "1", "0"))
         End Set
     End Property
     ''' <summary>
@@ -122,7 +122,7 @@ Public Class OptTwinDrive
         End Get
         Set(ByVal Value As Boolean)
 
-            Send("P466=" & Value)
+            Send("P466=" & If(Value, "1", "0"))
         End Set
     End Property
     ''' <summary>
