@@ -222,7 +222,7 @@ Public Class ProbePoint2
             _r & ControlChars.Tab & _
             _pv & ControlChars.Tab & _
             _qv & ControlChars.Tab & _
-            _rv & ControlChars.Tab & ControlChars.Tab & _
+            _rv & ControlChars.Tab & _
             _moveID & ControlChars.Tab & _
             _pointID
     End Function
