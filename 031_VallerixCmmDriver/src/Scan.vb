@@ -289,7 +289,7 @@ Namespace Vallerix.Cmm.Driver
             GetSurfaceDirection(dirI, dirJ, dirK)
             ' All six variables go out in one Send, so the start point and P150-P152 are written
             ' together.
-            Send("P150=" + CStr((sx - dirI)) + "P151=" + CStr((sy - dirJ)) + "P152=" + CStr((sz - dirK)) + _
+            Send("P150=" + CStr((sx + dirI)) + "P151=" + CStr((sy + dirJ)) + "P152=" + CStr((sz + dirK)) + _
                                   "P153=" + CStr(sx) + "P154=" + CStr(sy) + "P155=" + CStr(sz))
         End Sub
         ''' <summary>
@@ -478,6 +478,8 @@ Namespace Vallerix.Cmm.Driver
             ' between them. Together they define the rotation that turns +Z onto the requested
             ' normal.
             Dim CrosstoZ2 As Vector3D = zAxis.CrossProduct(vn)
+            ' A normal along -Z has no cross product with Z, so any axis perpendicular to Z is used.
+            If CrosstoZ2.Magnitude = 0 And vn.K < 0 Then CrosstoZ2 = New Vector3D(1, 0, 0)
             CrosstoZ2.Normalize()
             Dim radAngle As Double = zAxis.Angle(vn)
 
