@@ -38,7 +38,7 @@ Namespace Vallerix.Cmm.Driver
                 Dim p As Double
                 p = Val(Send("P156"))
 
-                Return CType(CInt(p <> 0), ScanPlanes)
+                Return CType(CInt(p), ScanPlanes)
             End Get
             Set(ByVal Value As ScanPlanes)
                 ' Math.Abs drops the sign, so this setter only ever writes a non-negative value to
@@ -58,7 +58,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("P158"))
             End Get
             Set(ByVal value As Double)
-                Send("P158=" + CStr(value))
+                Send("P158=" + value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
         ''' <summary>
