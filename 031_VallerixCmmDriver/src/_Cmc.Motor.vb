@@ -29,7 +29,7 @@ Namespace Vallerix.Cmm.Driver
 
         ''' <summary>
         ''' Both tables are indexed by the motor's numeric value, so only values 0 to 4 have a name.
-        ''' Any other value throws IndexOutOfRangeException from Name and ToString.
+        ''' Any higher value is named by its CmcMotors member name instead.
         ''' </summary>
         Private Shared motorNamesWpc2030() As String = {"None", "X", "Y", "Z", "R"}
         Private Shared motorNamesWpc2040() As String = {"None", "X", "Y", "Z", "R"}
@@ -39,6 +39,9 @@ Namespace Vallerix.Cmm.Driver
         ''' names, so the version changes nothing yet.
         ''' </summary>
         Private Shared Function MotorToString(ByVal motor As CmcMotors) As String
+            If CInt(motor) >= motorNamesWpc2030.Length OrElse CInt(motor) >= motorNamesWpc2040.Length Then
+                Return motor.ToString()
+            End If
             If Cmc.pmacSwVersion >= 30 Then
                 Return motorNamesWpc2040(motor)
             Else
