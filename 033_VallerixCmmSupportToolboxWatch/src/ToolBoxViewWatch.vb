@@ -317,7 +317,7 @@ Public Class ToolBoxViewWatch
     Private Sub ListBoxViewWatch_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ListBoxViewWatch.KeyPress
         ' Backspace clears the value cell, or removes the selected rows in any other column.
         If Asc(e.KeyChar) = 8 Then
-            If ListBoxViewWatch.CurrentCell.ColumnIndex = 2 Then
+            If ListBoxViewWatch.CurrentCell IsNot Nothing AndAlso ListBoxViewWatch.CurrentCell.ColumnIndex = 2 Then
                 ListBoxViewWatch.CurrentCell.Value = ""
             Else
                 RemoveItemToolStripMenuItem.PerformClick()
@@ -352,6 +352,7 @@ Public Class ToolBoxViewWatch
             ' Keys.Enter has code 13, the same as vbCr, so this goes through the same add path as
             ' a typed CR.
             tbAdd_KeyPress(Me, New System.Windows.Forms.KeyPressEventArgs(ChrW(e.KeyCode)))
+            e.SuppressKeyPress = True
         End If
     End Sub
 
@@ -396,9 +397,9 @@ Public Class ToolBoxViewWatch
 
         'Liste einlesen
         If filePath <> "" Then
-            ' This check is case-sensitive: only an upper-case ".WTB" goes to the text import, and
+            ' This check ignores case: any ".WTB" extension goes to the text import, and
             ' every other extension is read as XML.
-            If Path.GetExtension(filePath) = ".WTB" Then
+            If String.Equals(Path.GetExtension(filePath), ".WTB", StringComparison.OrdinalIgnoreCase) Then
                 NewData = OpenPWinFile(filePath)
             Else
                 Try
@@ -503,6 +504,7 @@ Public Class ToolBoxViewWatch
             Trace.TraceEvent(ToolBoxViewWatch.source, ToolBoxViewWatch.version, TraceEventType.Error, ToolBoxViewWatch.baseId + 2, ex.ToString)
             MsgBox("An error occurred while saving the file" & vbCrLf & path & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, Service_Name)
             _data_path = ""
+            Exit Sub
         Finally
             If fs IsNot Nothing Then fs.Close()
             fs = Nothing
@@ -558,9 +560,15 @@ Public Class ToolBoxViewWatch
         Dim row As DataGridViewRow
         ' Removal is skipped while the value column is current, because Backspace there only
         ' clears the cell.
-        If ListBoxViewWatch.CurrentCell.ColumnIndex <> 2 Then
+        If ListBoxViewWatch.CurrentCell IsNot Nothing AndAlso ListBoxViewWatch.CurrentCell.ColumnIndex <> 2 Then
+            Dim indices As New List(Of Integer)
             For Each row In ListBoxViewWatch.SelectedRows
-                DataList.RemoveAt(row.Index)
+                indices.Add(row.Index)
+            Next
+            indices.Sort()
+            indices.Reverse()
+            For Each index As Integer In indices
+                DataList.RemoveAt(index)
             Next
             DataList = DataList
         End If
