@@ -45,7 +45,7 @@ Public Class List
     End Sub
 
     Overloads Sub RemoveRange(ByVal index As Integer, ByVal count As Integer)
-        Dim c As System.Collections.ICollection = Me.GetRange(index, count)
+        Dim c As System.Collections.ICollection = New System.Collections.ArrayList(Me.GetRange(index, count))
         MyBase.RemoveRange(index, count)
         RaiseEvent ItemsRemoved(Me, New ListEventArgs(c))
     End Sub
