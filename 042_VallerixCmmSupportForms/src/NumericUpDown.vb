@@ -167,7 +167,7 @@ Public Class NumericUpDown
             ' Truncates rather than rounds. With DecimalPlaces 2, "3.14159" becomes "3.14". The
             ' conversion uses the current culture, so this only takes effect where that culture's
             ' separator is ".".
-            valueText = Value
+            valueText = MyBase.Value
             pt = InStr(valueText, ".")
             If pt > 0 Then
                 If DecimalPlaces = 0 Then
@@ -213,6 +213,7 @@ Public Class NumericUpDown
             m_ProgValueChange = True
             MyBase.Value = newValue
             m_ProgValueChange = False
+            CheckHasChanges()
         End Set
     End Property
 
@@ -314,7 +315,7 @@ Public Class NumericUpDown
                 ' it can be restored later.
                 If m_backColor = Color.Empty Then m_backColor = Me.BackColor
                 Me.BackColor = Color.Yellow
-            Else
+            ElseIf m_backColor <> Color.Empty Then
                 Me.BackColor = m_backColor
             End If
         End If
