@@ -102,9 +102,9 @@ Public Class Main
     Dim _TextRefreshDelegate As TextRefreshDelegate = AddressOf TextRefresh
     Private Sub TextRefresh(ByVal c As Long, ByVal t As String)
         If Me.InvokeRequired Then
-            ' Invoke is synchronous, so the text thread waits until the UI thread has applied the
-            ' update.
-            Me.Invoke(_TextRefreshDelegate, c, t)
+            ' BeginInvoke is asynchronous, so the text thread does not wait for the UI thread to
+            ' apply the update.
+            Me.BeginInvoke(_TextRefreshDelegate, c, t)
         Else
             ' txt counts characters after the control-character expansion, not bytes. With
             ' bytesMax 100000, nothing is trimmed until txt passes 200000 characters; then it is
@@ -248,7 +248,7 @@ Public Class Main
             tbPort.Enabled = True
             tbBufferSize.Enabled = True
             
-            If bytes.Count > 0 Then
+            If bytes IsNot Nothing AndAlso bytes.Count > 0 Then
                 ButtonSave.Enabled = True
             End If
             
@@ -262,9 +262,9 @@ Public Class Main
             If (MessageBox.Show("Files are saved in path: " & Application.LocalUserAppDataPath & "\trace.bin and " & Application.LocalUserAppDataPath & "\trace.txt", "Information", MessageBoxButtons.OKCancel, MessageBoxIcon.Information) = Windows.Forms.DialogResult.OK) Then
                 Try
                     ' FileMode.Create overwrites an earlier capture.
-                    Dim binaryWriter As New BinaryWriter(File.Open(Application.LocalUserAppDataPath & "\trace.bin", FileMode.Create))
-                    binaryWriter.Write(bytes.ToArray)
-                    binaryWriter.Close()
+                    Using binaryWriter As New BinaryWriter(File.Open(Application.LocalUserAppDataPath & "\trace.bin", FileMode.Create))
+                        binaryWriter.Write(bytes.ToArray)
+                    End Using
                     
                     Dim txt As String = System.Text.Encoding.ASCII.GetString(bytes.ToArray)
                     txt = txt.Replace(CHAR_ACK, "<ACK>")
@@ -278,9 +278,9 @@ Public Class Main
                     txt = txt.Replace("<CR>", "<CR>" + CHAR_CR + CHAR_LF)
                     txt = txt.Replace("<CRLF>", "<CR><LF>" + CHAR_CR + CHAR_LF)
                     
-                    Dim streamWriter As New StreamWriter(Application.LocalUserAppDataPath & "\trace.txt", False, System.Text.Encoding.ASCII)
-                    streamWriter.Write(txt)
-                    streamWriter.Close()
+                    Using streamWriter As New StreamWriter(Application.LocalUserAppDataPath & "\trace.txt", False, System.Text.Encoding.ASCII)
+                        streamWriter.Write(txt)
+                    End Using
                     
                     ' The buffer is released only after both files are written. After an error it
                     ' is kept, so saving can be retried.
