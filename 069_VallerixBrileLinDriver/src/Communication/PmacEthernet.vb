@@ -277,6 +277,7 @@ Partial Friend Class PmacEthernet
                             ' ACK bytes are dropped and BEL (7) marks the reply invalid. The loop
                             ' and the remaining lines still run, so the caller gets the full
                             ' joined text with a False result.
+                            If rByteArray Is Nothing Then rByteArray = New Byte() {}
                             For Each rbyte In rByteArray
 
                                 'When we recieve a bell character we should not continue to read into the buffer. The string then becomes invalid.
@@ -541,7 +542,7 @@ Partial Friend Class PmacEthernet
             Else
 
                 Trace.TraceData(Me.GetType().FullName, Controller.version, TraceEventType.Error, Controller.baseId + 522, "Connection is closed")
-                Throw New Exception(Controller.baseId + 522, "Connection is closed", "GetDPRAMQueue(" & queue.ToString & ")")
+                Throw New Exception(Controller.baseId + 522, "Connection is closed", "GetDPRAMQueue(" & Convert.ToString(queue) & ")")
 
             End If
 
