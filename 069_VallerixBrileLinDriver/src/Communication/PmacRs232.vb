@@ -87,11 +87,10 @@ Friend Class PmacRs232
                         response = Replace(response, Chr(32), "")
                         response = Replace(response, Chr(9), "")
                         response = Replace(response, Chr(6), "")
-                        ' The reply is compared with the configured protocol, not with value. Open
-                        ' passes the configured value, so there the write is skipped when the
-                        ' controller already matches. The setter never stores value in the
-                        ' configuration.
-                        If (Val(response) <> CInt(pConfiguration.Protocol)) Then
+                        ' The reply is compared with value. Open passes the configured value, so
+                        ' there the write is skipped when the controller already matches. The
+                        ' setter stores value in the configuration once the controller has it.
+                        If (Val(response) <> CInt(value)) Then
                             Select Case value
                                 Case Protocols.P0
                                     box = "I3=0"
@@ -110,6 +109,7 @@ Friend Class PmacRs232
                                 Throw New Vallerix.BrileLin.Driver.Exception(Controller.baseId + 101, "Could not set I3 (I/O Handshake Control) value", "Protocol = " & CStr(CInt(value)))
                             End If
                         End If
+                        pConfiguration.Protocol = value
                     Else
                         Trace.TraceData(Me.GetType().FullName, Controller.version, TraceEventType.Error, Controller.baseId + 102,
                                         "Could not read I3 (I/O Handshake Control) value",
@@ -157,9 +157,9 @@ Friend Class PmacRs232
                         response = Replace(response, Chr(32), "")
                         response = Replace(response, Chr(9), "")
                         response = Replace(response, Chr(6), "")
-                        ' As in Protocol, the reply is compared with the configured mode, not with
-                        ' value, and value is not stored.
-                        If (Val(response) <> CInt(pConfiguration.SerialPortMode)) Then
+                        ' As in Protocol, the reply is compared with value, and value is then
+                        ' stored.
+                        If (Val(response) <> CInt(value)) Then
                             Select Case value
                                 Case SerialPortModes.SPM0
                                     box = "I1=0"
@@ -178,6 +178,7 @@ Friend Class PmacRs232
                                 Throw New Vallerix.BrileLin.Driver.Exception(Controller.baseId + 101, "Could not set I1 (Serial Port Mode) value", "Protocol = " & CStr(CInt(value)))
                             End If
                         End If
+                        pConfiguration.SerialPortMode = value
                     Else
                         Trace.TraceData(Me.GetType().FullName, Controller.version, TraceEventType.Error, Controller.baseId + 102,
                                         "Could not read I1 (Serial Port Mode) value",
@@ -321,6 +322,9 @@ Friend Class PmacRs232
             End If
         Catch ex As System.Exception
             Open = False
+            If IsOpen Then
+                MsCommClose()
+            End If
             Throw ex
         Finally
             inOpen = False
