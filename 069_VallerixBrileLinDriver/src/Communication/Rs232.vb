@@ -245,10 +245,12 @@ Namespace Vallerix.BrileLin.Driver.Communication
         Dim b As Byte
         SyncLock pMsCommInputBuffer.SyncRoot
           ' Reads and enqueues under the lock MSCommInput uses, which keeps byte order intact.
-          b = pMsComm.ReadByte
-          pMsCommInputBuffer.Enqueue(b)
+          Do
+            b = pMsComm.ReadByte
+            pMsCommInputBuffer.Enqueue(b)
+            Trace.TraceData(Me.GetType.FullName, Controller.version, TraceEventType.Verbose, Controller.baseId + 1, b)
+          Loop While pMsComm.BytesToRead > 0
         End SyncLock
-        Trace.TraceData(Me.GetType.FullName, Controller.version, TraceEventType.Verbose, Controller.baseId + 1, b)
       Catch ex As System.Exception
         Trace.TraceData(Me.GetType.FullName, Controller.version, TraceEventType.Error, Controller.baseId + 2, ex)
       End Try
