@@ -133,6 +133,7 @@ Public Class Controller
             ' The reply is stripped of CR, LF, space, tab and ACK (Chr(6)) so that the bootstrap
             ' reply can be matched exactly.
             Dim motstring As String = Me.Send("???")
+            If motstring Is Nothing Then Return Nothing
             motstring = motstring.Replace(Chr(13), "")
             motstring = motstring.Replace(Chr(10), "")
             motstring = motstring.Replace(Chr(32), "")
@@ -159,7 +160,7 @@ Public Class Controller
         Dim dev As DeviceBase = CType(Me._communication.Device, DeviceBase)
         ' This queries "typ" and replaces the device's PmacType as a side effect, so later CpuType
         ' reads see the new value.
-        dev.Send("typ", poll)
+        If Not dev.Send("typ", poll) Then Return dev.PmacType.ToString
         poll = Replace(poll, Chr(13), "")
         poll = Replace(poll, Chr(10), "")
         poll = Replace(poll, Chr(32), "")
