@@ -122,7 +122,7 @@ Class DataMathItem
                         y2 = y
                         computed = True
                     End If
-                Catch ex As Exception
+                Catch ex As System.Exception
                     Dim e1 = New Exception("Correlation error in math operation between 2 functions. X values do not match and interpolation is not available." + vbCrLf +
                                             "See inner exception for details:" + vbCrLf, ex)
                     Trace.TraceData(Me.GetType.FullName, Controller.Version, TraceEventType.Error, Controller.BaseId + 12, e1)
