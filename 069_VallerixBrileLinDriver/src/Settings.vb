@@ -88,7 +88,7 @@ Namespace Vallerix.BrileLin.Driver
       Catch ex As System.Exception
         MsgBox(ex.ToString, MsgBoxStyle.Critical, "w32SetConfString")
       End Try
-      Return True
+      Return retVal <> 0
     End Function
 
 #End Region
