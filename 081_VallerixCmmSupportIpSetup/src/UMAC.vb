@@ -14,7 +14,9 @@ Friend Module UMAC
     Public Function UmacOpenUdp() As Integer
         If UmacUDP Is Nothing Then
             UmacUDP = New Pmac.Client.ClientUdp
-            Return UmacUDP.Open(UDPPORT, 5000)
+            Dim r As Integer = UmacUDP.Open(UDPPORT, 5000)
+            If r < 0 Then UmacUDP = Nothing
+            Return r
         End If
     End Function
     ''' <summary>
@@ -91,6 +93,7 @@ Friend Module UMAC
 
         If Not UmacTCP Is Nothing Then
             ret = UmacTCP.Close()
+            UmacTCP = Nothing
             UmacClose = ret
         Else
             UmacClose = -1
@@ -100,7 +103,7 @@ Friend Module UMAC
         Dim i As Integer
         Dim ret As Integer
         If UmacTCP Is Nothing Then
-            i = UmacOpenUdp()
+            i = -1
         End If
         If i < 0 Then
             ret = i
