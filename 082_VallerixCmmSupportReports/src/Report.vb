@@ -420,6 +420,10 @@ Partial Public Class Report
         ' Sort the list
         wPointers.Sort()
         ' Recallculate the pointer
+        If Not wActual Is Nothing AndAlso wPanelContent.Controls.Contains(wActual) Then
+            pointer = wPointers.IndexOf(wActual.Key)
+            wNavigationBar.cmdBack.Enabled = pointer > 0
+        End If
         If pointer >= 0 And pointer < wPointers.Count Then
             wTree.SetNode(wPointers(pointer))
         End If
