@@ -26,8 +26,8 @@ Public Class ReportMachine
     End Sub
 
     Public Overrides Sub OnDoJob()
-        ' Goes through the button so a job run meets the same in-work guard as a click.
-        Me.ButtonStart.PerformClick()
+        ' Calls the click handler so a job run meets the same in-work guard as a click.
+        ButtonStart_Click(Me.ButtonStart, System.EventArgs.Empty)
     End Sub
 
     Private Sub ButtonStart_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ButtonStart.Click
