@@ -76,16 +76,22 @@ Public Class ReportFinish
             ' Reads the copy in the chosen folder, so the template under the application folder is
             ' never changed.
             sr = New StreamReader(FolderBrowserDialog1.SelectedPath & "\Report.htm")
-            tbuffer = sr.ReadToEnd
-            sr.Close()
+            Try
+                tbuffer = sr.ReadToEnd
+            Finally
+                sr.Close()
+            End Try
             'Find and replace the fields of the document
             Me.FindReplace(FolderBrowserDialog1.SelectedPath)
 
             'Compose the final report
             Dim sw As StreamWriter
             sw = New StreamWriter(FolderBrowserDialog1.SelectedPath & "\Report.htm")
-            sw.Write(tbuffer)
-            sw.Close()
+            Try
+                sw.Write(tbuffer)
+            Finally
+                sw.Close()
+            End Try
 
             'Display the final report
             Shell("explorer """ & FolderBrowserDialog1.SelectedPath & "\Report.htm""", vbNormalFocus)
@@ -170,8 +176,11 @@ Public Class ReportFinish
                         bufferCsv = thedata.Data
                         Dim sw As StreamWriter
                         sw = New StreamWriter(path & "\" & tstring & ".csv")
-                        sw.Write(bufferCsv)
-                        sw.Close()
+                        Try
+                            sw.Write(bufferCsv)
+                        Finally
+                            sw.Close()
+                        End Try
                     End If
                 Else
 
