@@ -161,7 +161,7 @@ Public Class ServiceUI
             exService = Nothing
         Else
             Throw New Exception("ExclusiveBlockEnd: An operation in ExclusiveBlock is still running and can not be ended by another service" & vbCrLf & _
-                    "Exclusive service: " & exService.GetType.Name & vbCrLf & _
+                    "Exclusive service: " & If(exService Is Nothing, "(none)", exService.GetType.Name) & vbCrLf & _
                     "Caller service: " & sender.GetType.Name)
         End If
     End Sub
@@ -352,7 +352,7 @@ Public Class ServiceUI
 
             ' The stopwatch keeps running while these conditions are false, so dispatch can
             ' come at once when they hold again.
-            If (Visible Or Service_Visible) AndAlso _timerEnabled AndAlso Service_DispatchThreadTime >= 0 Then
+            If (Visible Or Service_Visible) AndAlso Service_TimerEnabled AndAlso Service_DispatchThreadTime >= 0 Then
                 If t Is Nothing Then
                     t = New Stopwatch
                     t.Start()
