@@ -14,6 +14,17 @@ Partial Public Class ToolBoxAxesStatus
 
 #Region "membervariables and properties"
 
+    ' Puts a returning axis row back in its place: header, separator, then the axes in the order
+    ' of the refresh below.
+    Private Sub RestoreRowOrder(ByVal row As Control)
+        Dim index As Integer = 0
+        For Each c As Control In New Control() {flpHeader, flpSeparator, flpX, flpY, flpZ, flpR, flpD, flpE, flpM11, flpM12}
+            If c Is row Then Exit For
+            If pnlMain.Controls.Contains(c) Then index += 1
+        Next
+        pnlMain.Controls.SetChildIndex(row, index)
+    End Sub
+
 #End Region
 #Region "controls"
 #End Region
@@ -125,48 +136,56 @@ Partial Public Class ToolBoxAxesStatus
                 CurrentFollowingErrorM12, strCurrentFollowingErrorUnitM12)
 
             ' Row visibility depends on the position unit alone. An empty unit removes the row and
-            ' a non-empty one puts it back. Controls.Add appends, so a returning row goes to the
-            ' end of pnlMain rather than its earlier place. The Contains checks keep each pass
-            ' from touching the layout when nothing changed.
+            ' a non-empty one puts it back. Controls.Add appends, so a returning row is then moved
+            ' back to its place in axis order. The Contains checks keep each pass from touching the
+            ' layout when nothing changed.
             If strCurrentUnitX = "" And pnlMain.Controls.Contains(flpX) Then
                 pnlMain.Controls.Remove(flpX)
             ElseIf Not strCurrentUnitX = "" And Not pnlMain.Controls.Contains(flpX) Then
                 pnlMain.Controls.Add(flpX)
+                RestoreRowOrder(flpX)
             End If
             If strCurrentUnitY = "" And pnlMain.Controls.Contains(flpY) Then
                 pnlMain.Controls.Remove(flpY)
             ElseIf Not strCurrentUnitY = "" And Not pnlMain.Controls.Contains(flpY) Then
                 pnlMain.Controls.Add(flpY)
+                RestoreRowOrder(flpY)
             End If
             If strCurrentUnitZ = "" And pnlMain.Controls.Contains(flpZ) Then
                 pnlMain.Controls.Remove(flpZ)
             ElseIf Not strCurrentUnitZ = "" And Not pnlMain.Controls.Contains(flpZ) Then
                 pnlMain.Controls.Add(flpZ)
+                RestoreRowOrder(flpZ)
             End If
             If strCurrentUnitR = "" And pnlMain.Controls.Contains(flpR) Then
                 pnlMain.Controls.Remove(flpR)
             ElseIf Not strCurrentUnitR = "" And Not pnlMain.Controls.Contains(flpR) Then
                 pnlMain.Controls.Add(flpR)
+                RestoreRowOrder(flpR)
             End If
             If strCurrentUnitD = "" And pnlMain.Controls.Contains(flpD) Then
                 pnlMain.Controls.Remove(flpD)
             ElseIf Not strCurrentUnitD = "" And Not pnlMain.Controls.Contains(flpD) Then
                 pnlMain.Controls.Add(flpD)
+                RestoreRowOrder(flpD)
             End If
             If strCurrentUnitE = "" And pnlMain.Controls.Contains(flpE) Then
                 pnlMain.Controls.Remove(flpE)
             ElseIf Not strCurrentUnitE = "" And Not pnlMain.Controls.Contains(flpE) Then
                 pnlMain.Controls.Add(flpE)
+                RestoreRowOrder(flpE)
             End If
             If strCurrentUnitM11 = "" And pnlMain.Controls.Contains(flpM11) Then
                 pnlMain.Controls.Remove(flpM11)
             ElseIf Not strCurrentUnitM11 = "" And Not pnlMain.Controls.Contains(flpM11) Then
                 pnlMain.Controls.Add(flpM11)
+                RestoreRowOrder(flpM11)
             End If
             If strCurrentUnitM12 = "" And pnlMain.Controls.Contains(flpM12) Then
                 pnlMain.Controls.Remove(flpM12)
             ElseIf Not strCurrentUnitM12 = "" And Not pnlMain.Controls.Contains(flpM12) Then
                 pnlMain.Controls.Add(flpM12)
+                RestoreRowOrder(flpM12)
             End If
 
             ' Rows are added before their labels are written in the same pass, so a row that
