@@ -277,10 +277,10 @@ Partial Public Class ToolBoxAxesStatus
                     End If
                 Next
 
-            End If
+                'actual samples can be modified anytime
+                dis.Samples = CInt(ServiceSettings.Default.PlotSamples)
 
-            'actual samples can be modified anytime
-            dis.Samples = CInt(ServiceSettings.Default.PlotSamples)
+            End If
 
         End If
 
