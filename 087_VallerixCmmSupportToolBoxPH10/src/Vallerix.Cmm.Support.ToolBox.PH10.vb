@@ -361,12 +361,12 @@ Partial Public Class PH10
                     ' Runs only on the switch into the Reset state, because the button text is the
                     ' state flag. Int floors rather than rounds, so -0.4 steps gives -1, unlike
                     ' Math.Round at 883.
-                    Apos = Int(Val(Apos) / 7.5)
+                    Apos = Int(Val(Me.tActualPositionA.Text) / 7.5)
                     If CDbl(Apos) < tbA.Minimum Then Apos = tbA.Minimum
                     If CDbl(Apos) > tbA.Maximum Then Apos = tbA.Maximum
                     tbA.Value = CInt(Apos)
 
-                    Bpos = Int(Val(Bpos) / 7.5)
+                    Bpos = Int(Val(Me.tActualPositionB.Text) / 7.5)
                     If CDbl(Bpos) < tbB.Minimum Then Bpos = tbB.Minimum
                     If CDbl(Bpos) > tbB.Maximum Then Bpos = tbB.Maximum
                     tbB.Value = CInt(Bpos)
