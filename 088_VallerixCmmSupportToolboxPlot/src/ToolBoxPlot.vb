@@ -751,7 +751,7 @@ Public Class ToolBoxPlot
                     ' the old source is removed and the click is run again as a plain creation
                     ' under the same name.
                     If (mtmp.GetType Is GetType(DataGatheringSource) And mMathOperations(cbOperation.SelectedIndex) <> DataMathOperations.None) _
-                           Or (mtmp.GetType Is GetType(DataMathSource) And mAddressTypes(cbAddressType.SelectedIndex) <> -1) Then
+                           Or (mtmp.GetType Is GetType(DataMathSource) And mAddressTypes(cbAddressType.SelectedIndex) <> PmacAddressTypes.None) Then
                         ' The text must read "Create" before PerformClick, because the nested
                         ' click picks its branch from this text. Mutex m is re-entrant for the
                         ' owning thread, so the nested click takes and releases it again inside
