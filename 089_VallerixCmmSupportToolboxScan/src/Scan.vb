@@ -352,8 +352,12 @@ Public Class Scan
 
         ' Navigation order is ascending key order, not the order the types were found.
         wPointers.Sort()
-        ' The pointer is not remapped after the rebuild. When pages appear or vanish, the node at
-        ' the same index is selected.
+        ' The pointer follows the shown page to its new index, or becomes -1 when that page is now
+        ' hidden.
+        If wActual IsNot Nothing AndAlso wPanelContent.Controls.Contains(wActual) Then
+            pointer = wPointers.IndexOf(wActual.Key)
+            wNavigationBar.cmdBack.Enabled = pointer > 0
+        End If
         If pointer >= 0 And pointer < wPointers.Count Then
             wTree.SetNode(CStr(wPointers.Item(pointer)))
         End If
