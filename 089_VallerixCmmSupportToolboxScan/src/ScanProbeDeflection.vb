@@ -21,12 +21,12 @@ Public Class ScanProbeDeflection
 
     Public Property DeflectionMax() As Double
         Get
-            Return _deflectionMax
+            Return _deflectionMax / 1.2
         End Get
         Set(ByVal value As Double)
             If value <= 0 Then value = 1
-            ' Stored with a 20% margin, and the getter returns the padded value: setting 2.5 reads
-            ' back 3.
+            ' Stored with a 20% margin, and the getter removes it: setting 2.5 stores 3 and reads
+            ' back 2.5.
             _deflectionMax = value * 1.2
         End Set
     End Property
