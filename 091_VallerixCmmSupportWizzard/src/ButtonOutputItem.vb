@@ -120,6 +120,18 @@ Public Class ButtonOutputItem
     Private Sub Item_InvertChanged(item As Vallerix.Cmm.Driver.Devices.IO.IItem, e As Vallerix.Cmm.Driver.Devices.IO.ValueEventArgs)
         cbInvert.ValueOutput = e.Value
     End Sub
+
+    Private Sub ButtonOutputItem_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        If _item IsNot Nothing Then
+            RemoveHandler _item.ValueHw_Changed, AddressOf Item_ValueHwChanged
+            RemoveHandler _item.ValueSw_Changed, AddressOf Item_ValueSwChanged
+            RemoveHandler _item.Invert_Changed, AddressOf Item_InvertChanged
+            _valueSw_delegate = Nothing
+            _valueHw_delegate = Nothing
+            _invert_delegate = Nothing
+            _item = Nothing
+        End If
+    End Sub
 #Region "General Delegates"
     Private _valueSw_delegate As DelegateValueType
     Private _valueHw_delegate As DelegateValueType
