@@ -239,6 +239,7 @@ Public Class FirmwareManager
         ' Get a reference to each file in that directory
         Dim fiArr As System.IO.FileInfo() = di.GetFiles()
         Dim fri As IO.FileInfo
+        _fwList.Clear()
         'Abspeichern als Dictionary mit key:"dezimalzahl" und Wert: name
         For Each fri In fiArr
 
