@@ -19,7 +19,13 @@ Public Structure INIDatas
         Dim a() As String
         Dim c As String
 
-        GetPrivateProfileSection(section, strBuf, 1000, file)
+        Dim bufSize As Integer = 1000
+        Do
+            ' A return value of bufSize - 2 means the section did not fit, so the buffer is doubled.
+            If GetPrivateProfileSection(section, strBuf, bufSize, file) < bufSize - 2 Then Exit Do
+            bufSize = bufSize * 2
+            strBuf = New String(vbNullChar, bufSize)
+        Loop
         ' Entries come back separated by single nulls, and the list ends with two nulls. Example:
         ' "a=1\0b=2\0\0" becomes "a=1\0b=2".
         strBuf = Microsoft.VisualBasic.Left$(strBuf, InStr(1, strBuf, vbNullChar + vbNullChar) - 1)
