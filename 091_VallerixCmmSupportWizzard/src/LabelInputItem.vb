@@ -238,4 +238,16 @@ Public Class LabelInputItem
         End If
     End Sub
 
+    Private Sub LabelInputItem_Disposed(sender As Object, e As System.EventArgs) Handles Me.Disposed
+        If _item Is Nothing = False Then
+            RemoveHandler _item.ValueHw_Changed, AddressOf Item_ValueHwChanged
+            RemoveHandler _item.ValueSw_Changed, AddressOf Item_ValueSwChanged
+            RemoveHandler _item.Invert_Changed, AddressOf Item_InvertChanged
+            _valueSw_delegate = Nothing
+            _valueHw_delegate = Nothing
+            _invert_delegate = Nothing
+            _item = Nothing
+        End If
+    End Sub
+
 End Class
