@@ -247,7 +247,7 @@ Public NotInheritable Class ServiceSettings
         End Get
     End Property
 
-    <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+    <Global.System.Configuration.UserScopedSettingAttribute(), _
      Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
      Global.System.ComponentModel.BrowsableAttribute(False), _
      Global.System.ComponentModel.Description("Brake output selection index" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "Default: 0" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "Brake output selection index for each " & _
@@ -294,7 +294,7 @@ Public NotInheritable Class ServiceSettings
         End Set
     End Property
 
-    <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+    <Global.System.Configuration.UserScopedSettingAttribute(), _
      Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
      Global.System.ComponentModel.BrowsableAttribute(False), _
      Global.System.ComponentModel.Description("Brake output delay [ms]" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "Default: 0" & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "Brak" & _
