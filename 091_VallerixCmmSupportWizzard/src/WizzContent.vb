@@ -955,13 +955,16 @@ Public Class WizzContent
     End Sub
 
     ''' <summary>
-    ''' Toggling twin drive unchecks enable, so the next enable rebuilds the brake strings with the
-    ''' new twin setting.
+    ''' Toggling twin drive disables the motor with the twin setting it was enabled with, so the
+    ''' next enable rebuilds the brake strings with the new twin setting.
     ''' </summary>
     Private Sub TwinDriveEnable_Click(ByVal sender As Object, ByVal e As EventArgs)
 
         If (Not Me.cbEnable Is Nothing) AndAlso Me.cbEnable.Checked Then
             Me.cbEnable.Checked = False
+            wtd.cbTwinDriveEnable.Checked = Not wtd.cbTwinDriveEnable.Checked
+            Me.cbEnable_CheckedChanged(Me.cbEnable, EventArgs.Empty)
+            wtd.cbTwinDriveEnable.Checked = Not wtd.cbTwinDriveEnable.Checked
         End If
 
     End Sub
