@@ -19,9 +19,15 @@ Public Class WizzMoveCommonSettings
         AddHandler Me.nupEndDelay.ValueChanged, AddressOf nupEndDelay_ValueChanged
         AddHandler Me.nupRecurrences.ValueChanged, AddressOf nupRecurrences_ValueChanged
 
-        ' The list is Shared, so a change in any open panel reaches all panels created so far.
+        ' The list is Shared, so a change in any open panel reaches all panels not yet disposed.
         objects.Add(Me)
         AddHandler Me.ValuesChanged, AddressOf WizzMoveCommonSettings_ValuesChanged
+        AddHandler Me.Disposed, AddressOf WizzMoveCommonSettings_Disposed
+    End Sub
+
+    Private Sub WizzMoveCommonSettings_Disposed(ByVal sender As Object, ByVal e As System.EventArgs)
+        RemoveHandler Me.ValuesChanged, AddressOf WizzMoveCommonSettings_ValuesChanged
+        objects.Remove(Me)
     End Sub
 
     ''' <summary>
