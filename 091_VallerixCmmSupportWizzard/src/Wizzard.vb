@@ -348,8 +348,8 @@ Public Class Wizzard
     End Sub
 
     ''' <summary>
-    ''' Rebuilds the visible page list and tree. pointer is kept as an index, so it may now refer to
-    ''' a different page.
+    ''' Rebuilds the visible page list and tree. pointer is looked up again from the shown page's key,
+    ''' so it keeps referring to that page, or becomes -1 if that page is now hidden.
     ''' </summary>
     Private Sub SetVisibleContent(usr_flag As Boolean)
         wPointers.Clear()
@@ -364,6 +364,10 @@ Public Class Wizzard
         Next
         ' Keys are sorted so that Back and Next follow key order, not dictionary order.
         wPointers.Sort()
+        If wActual IsNot Nothing AndAlso wPanelContent.Controls.Contains(wActual) Then
+            pointer = wPointers.IndexOf(wActual.Key)
+            wNavigationBar.cmdBack.Enabled = pointer > 0
+        End If
         If pointer >= 0 And pointer < wPointers.Count Then wTree.SetNode(wPointers.Item(pointer))
 
         ' With no visible page, pointer -1 is not below -1, so Finish is set here.
