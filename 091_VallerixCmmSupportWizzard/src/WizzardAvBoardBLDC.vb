@@ -154,7 +154,7 @@ Public Class WizzardAvBoardBLDC
         ' Controllers older than the Power PMAC request no variables, and OnIsVisible returns False for
         ' them.
         If TalkCmc.Controller.CpuType >= Vallerix.BrileLin.Driver.PmacTypes.PPMAC Then
-            Return New String() {"P4100", "P4200", "P1770"}
+            Return New String() {"P4100", "P4200", "P1770", "P1020"}
         Else
             Return Nothing
         End If
@@ -294,11 +294,15 @@ Public Class WizzardAvBoardBLDC
                 sm_state = SM_BLDC.SM_MOVE_SET
                 ' if 5 rows were store then stop the test
                 If data_ix > 5 Then
-                    ' Errors while filling the table are ignored, so SM_STOP is still reached and
+                    ' Errors while filling the table are reported, and SM_STOP is still reached and
                     ' the outputs are switched off.
                     Try
                         PrintValues()
-                    Catch
+                    Catch ex As Exception
+                        MsgBox("An error occurred when filling the result table" & vbNewLine & _
+                               "The values shown may be outdated" & vbNewLine & _
+                               "Error message:" & vbNewLine & _
+                               ex.Message, MsgBoxStyle.Exclamation, source & "-" & Title)
                     End Try
                     sm_state = SM_BLDC.SM_STOP
                 End If
