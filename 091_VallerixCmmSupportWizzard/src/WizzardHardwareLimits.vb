@@ -59,7 +59,7 @@ Public Class WizzardHardwareLimits
 
         ' Without P1020 in the variables, the group visibility stays as it was.
         If variables.ContainsKey(variable) Then
-            If variables.Item(variable) >= constlimit Then
+            If Val(variables.Item(variable)) >= Val(constlimit) Then
                 ' From 30.28 on, one input is picked per axis direction instead of one overall
                 ' scheme. From 30.55 on, each selection is activated at once, so the button is
                 ' hidden; older versions need it to apply the changes.
