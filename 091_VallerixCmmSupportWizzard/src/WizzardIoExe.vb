@@ -43,8 +43,8 @@ Public Class WizzardIoExe
         ' Stays False when P1020 is absent, so a missing encoder type hides the ABC group.
         Dim IsABC As Boolean
         If variables.ContainsKey(ENCODER_TYPE) Then
-            ' Both operands are strings, so this is a text comparison rather than a numeric one.
-            If (variables.Item(ENCODER_TYPE) >= MAX_ENCODER_CHANNELS) Then
+            ' Both operands are converted to numbers, so this is a numeric comparison rather than a text one.
+            If (Val(variables.Item(ENCODER_TYPE)) >= Val(MAX_ENCODER_CHANNELS)) Then
                 IsABC = True
             Else
                 IsABC = False
