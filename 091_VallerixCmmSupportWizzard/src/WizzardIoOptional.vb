@@ -46,6 +46,7 @@ Public Class WizzardIoOptional
             Else
                 visible = False
             End If
+            Return visible
         End If
 
         Return True
