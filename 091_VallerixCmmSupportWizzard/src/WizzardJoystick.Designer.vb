@@ -490,7 +490,7 @@ Me.FormJoy.Text = "Adjustment"
 '
 Me.lblMinAD.AutoSize = True
 Me.lblMinAD.Cursor = System.Windows.Forms.Cursors.Default
-Me.lblMinAD.Location = New System.Drawing.Point(262, 225)
+Me.lblMinAD.Location = New System.Drawing.Point(262, 197)
 Me.lblMinAD.Name = "lblMinAD"
 Me.lblMinAD.RightToLeft = System.Windows.Forms.RightToLeft.No
 Me.lblMinAD.Size = New System.Drawing.Size(52, 16)
@@ -502,7 +502,7 @@ Me.lblMinAD.TextAlign = System.Drawing.ContentAlignment.TopRight
 '
 Me.lblMaxAD.AutoSize = True
 Me.lblMaxAD.Cursor = System.Windows.Forms.Cursors.Default
-Me.lblMaxAD.Location = New System.Drawing.Point(262, 197)
+Me.lblMaxAD.Location = New System.Drawing.Point(262, 225)
 Me.lblMaxAD.Name = "lblMaxAD"
 Me.lblMaxAD.RightToLeft = System.Windows.Forms.RightToLeft.No
 Me.lblMaxAD.Size = New System.Drawing.Size(56, 16)
