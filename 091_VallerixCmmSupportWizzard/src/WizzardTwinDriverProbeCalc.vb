@@ -10,6 +10,8 @@ Public Class WizzardTwinDriverProbeCalc
 
         RemoveHandlers()
 
+        Dim old_image As Image = pbTwinDriveProbeCalcPicture.Image
+
         ' A P360 value of 2 selects the Y1/Y2 texts and picture, 3 the X1/X2 ones; any other value
         ' leaves the previous texts and picture in place.
         If TalkCmc.Controller.SendQuery("P360") = 2 Then
@@ -33,6 +35,7 @@ Public Class WizzardTwinDriverProbeCalc
         orig_bmp = New Bitmap(width, height)
 
         ' Stretch the original bitmap into the one sized to fit the PictureBox.
+        Dim src_image As Image = pbTwinDriveProbeCalcPicture.Image
         Using gr As Graphics = Graphics.FromImage(orig_bmp)
             gr.DrawImage(pbTwinDriveProbeCalcPicture.Image, 0, 0, orig_bmp.Width, orig_bmp.Height)
         End Using
@@ -41,6 +44,10 @@ Public Class WizzardTwinDriverProbeCalc
         orig_bmp.MakeTransparent(orig_bmp.GetPixel(10, 10))
         ' Display the stretched result.
         pbTwinDriveProbeCalcPicture.Image = orig_bmp
+
+        ' Release the images that were replaced.
+        If src_image IsNot Nothing AndAlso src_image IsNot old_image Then src_image.Dispose()
+        If old_image IsNot Nothing Then old_image.Dispose()
 
         cbUseCalc.Checked = TalkCmc.Options.TwinDrive.YYProbePointtoP181
         ' The first box edits a different option field per drive axis, while the second box always
