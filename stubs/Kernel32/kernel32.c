@@ -51,13 +51,13 @@ static int each_line(const char *section, const char *file, int (*f)(char *line,
     return found;
 }
 
-struct section_ctx { char *out; int size; int len; };
+struct section_ctx { char *out; int size; int len; int full; };
 
 static int add_line(char *line, void *p)
 {
     struct section_ctx *c = p;
     int n = (int)strlen(line);
-    if (c->len + n + 2 > c->size) return 1;
+    if (c->len + n + 2 > c->size) return c->full = 1;
     memcpy(c->out + c->len, line, n + 1);
     c->len += n + 1;
     return 0;
@@ -65,12 +65,13 @@ static int add_line(char *line, void *p)
 
 int GetPrivateProfileSectionA(const char *app, char *out, int size, const char *file)
 {
-    struct section_ctx c = { out, size, 0 };
+    struct section_ctx c = { out, size, 0, 0 };
     if (size < 2) return 0;
     each_line(app, file, add_line, &c);
     out[c.len] = 0;
     if (c.len == 0) out[1] = 0;
-    return c.len;
+    /* As in Windows, a section that does not fit returns size - 2. */
+    return c.full ? size - 2 : c.len;
 }
 
 struct key_ctx { const char *key; char *value; };
