@@ -412,6 +412,8 @@ Partial Public Class IOs
             iitm.Pin = curPin.Number
             iitm.Plug = curPlug.Name
             iitm.Key = ItemBase.GetKey(curPlug.Key, curPin.Number, iitm.Name)
+            curPin.Item = iitm
+            curPlug.PinsCollection.Add(curPin.Number, curPin)
             iitm = New Output(controller)
             iitm.Name = "Enable Emerg in 2"
             iitm.Type = "Internal"
@@ -421,8 +423,6 @@ Partial Public Class IOs
             iitm.Pin = curPin.Number
             iitm.Plug = curPlug.Name
             iitm.Key = ItemBase.GetKey(curPlug.Key, curPin.Number, iitm.Name)
-            curPin.Item = iitm
-            curPlug.PinsCollection.Add(curPin.Number, curPin)
         End If
 
         curPin = New Pin
