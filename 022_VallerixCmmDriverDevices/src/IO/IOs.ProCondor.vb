@@ -817,6 +817,9 @@ Partial Public Class IOs
 
                     End With
 
+                    newPin.Item = item
+                    newPlug.PinsCollection.Add(newPin.Number, newPin)
+
                     item = New Output(controller)
                     With item
 
@@ -833,9 +836,6 @@ Partial Public Class IOs
                         .Key = ItemBase.GetKey(newPlug.Key, newPin.Number, item.Name)
 
                     End With
-
-                    newPin.Item = item
-                    newPlug.PinsCollection.Add(newPin.Number, newPin)
 
                 End With
             End If
