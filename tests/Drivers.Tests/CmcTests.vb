@@ -78,4 +78,13 @@ Public Class CmcTests
         Assert.Equal(RETURN_CODES.RC_OK, d.EndSession().Code)
     End Sub
 
+    ' A three-entry table ending at zero: entries 0, 1, 2 correct -2, -1 and 0 steps; the start
+    ' between grid points is interpolated on its own segment.
+    <Fact>
+    Public Sub CompTableEndingAtZeroDecodesOntoItsGrid()
+        Dim map = Devices.CompTable1D.Decipher({16, 48, 32}, 1, -15, 0, 10, 3)
+        Assert.Equal({-15.0, -10.0, 0.0}, {map(0, 0), map(1, 0), map(2, 0)})
+        Assert.Equal({2.0, 3.0, 2.0}, {map(0, 1), map(1, 1), map(2, 1)})
+    End Sub
+
 End Class
