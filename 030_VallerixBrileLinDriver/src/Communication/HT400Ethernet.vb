@@ -162,9 +162,9 @@ Namespace Communication
                                 Me._sbuffer = Me._sbuffer.Remove(0, 5)
 
 
-                            ElseIf Me._sbuffer.StartsWith(":$K") And Me._sbuffer.Length >= 4 Then
-                                RaiseEvent CommunicationEvent(Me, New DataEventArgs(Me._sbuffer.Substring(0, 4)))
-                                Me._sbuffer = Me._sbuffer.Remove(0, 4)
+                            ElseIf Me._sbuffer.StartsWith(":$K") And Me._sbuffer.Length >= 12 Then
+                                RaiseEvent CommunicationEvent(Me, New DataEventArgs(Me._sbuffer.Substring(0, 12)))
+                                Me._sbuffer = Me._sbuffer.Remove(0, 12)
 
                             ElseIf Me._sbuffer.StartsWith(":$LX") And Me._sbuffer.Length >= 15 Then
                                 RaiseEvent CommunicationEvent(Me, New DataEventArgs(Me._sbuffer.Substring(0, 15)))
@@ -220,10 +220,11 @@ Namespace Communication
                                 Me._sbuffer = Me._sbuffer.Remove(0, 6)
 
                             ElseIf Me._sbuffer.StartsWith(":$S") And Me._sbuffer.Length >= 6 Then
-                                ' A ':$SH' message shorter than 8 characters falls through to this
-                                ' branch. It is not cut at 6, so it can still complete. Example:
-                                ' ':$SH12' has 6 characters and stays in the buffer.
-                                If Not Me._sbuffer.Substring(3, 1) = "H" Then
+                                ' A ':$SH' message shorter than 8 characters, or a ':$S ' message
+                                ' shorter than 21, falls through to this branch. It is not cut at
+                                ' 6, so it can still complete. Example: ':$SH12' has 6 characters
+                                ' and stays in the buffer.
+                                If Not Me._sbuffer.Substring(3, 1) = "H" AndAlso Not Me._sbuffer.Substring(3, 1) = " " Then
                                     RaiseEvent CommunicationEvent(Me, New DataEventArgs(Me._sbuffer.Substring(0, 6)))
                                     Me._sbuffer = Me._sbuffer.Remove(0, 6)
                                 End If
