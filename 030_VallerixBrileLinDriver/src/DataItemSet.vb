@@ -225,16 +225,8 @@ Public Class DataItemSet
                     Dim dgsource As DataGatheringSource = Nothing
                     dgsource = CType(source, DataGatheringSource)
                     With dgsource
-                        Add(.Name, _
-                            .PmacAddress, _
-                            .Offset, _
-                            .Factor, _
-                            .YUnits, _
-                            .XUnits, _
-                            sortIndex, _
-                            visible, _
-                            hide, _
-                            color)
+                        AddDataGatheringSource(.Name, .PmacAddress, .Offset, .Factor, .YUnits, .XUnits)
+                        AddDataGatheringItem(.Name, sortIndex, visible, hide, color)
                     End With
                 ElseIf source.GetType Is GetType(DataMathSource) Then
                     Dim dmsource As DataMathSource = Nothing
