@@ -50,4 +50,15 @@ Public Class ControllerTests
         Assert.ThrowsAny(Of System.Exception)(Function() c.Send("P1"))
     End Sub
 
+    ' A program goes out as the Plot toolbox sends PLC 30: one line a statement. The emulator holds
+    ' its lines until CLOSE and then takes commands again.
+    <Fact>
+    Public Sub ProgramSentLineByLineIsHeldUntilClose()
+        Dim c = OpenOffLine(104)
+        c.Send("OPEN PLC 30 CLEAR" & vbCrLf & "IF (P175>5) CMD""GATHER"" ENDIF" & vbCrLf & "CLOSE")
+        c.SendAssignment("P101", 7)
+        Assert.Equal(7, c.SendQuery("P101"))
+        c.Communication.Device.Close()
+    End Sub
+
 End Class
