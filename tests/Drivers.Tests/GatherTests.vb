@@ -21,6 +21,15 @@ Public Class GatherTests
         Assert.Equal(125.0, peak.X, 3)
     End Sub
 
+    ' An X or Y address without a bit field is read as its whole 24-bit word.
+    <Fact>
+    Public Sub WholeWordAddressKeepsTheGatheredWord()
+        Dim s = DataItemSet.Create("wordset", PlotTypes.FIXED_TIME)
+        Dim m As DataGatheringItem = s.Add("M5", MemoryPmacAddress.FromString("Y:$4005"), 0, 1, "", "ms", 0, True, False, Color.Red)
+        Assert.Equal("", m.AddRawValue("00002A", 0, "run", -1))
+        Assert.Equal(42.0F, m("run")(0).Y)
+    End Sub
+
     ' The Plot toolbox's gather (TalkDG.Gather) of P175, the X position, on the controller
     ' stand-in through the Ethernet link on 127.0.0.1: a move sent while it gathers shows.
     <Fact>
