@@ -172,18 +172,21 @@ Public Class Controller : Inherits Service : Implements IController
             Dim sres As String : Dim hres As String
             If CpuType = PmacTypes.PPMAC Then
                 sres = Send("Gather.Enable")
+                If sres Is Nothing Then Return Nothing
                 ' Line breaks, spaces, tabs and ASCII ACK (Chr(6)) are stripped so the status
                 ' parser gets only the bare value. The "Gather.Enable" reply is read before
                 ' the "?" reply, and both are passed in.
                 sres = sres.Replace(vbCr, "") : sres = sres.Replace(vbLf, "") : sres = sres.Replace(" ", "") : sres = sres.Replace(vbTab, "")
                 sres = sres.Replace(Chr(6), "")
                 hres = Send("?")
+                If hres Is Nothing Then Return Nothing
                 hres = hres.Replace(vbCr, "") : hres = hres.Replace(vbLf, "") : hres = hres.Replace(" ", "") : hres = hres.Replace(vbTab, "")
                 ' The "$" prefix is removed from the PPMAC status reply.
                 hres = hres.Replace(Chr(6), "") : hres = hres.Replace("$", "")
                 Return New GlobalStatusRegisterPpmac(hres, sres)
             Else
                 hres = Send("???")
+                If hres Is Nothing Then Return Nothing
                 hres = hres.Replace(vbCr, "") : hres = hres.Replace(vbLf, "") : hres = hres.Replace(" ", "") : hres = hres.Replace(vbTab, "")
                 hres = hres.Replace(Chr(6), "")
                 ' A controller answering BOOTSTRAPPROM yields Nothing instead of a status
