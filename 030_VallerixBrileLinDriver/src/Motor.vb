@@ -24,6 +24,7 @@ Public Class Motor
                 ' Motor 3 sends "I300". Three separate replies are read here, so they are not
                 ' taken at one instant.
                 Dim sIxx00 As String = _controller.Send("I" & CInt(n) & "00")
+                If sIxx00 Is Nothing Then Return Nothing
                 sIxx00 = sIxx00.Replace(vbCr, "")
                 sIxx00 = sIxx00.Replace(vbLf, "")
                 sIxx00 = sIxx00.Replace(" ", "")
@@ -36,6 +37,7 @@ Public Class Motor
                                                     CInt(n) & "].PhaseFindingStep") > 0.0, True, False)
 
                 sret = _controller.Send("#" & CInt(n) & "?")
+                If sret Is Nothing Then Return Nothing
                 sret = sret.Replace(vbCr, "")
                 sret = sret.Replace(vbLf, "")
                 sret = sret.Replace(" ", "")
@@ -48,6 +50,7 @@ Public Class Motor
                 Return New MotorStatusRegisterPpmac(sret, sIxx00, phaseFindingEnabled)
             Else
                 sret = _controller.Send("#" & CInt(n) & "?")
+                If sret Is Nothing Then Return Nothing
                 sret = sret.Replace(vbCr, "")
                 sret = sret.Replace(vbLf, "")
                 sret = sret.Replace(" ", "")
