@@ -386,6 +386,7 @@ Namespace Communication
                     End If
                 Catch ex As System.Exception
                     OnOpen = False
+                    MsCommClose()
                     Throw ex
                 Finally
                     openBusy = False
