@@ -8,9 +8,7 @@ Namespace Vallerix.Cmm.Driver
     ''' digits: axis 2's setting 30 is sent as I230. Reads parse the reply with Val, so an empty or
     ''' non-numeric reply reads as 0.
     ''' </summary>
-    <Guid(Axis.ClassId), _
-    ClassInterface(ClassInterfaceType.None), _
-    ComClass(Axis.ClassId, Axis.InterfaceId, Axis.EventsId)> _
+    <ComClass(Axis.ClassId, Axis.InterfaceId, Axis.EventsId)> _
     Public Class Axis
         Inherits CmcHelper
 
