@@ -3,7 +3,7 @@ Namespace Vallerix.Cmm.Driver
 ''' Exposes the CNC-move parameters to COM clients. Every getter and setter makes one Send call and
 ''' nothing is cached, so a read always returns what the controller holds now.
 ''' </summary>
-<System.Runtime.InteropServices.Guid(CNC.ClassId), System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None), Microsoft.VisualBasic.ComClass(CNC.ClassId, CNC.InterfaceId, CNC.EventsId)> Public Class CNC
+<Microsoft.VisualBasic.ComClass(CNC.ClassId, CNC.InterfaceId, CNC.EventsId)> Public Class CNC
     Inherits CmcHelper
 #Region "COM GUIDs"
     ' These  GUIDs provide the COM identity for this class 
