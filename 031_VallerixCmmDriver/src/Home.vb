@@ -3,7 +3,7 @@ Namespace Vallerix.Cmm.Driver
 ''' Exposes the homing parameters and the choice of reference mark. Each member is a direct
 ''' controller read or write with no caching.
 ''' </summary>
-<System.Runtime.InteropServices.Guid(Home.ClassId), System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None), Microsoft.VisualBasic.ComClass(Home.ClassId, Home.InterfaceId, Home.EventsId)> Public Class Home
+<Microsoft.VisualBasic.ComClass(Home.ClassId, Home.InterfaceId, Home.EventsId)> Public Class Home
     Inherits CmcHelper
 #Region "COM GUIDs"
     ' These  GUIDs provide the COM identity for this class 
