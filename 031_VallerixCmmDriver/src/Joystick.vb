@@ -3,7 +3,7 @@ Namespace Vallerix.Cmm.Driver
 ''' Exposes the joystick-mode parameters, live deflection and axis readouts, and the probe switch.
 ''' No value is cached, and every access queries the controller.
 ''' </summary>
-<System.Runtime.InteropServices.Guid(Joystick.ClassId), System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None), Microsoft.VisualBasic.ComClass(Joystick.ClassId, Joystick.InterfaceId, Joystick.EventsId)> Public Class Joystick
+<Microsoft.VisualBasic.ComClass(Joystick.ClassId, Joystick.InterfaceId, Joystick.EventsId)> Public Class Joystick
     Inherits CmcHelper
 
 #Region "COM GUIDs"
