@@ -2,7 +2,7 @@ Namespace Vallerix.Cmm.Driver
 ''' <summary>
 ''' Root object that groups the mode settings for COM clients.
 ''' </summary>
-<System.Runtime.InteropServices.Guid(Modes.ClassId), System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None), Microsoft.VisualBasic.ComClass(Modes.ClassId, Modes.InterfaceId, Modes.EventsId)> Public Class Modes
+<Microsoft.VisualBasic.ComClass(Modes.ClassId, Modes.InterfaceId, Modes.EventsId)> Public Class Modes
     Inherits CmcHelper
 #Region "COM GUIDs"
     ' These  GUIDs provide the COM identity for this class 
