@@ -6,9 +6,7 @@ Namespace Vallerix.Cmm.Driver
 ''' Provides a Probe Point class to record
 ''' control performance
 ''' </summary>
-<Guid("D7D8B4EE-E303-476f-9BC4-15AE3527B963"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass(ProbePoint.ClassId, ProbePoint.InterfaceId, ProbePoint.EventsId)> _
+<ComClass(ProbePoint.ClassId, ProbePoint.InterfaceId, ProbePoint.EventsId)> _
 Public Class ProbePoint
     Inherits Vallerix.Geometry.Point3D
     Implements IProbePoint
