@@ -63,7 +63,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P101=" & value)
+            Send("P101=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -73,7 +73,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P102=" & value)
+            Send("P102=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -83,7 +83,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P103=" & value)
+            Send("P103=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -93,7 +93,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P104=" & value)
+            Send("P104=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -103,7 +103,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P108=" & value)
+            Send("P108=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -113,7 +113,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P109=" & value)
+            Send("P109=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -123,7 +123,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P137=" & value)
+            Send("P137=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -133,7 +133,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P138=" & value)
+            Send("P138=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -143,7 +143,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P139=" & value)
+            Send("P139=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -153,7 +153,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P209=" & value)
+            Send("P209=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -167,7 +167,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P965=" & value)
+            Send("P965=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -177,7 +177,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P966=" & value)
+            Send("P966=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
