@@ -83,7 +83,7 @@ Public Class OptRotary
             Return Val(Send("P364"))
         End Get
         Set(ByVal Value As Double)
-            Send("P364=" & Value)
+            Send("P364=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -97,7 +97,7 @@ Public Class OptRotary
             Return Val(Send("P365"))
         End Get
         Set(ByVal Value As Double)
-            Send("P365=" & Value)
+            Send("P365=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -111,7 +111,7 @@ Public Class OptRotary
             Return Val(Send("P351"))
         End Get
         Set(ByVal Value As Double)
-            Send("P351=" & Value)
+            Send("P351=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -125,7 +125,7 @@ Public Class OptRotary
             Return Val(Send("P363"))
         End Get
         Set(ByVal Value As Double)
-            Send("P363=" & Value)
+            Send("P363=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -139,7 +139,7 @@ Public Class OptRotary
             Return Val(Send("P362"))
         End Get
         Set(ByVal Value As Double)
-            Send("P362=" & Value)
+            Send("P362=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -153,7 +153,7 @@ Public Class OptRotary
             Return Val(Send("P368"))
         End Get
         Set(ByVal Value As Double)
-            Send("P368=" & Value)
+            Send("P368=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -167,7 +167,7 @@ Public Class OptRotary
             Return Val(Send("P369"))
         End Get
         Set(ByVal Value As Double)
-            Send("P369=" & Value)
+            Send("P369=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -181,7 +181,7 @@ Public Class OptRotary
             Return Val(Send("P370"))
         End Get
         Set(ByVal Value As Double)
-            Send("P370=" & Value)
+            Send("P370=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -225,7 +225,7 @@ Public Class OptRotary
             Return Val(Send("P358"))
         End Get
         Set(ByVal Value As Double)
-            Send("P358=" & Value)
+            Send("P358=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -239,7 +239,7 @@ Public Class OptRotary
             Return Val(Send("P359"))
         End Get
         Set(ByVal Value As Double)
-            Send("P359=" & Value)
+            Send("P359=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
