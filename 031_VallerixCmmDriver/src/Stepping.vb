@@ -73,7 +73,7 @@ Namespace Vallerix.Cmm.Driver
 
             End Get
             Set(ByVal value As Double)
-                Send("P159=" + CStr(value))
+                Send("P159=" + value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -88,7 +88,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("P160"))
             End Get
             Set(ByVal value As Double)
-                Send("P160=" + CStr(value))
+                Send("P160=" + value.ToString(System.Globalization.CultureInfo.InvariantCulture))
 
             End Set
         End Property
@@ -114,7 +114,7 @@ Namespace Vallerix.Cmm.Driver
         Public WriteOnly Property SteppinHeight() As Double
             Set(ByVal Value As Double)
                 ' This writes the same P161 that SteppingHeight reads.
-                Send("P161=" + CStr(Value))
+                Send("P161=" + Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
         ''' <summary>
@@ -131,7 +131,7 @@ Namespace Vallerix.Cmm.Driver
 
             End Get
             Set(ByVal value As Double)
-                Send("P162=" + CStr(value))
+                Send("P162=" + value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
