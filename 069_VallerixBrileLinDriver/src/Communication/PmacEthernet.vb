@@ -511,7 +511,7 @@ Partial Friend Class PmacEthernet
         If flgProtectGetDPRAMQueue Then
             Trace.TraceData(Me.GetType().FullName, Controller.version, TraceEventType.Error, Controller.baseId + 517, "Thread already in, possible recursive call")
             ' ToString on a List gives its type name, not its contents.
-            Throw New Exception(Controller.baseId + 517, "Thread already in, possible recursive call", "GetDPRAMQueue(" & queue.ToString & ")")
+            Throw New Exception(Controller.baseId + 517, "Thread already in, possible recursive call", "GetDPRAMQueue(" & Convert.ToString(queue) & ")")
         End If
 
         Try
@@ -535,7 +535,7 @@ Partial Friend Class PmacEthernet
                     'Convert error to string
                     ErrToString(res, errorMessage)
                     Trace.TraceData(Me.GetType().FullName, Controller.version, TraceEventType.Error, Controller.baseId + 526, "Send buffer failed, return: " & CStr(res) & " error message: " & errorMessage)
-                    Throw New Exception(res, errorMessage, "GetDPRAMQueue(" & queue.ToString & ")")
+                    Throw New Exception(res, errorMessage, "GetDPRAMQueue(" & Convert.ToString(queue) & ")")
 
                 End If
 
