@@ -32,6 +32,7 @@ Public Class Motor
             ' Sends "#n?" with the enum's integer value, so motor 3 sends "#3?". The reply must be
             ' a hex string.
             response = _controller.Send("#" & CStr(CInt(n)) & "?")
+            If response Is Nothing Then Return Nothing
 
             ' Line breaks, spaces, tabs and ACK (6) are removed so the hex parse sees only digits.
             response = response.Replace(vbCr, "")
