@@ -182,8 +182,7 @@ Public Class WizzardAvBoardBLDC
                     enabled = True
                 End If
                 If variables.ContainsKey(min_fw) Then
-                    ' Both sides are strings, so this is a text comparison, not a numeric one.
-                    If variables(min_fw) >= version Then
+                    If Val(variables(min_fw)) >= Val(version) Then
                         ' The firmware check can only turn visibility off. If the key is missing,
                         ' the result is left unchanged.
                         enabled = enabled And True
