@@ -41,7 +41,7 @@ Public Class WizzardIoOptional
 
         If (variables.ContainsKey(key)) Then
             Dim visible As Boolean
-            If (variables.Item(key) >= value) Then
+            If (Val(variables.Item(key)) >= Val(value)) Then
                 visible = True
             Else
                 visible = False
