@@ -404,7 +404,7 @@ Public Class WizzardAxisSettings
         ' For axis 2 this is "P3215", the drive-mode variable dispatched by cbDriveMode.
         currentLimitCheck = "P" & (30 + pAxis) & "15"
 
-        Dim visibleTrigger = variables.ContainsKey(pwmTypeCheck) AndAlso variables.Item(pwmTypeCheck) >= CNST_PWM_TYPE
+        Dim visibleTrigger = variables.ContainsKey(pwmTypeCheck) AndAlso Val(variables.Item(pwmTypeCheck)) >= Val(CNST_PWM_TYPE)
         gbLimits.Visible = visibleTrigger
 
         If variables.ContainsKey(clampCheck) Then
