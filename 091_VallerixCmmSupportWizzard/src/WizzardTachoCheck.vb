@@ -65,10 +65,9 @@ Public Class WizzardTachoCheck
               channel4_is_tacho As String = "P3415", _
               action_ref1 As String = "3"
 
-        ' With no P1020 entry the page is always hidden. P1020 is compared as text against "3", so
-        ' single digits 0 to 3 pass.
+        ' With no P1020 entry the page is always hidden.
         If (variables.ContainsKey(channel_aktiv)) Then
-            If (variables.Item(channel_aktiv) <= action_ref1) Then
+            If (Val(variables.Item(channel_aktiv)) <= Val(action_ref1)) Then
                 Return True
             End If
             If (variables.ContainsKey(channel1_is_tacho)) Then
