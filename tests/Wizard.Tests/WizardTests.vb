@@ -267,6 +267,28 @@ Public Class WizardTests
         axes.Hide()
     End Sub
 
+    <Fact>
+    Public Sub WizardGoesOnFromTheShownPageWhenPagesBeforeItAppear()
+        Dim wizard = host.Running(Of Vallerix.Cmm.Support.Wizzard.Wizzard)()
+        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        wizard.Service_Tsmi.PerformClick()
+        wizard.SetContent(Vallerix.Cmm.Support.Wizzard.Wizzard.WizzardKeys.WIZZKEY_JOYSTICK)
+        ' The controller type P1020 (4 on the stand-in; a Power PMAC's pages ask for it) shows the
+        ' driver settings and emergency I/O pages, which come before the joystick page.
+        Dim conditions = CType(wizard.GetType.GetField("wConditionVariables", flags).GetValue(wizard), Dictionary(Of String, String))
+        conditions.Add("P1020", "")
+        Dim page = Shown(wizard, "WizzardJoystick")
+        page.Dispatch_VisibleConditionVariableValueChanged(page, "P1020", "4")
+        Try
+            HostFixture.Find(Of Vallerix.Cmm.Support.Wizzard.WizzNavigationBar)(wizard, "wNavigationBar").cmdNext.PerformClick()
+            Assert.EndsWith("[Home Settings]", wizard.Text)
+        Finally
+            conditions.Remove("P1020")
+            wizard.GetType.GetMethod("SetVisibleContent", flags).Invoke(wizard, {wizard.GetType.GetField("_usr_flag", flags).GetValue(wizard)})
+            wizard.Hide()
+        End Try
+    End Sub
+
     ''' <summary>The page the report shows (late bound).</summary>
     Private Shared Function Shown(ByVal report As Form, ByVal type As String) As Object
         Return report.Controls.Find("wPanelContent", True)(0).Controls.Cast(Of Control).Single(Function(c) c.GetType.Name = type)
