@@ -289,6 +289,23 @@ Public Class WizardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ControllerTypeTenCountsAsFourOrAbove()
+        Dim type10 As New Dictionary(Of String, String) From {{"P1020", "10"}}
+        Using optionalIo As New Vallerix.Cmm.Support.Wizzard.WizzardIoOptional
+            Assert.True(optionalIo.IsVisible(type10))
+            Assert.False(optionalIo.IsVisible(New Dictionary(Of String, String) From {{"P1020", "3"}}))
+        End Using
+        ' The hardware limits page shows one input list per axis direction instead of the old limit groups.
+        Dim wizard = host.Running(Of Vallerix.Cmm.Support.Wizzard.Wizzard)()
+        wizard.Service_Tsmi.PerformClick()
+        wizard.SetContent(Vallerix.Cmm.Support.Wizzard.Wizzard.WizzardKeys.WIZZKEY_HARDWARE_LIMITS)
+        Shown(wizard, "WizzardHardwareLimits").IsVisible(type10)
+        Assert.True(HostFixture.Find(Of GroupBox)(wizard, "gbLimitInputs").Visible)
+        Assert.False(HostFixture.Find(Of GroupBox)(wizard, "gbLimitConfigurations").Visible)
+        wizard.Hide()
+    End Sub
+
     ''' <summary>The page the report shows (late bound).</summary>
     Private Shared Function Shown(ByVal report As Form, ByVal type As String) As Object
         Return report.Controls.Find("wPanelContent", True)(0).Controls.Cast(Of Control).Single(Function(c) c.GetType.Name = type)
