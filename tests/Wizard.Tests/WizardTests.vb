@@ -306,6 +306,21 @@ Public Class WizardTests
         wizard.Hide()
     End Sub
 
+    <Fact>
+    Public Sub BrakeSelectionAndDelayAreKeptWhenTheSettingsAreSavedAndReadAgain()
+        ' Values other than those stored, saved as the host saves each service's settings when it
+        ' closes, and read again as the next start reads them.
+        Dim settings = Vallerix.Cmm.Support.Wizzard.ServiceSettings.Default
+        Dim selection = (settings.BrakeSelection(CmcMotors.Y) + 1) Mod settings.BrakeNames.Length
+        Dim delay = settings.BrakeDelay(CmcMotors.Y) + 10
+        settings.BrakeSelection(CmcMotors.Y) = selection
+        settings.BrakeDelay(CmcMotors.Y) = delay
+        settings.Save()
+        settings.Reload()
+        Assert.Equal(selection, settings.BrakeSelection(CmcMotors.Y))
+        Assert.Equal(delay, settings.BrakeDelay(CmcMotors.Y))
+    End Sub
+
     ''' <summary>The page the report shows (late bound).</summary>
     Private Shared Function Shown(ByVal report As Form, ByVal type As String) As Object
         Return report.Controls.Find("wPanelContent", True)(0).Controls.Cast(Of Control).Single(Function(c) c.GetType.Name = type)
