@@ -51,4 +51,40 @@ Public Class MainFormTests
         form.Close()
         Assert.Equal("11000", port.Text)
     End Sub
+
+    <Fact>
+    Public Sub StopAfterAStartOnABusyPort()
+        ' A program holding the port without sharing it.
+        Using busy As New Net.Sockets.Socket(Net.Sockets.AddressFamily.InterNetwork, Net.Sockets.SocketType.Dgram, Net.Sockets.ProtocolType.Udp) With {.ExclusiveAddressUse = True}
+            busy.Bind(New Net.IPEndPoint(Net.IPAddress.Any, 11043))
+            Dim form As New Vallerix.Diagnostics.TraceViewer.Main()
+            form.Show()
+            Find(Of TextBox)(form, "tbPort").Text = "11043"
+            Dim start = Find(Of CheckBox)(form, "CheckBoxEnabled")
+            Assert.Throws(Of Net.Sockets.SocketException)(Sub() start.Checked = True)
+            start.Checked = False
+            Assert.True(Find(Of TextBox)(form, "tbPort").Enabled)
+            form.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StopRightAfterATraceStillShowsIt()
+        Dim form As New Vallerix.Diagnostics.TraceViewer.Main()
+        form.Show()
+        Find(Of TextBox)(form, "tbPort").Text = "11044"
+        Dim start = Find(Of CheckBox)(form, "CheckBoxEnabled")
+        start.Checked = True
+        Dim listener As New TraceListenerUdp("127.0.0.1:11044")
+        listener.WriteLine("probe touched")
+        ' The text thread hands the trace on while the window is busy, then Stop is pressed.
+        Threading.Thread.Sleep(300)
+        Dim watch = Stopwatch.StartNew()
+        start.Checked = False
+        Assert.True(watch.ElapsedMilliseconds < 1000)
+        Dim text = Find(Of TextBox)(form, "tbText")
+        PumpUntil(Function() text.Text.Contains("probe touched"))
+        Assert.Contains("probe touched", text.Text)
+        form.Close()
+    End Sub
 End Class
