@@ -26,6 +26,9 @@ Public Class MacroWatchTests
         Assert.False(macros.Macros.Keys.Any(Function(k) k.StartsWith("bad") OrElse k.StartsWith("long") OrElse k.StartsWith("twice") OrElse k.StartsWith("novar")))
         ' A missing file is reported, not thrown.
         Assert.Equal(1, HostFixture.ClosingMessageBoxes(Sub() HostFixture.Call_(macros, "LoadMacroFile", "/nonexistent.tbl")))
+        ' Lines may also end in a bare line feed.
+        HostFixture.Click(macros, "bClear")
+        Assert.Equal(New String() {"probe2 (p13)", "home2 (m101)"}, LoadMacros("Probe2 = p13" & vbLf & "Home2=M101").Macros.Keys.ToArray())
     End Sub
 
     <Fact>
@@ -76,5 +79,38 @@ Public Class MacroWatchTests
         Dim viewer = HostFixture.Running(Of ToolBoxPropertyViewer)()
         Assert.True(viewer.Visible)
         Assert.Same(watch.Service_Settings, viewer.SelectedObject)
+    End Sub
+
+    Private Shared Function WatchGrid(ParamArray variables() As String) As DataGridView
+        Dim watch = HostFixture.Running(Of ToolBoxViewWatch)()
+        watch.Service_Tsmi.PerformClick()
+        Dim grid = CType(watch.Controls.Find("ListBoxViewWatch", True)(0), DataGridView)
+        Dim list As New DataItemList
+        list.AddRange(variables.Select(Function(v) New DataItem With {.Variable = v}))
+        grid.DataSource = list
+        Return grid
+    End Function
+
+    <Fact>
+    Public Sub WatchRemovesTheSelectedRows()
+        Dim grid = WatchGrid()
+        Dim remove = grid.ContextMenuStrip.Items("RemoveItemToolStripMenuItem")
+        ' Nothing to remove from an empty list.
+        remove.PerformClick()
+        grid = WatchGrid("P1", "P2", "P3")
+        grid.CurrentCell = grid.Rows(0).Cells(0)
+        grid.Rows(1).Selected = True
+        remove.PerformClick()
+        Assert.Equal(New String() {"P3"}, CType(grid.DataSource, DataItemList).Select(Function(d) d.Variable).ToArray())
+        grid.DataSource = Nothing
+    End Sub
+
+    <Fact>
+    Public Sub WatchKeepsTheChangesWhenSavingFails()
+        Dim grid = WatchGrid("P1")
+        Dim watch = HostFixture.Running(Of ToolBoxViewWatch)()
+        Assert.Equal(1, HostFixture.ClosingMessageBoxes(Sub() HostFixture.Call_(watch, "SaveFile", "/nonexistent/list.pswatch")))
+        Assert.True(CType(grid.DataSource, DataItemList).DataModified)
+        grid.DataSource = Nothing
     End Sub
 End Class
