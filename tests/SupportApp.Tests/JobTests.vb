@@ -30,6 +30,15 @@ Public Class CncMoveTableTests
         Assert.True(moves.ButtonTeach.Enabled)
         CNCMovesData.Save()
         Assert.Contains("1;7;10;20;30", IO.File.ReadAllText(HostFixture.MovesCsv))
+        ' Where the culture writes a decimal comma, the file still holds the point that Val reads.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            CNCMovesData.Save()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Contains(";0.5" & vbCrLf, IO.File.ReadAllText(HostFixture.MovesCsv))
     End Sub
 
     ' A number typed into a cell passes the table's validating and is saved to the row when the
