@@ -84,7 +84,9 @@ Friend Module UMAC
     Public Function UmacOpen(ByVal ip As String, ByVal port As Integer) As Integer
         If UmacTCP Is Nothing Then
             UmacTCP = New Pmac.Client.Client
-            Return UmacTCP.Open(ip, port, 5000, 500)
+            Dim r As Integer = UmacTCP.Open(ip, port, 5000, 500)
+            If r < 0 Then UmacTCP = Nothing
+            Return r
         End If
     End Function
 
