@@ -26,7 +26,7 @@ Public Class ReportHardware
     End Sub
 
     Public Overrides Sub OnDoJob()
-        Me.ButtonStart.PerformClick()
+        ButtonStart_Click(Me.ButtonStart, System.EventArgs.Empty)
     End Sub
 
     Private Sub ButtonStart_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ButtonStart.Click
