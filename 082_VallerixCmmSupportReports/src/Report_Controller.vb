@@ -46,11 +46,11 @@ Public Class ReportController
     End Sub
 
     ''' <summary>
-    ''' Goes through the click handler so automatic runs get the same re-entry guard and button
-    ''' disabling as a user click.
+    ''' Calls the click handler so automatic runs get the same re-entry guard and button
+    ''' disabling as a user click, also while the button cannot be selected.
     ''' </summary>
     Public Overrides Sub OnDoJob()
-        ButtonStart.PerformClick()
+        ButtonStart_Click(ButtonStart, EventArgs.Empty)
     End Sub
 
     Private Sub ButtonStart_Click(sender As Object, e As EventArgs) Handles ButtonStart.Click
