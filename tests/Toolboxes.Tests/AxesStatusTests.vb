@@ -1,4 +1,5 @@
 Imports Vallerix.BrileLin.Driver
+Imports Vallerix.Cmm.Server.Devices.Interface
 Imports Vallerix.Cmm.Support.Toolbox.AxesStatus
 
 <Collection("host")>
@@ -19,5 +20,20 @@ Public Class AxesStatusTests
             device.Open()
             Vallerix.Cmm.Support.Services.ServiceUI.CmcServer.i_StartSession()
         End Try
+    End Sub
+End Class
+
+<Collection("host")>
+Public Class PH10Tests
+    ' A datum error from the head's status callback, which brings no angles, leaves the desired
+    ' position at the step of the last actual angles.
+    <Fact>
+    Public Sub DatumErrorKeepsTheDesiredPositionAtTheActualAngles()
+        Dim ph10 = HostFixture.Running(Of Vallerix.Cmm.Support.ToolBox.PH10.PH10)()
+        HostFixture.Call_(ph10, "PH10Callback_RefreshStatus", PH_ERROR.NO_ERROR, "52.5", "15.0")
+        HostFixture.Call_(ph10, "PH10Callback_Status", CMM_ALIGN_STATUS.ALIGNED, PH_ERROR.DATUM_ERROR)
+        Assert.Equal("Reset", HostFixture.Find(Of Button)(ph10, "bMove").Text)
+        Assert.Equal({"52.5", "15.0"}, {HostFixture.Find(Of Control)(ph10, "tDesiredPositionA").Text, HostFixture.Find(Of Control)(ph10, "tDesiredPositionB").Text})
+        HostFixture.Call_(ph10, "PH10Callback_RefreshStatus", PH_ERROR.NO_ERROR, "0.0", "0.0")
     End Sub
 End Class
