@@ -326,3 +326,27 @@ Public Class WizardTests
         Return report.Controls.Find("wPanelContent", True)(0).Controls.Cast(Of Control).Single(Function(c) c.GetType.Name = type)
     End Function
 End Class
+
+<Collection("host")>
+Public Class ReportJobTests
+    Private ReadOnly host As HostFixture
+
+    Public Sub New(ByVal host As HostFixture)
+        Me.host = host
+    End Sub
+
+    ' The job of the machine page, run while the report window is hidden (closed during an
+    ' automatic run), still reads the limits from the controller.
+    <Fact>
+    Public Sub MachinePageJobReadsTheLimitsWhileTheReportIsHidden()
+        host.Running(Of Cmc)().Modes.CNC.PositioningVelocityMaximum = 120
+        Dim report = host.Running(Of Vallerix.Cmm.Support.Reports.Report)()
+        report.Service_Tsmi.PerformClick()
+        HostFixture.Find(Of CheckBox)(report, "cbAutomatic").Checked = False
+        report.SetContent(Vallerix.Cmm.Support.Reports.ReportMachine.ClassKey)
+        Dim page = report.Controls.Find("wPanelContent", True)(0).Controls(0)
+        report.Hide()
+        DirectCast(page, Vallerix.Cmm.Support.Reports.ReportMachine).OnDoJob()
+        Assert.Contains("MaxPosVel: 120" & vbCrLf, HostFixture.Find(Of Label)(page, "ldata").Text)
+    End Sub
+End Class
