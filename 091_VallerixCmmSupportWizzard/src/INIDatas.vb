@@ -45,10 +45,10 @@ Public Structure INIDatas
             For x = 0 To UBound(a)
                 If InStr(1, a(x), "=") Then
                     ' The name is the text before the first "=", and the value is the text after
-                    ' the last "=" with quotes removed. Example: name="abc" gives name and abc.
+                    ' it with quotes removed. Example: name="a=b" gives name and a=b.
                     c = Microsoft.VisualBasic.Left$(a(x), InStr(1, a(x), "=") - 1)
 
-                    Dim strInhalt As String = Microsoft.VisualBasic.Right$(a(x), Microsoft.VisualBasic.Len(a(x)) - InStrRev(a(x), "=")).Replace("""", "")
+                    Dim strInhalt As String = Mid$(a(x), InStr(1, a(x), "=") + 1).Replace("""", "")
                     If c = "desc" Then
                         desc = strInhalt
                         ' Drops one slot for the desc entry, since it is not stored in Data.
