@@ -627,9 +627,14 @@ Partial Public Class Report
 #End Region
 
     Public Shared Sub GetIniValues(ByRef Data() As INIDatas, ByRef section As String, ByRef file As String)
-        ' The API writes into this preallocated buffer, and the same 1000 is passed as its size.
-        Dim sections As String = New String(Chr(0), 1000)
-        GetPrivateProfileSectionLib(section, sections, 1000, file)
+        ' The API writes into this preallocated buffer, and its size is passed with it. A return
+        ' value of the size less 2 means the section did not fit, so the buffer is doubled.
+        Dim bufSize As Integer = 1000
+        Dim sections As String = New String(Chr(0), bufSize)
+        Do While GetPrivateProfileSectionLib(section, sections, bufSize, file) >= bufSize - 2
+            bufSize = bufSize * 2
+            sections = New String(Chr(0), bufSize)
+        Loop
         ' The section comes back as Nul-separated lines ending in a double Nul. For example,
         ' "a=1\0b=2\0\0" becomes "a=1\0b=2" and then the lines "a=1" and "b=2".
         sections = Microsoft.VisualBasic.Strings.Left(sections, InStr(1, sections, Chr(0) & Chr(0)) - 1)
@@ -647,10 +652,10 @@ Partial Public Class Report
             ' InStr is 1-based and returns 0 when "=" is absent; any non-zero result counts as
             ' True.
             If InStr(1, splitsections(Counter), "=") Then
-                ' Name is the text before the first "=". Value is the text after the last "=", so
-                ' "k=a=b" gives Name "k" and Value "b".
+                ' Name is the text before the first "=". Value is the text after it, so
+                ' "k=a=b" gives Name "k" and Value "a=b".
                 Data(Counter).Name = Microsoft.VisualBasic.Strings.Left(splitsections(Counter), InStr(1, splitsections(Counter), "=") - 1)
-                Data(Counter).Value = Microsoft.VisualBasic.Strings.Right(splitsections(Counter), Len(splitsections(Counter)) - InStrRev(splitsections(Counter), "="))
+                Data(Counter).Value = Mid(splitsections(Counter), InStr(1, splitsections(Counter), "=") + 1)
             Else
                 ' A line without "=" is used as both name and value.
                 Data(Counter).Name = splitsections(Counter)
