@@ -119,10 +119,14 @@ Public Class LEDsSettings
     ''' </summary>
     Public Shared Sub GetIniValues(ByRef Data() As INIDatas, ByRef section As String, ByRef file As String, ByRef desc As String)
 
-        ' The buffer is pre-filled with 1000 null characters. A section longer than that is cut
-        ' off by the API.
-        Dim ini_content As String = New String(Chr(0), 1000)
-        GetPrivateProfileSection(section, ini_content, 1000, file)
+        ' The buffer is pre-filled with null characters. A return value of its size less 2 means
+        ' the section did not fit, so the buffer is doubled.
+        Dim bufSize As Integer = 1000
+        Dim ini_content As String = New String(Chr(0), bufSize)
+        Do While GetPrivateProfileSection(section, ini_content, bufSize, file) >= bufSize - 2
+            bufSize = bufSize * 2
+            ini_content = New String(Chr(0), bufSize)
+        Loop
         ' The API separates entries with a null and ends the list with two nulls. For example,
         ' "A=1\0B=2\0\0" becomes "A=1\0B=2", and the trailing unused nulls are dropped.
         ini_content = Strings.Left(ini_content, InStr(1, ini_content, Chr(0) & Chr(0)) - 1)
