@@ -783,11 +783,11 @@ Public Class WizzContent
     End Sub
 
     ''' <summary>
-    ''' Perform ON-Click
+    ''' Perform ON-Click: calls the click handler, so a job runs while the page is not shown
     ''' </summary>
     ''' <remarks></remarks>
     Protected Sub Start_PerformClick()
-        If (Not ButtonStart Is Nothing) Then ButtonStart.PerformClick()
+        If (Not ButtonStart Is Nothing) Then ButtonStart_Click(ButtonStart, EventArgs.Empty)
 
     End Sub
 
