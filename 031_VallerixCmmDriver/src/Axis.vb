@@ -78,7 +78,7 @@ Namespace Vallerix.Cmm.Driver
                 ' The value is written as default Double text, which can switch to exponent form
                 ' for very small or large values; the current-loop gains use a fixed format
                 ' instead.
-                Send("I" & n & "30=" & value)
+                Send("I" & n & "30=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -87,7 +87,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "31"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "31=" & value)
+                Send("I" & n & "31=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -96,7 +96,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "32"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "32=" & value)
+                Send("I" & n & "32=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -105,7 +105,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "33"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "33=" & value)
+                Send("I" & n & "33=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -114,7 +114,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "34"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "34=" & value)
+                Send("I" & n & "34=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -123,7 +123,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "35"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "35=" & value)
+                Send("I" & n & "35=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -132,7 +132,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "64"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "64=" & value)
+                Send("I" & n & "64=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -141,7 +141,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "65"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "65=" & value)
+                Send("I" & n & "65=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -150,7 +150,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "12"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "12=" & value)
+                Send("I" & n & "12=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -159,7 +159,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "11"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "11=" & value)
+                Send("I" & n & "11=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -168,7 +168,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "22"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "22=" & value)
+                Send("I" & n & "22=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -177,7 +177,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "20"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "20=" & value)
+                Send("I" & n & "20=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -197,7 +197,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "29"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "29=" & value)
+                Send("I" & n & "29=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -319,7 +319,7 @@ Namespace Vallerix.Cmm.Driver
                     Case Else
                         Throw New Exception("Not implemented")
                 End Select
-                Send(cmd & "=" & value)
+                Send(cmd & "=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -336,7 +336,7 @@ Namespace Vallerix.Cmm.Driver
                 Return _servoCyclePeriodExtensionBuffered
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "60=" & value)
+                Send("I" & n & "60=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
                 ' The cache is cleared rather than set to value, so the next buffered read fetches
                 ' what the controller now holds.
                 _servoCyclePeriodExtensionBuffered = -1
@@ -360,7 +360,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "71"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "71=" & value)
+                Send("I" & n & "71=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -392,7 +392,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "69"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "69=" & value)
+                Send("I" & n & "69=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -411,7 +411,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "77"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "77=" & value)
+                Send("I" & n & "77=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -421,7 +421,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "16"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "16=" & value)
+                Send("I" & n & "16=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
@@ -430,7 +430,7 @@ Namespace Vallerix.Cmm.Driver
                 Return Val(Send("I" & n & "17"))
             End Get
             Set(ByVal value As Double)
-                Send("I" & n & "17=" & value)
+                Send("I" & n & "17=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End Set
         End Property
 
