@@ -25,7 +25,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P280=" & value)
+            Send("P280=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -35,7 +35,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P259=" & value)
+            Send("P259=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -45,7 +45,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P284=" & value)
+            Send("P284=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
