@@ -41,7 +41,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P123=" & value)
+            Send("P123=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -51,7 +51,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P124=" & value)
+            Send("P124=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -61,7 +61,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P200=" & value)
+            Send("P200=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -71,7 +71,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P203=" & value)
+            Send("P203=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -81,7 +81,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P201=" & value)
+            Send("P201=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -91,7 +91,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P202=" & value)
+            Send("P202=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -101,7 +101,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P205=" & value)
+            Send("P205=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -111,7 +111,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P206=" & value)
+            Send("P206=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -121,7 +121,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P210=" & value)
+            Send("P210=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -131,7 +131,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P213=" & value)
+            Send("P213=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -141,7 +141,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P214=" & value)
+            Send("P214=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -155,7 +155,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P458=" & value)
+            Send("P458=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -165,7 +165,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P459=" & value)
+            Send("P459=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -180,7 +180,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P235=" & value)
+            Send("P235=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -190,7 +190,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P236=" & value)
+            Send("P236=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -200,7 +200,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P237=" & value)
+            Send("P237=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -210,7 +210,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P238=" & value)
+            Send("P238=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -223,7 +223,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P967=" & value)
+            Send("P967=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
@@ -233,7 +233,7 @@ Namespace Vallerix.Cmm.Driver
             Return value
         End Get
         Set(ByVal value As Double)
-            Send("P968=" & value)
+            Send("P968=" & value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
