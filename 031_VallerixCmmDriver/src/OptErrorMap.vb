@@ -29,7 +29,7 @@ Public Class OptErrorMap
       ErrorMapNumSelect = Val(Send("P954"))
     End Get
     Set(ByVal Value As Double)
-      Send("P954=" & Value)
+      Send("P954=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
     End Set
   End Property
   Public Property ErrorMapVolComp() As Double
@@ -37,7 +37,7 @@ Public Class OptErrorMap
       ErrorMapVolComp = Val(Send("P951"))
     End Get
     Set(ByVal Value As Double)
-      Send("P951=" & Value)
+      Send("P951=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
     End Set
   End Property
   Public Property ErrorMapSquComp() As Double
@@ -45,7 +45,7 @@ Public Class OptErrorMap
       ErrorMapSquComp = Val(Send("P953"))
     End Get
     Set(ByVal Value As Double)
-      Send("P953=" & Value)
+      Send("P953=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
     End Set
   End Property
   Public Property ErrorMapLinComp() As Double
@@ -53,7 +53,7 @@ Public Class OptErrorMap
       ErrorMapLinComp = Val(Send("P952"))
     End Get
     Set(ByVal Value As Double)
-      Send("P952=" & Value)
+      Send("P952=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
     End Set
   End Property
 End Class
