@@ -66,7 +66,7 @@ Public Class OptTwinDrive
             Return Val(Send("P445"))
         End Get
         Set(ByVal Value As Double)
-            Send("P445=" & Value)
+            Send("P445=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
     ''' <summary>
@@ -79,7 +79,7 @@ Public Class OptTwinDrive
             Return Val(Send("P442"))
         End Get
         Set(ByVal Value As Double)
-            Send("P442=" & Value)
+            Send("P442=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
     ''' <summary>
@@ -92,7 +92,7 @@ Public Class OptTwinDrive
             Return Val(Send("P448"))
         End Get
         Set(ByVal Value As Double)
-            Send("P448=" & Value)
+            Send("P448=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
     ''' <summary>
@@ -135,7 +135,7 @@ Public Class OptTwinDrive
             Return Val(Send("P447"))
         End Get
         Set(ByVal Value As Double)
-            Send("P447=" & Value)
+            Send("P447=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
