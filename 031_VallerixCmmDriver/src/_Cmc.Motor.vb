@@ -121,11 +121,11 @@ Namespace Vallerix.Cmm.Driver
             Set(ByVal Value As Double)
                 Select Case n
                     Case CmcMotors.X
-                        Send("P250=" & Value)
+                        Send("P250=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
                     Case CmcMotors.Y
-                        Send("P252=" & Value)
+                        Send("P252=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
                     Case CmcMotors.Z
-                        Send("P254=" & Value)
+                        Send("P254=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
                     Case Else
                         Throw New Exception("Not implemented")
                 End Select
@@ -150,11 +150,11 @@ Namespace Vallerix.Cmm.Driver
             Set(ByVal Value As Double)
                 Select Case n
                     Case CmcMotors.X
-                        Send("P251=" & Value)
+                        Send("P251=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
                     Case CmcMotors.Y
-                        Send("P253=" & Value)
+                        Send("P253=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
                     Case CmcMotors.Z
-                        Send("P255=" & Value)
+                        Send("P255=" & Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
                     Case Else
                         Throw New Exception("Not implemented")
                 End Select
