@@ -325,15 +325,6 @@ Public Class WizardTests
     Private Shared Function Shown(ByVal report As Form, ByVal type As String) As Object
         Return report.Controls.Find("wPanelContent", True)(0).Controls.Cast(Of Control).Single(Function(c) c.GetType.Name = type)
     End Function
-End Class
-
-<Collection("host")>
-Public Class ReportJobTests
-    Private ReadOnly host As HostFixture
-
-    Public Sub New(ByVal host As HostFixture)
-        Me.host = host
-    End Sub
 
     ' The job of the machine page, run while the report window is hidden (closed during an
     ' automatic run), still reads the limits from the controller.
