@@ -4,9 +4,6 @@ using System.Text;
 using Meltazo.IO.Usb;
 using Xunit;
 
-// Run in parallel, these tests now and then crash the Mono test host (SIGSEGV in the runtime).
-[assembly: CollectionBehavior(DisableTestParallelization = true)]
-
 namespace MeltazoIO.Tests
 {
     public class UsbTests
