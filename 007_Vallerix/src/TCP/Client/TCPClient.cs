@@ -362,7 +362,7 @@ namespace Vallerix.TCP.Client
 							temp(this, new EventArgs());
 						}
 					}
-					else if (this.client != null && !this.client.Connected)
+					else if (this.client != null && !this.client.Connected && !this.post_accept)
 					{
 						this.Stop();
 					}
@@ -403,9 +403,11 @@ namespace Vallerix.TCP.Client
 					Monitor.Enter(this._socketListener_Lock, ref lockTaken);
 					if (this._socketListener != null && this._socketListener.IsMarkedForDeletion())
 					{
+						// Set before the old socket closes: the connect thread reads a closed
+						// client as a lost link and stops the whole client.
+						this.post_accept = true;
 						this._socketListener.StopSocketListener();
 						this._socketListener = null;
-						this.post_accept = true;
 					}
 				}
 				finally
