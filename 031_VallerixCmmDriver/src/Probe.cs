@@ -536,7 +536,7 @@ namespace Vallerix.Cmm.Driver
 
         /// <summary>
         /// Reads DesiredDeflection from the scan mode settings, not from the probe options. Unlike
-        /// the other getters, the value is passed on without an int cast.
+        /// the tDeflection getters, the value is passed on without an int cast.
         /// </summary>
         public tResponse GetDesiredDeflection(
             ref double deflection)
@@ -766,8 +766,7 @@ namespace Vallerix.Cmm.Driver
         }
 
         /// <summary>
-        /// The value is cast to int and then widened back to double, so the fraction is lost: 0.8
-        /// reads as 0.0 and 3.6 reads as 3.0.
+        /// Returns the minimum deflection for measuring as stored, fraction included.
         /// </summary>
         public tResponse GetMinimumDeflectionForMeas(
             ref double deflection)
@@ -782,10 +781,8 @@ namespace Vallerix.Cmm.Driver
             {
                 lock (cmc)
                 {
-                    // Because of this cast, a value stored by SetMinimumDeflectionForMeas can read
-                    // back different from what was written, e.g. 2.5 is written but 2.0 is read.
                     deflection =
-                        (int)cmc.Options.Probe.MinimumDeflectionMes;
+                        cmc.Options.Probe.MinimumDeflectionMes;
 
                     ok = true;
                 }
@@ -820,8 +817,7 @@ namespace Vallerix.Cmm.Driver
         }
 
         /// <summary>
-        /// Stores the minimum deflection for measuring without rounding. Only the getter cuts it to
-        /// a whole number.
+        /// Stores the minimum deflection for measuring without rounding.
         /// </summary>
         public tResponse SetMinimumDeflectionForMeas(
             double deflection)

@@ -78,6 +78,15 @@ Public Class CmcTests
         Assert.Equal(RETURN_CODES.RC_OK, d.EndSession().Code)
     End Sub
 
+    <Fact>
+    Public Sub ProbeMinimumDeflectionForMeasReadsBackAsStored()
+        Dim d As New Vallerix.Cmm.Driver.Cmc(OpenCmc(505))
+        Assert.Equal(RETURN_CODES.RC_OK, d.Probe.SetMinimumDeflectionForMeas(2.5).Code)
+        Dim v As Double
+        Assert.Equal(RETURN_CODES.RC_OK, d.Probe.GetMinimumDeflectionForMeas(v).Code)
+        Assert.Equal(2.5, v)
+    End Sub
+
     ' A three-entry table ending at zero: entries 0, 1, 2 correct -2, -1 and 0 steps; the start
     ' between grid points is interpolated on its own segment.
     <Fact>
