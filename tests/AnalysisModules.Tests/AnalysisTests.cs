@@ -208,6 +208,8 @@ namespace AnalysisModules.Tests
             AssertResults(leastSquares, "StraightnessError", 1, "UnidirectionalRepeatability", 4 * R2, "OverallAccuracy", 4 * R2);
             Assert.Equal(new[] { 0.0, 1, 0 }, endPoint.Series["Mean Forward"].Select(m => Math.Round(m.Quantity, 9)));
             Assert.Equal(-1 / 3.0, leastSquares.Series["Mean Forward"][0].Quantity, 9);
+            Assert.Equal("Tripleplot end point fit", ((Meltazo.Calibration.Valrevia.EvvaRel.EndPointStraightnessAnalysisService)endPoint).Name);
+            Assert.Equal("Tripleplot least square fit", ((Meltazo.Calibration.Valrevia.EvvaRel.LeastSquaresStraightnessAnalysisService)leastSquares).Name);
         }
 
         [Fact]

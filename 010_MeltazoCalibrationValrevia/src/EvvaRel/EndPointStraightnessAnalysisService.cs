@@ -14,7 +14,7 @@ namespace Meltazo.Calibration.Valrevia.EvvaRel
         public EndPointStraightnessAnalysisService(IStringService stringService)
             : base(stringService)
         {
-            this.Name = stringService.GetString("TripleplotLeastSquareFit");
+            this.Name = stringService.GetString("TripleplotEndPointFit");
         }
 
         public string Name { get; private set; }

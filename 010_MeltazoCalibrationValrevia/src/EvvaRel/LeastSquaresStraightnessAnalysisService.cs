@@ -14,7 +14,7 @@ namespace Meltazo.Calibration.Valrevia.EvvaRel
         public LeastSquaresStraightnessAnalysisService(IStringService stringService)
             : base(stringService)
         {
-            this.Name = stringService.GetString("TripleplotEndPointFit");
+            this.Name = stringService.GetString("TripleplotLeastSquareFit");
         }
 
         public string Name { get; private set; }
