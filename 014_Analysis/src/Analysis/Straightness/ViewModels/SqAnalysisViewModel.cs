@@ -664,6 +664,7 @@ namespace Analysis.Straightness.ViewModels
                 testName = test.TestDoc.AxesUnderTest.Name;
                 channelDisplayName = SettingsManager.Instance.DecodeChannelNamesToIsoStandard(channelInfo.DisplayName);
                 int TestNameLength = test.TestDoc.Name.Length;
+                TestNotesValue = ModuleTestNoteProvider.GetTestComments(test.TestDoc);
                 StraightnessAnalysisPrintModel printModel = new StraightnessAnalysisPrintModel
                 {
                     AnalysisName = analysisResults[numOfPrintRecords].AnalysisInfo.Name + " - " + analysisResults[numOfPrintRecords].AnalysisInfo.Year,
@@ -1071,7 +1072,7 @@ namespace Analysis.Straightness.ViewModels
             if (Test2 != null && Test2.TestDoc.Method.TargetInfo.NumberOfRuns > 0)
             {
                 // The report notes are taken from the comments of a loaded test.
-                m_testNotesValue = ModuleTestNoteProvider.GetTestComments(Test1.TestDoc);
+                m_testNotesValue = ModuleTestNoteProvider.GetTestComments(Test2.TestDoc);
                 GraphData2.SwitchStyle(GraphControlViewModel.Styles.BWMode);
                 PngExporter.Export(this.GraphData2.GraphData, Path.GetTempPath() + @"StraightnessPlot_Test2.png", 1100, 380, OxyColors.White, 96);
                 GraphData2.SwitchStyle(GraphControlViewModel.Styles.Black);
