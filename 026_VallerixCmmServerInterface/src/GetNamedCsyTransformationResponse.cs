@@ -30,10 +30,9 @@ namespace Vallerix.Cmm.Server.Interface
         }
 
         /// <summary>
-        /// This has its own signature with an unused buffer argument, so it does not override the
-        /// base getResponseStringT. It writes the name in quotes ahead of the same numbers.
+        /// Writes the name in quotes ahead of the same numbers as the base.
         /// </summary>
-        public string getResponseStringT(string buffer, string tagString)
+        protected override string getResponseStringT(string tagString)
         {
             return string.Format(NumberFormatInfo.InvariantInfo, "{0} # GetNamedCsyTransformation(\"{1}\", {2:f6}, {3:f6}, {4:f6}, {5:f2}, {6:f2}, {7:f2})", new object[] { tagString, this.CsyName, this.getX0(), this.getY0(), this.getZ0(), this.getTheta(), this.getPsi(), this.getPhi() });
         }

@@ -66,6 +66,8 @@ namespace CmmInterface.Tests
             Assert.Equal("00003 &", new Response(tag, responseNameType.Ack).getResponseString());
             Assert.Equal("00003 %", new Response(tag, responseNameType.Complete).getResponseString());
             Assert.Equal("00002 # DMEVersion(\"4.0\")", new GetDMEVersionResponse(2, "4.0").getResponseString());
+            Assert.Equal("00004 # GetNamedCsyTransformation(\"Part\", 1.000000, 2.000000, 3.000000, 10.00, 20.00, 30.00)",
+                new GetNamedCsyTransformationResponse(4, "Part", 1, 2, 3, 10, 20, 30).getResponseString());
             // An unknown command name has no class; the server answers with the protocol error.
             Assert.Null(Type.GetType("Vallerix.Cmm.Server.Interface.FlyCommand, Vallerix.Cmm.Server.Interface"));
             string err = new ErrorResponse(tag, errorNameType.IllegalCommand, "Parser").getResponseString();
