@@ -157,6 +157,18 @@ namespace AnalysisCore.Tests
         }
 
         [Fact]
+        public void OneXl80WriterRewritesEachFileFromItsFirstUserField()
+        {
+            string first = CopySample(), second = Path.Combine(m_dir, "Second.rtl");
+            File.Copy(first, second);
+            var doc = Repository().OpenTest(first, null).TestDoc;
+            var writer = new XL80Writer(m_units);
+            writer.Write(new Uri(first), doc, "");
+            writer.Write(new Uri(second), doc, "");
+            Assert.Equal(File.ReadAllText(first), File.ReadAllText(second));
+        }
+
+        [Fact]
         public void DetrenderRemovesAndRestoresLinearTrends()
         {
             double[] x = { 0, 1, 2, 3 };

@@ -68,13 +68,14 @@ namespace Meltazo.Calibration.Valrevia.Persistence.Writers
         {
             this.m_missedToAddUserNotes = true;
             this.m_userSectionPassed = false;
+            this.m_userTextIndex = 0;
             this.m_containsEnvData = false;
             this.m_numberOfTargets = test.Method.TargetInfo.NumberOfTargets;
             this.m_isBidir = test.Method.TargetInfo.IsBidirectional;
             this.m_location = test.AxesUnderTest.Machine.Location;
             this.m_author = test.Result.Operator;
-            // With no axes the axis field keeps the value from the previous call, or null on first
-            // use.
+            // With no axes the axis field is written empty.
+            this.m_machineAxis = null;
             if (test.AxesUnderTest.Axes.Count > 0)
             {
                 this.m_machineAxis = test.AxesUnderTest.Axes.First().Name;
