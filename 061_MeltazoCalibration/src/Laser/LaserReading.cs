@@ -78,12 +78,21 @@ namespace Meltazo.Calibration.Laser
                 return m_status;
             }
 
-            // Changing Status after construction does not update the validity captured at
-            // construction, and these setters contradict the thread-safety note.
+            // Valid follows the status set here (see IsValid); these setters contradict the
+            // thread-safety note.
             set
             {
                 m_status = value;
             }
+        }
+
+        /// <summary>
+        /// Returns a value indicating whether the reading is valid: the current status has no NotReady bit.
+        /// </summary>
+        /// <returns><see langword="true"/> if the reading is valid; otherwise <see langword="false"/>.</returns>
+        protected override bool IsValid()
+        {
+            return !LaserReading.IsNotReady(m_status);
         }
 
         /// <summary>
