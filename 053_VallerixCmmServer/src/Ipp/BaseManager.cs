@@ -80,8 +80,10 @@ namespace Vallerix.Cmm.Server.Ipp
                         TransactionInternal ti = pendQ.Dequeue();
                         // Add throws if a transaction with the same tag number is already
                         // executing; the outer catch logs it and the dequeued transaction is
-                        // dropped.
-                        execQ.Add(ti.Tag.getTagNumber(), ti);
+                        // dropped. Each change to execQ and to a transaction's Tags is made
+                        // under the lock that i_Response reads them under.
+                        lock (execQ)
+                            execQ.Add(ti.Tag.getTagNumber(), ti);
                     }
                     // PROCESS
                     if (execQ.Count > 0)
@@ -114,7 +116,8 @@ namespace Vallerix.Cmm.Server.Ipp
                                         // The step is keyed by the transaction's own tag number,
                                         // the same key used to route driver replies back and to
                                         // look the step up when processing replies.
-                                        ti.Tags.Add(ta, t);
+                                        lock (execQ)
+                                            ti.Tags.Add(ta, t);
 
                                         try
                                         {
@@ -212,6 +215,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                             }
                                         }
                                         if (t.State == TransactionState.COMPLETE)
+                                        lock (execQ)
                                         {
                                             ti.Tags.Remove(ta);
                                             t.Dispose();
@@ -237,7 +241,8 @@ namespace Vallerix.Cmm.Server.Ipp
                             // Removal happens after the foreach so the enumeration over
                             // execQ.Values is not invalidated.
                             TransactionInternal ti = execQ[rp];
-                            execQ.Remove(rp);// Clean up
+                            lock (execQ)
+                                execQ.Remove(rp);// Clean up
                             {
                                 // Collected replies are handed to the caller in the order they
                                 // were queued, ending with the Done added when the transaction
@@ -282,14 +287,18 @@ namespace Vallerix.Cmm.Server.Ipp
         {
             int tr = r.getTag().getTagNumber();
             // Replies whose tag has no executing transaction or no step in flight are dropped
-            // silently.
-            if (execQ.ContainsKey(tr))
+            // silently. The driver calls this from its own threads, so it takes the lock under
+            // which the worker changes execQ and Tags.
+            lock (execQ)
             {
-                TransactionInternal ti = execQ[tr];
-                if (ti.Tags.ContainsKey(tr))
+                if (execQ.ContainsKey(tr))
                 {
-                    Transaction et = ti.Tags[tr];
-                    et.Responses.Enqueue(r);
+                    TransactionInternal ti = execQ[tr];
+                    if (ti.Tags.ContainsKey(tr))
+                    {
+                        Transaction et = ti.Tags[tr];
+                        et.Responses.Enqueue(r);
+                    }
                 }
             }
         }
