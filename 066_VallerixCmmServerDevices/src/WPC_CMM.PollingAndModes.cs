@@ -41,6 +41,7 @@ namespace Vallerix.Cmm.Server.Devices
             if (ret != RETURN_CODE.RET_OK)
             {
                 trace(true, "WPC_CMM.CmmSetTool", "Error rotating PH (" + ret + ")");
+                m_PHRotInProgress = false;
                 m_IsToolAligned = CMM_ALIGN_STATUS.CMM_ALIGN_INVALID;
 
                 // The error is reset before the query. If i_GetError fails, the event gets
@@ -53,7 +54,7 @@ namespace Vallerix.Cmm.Server.Devices
                 return;
             }
 
-            // Waits for m_PHRotInProgress to go false. This method does not set the flag; it only
+            // Waits for m_PHRotInProgress to go false. This method does not raise the flag; it only
             // waits on it. The check runs every 100 ms and gives up after 10000 ms, which is about
             // 100 checks.
             Stopwatch sw = new Stopwatch();
@@ -135,6 +136,7 @@ namespace Vallerix.Cmm.Server.Devices
                 if (ret != RETURN_CODE.RET_OK)
                 {
                     trace(true, "WPC_CMM.CmmSetTool", "Error rotating PH (" + ret + ")");
+                    m_PHRotInProgress = false;
                     return RETURN_CODE.RET_TASK_FAILED;
                 }
 
