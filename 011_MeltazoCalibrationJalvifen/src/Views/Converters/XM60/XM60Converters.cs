@@ -301,7 +301,7 @@ namespace Meltazo.Calibration.Jalvifen.Views.Converters.XM60
     public class XM60ConnectionStatusConverter : IMultiValueConverter
     {
         /// <summary>
-        /// Any receiver bit inside this mask turns an attached unit's light from blue to green.
+        /// Any receiver bit inside this mask turns an attached unit's light from green to blue.
         /// </summary>
         private const int ReceiverErrorMask = 1933314;
 
@@ -344,15 +344,15 @@ namespace Meltazo.Calibration.Jalvifen.Views.Converters.XM60
                         return FaultyIcon;
                     }
 
-                    // No masked receiver bits gives the blue Ready light. Any masked bit gives
-                    // green.
+                    // No masked receiver bits gives the green Ok light. Any masked bit gives
+                    // blue.
                     if( ( ( (int)receiverStatus ) & ReceiverErrorMask ) == 0 )
                     {
-                        return ReadyIcon;
+                        return OkIcon;
                     }
                     else
                     {
-                        return OkIcon;
+                        return ReadyIcon;
                     }
 
                 default:
