@@ -201,6 +201,41 @@ namespace LaserDevices.Tests
             Assert.False(connecting.IsCompleted);
         }
 
+        /// <summary>Loses the first query request, as a device that answers too late.</summary>
+        private class LateOnce : UsbTmcInstrument, Meltazo.IO.Usb.IWritePipe
+        {
+            private Meltazo.IO.Usb.IWritePipe m_out;
+            private bool m_lost;
+            public LateOnce() : base(0x14) { }
+            public override Meltazo.IO.Usb.IWritePipe CreateWriter(string path, int address, int size) { m_out = base.CreateWriter(path, address, size); return this; }
+            public int EndpointAddress { get { return 1; } }
+            public void Bind() { }
+            public void Unbind() { }
+            public void ResetPipe() { }
+            public void AbortPipe() { }
+            public bool IsHalted() { return false; }
+            public void ClearHalt() { }
+            public void Write(byte[] buffer, int offset, int count) { if (buffer[offset] == 2 && !m_lost) m_lost = true; else m_out.Write(buffer, offset, count); }
+            public Task WriteAsync(byte[] buffer, int offset, int count, CancellationToken token) { throw new NotSupportedException(); }
+            public Task WriteAsync(byte[] buffer, int offset, int count) { throw new NotSupportedException(); }
+        }
+
+        [Fact]
+        public void QueryAfterATimedOutQueryReadsItsOwnReply()
+        {
+            var laser = new LateOnce();
+            laser.Responses[7] = new byte[] { 7, 0, 0, 0 };
+            var usb = new Meltazo.Calibration.Devices.Infrastructure.UsbTmcInterface(LittleEndianMarshaler.CreateInstance());
+            usb.Initialize(laser, "xl80");
+            usb.SendDeviceDependentCommand(6);
+            Assert.Throws<TimeoutException>(() => usb.ReadDeviceDependentResponse(new byte[4], 0, 4));
+
+            usb.SendDeviceDependentCommand(7);
+            var reply = new byte[4];
+            usb.ReadDeviceDependentResponse(reply, 0, 4);
+            Assert.Equal(7, reply[0]);
+        }
+
         private static UsbTmcInstrument XM60()
         {
             return new UsbTmcInstrument(0x2f) { SyncPacketOnOpen = true };

@@ -151,9 +151,11 @@ namespace Meltazo.Calibration.Devices.Infrastructure
 
             var aResult = ReadDeviceDependentResponseAsync(response, offset, count);
             
-            // Waits for the reply synchronously with a one second limit.
+            // Waits for the reply synchronously with a one second limit. On a timeout the read
+            // still queued on the in pipe is aborted, so it cannot take the next query's reply.
             if (!aResult.Wait(1000))
             {
+                m_bulkIn.AbortPipe();
                 throw new TimeoutException();
             }
 
