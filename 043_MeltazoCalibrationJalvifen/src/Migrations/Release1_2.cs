@@ -109,8 +109,8 @@ namespace Meltazo.Calibration.Jalvifen.Migrations
         
         /// <summary>
         /// Steps run in reverse of Up. The view is redefined first so it no longer references the
-        /// columns that are dropped afterwards. Note that the restored view still keeps the
-        /// deleted-tag filter and the channel filter, and still depends on Tags.UserDefined.
+        /// columns that are dropped afterwards. The restored view still keeps the deleted-tag filter
+        /// and the channel filter, without the UserDefined condition.
         /// </summary>
         public override void Down()
         {
@@ -170,7 +170,6 @@ namespace Meltazo.Calibration.Jalvifen.Migrations
                                                                     FROM dbo.Tags tg, dbo.TestDocumentTags tdt
                                                                     WHERE tdt.TestDocument_Id = td2.Id
                                                                     AND tg.Id = tdt.Tag_Id
-                                                                    AND tg.UserDefined = 0
                                                                     AND UPPER(tg.Name) = 'DELETED'
                                                                   )
                                                )
@@ -186,8 +185,6 @@ namespace Meltazo.Calibration.Jalvifen.Migrations
             // because the view above no longer selects them.
             DropColumn("dbo.TestMethods", "FixedMaterialTemperature");
             DropColumn("dbo.TestMethods", "IsMaterialTemperatureFixed");
-            // The view restored above still filters on tg.UserDefined, so dropping this column
-            // leaves the view referencing a missing column.
             DropColumn("dbo.Tags", "UserDefined");
         }
     }
