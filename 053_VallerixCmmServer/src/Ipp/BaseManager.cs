@@ -215,22 +215,22 @@ namespace Vallerix.Cmm.Server.Ipp
                                             }
                                         }
                                         if (t.State == TransactionState.COMPLETE)
-                                        lock (execQ)
-                                        {
-                                            ti.Tags.Remove(ta);
-                                            t.Dispose();
-                                            if (ti.HasError) // Stop Transactions
+                                            lock (execQ)
                                             {
-                                                foreach (Transaction t1 in ti.Tags.Values)
+                                                ti.Tags.Remove(ta);
+                                                t.Dispose();
+                                                if (ti.HasError) // Stop Transactions
                                                 {
-                                                    t1.Dispose();
+                                                    foreach (Transaction t1 in ti.Tags.Values)
+                                                    {
+                                                        t1.Dispose();
+                                                    }
+                                                    // Tags is emptied so the next pass takes the no-tags
+                                                    // branch, finds PendQ empty and emits the final
+                                                    // Done.
+                                                    ti.Tags.Clear();// Leave Transaction to check Done
                                                 }
-                                                // Tags is emptied so the next pass takes the no-tags
-                                                // branch, finds PendQ empty and emits the final
-                                                // Done.
-                                                ti.Tags.Clear();// Leave Transaction to check Done
                                             }
-                                        }
                                     }
                                 }
                             }
