@@ -5,7 +5,7 @@ Imports Devices = Vallerix.Cmm.Driver.Devices
 ' Devices.Cmc (machine driver) and Driver.Cmc (v400 front end) on the OffLine controller.
 Public Class CmcTests
 
-    Friend Shared Function OpenCmc(ByVal parentID As Integer, Optional ByVal opt As Integer = 0) As Devices.Cmc
+    Friend Shared Function OpenCmc(ByVal parentID As Integer, Optional ByVal opt As Integer = 0, Optional ByVal type As Integer = 4) As Devices.Cmc
         Dim c As New Controller(parentID)
         Dim m As New Devices.Cmc(parentID)
         m.Service_ServiceLoaded(c)
@@ -13,6 +13,7 @@ Public Class CmcTests
         Dim s = c.Communication.CommunicationSetting
         s.Connection.Type = 2
         s.Connection.OffLine.Controller_Opt = opt
+        s.Connection.OffLine.Controller_Type = type
         c.Communication.CommunicationSetting = s
         Assert.True(c.Communication.Device.Open())
         Return m
@@ -50,6 +51,19 @@ Public Class CmcTests
         Dim pro = OpenCmc(504, 1)
         Assert.True(pro.ProBoardDetected)
         Assert.True(CType(pro.IOs.Plugs, Devices.IO.Plugs).ContainsKey("Emergency"))
+    End Sub
+
+    ' On the PRO board's Emergency plug, the R limit contact (pin 15) has its own marker and is
+    ' not a second reading of the air sensor on pin 16; type 5 is the CONDOR (AVBoard) variant.
+    <Fact>
+    Public Sub EmergencyLimitRReadsItsOwnMarker()
+        For Each type As Integer In {4, 5}
+            Dim plugs = CType(OpenCmc(502 + type, 1, type).IOs.Plugs, Devices.IO.Plugs)
+            Assert.Equal(type = 5, plugs.ContainsKey("AVBoard Motor X8"))
+            Dim emerg = plugs("Emergency").Pins
+            Assert.Equal("M844", emerg.Pin(15).Item.ValueHwVariable)
+            Assert.Equal("M976", emerg.Pin(16).Item.ValueHwVariable)
+        Next
     End Sub
 
     <Fact>

@@ -472,7 +472,7 @@ Namespace IO
             ' key, stays "Emerg LIM R".
             If swapp = Services.AppTypes.Main Then item.NameAlias = "Emerg LIM Z2"
             item.Type = "Voltage-free contact"
-            item.ValueHwVariable = "M976"
+            item.ValueHwVariable = "M844"
             item.InvertSwVariable = Nothing
             item.ValueHwLowLevel = 1
             item.Pin = curPin.Number

@@ -679,7 +679,7 @@ Partial Public Class IOs
                     ' key still uses the Name "Emerg LIM R".
                     If swapp = Vallerix.Services.AppTypes.Main Then .NameAlias = "Emerg LIM Z2"
                     .Type = "Voltage-free contact"
-                    .ValueHwVariable = "M976"
+                    .ValueHwVariable = "M844"
                     .InvertSwVariable = Nothing
                     .ValueHwLowLevel = CType(1, Byte)
                     .Pin = newPin.Number
