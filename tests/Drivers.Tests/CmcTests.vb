@@ -66,6 +66,38 @@ Public Class CmcTests
         Next
     End Sub
 
+    ' A touch read through the fast probe-point queue (P2480=1) of the controller stand-in, with
+    ' no rotary table (P360=0), keeps its R as the P-variable path does.
+    <Fact>
+    Public Sub FastQueueTouchKeepsRWithoutRotaryTable()
+        Using stand As New PmacController.PmacController(0)
+            Dim c As New Controller(508)
+            Dim m As New Devices.Cmc(508)
+            m.Service_ServiceLoaded(c)
+            c.Service_ServiceLoaded(m)
+            Dim s = c.Communication.CommunicationSetting
+            s.Connection.Type = 1
+            s.Connection.Ethernet.IP = "127.0.0.1"
+            s.Connection.Ethernet.Port = stand.Port
+            c.Communication.CommunicationSetting = s
+            Assert.True(c.Communication.Device.Open())
+            m.RotaryAxisUnitDefinition = Devices.RotaryAxisUnit.Degrees
+            m.Mode = Devices.CmcModes.Home
+            Dim homeFlag As Boolean
+            Assert.True(Threading.SpinWait.SpinUntil(Function()
+                                                         m.GetStatus(homeFlag:=homeFlag)
+                                                         Return homeFlag
+                                                     End Function, 5000))
+            m.Mode = Devices.CmcModes.CNC
+            Dim moves As New Queue(Of Devices.IMovePoint)
+            moves.Enqueue(New Devices.MovePoint(10, 0, 0, 0.25, Devices.CncMoveTypes.Measuring, 50, 0, 0, 0, 1))
+            Assert.Equal(1, m.SendMoves(moves))
+            Dim pps As New List(Of Devices.IProbePoint)
+            Assert.True(m.GetProbePoints(pps))
+            Assert.Equal(0.25, pps.Single().R)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub FrontEndSessionPropertiesMovesAndPoints()
         Dim d As New Vallerix.Cmm.Driver.Cmc(OpenCmc(502))
