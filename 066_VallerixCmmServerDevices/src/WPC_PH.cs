@@ -726,16 +726,17 @@ namespace Vallerix.Cmm.Server.Devices
                 return false;
             }
 
-            // Any reply other than a bare XON or XOFF ends the busy state and fires
-            // o_PHEndRotation with the analysed error code, even for status and position queries.
-            if (m_rotInProgress)
+            // Only the reply to the update command of a rotation in progress means the head has
+            // moved: it ends the busy state and fires o_PHEndRotation with the analysed error
+            // code. A failed update is left to the timeout watcher.
+            if (m_rotInProgress && result && command == PHC10_UPDATE)
+            {
                 m_rotInProgress = false;
-            wasException = true;
+                wasException = true;
+            }
             if (wasException)
             {
                 wasException = false;
-                // This runs even when the send code was negative; the boolean returned is still
-                // the send result.
                 PH_ERROR error_code = phc10_AnalizeError(response);
                 phc10_fireEndRot(error_code);
             }

@@ -1,0 +1,50 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.Threading;
+using Vallerix.BrileLin.Driver;
+using Vallerix.Cmm.Driver.Interface.v400;
+using Vallerix.Cmm.Server.Devices;
+using Vallerix.Cmm.Server.Devices.Interface;
+using Xunit;
+
+// The server's probe head driver (066 WPC_PH) on the PH10 stand-in through the probe head link
+// (069).
+public class DeviceTests
+{
+    [Fact]
+    public void ProbeHeadRotationEndsOnTheReplyToTheUpdateOnly()
+    {
+        using (var dev = new PH10Device.PH10Device(0))
+        {
+            var head = new ProbeHead(711);
+            var s = head.CommunicationSetting;
+            s.Connection.Type = 1;
+            s.Connection.Ethernet.IP = "127.0.0.1";
+            s.Connection.Ethernet.Port = dev.Port;
+            head.CommunicationSetting = s;
+            Assert.True(head.Connect());
+            string last = null;
+            var ends = new List<string>();
+            var errors = new List<PH_ERROR>();
+            var ph = new WPC_PH();
+            ph.o_PHStatus += st => { };
+            ph.o_PHEndRotation += e => { ends.Add(last); errors.Add(e); };
+            ph.o_PH_Send += (string c, ref string r) =>
+            {
+                last = c;
+                return new tResponse { Code = head.Send(c, ref r) >= 0 ? RETURN_CODES.RC_OK : RETURN_CODES.RC_ERROR };
+            };
+            var target = new PH_POSITION { A = 45, B = -22.5 };
+            Assert.Equal(RETURN_CODE.success, ph.i_Rotate(ref target));
+            var pos = new PH_POSITION();
+            Assert.Equal(RETURN_CODE.success, ph.i_GetActualPosition(ref pos));
+            Assert.Equal(new[] { 45.0, -22.5 }, new[] { pos.A, pos.B });
+            ph.Dispose();
+            head.Disconnect();
+            // one end of rotation, on the head's answer to the update that moves it
+            Assert.Equal(new[] { "U" }, ends);
+            Assert.Equal(PH_ERROR.none, Assert.Single(errors));
+        }
+    }
+}
