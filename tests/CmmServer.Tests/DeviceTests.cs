@@ -6,10 +6,12 @@ using Vallerix.BrileLin.Driver;
 using Vallerix.Cmm.Driver.Interface.v400;
 using Vallerix.Cmm.Server.Devices;
 using Vallerix.Cmm.Server.Devices.Interface;
+using Vallerix.Cmm.Server.Interface;
+using Vallerix.Cmm.Server.Ipp;
 using Xunit;
 
 // The server's probe head driver (066 WPC_PH) on the PH10 stand-in through the probe head link
-// (069).
+// (069), and the I++ command manager's worker.
 public class DeviceTests
 {
     [Fact]
@@ -45,6 +47,36 @@ public class DeviceTests
             // one end of rotation, on the head's answer to the update that moves it
             Assert.Equal(new[] { "U" }, ends);
             Assert.Equal(PH_ERROR.none, Assert.Single(errors));
+        }
+    }
+
+    [Fact]
+    public void CommandManagerRunsLaterCommandsAfterAStatusSubscriberThrows()
+    {
+        var m = new CommandManager();
+        m.o_Status += r => { throw new InvalidOperationException(); };
+        m.o_GetDMEVersion += (c, respond) =>
+        {
+            respond(new StringResponse(c.getTag().getTagNumber(), "1.0"));
+            respond(new Response(c.getTag(), responseNameType.Complete));
+        };
+        m.i_Start();
+        try
+        {
+            for (int tag = 1; tag <= 2; tag++)
+            {
+                var t = new Transaction(new GetDMEVersionCommand(tag)) { State = TransactionState.ACK };
+                m.i_Execute(t);
+                t.State = TransactionState.EXECUTING;
+                var sw = Stopwatch.StartNew();
+                while (t.State != TransactionState.COMPLETE && sw.ElapsedMilliseconds < 2000)
+                    Thread.Sleep(10);
+                Assert.Equal(TransactionState.COMPLETE, t.State);
+            }
+        }
+        finally
+        {
+            m.i_Stop();
         }
     }
 }

@@ -14,6 +14,9 @@ namespace Vallerix.Cmm.Server.Ipp
         #region Fields
 
         private const int SLEEP_LOOP_INTERVAL = 10;
+        private static string source = System.Reflection.Assembly.GetExecutingAssembly().GetName().Name;
+        private static string version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString();
+        private static int baseId = 3000;
         /// <summary>
         /// Transactions with sequential tags, keyed by tag number, from admission until release.
         /// </summary>
@@ -54,8 +57,8 @@ namespace Vallerix.Cmm.Server.Ipp
         public void i_Start()
         {
             th_Stop();
-            // Reset here because th_Stop, or a failure in the loop, leaves the flag set, and the
-            // new thread would otherwise exit immediately.
+            // Reset here because th_Stop leaves the flag set, and the new thread would otherwise
+            // exit immediately.
             th_stop = false;
             th = new Thread(th_Start);
             th.Name = "Vallerix.Cmm.Server.Ipp.Server.CommandManager";
@@ -214,7 +217,10 @@ namespace Vallerix.Cmm.Server.Ipp
                         }
                     }
                 }
-                catch { th_stop = true; }
+                catch (Exception e)
+                {
+                    Vallerix.Diagnostics.Trace.TraceEvent(source, version, System.Diagnostics.TraceEventType.Critical, baseId, "ServerIpp.Server.CommandManager: Exception occurred:" + e.ToString());
+                }
                 // Polling interval between passes, in milliseconds. A command that becomes READY
                 // waits up to about one interval before dispatch.
                 Thread.Sleep(SLEEP_LOOP_INTERVAL);
