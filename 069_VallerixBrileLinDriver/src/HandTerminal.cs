@@ -259,16 +259,16 @@ namespace Vallerix.BrileLin.Driver
 				trace(true, "Send", "HT400 line not opened");
 				return -1;
 			}
-			lock (_qPCKT_Lock)
-			{
-				// Switch to reply mode and drop earlier packets before sending, so an older packet
-				// is not mistaken for the reply to this command.
-				unsolicited = false;
-				_qPCKT.Clear();
-			}
 			// Serialises callers so only one command waits for a reply at a time.
 			lock (m_tmrOnCommProcess_Lock)
 			{
+				lock (_qPCKT_Lock)
+				{
+					// Switch to reply mode and drop earlier packets before sending, so an older packet
+					// is not mistaken for the reply to this command.
+					unsolicited = false;
+					_qPCKT.Clear();
+				}
 				if (m_HTcomm.Device.Send(command))
 				{
 					if (ht400_waitPckt(out pckt_rcvd) == false)
@@ -287,11 +287,11 @@ namespace Vallerix.BrileLin.Driver
 					response = "";
 					lResult = -1;
 				}
-			}
-			// Restored on every path after the send, so later input goes back to KeyEvent.
-			lock (_qPCKT_Lock)
-			{
-				unsolicited = true;
+				// Restored on every path after the send, so later input goes back to KeyEvent.
+				lock (_qPCKT_Lock)
+				{
+					unsolicited = true;
+				}
 			}
 			return lResult;
 		}

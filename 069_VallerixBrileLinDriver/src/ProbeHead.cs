@@ -256,13 +256,13 @@ namespace Vallerix.BrileLin.Driver
 				trace(true, "Send", "PH line not opened");
 				return -1;
 			}
-				lock (_qPCKT_Lock)
-				{
-					unsolicited = false;
-					_qPCKT.Clear();
-				}
 				lock (m_tmrOnCommProcess_Lock)
 				{
+					lock (_qPCKT_Lock)
+					{
+						unsolicited = false;
+						_qPCKT.Clear();
+					}
 					if (m_PHcomm.Device.Send(command))
 					{
                         // These commands bypass the reply wait and always return 0 with an empty
@@ -315,11 +315,11 @@ namespace Vallerix.BrileLin.Driver
 						response = "";
 						lResult = -1;
 					}
+					lock (_qPCKT_Lock)
+					{
+						unsolicited = true;
+					}
 				}
-			lock (_qPCKT_Lock)
-			{
-				unsolicited = true;
-			}
 			return lResult;
 		}
 

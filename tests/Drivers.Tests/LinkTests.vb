@@ -43,6 +43,57 @@ Public Class LinkTests
         End Using
     End Sub
 
+    ' Two threads sending at once on the probe head or the hand terminal each get the reply to
+    ' their own command.
+    <Fact>
+    Public Sub SendsFromTwoThreadsAtOnceEachGetTheirOwnReply()
+        Using phDev As New PH10Device.PH10Device(0), htDev As New HT400Device.HT400Device(0)
+            Dim p As New ProbeHead(703)
+            Dim ps = p.CommunicationSetting
+            ps.Connection.Type = 1
+            ps.Connection.Ethernet.IP = "127.0.0.1"
+            ps.Connection.Ethernet.Port = phDev.Port
+            p.CommunicationSetting = ps
+            Dim h As New HandTerminal(704)
+            Dim hs = h.CommunicationSetting
+            hs.Connection.Type = 1
+            hs.Connection.Ethernet.IP = "127.0.0.1"
+            hs.Connection.Ethernet.Port = htDev.Port
+            h.CommunicationSetting = hs
+            Assert.True(p.Connect())
+            Assert.True(h.Connect())
+            Dim replies = FromTwoThreads(Function(c)
+                                             Dim r As String = Nothing
+                                             Return p.Send(c, r) & " " & r
+                                         End Function, "A45", "S")
+            Assert.All(replies, Sub(r) Assert.Contains(r, {"A45 0 V", "S 0 MA0.0B0.0"}))
+            replies = FromTwoThreads(Function(c)
+                                         Dim r As String = Nothing
+                                         Return h.Send(c, r) & " " & r
+                                     End Function, ":$?V", ":$RS00")
+            Assert.All(replies, Sub(r) Assert.Contains(r, {":$?V 0 :$V01.00", ":$RS00 0 :$AA00"}))
+            p.Disconnect()
+            h.Disconnect()
+        End Using
+    End Sub
+
+    Private Shared Function FromTwoThreads(send As Func(Of String, String), c1 As String, c2 As String) As List(Of String)
+        Dim replies As New List(Of String)
+        Dim threads = {c1, c2}.Select(Function(c) New Threading.Thread(
+            Sub()
+                For n = 1 To 3
+                    Dim r = c & " " & send(c)
+                    SyncLock replies
+                        replies.Add(r)
+                    End SyncLock
+                Next
+            End Sub)).ToList()
+        threads.ForEach(Sub(t) t.Start())
+        threads.ForEach(Sub(t) t.Join())
+        Assert.Equal(6, replies.Count)
+        Return replies
+    End Function
+
     ' The probe head and hand terminal links' TCP client: a connect that fails (device off) stops
     ' the client at once, a later Start connects, and a session the device drops is connected again.
     <Fact>
