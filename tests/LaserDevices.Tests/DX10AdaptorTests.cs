@@ -1,4 +1,5 @@
 using System.Runtime.InteropServices;
+using Meltazo.Calibration.XLLaserSystem.Compensation;
 using Meltazo.Calibration.XLLaserSystem.DX10Sdk;
 using Xunit;
 
@@ -36,6 +37,22 @@ namespace LaserDevices.Tests
             Assert.True(laser.IgnoreLatchedBeamLoss);
             trigger.Disarm();
             Assert.False(laser.IgnoreLatchedBeamLoss);
+        }
+
+        [Fact]
+        public void WeatherStationReadingsAreNotValidBeforeTheFirstUpdateNorOnceUnavailable()
+        {
+            var station = new XCWeatherStation();
+            Assert.False(station.AirTemperature.Valid);
+            Assert.False(station.AirPressure.Valid);
+            Assert.False(station.MaterialTemperature[0].Valid);
+            Assert.False(station.AirHumidity.Valid);
+            Assert.False(station.PartialPressureOfWaterVapor.Valid);
+
+            var humidity = (XCHumiditySensor)station.Sensors["RH"];
+            humidity.MakeSensorUnavailable();
+            Assert.False(humidity.PartialPressureOfWaterVapor.Valid);
+            Assert.False(humidity.RelativeHumidity.Valid);
         }
 
         [Fact]

@@ -9,7 +9,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Compensation
             : base(id, EnvironmentalSensorKind.AirPressureSensor)
         {
             // Standard atmospheric pressure
-            LatestReading = new SensorReading(101325.0);
+            LatestReading = new RcuSensorReading(101325.0);
         }
 
         protected override string ProductDescription

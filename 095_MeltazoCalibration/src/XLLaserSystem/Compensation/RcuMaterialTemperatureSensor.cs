@@ -41,7 +41,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Compensation
     {
       // Starts at 20 so consumers have a value before the first packet arrives. With raw 2560 and
       // offset 0 it matches what CalculateReading would give.
-      this.LatestReading = new SensorReading(20);
+      this.LatestReading = new RcuSensorReading(20);
     }
 
     /// <summary>

@@ -29,7 +29,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Compensation
             }
 
             // Defaults are 50 % humidity at 20 degrees, both not valid until the first update.
-            m_relativeHumidity = new SensorReading(50.0);
+            m_relativeHumidity = new SensorReading(50.0, SensorStatus.NotCalibrated);
             double defaultPartialPressure =
                 Edlen.GetPartialPressureOfWaterVapor(50.0, 
                 20.0);
@@ -141,7 +141,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Compensation
             {
                 // The old values are kept but rebuilt without a valid status.
                 m_partialPressure = new XCHumiditySensorReading(PartialPressureOfWaterVapor.ValueOf);
-                m_relativeHumidity = new SensorReading(RelativeHumidity.ValueOf);
+                m_relativeHumidity = new SensorReading(RelativeHumidity.ValueOf, SensorStatus.NotCalibrated);
                 LatestReading = m_partialPressure;
             }
         }

@@ -66,7 +66,7 @@ namespace Meltazo.Calibration.XLLaserSystem.Compensation
         /// Initializes a new instance of the <see cref="XCHumiditySensorReading"/> class.
         /// </summary>
         public XCHumiditySensorReading(double valueOf)
-            : this(valueOf, SensorStatus.SensorOk, 0, 0, XCHumiditySensorStatus.None, null)
+            : this(valueOf, SensorStatus.NotCalibrated, 0, 0, XCHumiditySensorStatus.None, null)
         {
         }
 
