@@ -107,11 +107,9 @@ namespace Meltazo.Calibration.Jalvifen.Models.XM60
                 x.Exception.Handle(HandleAndNotifyFaulted);
             }, TaskContinuationOptions.OnlyOnFaulted);
 
-            // A fault in launch-stream processing is swallowed without raising FatalErrorOccurred,
-            // unlike the other three tasks.
             ReadAndProcessLaunchStream().ContinueWith((x) =>
             {
-                x.Exception.Handle(HandleException);
+                x.Exception.Handle(HandleAndNotifyFaulted);
             }, TaskContinuationOptions.OnlyOnFaulted);
 
             ReadAndProcessReceiverStream().ContinueWith((x) =>
