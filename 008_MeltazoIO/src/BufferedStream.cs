@@ -357,8 +357,10 @@ namespace Meltazo.IO
                 }
             }
 
-            // Subtracts the clamped count. If the loop breaks early, this is more than was
-            // actually copied.
+            // Subtracts and reports only what was copied. Length can differ from the queue, even
+            // fall below zero, when Flush drops a chunk that a concurrent Write has queued but not
+            // yet counted; the loop then stops early or copies nothing.
+            count -= remaining;
             Interlocked.Add(ref m_length, -count);
             return count;
         }

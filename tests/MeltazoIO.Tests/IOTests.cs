@@ -28,6 +28,29 @@ namespace MeltazoIO.Tests
         }
 
         [Fact]
+        public void BufferedStreamReadsOnlyWhatItCopiesWhileAWriterRunsThroughFlushes()
+        {
+            var stream = new Meltazo.IO.BufferedStream();
+            var chunk = new byte[] { 0xAA, 0xAA, 0xAA, 0xAA };
+            var stop = false;
+            var writer = new Thread(() => { while (!Volatile.Read(ref stop)) stream.Write(chunk, 0, chunk.Length); });
+            writer.Start();
+            var buffer = new byte[4];
+            for (int i = 0; i < 200000; i++)
+            {
+                stream.Flush();
+                Array.Clear(buffer, 0, 4);
+                var read = stream.Read(buffer, 0, 4);
+                Assert.InRange(read, 0, 4);
+                for (int j = 0; j < read; j++) Assert.Equal(0xAA, buffer[j]);
+            }
+            Volatile.Write(ref stop, true);
+            writer.Join();
+            stream.Flush();
+            Assert.Equal(0, stream.Length);
+        }
+
+        [Fact]
         public void LittleEndianMarshalerRules()
         {
             var marshaler = LittleEndianMarshaler.CreateInstance();
