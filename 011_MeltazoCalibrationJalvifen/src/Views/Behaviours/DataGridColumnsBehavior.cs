@@ -34,8 +34,8 @@ namespace Meltazo.Calibration.Jalvifen.Views.Behaviours
       private const int FooterRowHeight = 25;
 
       /// <summary>
-      /// Registered with ObservableCollection&lt;IDataCaptureHeading&gt;, so values passed through
-      /// SetBindableColumns must match that type at run time.
+      /// Registered with ObservableCollection&lt;IDataCaptureHeading&gt;, the type that
+      /// GetBindableColumns and SetBindableColumns take.
       /// </summary>
       public static readonly DependencyProperty BindableColumnsProperty =
          DependencyProperty.RegisterAttached(
@@ -91,11 +91,11 @@ namespace Meltazo.Calibration.Jalvifen.Views.Behaviours
       /// <param name="element">The element.</param>
       /// <returns></returns>
       /// <exception cref="System.ArgumentNullException">element</exception>
-      public static ObservableCollection<DataGridColumn> GetBindableColumns(
+      public static ObservableCollection<IDataCaptureHeading> GetBindableColumns(
          DependencyObject element)
       {
          Guard.ArgumentNotNull(element);
-         return (ObservableCollection<DataGridColumn>)element.GetValue(BindableColumnsProperty);
+         return (ObservableCollection<IDataCaptureHeading>)element.GetValue(BindableColumnsProperty);
       }
 
       /// <summary>
@@ -105,7 +105,7 @@ namespace Meltazo.Calibration.Jalvifen.Views.Behaviours
       /// <param name="value">The value.</param>
       /// <exception cref="System.ArgumentNullException">element</exception>
       public static void SetBindableColumns(
-         DependencyObject element, ObservableCollection<DataGridColumn> value)
+         DependencyObject element, ObservableCollection<IDataCaptureHeading> value)
       {
          Guard.ArgumentNotNull(element);
          element.SetValue(BindableColumnsProperty, value);
