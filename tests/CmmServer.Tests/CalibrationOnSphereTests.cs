@@ -52,4 +52,29 @@ public class CalibrationOnSphereTests
         Assert.Equal(0, qualified.Tool.Offset.y, 6);
         Assert.Equal(-2, qualified.Tool.Offset.z, 6);
     }
+
+    // The LSP X1 qualification must not report success when its deflection scans never ran.
+    [Theory]
+    [InlineData(true, CALIB_RETURN_CODE.CAL_ABORTED_BY_USER)]
+    [InlineData(false, CALIB_RETURN_CODE.CAL_OTHERERROR)]
+    public void LspX1QualificationReportsACancelledOrFailedScanRun(bool cancel, CALIB_RETURN_CODE expected)
+    {
+        Func<int, tCmcPosition, RETURN_CODE> fails = (tag, p) => RETURN_CODE.FAILED;
+        Func<int, tCmcPosition, tCmcPosition, tCmcPosition, RETURN_CODE> circleFails = (tag, a, b, c) => RETURN_CODE.FAILED;
+        Func<string, string, RETURN_CODE> setProp = (n, v) => RETURN_CODE.RET_SUCCESS;
+        Func<double, RETURN_CODE> setDouble = d => RETURN_CODE.RET_SUCCESS;
+        var tool = TCalibrationTool.Empty();
+        tool.PrimaryDirection = new TDirection(0, 0, -1);
+        var calibre = new TCalibreSphere { SteamDirection = new TDirection(0, 0, 1), IsSphereCenterDefined = true };
+        calibre.Sphere.Diameter = 25;
+        var cal = new TLSPX1CalibrationOnSphere(new tPolynomialCoefficients()) { Calibre = calibre };
+        var result = new CalibrationResult();
+        var dataQ = new Queue<TactileData>();
+
+        Assert.Equal(expected, cal.QualifyScanProbe(ref result, tool, new tCmcPosition { Z = -50 }, (string n, ref string v) => RETURN_CODE.RET_SUCCESS, setProp,
+            fails, circleFails, fails, b => RETURN_CODE.RET_SUCCESS, (t, c) => RETURN_CODE.RET_SUCCESS, fails, (b, f) => RETURN_CODE.RET_SUCCESS,
+            (ref double d) => RETURN_CODE.RET_SUCCESS, (ref tDeflection d) => RETURN_CODE.RET_SUCCESS, setDouble, setDouble, setDouble,
+            m => RETURN_CODE.RET_SUCCESS, b => RETURN_CODE.RET_SUCCESS, (ref tDeflection d) => RETURN_CODE.RET_SUCCESS,
+            null, null, null, null, ref dataQ, new CancellationToken(cancel)));
+    }
 }

@@ -81,7 +81,9 @@ namespace Vallerix.Cmm.Server.Calibration
 			try
 			{
 				o_HomeProbe(ref tDeflect);
-				CalibrateDeflection(tool, currentPosition, o_GetProp, o_SetProp, o_GoTo, o_GoToOnCircle, o_ScanOnPoint, o_Probe_GetDesiredDeflection, o_Probe_GetActualDeflection, o_Probe_SetDesiredDeflection, o_Probe_SetMinimumDeflectionForMeas, o_Q1_Init, o_Q1_CalculateMatrix, o_Q1_GetMatrix, ref dataQ, out DeflectResult, ct);
+				RETURN_CODE rc = CalibrateDeflection(tool, currentPosition, o_GetProp, o_SetProp, o_GoTo, o_GoToOnCircle, o_ScanOnPoint, o_Probe_GetDesiredDeflection, o_Probe_GetActualDeflection, o_Probe_SetDesiredDeflection, o_Probe_SetMinimumDeflectionForMeas, o_Q1_Init, o_Q1_CalculateMatrix, o_Q1_GetMatrix, ref dataQ, out DeflectResult, ct);
+				if (rc != RETURN_CODE.RET_NONE)
+					return rc == RETURN_CODE.RET_CLIENT_ABORTS ? CALIB_RETURN_CODE.CAL_ABORTED_BY_USER : CALIB_RETURN_CODE.CAL_OTHERERROR;
 				// The caller receives a fresh, empty result here, not the one passed in. Only the
 				// calibre and tool fields set below are filled.
 				result = Result;
@@ -110,8 +112,8 @@ namespace Vallerix.Cmm.Server.Calibration
 				o_Probe_SetZeroDeflectionProbePointsEnabled(false);
 			}
 			
-			// When deflection calibration fails, the error code stays 0 and this still reports
-			// success. Only a non-zero code from CalculateDeflection is mapped to a failure code.
+			// A failed or cancelled deflection run has returned above; here a non-zero code from
+			// CalculateDeflection is mapped to a failure code.
 			if (DeflectResult.ErrorCode != 0)
 			{
 
