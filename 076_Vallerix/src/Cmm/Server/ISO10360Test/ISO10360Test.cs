@@ -52,7 +52,7 @@ namespace Vallerix.Cmm.Server.ISO10360Test
 			// The queues are cleared and the token is cancelled before o_Aborted is raised, so a
 			// task that wakes up on cancellation finds no stale data. o_Aborted has to be
 			// subscribed, or this call throws.
-			if (compensatedDataQ.Count > 0)
+			lock (compensatedDataQ)
 			{
 				compensatedDataQ.Clear();
 			}
@@ -138,7 +138,8 @@ namespace Vallerix.Cmm.Server.ISO10360Test
 			{
 				m_tactiledata.measComplete = false;
 			}
-			compensatedDataQ.Enqueue(m_tactiledata);
+			lock (compensatedDataQ)
+				compensatedDataQ.Enqueue(m_tactiledata);
 		}
 
 		void trace(Boolean p1, String p2, String p3)
@@ -532,14 +533,16 @@ namespace Vallerix.Cmm.Server.ISO10360Test
 			// Each feature starts from an empty queue. Compensated points left over from an
 			// earlier step would otherwise be taken as the first manual touches of the next
 			// feature.
-			dataQ.Clear();
+			lock (dataQ)
+				dataQ.Clear();
 			ret = LocatePlane("Please take 3 points at the top of the step gauge", ref plane, ref dataQ, ct, log);
 			if (ret != ISO10360_RETURN_CODE.Okay)
 			{
 				return ret;
 			}
 			Line3d line = new Line3d();
-			dataQ.Clear();
+			lock (dataQ)
+				dataQ.Clear();
 			ret = LocateLine("Please take 2 points along the side" + "\n" + "(first point close to the end of the step gauge," + "\n" +
 				"second point close to the front)", ref line, ref dataQ, ct, log);
 			if (ret != ISO10360_RETURN_CODE.Okay)
@@ -547,7 +550,8 @@ namespace Vallerix.Cmm.Server.ISO10360Test
 				return ret;
 			}
 			Point3d front = new Point3d();
-			dataQ.Clear();
+			lock (dataQ)
+				dataQ.Clear();
 			ret = LocatePoint("Please take 1 point at the front", ref front, ref dataQ, ct, log);
 			if (ret != ISO10360_RETURN_CODE.Okay)
 			{

@@ -63,7 +63,7 @@ namespace Vallerix.Cmm.Server.ISO10360Test
         // Methods Handling
         public RETURN_CODE i_Abort()
         {
-            if (compensatedDataQ.Count > 0) compensatedDataQ.Clear();
+            lock (compensatedDataQ) compensatedDataQ.Clear();
             if (cts != null) cts.Cancel();
             if (configQ.Count > 0) configQ.Clear();
             m_ZRZTestInProgress = 0;
@@ -132,7 +132,8 @@ namespace Vallerix.Cmm.Server.ISO10360Test
             td.tag = tag;
             td.cmmPoints = points;
             td.measComplete = (ret == CALIB_RETURN_CODE.COMPLETED) ? true : false;
-            compensatedDataQ.Enqueue(td);
+            lock (compensatedDataQ)
+                compensatedDataQ.Enqueue(td);
         }
 
         private void trace(bool p1, string p2, string p3)
@@ -357,18 +358,18 @@ namespace Vallerix.Cmm.Server.ISO10360Test
             Plane3d origPlane = new Plane3d();
             // Points probed before a step began are discarded so each step only consumes points
             // taken for it.
-            dataQ.Clear();
+            lock (dataQ) dataQ.Clear();
             ret = LocatePlane("Please take 3 points at the measuring plane of the block gauge", ref origPlane, ref dataQ, ct, log);
             if (ret != ZRZ_RETURN_CODE.NO_ERROR) return ret;
 
             Line3d sideLine = new Line3d();
-            dataQ.Clear();
+            lock (dataQ) dataQ.Clear();
             ret = LocateLine("Please take 2 points along the side\n(first point close to the end of the block gauge,\nsecond point close to the top)", 
                 ref sideLine, ref dataQ, ct, log);
             if (ret != ZRZ_RETURN_CODE.NO_ERROR) return ret;
 
             Point3d measuringLinePoint = new Point3d(null);
-            dataQ.Clear();
+            lock (dataQ) dataQ.Clear();
             ret = LocatePoint("Please take 1 point at the measuring plane to define the measuring line", 
                 ref measuringLinePoint, ref dataQ, ct, log);
             if (ret != ZRZ_RETURN_CODE.NO_ERROR) return ret;

@@ -129,19 +129,25 @@ namespace Vallerix.Cmm.Server.Process
                 }
             } while ((dataQ.Count < 1) && (s.ElapsedMilliseconds < 20000));
 
-            // The wait may have ended on the timeout, so the queue can still be empty here.
-            if (dataQ.Count < 1)
+            TactileData td;
+            // The delivery thread enqueues and an abort clears the same queue, so it is read under
+            // its lock.
+            lock (dataQ)
             {
-                Executor.trace(true, "Executor.MeasurePoint", "o_PtMeas (TAG=" + myTag.ToString() + ") did not return data!");
-                return RETURN_CODE.RET_NO_MEAS;
+                // The wait may have ended on the timeout, so the queue can still be empty here.
+                if (dataQ.Count < 1)
+                {
+                    Executor.trace(true, "Executor.MeasurePoint", "o_PtMeas (TAG=" + myTag.ToString() + ") did not return data!");
+                    return RETURN_CODE.RET_NO_MEAS;
+                }
+                int meastag = dataQ.Peek().tag;
+                if (meastag != myTag)
+                {
+                    Executor.trace(true, "Executor.MeasurePoint", "no valid tag in data queue!");
+                    return RETURN_CODE.RET_MEAS_OUT_OF_ORDER;
+                }
+                td = dataQ.Dequeue();
             }
-            int meastag = dataQ.Peek().tag;
-            if (meastag != myTag)
-            {
-                Executor.trace(true, "Executor.MeasurePoint", "no valid tag in data queue!");
-                return RETURN_CODE.RET_MEAS_OUT_OF_ORDER;
-            }
-            TactileData td = dataQ.Dequeue();
             if (td.cmmPoints.Length < 1)
             {
                 Executor.trace(true, "Executor.MeasurePoint", "no data in data queue item!");
@@ -174,13 +180,17 @@ namespace Vallerix.Cmm.Server.Process
                     return RETURN_CODE.RET_NO_MEAS;
                 }
             }
-            int meastag = dataQ.Peek().tag;
-            if (meastag != -1) // manual point can only have -1 as tag
+            TactileData td;
+            lock (dataQ)
             {
-               Executor.trace(true, "Executor.MeasurePointManually", "no valid tag in data queue!");
-               return RETURN_CODE.RET_MEAS_OUT_OF_ORDER;
+                int meastag = dataQ.Peek().tag;
+                if (meastag != -1) // manual point can only have -1 as tag
+                {
+                   Executor.trace(true, "Executor.MeasurePointManually", "no valid tag in data queue!");
+                   return RETURN_CODE.RET_MEAS_OUT_OF_ORDER;
+                }
+                td = dataQ.Dequeue();
             }
-            TactileData td = dataQ.Dequeue();
             if (td.cmmPoints.Length < 1)
             {
                 Executor.trace(true, "Executor.MeasurePointManually", "no data in data queue item!");
