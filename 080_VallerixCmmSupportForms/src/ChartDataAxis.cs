@@ -149,13 +149,13 @@ namespace Vallerix.Cmm.Support.Forms
             if (cdas.ContainsKey(key))
                 throw new System.Exception("Can not create ChartDataAxis with key: " + key + ", because it already exists");
 
-            cdas.Add(key, this);
             _name = item_name;
             _plot_name = plot_name;
 
             string set_key = Vallerix.BrileLin.Driver.DataBaseItem.GetKey(set_name, item_name);
             if (Vallerix.BrileLin.Driver.DataBaseItem.DataItems.ContainsKey(set_key) == false)
                 throw new System.Exception("Can not create ChartDataAxis, because DataItem with key: " + set_key + " does not exist");
+            cdas.Add(key, this);
 
             mPoints = Vallerix.BrileLin.Driver.DataBaseItem.DataItems[set_key];
             ObservableCollection<PointF> ops = mPoints[plot_name];

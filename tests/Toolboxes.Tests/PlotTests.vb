@@ -32,6 +32,21 @@ Public Class PlotTests
         Assert.True(DataBaseSource.DataSources.ContainsKey("P12"))
     End Sub
 
+    ' An axis for an item not yet registered is refused and keeps no key, so the axis can be made
+    ' once the item is registered.
+    <Fact>
+    Public Sub ChartDataAxisCanBeMadeAfterARefusal()
+        ' A set saved by an earlier run would register the item.
+        Vallerix.BrileLin.Driver.DataItemSet.Create("late").Dispose()
+        Assert.Throws(Of System.Exception)(Function() New ChartDataAxis("late", "P177", "run"))
+        Dim s = Vallerix.BrileLin.Driver.DataItemSet.Create("late")
+        s.Add("P177", New MemoryPmacAddress("P177"), 0, 1, "mm", "ms", 0, True, False, Color.Red)
+        Dim axis As New ChartDataAxis("late", "P177", "run")
+        Assert.Same(axis, ChartDataAxis.ChartDataAxes(ChartDataAxis.GetKey("P177", "run")))
+        axis.Dispose()
+        s.Dispose()
+    End Sub
+
     ' A gathered 62.5 Hz sine, 1024 samples 1 ms apart, charted as the Plot toolbox opens it; FFT
     ' opens its spectrum's window. Both charts paint their series.
     <Fact>
