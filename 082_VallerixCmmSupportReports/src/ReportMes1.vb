@@ -154,7 +154,7 @@ Public Class ReportMes1
         Dim Dp As Double
         Dim GOK As Boolean
         Dim profil_Array_Size As Integer
-        Dim prof_Nr As Integer
+        Dim prof_Nr As Integer = cs
 
         ' extreme values of velocity and position in the marked move phases
         Dim vA As Double
@@ -451,8 +451,6 @@ Public Class ReportMes1
 
         Dim version As String() = Nothing
 
-        ' prof_Nr is never assigned, so the number used after "&" is always 0 when saving,
-        ' redefining and restoring.
         If GOK Then
             'Dimension and store original parameters
             profil_Array_Size = TalkCmc.Motors.MaxNumber

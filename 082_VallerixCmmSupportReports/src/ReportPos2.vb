@@ -209,7 +209,7 @@ Partial Public Class ReportPos2
         Dim axis_por2 As Double
         Dim axisp_orp As Double
         Dim axisp_orp2 As Double
-        Dim ilAxis As Integer
+        Dim ilAxis As Integer = cs
 
         ' The designer adds only TabPageRamp, so this case always runs. With another tab, nothing
         ' is downloaded and measdelayms stays 0.

@@ -321,6 +321,39 @@ Public Class WizardTests
         Assert.Equal(delay, settings.BrakeDelay(CmcMotors.Y))
     End Sub
 
+    ' Positioning Move 2 and Measurement 1 on X redefine, feed and gather in X's coordinate
+    ' system (1): the controller stand-in logs what it receives.
+    <Fact>
+    Public Sub ReportMovesUseTheMotorsCoordinateSystem()
+        Dim cmc = host.Running(Of Cmc)()
+        cmc.Motors(CmcMotors.X).ScaleRes = 0.0001
+        cmc.Modes.CNC.PositioningVelocityMaximum = 100
+        cmc.Modes.CNC.PositioningAccelerationMaximum = 1000
+        cmc.Modes.CNC.MeasuringVelocityMaximum = 50
+        cmc.Modes.CNC.MeasuringAccelerationMaximum = 500
+        Dim report = host.Running(Of Vallerix.Cmm.Support.Reports.Report)()
+        report.Service_Tsmi.PerformClick()
+        HostFixture.Find(Of CheckBox)(report, "cbAutomatic").Checked = False
+        For Each key In {Vallerix.Cmm.Support.Reports.ReportPos2.ClassKey, Vallerix.Cmm.Support.Reports.ReportMes1.ClassKey}
+            report.SetContent(key)
+            Dim page = report.Controls.Find("wPanelContent", True)(0).Controls(0)
+            Dim log As New System.IO.StringWriter
+            Dim out = Console.Out
+            Console.SetOut(System.IO.TextWriter.Synchronized(log))
+            host.Controller.Verbose = True
+            Try
+                DirectCast(page, Vallerix.Cmm.Support.Reports.RepContent).OnDoJob()
+            Finally
+                host.Controller.Verbose = False
+                Console.SetOut(out)
+            End Try
+            Assert.Contains("> &1UNDEFINE", log.ToString())
+            Assert.Contains("> &1%100", log.ToString())
+            Assert.DoesNotContain("> &0", log.ToString())
+        Next
+        report.Hide()
+    End Sub
+
     ''' <summary>The page the report shows (late bound).</summary>
     Private Shared Function Shown(ByVal report As Form, ByVal type As String) As Object
         Return report.Controls.Find("wPanelContent", True)(0).Controls.Cast(Of Control).Single(Function(c) c.GetType.Name = type)
