@@ -127,19 +127,14 @@ Partial Class WizzContent
         'wmcs
         '
         Me.wmcs.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right),System.Windows.Forms.AnchorStyles)
-        Me.wmcs.EndDelay = 0R
-        Me.wmcs.HalfWayDelay = 0R
         Me.wmcs.Location = New System.Drawing.Point(331, 130)
         Me.wmcs.Name = "wmcs"
-        Me.wmcs.Recurrences = 1
         Me.wmcs.Size = New System.Drawing.Size(213, 116)
-        Me.wmcs.StartDelay = 0R
         Me.wmcs.TabIndex = 75
         '
         'wbs
         '
         Me.wbs.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right),System.Windows.Forms.AnchorStyles)
-        Me.wbs.BrakeDelay = 0R
         Me.wbs.Location = New System.Drawing.Point(331, 252)
         Me.wbs.Name = "wbs"
         Me.wbs.Size = New System.Drawing.Size(213, 96)

@@ -321,6 +321,22 @@ Public Class WizardTests
         Assert.Equal(delay, settings.BrakeDelay(CmcMotors.Y))
     End Sub
 
+    ' Building a page keeps the stored move delays, recurrences and brake delay.
+    <Fact>
+    Public Sub BuildingAPageKeepsTheStoredDelays()
+        Dim settings = Vallerix.Cmm.Support.Wizzard.ServiceSettings.Default
+        Dim stored = {settings.StartDelay, settings.HalfWayDelay, settings.EndDelay, settings.Recurrences, settings.BrakeDelay(CmcMotors.None)}
+        Dim values = {5.0, 6.0, 7.0, 2.0, 8.0}
+        settings.StartDelay = values(0) : settings.HalfWayDelay = values(1) : settings.EndDelay = values(2) : settings.Recurrences = CInt(values(3)) : settings.BrakeDelay(CmcMotors.None) = values(4)
+        Try
+            Using page As New Vallerix.Cmm.Support.Wizzard.WizzContent
+                Assert.Equal(values, {settings.StartDelay, settings.HalfWayDelay, settings.EndDelay, settings.Recurrences, settings.BrakeDelay(CmcMotors.None)})
+            End Using
+        Finally
+            settings.StartDelay = stored(0) : settings.HalfWayDelay = stored(1) : settings.EndDelay = stored(2) : settings.Recurrences = CInt(stored(3)) : settings.BrakeDelay(CmcMotors.None) = stored(4)
+        End Try
+    End Sub
+
     ' Positioning Move 2 and Measurement 1 on X redefine, feed and gather in X's coordinate
     ' system (1): the controller stand-in logs what it receives.
     <Fact>
