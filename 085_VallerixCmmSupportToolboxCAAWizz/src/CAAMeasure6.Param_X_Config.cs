@@ -224,14 +224,14 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                     else
                         prgSignalStrengthLinear.BackColor = System.Drawing.SystemColors.Control;
 
-                    x = RealTimeData.pAngleIntensity * 100;
+                    x = RealTimeData.pStraightIntensity * 100;
                     prgSignalStrengthStraight.Value = System.Math.Max(prgSignalStrengthStraight.Minimum, System.Math.Min(prgSignalStrengthStraight.Maximum, (int)x));
                     if (x < 0)
                         prgSignalStrengthStraight.BackColor = System.Drawing.Color.Red;
                     else
                         prgSignalStrengthStraight.BackColor = System.Drawing.SystemColors.Control;
 
-                    x = RealTimeData.pStraightIntensity * 100;
+                    x = RealTimeData.pAngleIntensity * 100;
                     prgSignalStrengthAngular.Value = System.Math.Max(prgSignalStrengthAngular.Minimum, System.Math.Min(prgSignalStrengthAngular.Maximum, (int)x));
                     if (x < 0)
                         prgSignalStrengthAngular.BackColor = System.Drawing.Color.Red;

@@ -206,7 +206,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                         prgSignalStrengthLinear.BackColor = System.Drawing.SystemColors.Control;
 
                     // X-Axis straight intensity
-                    magnitude = (Double)RealTimeData.pAngleIntensity * 100.0f;
+                    magnitude = (Double)RealTimeData.pStraightIntensity * 100.0f;
                     prgSignalStrengthStraight.Value = System.Math.Max( prgSignalStrengthStraight.Minimum, System.Math.Min( prgSignalStrengthStraight.Maximum, (int)magnitude ) );
                     if ( magnitude < 0 )
                         prgSignalStrengthStraight.BackColor = System.Drawing.Color.Red;
@@ -214,7 +214,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                         prgSignalStrengthStraight.BackColor = System.Drawing.SystemColors.Control;
 
                     // Y-Axis angular intensity
-                    magnitude = (Double)RealTimeData.pStraightIntensity * 100.0f;
+                    magnitude = (Double)RealTimeData.pAngleIntensity * 100.0f;
                     prgSignalStrengthAngular.Value = System.Math.Max( prgSignalStrengthAngular.Minimum, System.Math.Min( prgSignalStrengthAngular.Maximum, (int)magnitude ) );
                     if ( magnitude < 0 )
                         prgSignalStrengthAngular.BackColor = System.Drawing.Color.Red;

@@ -194,7 +194,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                     else
                         prgSignalStrengthLinear.BackColor = SystemColors.Control;
 
-                    d_intensity = RealTimeData.pAngleIntensity * 100; // %
+                    d_intensity = RealTimeData.pStraightIntensity * 100; // %
                     prgSignalStrengthStraight.Value = System.Math.Max(prgSignalStrengthStraight.Minimum, System.Math.Min(prgSignalStrengthStraight.Maximum, (int)d_intensity));
 
                     if (d_intensity < 0)
@@ -202,7 +202,7 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
                     else
                         prgSignalStrengthStraight.BackColor = SystemColors.Control;
 
-                    d_intensity = RealTimeData.pStraightIntensity * 100; // %
+                    d_intensity = RealTimeData.pAngleIntensity * 100; // %
                     prgSignalStrengthAngular.Value = System.Math.Max(prgSignalStrengthAngular.Minimum, System.Math.Min(prgSignalStrengthAngular.Maximum, (int)d_intensity));
 
                     if (d_intensity < 0)
