@@ -130,6 +130,10 @@ namespace Meltazo.IO
         private void InternalAddHandler(object state)
         {
             KeyValuePair<WaitHandle, CallbackItem> entry = (KeyValuePair<WaitHandle, CallbackItem>)state;
+            // WaitAny takes at most 64 handles; a further one is refused here, on the caller's
+            // Send, rather than ending the loop.
+            if (!m_handlers.ContainsKey(entry.Key) && m_handlers.Count >= 64)
+                throw new NotSupportedException("The reactor can wait on at most 64 handles.");
             // The indexer replaces the callback for a handle that is already registered instead of
             // throwing.
             m_handlers[entry.Key] = entry.Value;

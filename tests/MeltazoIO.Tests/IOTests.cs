@@ -51,6 +51,23 @@ namespace MeltazoIO.Tests
         }
 
         [Fact]
+        public void ReactorRefusesAHandleBeyondWaitAnysLimitAndKeepsRunning()
+        {
+            using (var reactor = new Reactor())
+            {
+                reactor.RunEventLoop();
+                var handles = new ManualResetEvent[63];
+                for (int i = 0; i < 62; i++)
+                    reactor.AddHandler(handles[i] = new ManualResetEvent(false), s => { }, null);
+                Assert.Throws<NotSupportedException>(() => reactor.AddHandler(handles[62] = new ManualResetEvent(false), s => { }, null));
+                var ran = false;
+                reactor.SynchronizationContext.Send(s => ran = true, null);
+                Assert.True(ran);
+                foreach (var h in handles) h.Dispose();
+            }
+        }
+
+        [Fact]
         public void LittleEndianMarshalerRules()
         {
             var marshaler = LittleEndianMarshaler.CreateInstance();
