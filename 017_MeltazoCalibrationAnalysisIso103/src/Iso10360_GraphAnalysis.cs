@@ -592,9 +592,8 @@ namespace Meltazo.Calibration.Analysis.Iso10360 {
                     found++;
                 }
             }
-            // If no run has a valid reading at this position, found stays 0 and the decimal
-            // division throws.
-            mean = mean / found; /* Average measurement at this position */
+            // If no run has a valid reading at this position, the search starts from 0.
+            if (found > 0) mean = mean / found; /* Average measurement at this position */
             /* Find the max and min template values and point nearest the centre */
             bestCentre = mean;
             iCentre = mean;

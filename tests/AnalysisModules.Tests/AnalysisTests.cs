@@ -252,6 +252,22 @@ namespace AnalysisModules.Tests
         }
 
         [Fact]
+        public void Iso10360TemplateAnalysesATestWithNoValidReadingAtTheOrigin()
+        {
+            var test = Interleaved(Create());
+            foreach (var run in test.TestDoc.Result.Runs)
+                run.ChannelMeasurements[Channel][0].Value = new Meltazo.Calibration.Reading<Measurement>(run.ChannelMeasurements[Channel][0].Value.ValueOf, false);
+            var iso = new Meltazo.Calibration.Analysis.Iso10360.Iso10360_GraphAnalysis
+            {
+                Ap = 2, Kp = 0.01, Bp = 10, OriginPosition = 0,
+                MeasurementUnit = Micrometres, TargetUnit = Units.FindUnit("millimetres", "UT_LENGTH")
+            };
+            iso.Analyse(test, Channel);
+            Assert.Equal(-2m, iso.TemplateCenter);
+            Assert.Equal(0, iso.TotalOut);
+        }
+
+        [Fact]
         public void TheTestNotesAreReportedOverAnyLaterComment()
         {
             var test = Create();
