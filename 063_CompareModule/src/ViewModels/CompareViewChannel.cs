@@ -306,7 +306,7 @@ namespace CompareModule.ViewModels
         {
             get { return m_series; }
             set { m_series = value;
-            PropertyChanged("Series", new PropertyChangedEventArgs("Series"));
+            PropertyChanged(this, new PropertyChangedEventArgs("Series"));
             }
         }
 
@@ -513,7 +513,7 @@ namespace CompareModule.ViewModels
                     series.Series.Color = Colour;
                 }
 
-                PropertyChanged("Series", new PropertyChangedEventArgs("Series"));
+                PropertyChanged(this, new PropertyChangedEventArgs("Series"));
             }
         }
 
