@@ -1194,9 +1194,16 @@ namespace Meltazo.Calibration.Valrevia.TestExplorer.ViewModels
                     this.TestDocument.Comments["TestNotes"] = this.m_testNotesValue;
                 }
 
-                // The title is written to the document's Name. The constructor prefers
-                // Method.Title and uses Name only when Method.Title is null.
-                this.m_test.TestDoc.Name = this.m_title;
+                // The title is written back where the constructor read it: Method.Title, or Name
+                // when Method.Title is null.
+                if (this.m_test.TestDoc.Method.Title != null)
+                {
+                    this.m_test.TestDoc.Method.Title = this.m_title;
+                }
+                else
+                {
+                    this.m_test.TestDoc.Name = this.m_title;
+                }
 
                 if (this.m_test.TestDoc.Result != null)
                 {
