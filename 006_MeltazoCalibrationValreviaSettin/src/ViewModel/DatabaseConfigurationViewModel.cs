@@ -221,8 +221,8 @@ namespace Meltazo.Calibration.Valrevia.SettingsModule.ViewModel
     /// <param name="currentItemId">Current Item's Id.</param>
     private void GetCurrentServer(Guid currentItemId)
     {
-      // If the removed entry was the service's current one, the current view model is left as it
-      // is; otherwise it is rebuilt from the service's Current.
+      // If the removed entry was the service's current one, the current view model is rebuilt
+      // from the first remaining entry; otherwise it is rebuilt from the service's Current.
       if (m_databaseConfigService.Current.Id != currentItemId)
       {
         foreach (var config in m_databaseConfigService.AvailableConfigs)
@@ -233,6 +233,10 @@ namespace Meltazo.Calibration.Valrevia.SettingsModule.ViewModel
             break;
           }
         }
+      }
+      else if (m_databaseConfigService.AvailableConfigs.Count > 0)
+      {
+        this.CurrentConfigViewModel = new NetworkServerConfigurationViewModel(m_availableDatabaseTypes, m_stringService, m_databaseConfigService.AvailableConfigs[0]);
       }
 
       // Selects the row by position in the service list, which only works while both lists keep
