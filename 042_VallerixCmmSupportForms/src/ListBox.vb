@@ -450,10 +450,12 @@ Public Class ListBox
     ''' Re-raises the list event with the list as sender.
     ''' </summary>
     Private Sub Dispatch_ItemsAdded(ByVal sender As Object, ByVal e As ListEventArgs)
+        Me.Invalidate()
         RaiseEvent ItemsAdded(sender, e)
     End Sub
 
     Private Sub Dispatch_ItemsRemoved(ByVal sender As Object, ByVal e As ListEventArgs)
+        Me.Invalidate()
         RaiseEvent ItemsRemoved(sender, e)
     End Sub
 

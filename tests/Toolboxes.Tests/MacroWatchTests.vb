@@ -32,6 +32,19 @@ Public Class MacroWatchTests
     End Sub
 
     <Fact>
+    Public Sub MacroListRepaintsWhenCodeAddsOrRemovesItems()
+        Dim macros = HostFixture.Running(Of MacroDefinitions)()
+        macros.Service_Tsmi.PerformClick()
+        Dim lb = HostFixture.Find(Of Vallerix.Cmm.Support.Forms.ListBox)(macros, "lbMacros")
+        Dim invalidated As Integer
+        AddHandler lb.Invalidated, Sub() invalidated += 1
+        lb.Items.Add("Added (P7)")
+        Assert.Equal(1, invalidated)
+        lb.Items.Remove("Added (P7)")
+        Assert.Equal(2, invalidated)
+    End Sub
+
+    <Fact>
     Public Sub WatchAddsMacroPollsControllerSavesAndOpensWatchFiles()
         LoadMacros("Speed = P1")
         Dim watch = HostFixture.Running(Of ToolBoxViewWatch)()
