@@ -99,6 +99,23 @@ namespace LaserDevices.Tests
         }
 
         [Fact]
+        public async Task XL80ReportsAnErrorWhenItsStreamFailsAndStillStops()
+        {
+            var laser = new UsbTmcInstrument(0x14);
+            using (var device = await ConnectXL80(laser, new DevicePaths()))
+            {
+                var changed = new TaskCompletionSource<ConnectionStatus>();
+                device.ConnectionStatusChanged += (s, e) => changed.TrySetResult(e.ConnectionStatus);
+                device.StartStreaming(ChannelFilter.NullFilter);
+                await StreamRequested(laser, StreamIn);
+                laser.Send(StreamIn, new byte[12]); // a transfer out of sequence: tag 0 where 1 is due
+                Assert.Same(changed.Task, await Task.WhenAny(changed.Task, Task.Delay(3000)));
+                Assert.Equal(ConnectionStatus.Error, device.ConnectionStatus);
+                device.StopStreaming();
+            }
+        }
+
+        [Fact]
         public async Task TriggerIsNotCancelledByAnEarlierWaitsTokenAndFailsWhenTheLaserIsNotAvailable()
         {
             var detector = new TriggerDetector();

@@ -124,11 +124,13 @@ namespace Meltazo.Calibration.Devices.XL
         }
 
         /// <summary>
-        /// Accepting every exception means any fault in the stream or the read loop is silently
-        /// absorbed.
+        /// Accepts every exception; a fault in the stream or the read loop ends streaming, so it is
+        /// reported as ConnectionStatus Error.
         /// </summary>
         private bool HandleException(Exception arg)
         {
+            ConnectionStatus = ConnectionStatus.Error;
+            ConnectionStatusChanged(this, new ConnectionStatusChangedEventArgs(ConnectionStatus.Error));
             return true;
         }
 
@@ -260,6 +262,10 @@ namespace Meltazo.Calibration.Devices.XL
             catch (OperationCanceledException)
             {
                 // Swallow cancelled exception checked on read
+            }
+            catch (Exception)
+            {
+                // A stream fault has already been reported through HandleException.
             }
             finally
             {
