@@ -307,6 +307,13 @@ namespace Meltazo.Calibration.XLLaserSystem.Laser
             {
                 Trace.WriteLine(ex.ToString());
             }
+            catch (InvalidDataException ex)
+            {
+                // A stream configuration error ends the service and is reported as a
+                // communications error.
+                Trace.WriteLine(ex.ToString());
+                ProcessCommunicationsError();
+            }
             finally
             {
                 // Runs after Service has returned or thrown, whatever the outcome.
