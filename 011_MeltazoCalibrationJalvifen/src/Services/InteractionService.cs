@@ -142,8 +142,12 @@ namespace Meltazo.Calibration.Jalvifen.Services
                 return MeltazoMessageBoxImage.Warning;
             }
 
-            // Reached only for values outside the named WPF images; MessageBoxImage.None is one of
-            // them, so None throws here.
+            if (image == MessageBoxImage.None)
+            {
+                return MeltazoMessageBoxImage.None;
+            }
+
+            // Reached only for values outside the named WPF images.
             throw new NotImplementedException("MessageBox image type");
         }
 
