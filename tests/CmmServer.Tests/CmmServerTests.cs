@@ -194,6 +194,13 @@ public class CmmServerTests
     }
 
     [Fact]
+    public void PropertyCommandsTakeANullResponseDelegateAsTheOtherPathsDo()
+    {
+        new Vallerix.Cmm.Server.Ipp.ToolChanger().i_Command(new Vallerix.Cmm.Server.Interface.GetPropCommand(2), null);
+        new Vallerix.Cmm.Server.Ipp.Catalogue().i_Command(new Vallerix.Cmm.Server.Interface.GetPropCommand(3), null);
+    }
+
+    [Fact]
     public void GetPropEReadsAsGetPropUnderItsEventTag()
     {
         using (var s = new IppServer())

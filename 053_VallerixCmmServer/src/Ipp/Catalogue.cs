@@ -1573,7 +1573,8 @@ namespace Vallerix.Cmm.Server.Ipp
 										{
 											foreach (tProperty prop in externalProps)
 											{
-												rd(new EnumPropResponse(id,"Catalogue."+prop.Name,prop.Type));
+												if (rd != null)
+													rd(new EnumPropResponse(id,"Catalogue."+prop.Name,prop.Type));
 											}
 										}
 									}
@@ -1728,7 +1729,8 @@ namespace Vallerix.Cmm.Server.Ipp
 										{
 											foreach (tProperty prop in externalProps)
 											{
-												rd(new EnumPropResponse(id,"Catalogue."+prop.Name,prop.Type));
+												if (rd != null)
+													rd(new EnumPropResponse(id,"Catalogue."+prop.Name,prop.Type));
 											}
 										}
 									}
@@ -1755,7 +1757,8 @@ namespace Vallerix.Cmm.Server.Ipp
 						}
 						break;
 				}
-				rd(new Response(cmd.getTag(), responseNameType.Complete));				
+				if (rd != null)
+					rd(new Response(cmd.getTag(), responseNameType.Complete));				
 			}
 			else
 			{

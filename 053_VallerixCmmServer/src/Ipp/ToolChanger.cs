@@ -917,10 +917,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                             // becomes "FoundTool.Name". Replace changes every
                                             // occurrence, not only the prefix.
                                             EnumPropResponse p1 = new EnumPropResponse(tag, pt.Name.Replace("Tool.", "FoundTool."), pt.Type);
-                                            // rd is called here without a null check, unlike the
-                                            // error paths. The endOfResponse call below is not
-                                            // guarded either.
-                                            rd(p1);
+                                            if (rd != null) rd(p1);
                                         }
                                     }
                                 }
@@ -973,7 +970,7 @@ namespace Vallerix.Cmm.Server.Ipp
                                         foreach (var pt in pl)
                                         {
                                             EnumPropResponse p1 = new EnumPropResponse(tag, pt.Name.Replace("Tool.", "FoundTool."), pt.Type);
-                                            rd(p1);
+                                            if (rd != null) rd(p1);
                                         }
                                     }
                                 }
@@ -993,7 +990,7 @@ namespace Vallerix.Cmm.Server.Ipp
                 }
 
                 // Property commands get exactly one endOfResponse, sent after any error or data.
-                rd(new Response(cmd.getTag(), responseNameType.Complete));
+                if (rd != null) rd(new Response(cmd.getTag(), responseNameType.Complete));
 
                 return;
             }
