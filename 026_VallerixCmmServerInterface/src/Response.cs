@@ -106,12 +106,13 @@ namespace Vallerix.Cmm.Server.Interface
         }
 
         /// <summary>
-        /// The finalizer disposes the tag, so a Tag shared through the setter or getTag can be
-        /// disposed while another owner still holds it.
+        /// The finalizer disposes the tag, if any; Tag.Dispose releases nothing, so a Tag shared
+        /// through the setter or getTag stays usable by another owner.
         /// </summary>
         ~Response()
         {
-            tag.Dispose();
+            if (tag != null)
+                tag.Dispose();
             tag = null;
         }
 

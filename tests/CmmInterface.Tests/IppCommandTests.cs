@@ -75,6 +75,14 @@ namespace CmmInterface.Tests
             Assert.Contains(", 0507, \"Parser\"", err);
         }
 
+        [Fact]
+        public void AResponseWhoseTagWasSetToNullIsFinalizedQuietly()
+        {
+            var r = new Response(new Tag(3, tagIdType.CommandTag), responseNameType.Complete) { Tag = null };
+            GC.SuppressFinalize(r);
+            typeof(Response).GetMethod("Finalize", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(r, null);
+        }
+
         [Theory]
         [InlineData("GoTo", "X(1), X(2)", parserCmdErrorId.X_ARGUMENT_USED_TWICE)]
         [InlineData("GoTo", "", parserCmdErrorId.X_Y_Z_ALL_MISSING)]
