@@ -79,4 +79,30 @@ public class DeviceTests
             m.i_Stop();
         }
     }
+
+    [Fact]
+    public void ToolEndsASetToolWithAnErrorAndDoneWhenTranslatingItsDoneThrows()
+    {
+        var tool = new Vallerix.Cmm.Server.Ipp.Tool();
+        tool.o_SetTool += (c, respond) => respond(new Response(c.getTag(), responseNameType.Complete));
+        tool.o_Prop += (c, respond) => { };
+        var replies = new List<responseNameType>();
+        var done = new ManualResetEvent(false);
+        tool.i_Start();
+        try
+        {
+            // a SetTool without a tool: Acquire throws on its Done (the null tool's name)
+            tool.i_SetTool(new SetToolCommand(5, "RefTool"), r =>
+            {
+                replies.Add(r.getResponseName());
+                if (r.getResponseName() == responseNameType.Complete) done.Set();
+            });
+            Assert.True(done.WaitOne(2000));
+            Assert.Equal(new[] { responseNameType.Error, responseNameType.Complete }, replies.ToArray());
+        }
+        finally
+        {
+            tool.i_Stop();
+        }
+    }
 }

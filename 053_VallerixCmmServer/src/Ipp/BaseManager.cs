@@ -169,10 +169,11 @@ namespace Vallerix.Cmm.Server.Ipp
                                                     catch (Exception e)
                                                     {
                                                         Trace.TraceEvent(source, version, System.Diagnostics.TraceEventType.Critical, baseId, "ServerIpp.Server." + this.GetType().Name + ": Exception occurred:" + e.ToString());
-                                                        // Replacing r with an error makes the switch below
-                                                        // mark the transaction as failed, so a throwing
-                                                        // driver stops the remaining steps.
-                                                        r = new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server." + this.GetType().Name + ": Exception occurred:" + e.Message);
+                                                        // The error marks the transaction as failed, so a
+                                                        // throwing driver stops the remaining steps; r is
+                                                        // still counted below, so a Done still ends the step.
+                                                        ti.Responses.Enqueue(new ErrorResponse(t.Tag, errorNameType.CustErrGenericError, "ServerIpp.Server." + this.GetType().Name + ": Exception occurred:" + e.Message));
+                                                        ti.HasError = true;
                                                     }
                                                     if (re != null)
                                                     {
