@@ -112,8 +112,9 @@ namespace Vallerix.Cmm.Server.Ipp
                         {
                             // The tag must be removed from the map it was added to. Otherwise the
                             // number stays taken and a later Add with it throws.
-                            if (t_abort.Tag.getTagType() == tagIdType.CommandTag) tagsSQ.Remove(t_abort.Tag.getTagNumber());
-                            else tagsFQ.Remove(t_abort.Tag.getTagNumber());
+                            lock (tagsSQ)
+                                if (t_abort.Tag.getTagType() == tagIdType.CommandTag) tagsSQ.Remove(t_abort.Tag.getTagNumber());
+                                else tagsFQ.Remove(t_abort.Tag.getTagNumber());
                             t_abort.State = TransactionState.COMPLETE;
                             // Clearing the slot is what lets the loop stop looking at this abort.
                             t_abort = null;
@@ -164,8 +165,9 @@ namespace Vallerix.Cmm.Server.Ipp
                         {
                             // Removing the tag frees its number for a new transaction. After this,
                             // late responses carrying that tag are reported as unassignable.
-                            if (t.Tag.getTagType() == tagIdType.CommandTag) tagsSQ.Remove(t.Tag.getTagNumber());
-                            else tagsFQ.Remove(t.Tag.getTagNumber());
+                            lock (tagsSQ)
+                                if (t.Tag.getTagType() == tagIdType.CommandTag) tagsSQ.Remove(t.Tag.getTagNumber());
+                                else tagsFQ.Remove(t.Tag.getTagNumber());
                             acquQ.Dequeue();
                             t.State = TransactionState.COMPLETE;
                         }
@@ -181,11 +183,11 @@ namespace Vallerix.Cmm.Server.Ipp
                         // the transaction.
                         if (r.getTag().getTagType() == tagIdType.CommandTag)
                         {
-                            if (tagsSQ.ContainsKey(tagNum)) t = tagsSQ[tagNum];
+                            lock (tagsSQ) if (tagsSQ.ContainsKey(tagNum)) t = tagsSQ[tagNum];
                         }
                         else
                         {
-                            if (tagsFQ.ContainsKey(tagNum)) t = tagsFQ[tagNum];
+                            lock (tagsSQ) if (tagsFQ.ContainsKey(tagNum)) t = tagsFQ[tagNum];
                         }
                         if (t != null)
                         {
@@ -772,9 +774,11 @@ namespace Vallerix.Cmm.Server.Ipp
                     // Sequential and other tags live in separate maps, so the same tag number can
                     // exist once in each. Dictionary.Add throws ArgumentException if the number is
                     // already in its map; that happens before the state changes and before the
-                    // transaction is queued.
-                    if (t.Tag.getTagType() == tagIdType.CommandTag) tagsSQ.Add(t.Tag.getTagNumber(), t);
-                    else tagsFQ.Add(t.Tag.getTagNumber(), t);
+                    // transaction is queued. Both maps are changed and read under the lock of
+                    // tagsSQ, as the worker thread removes and looks up tags while this runs.
+                    lock (tagsSQ)
+                        if (t.Tag.getTagType() == tagIdType.CommandTag) tagsSQ.Add(t.Tag.getTagNumber(), t);
+                        else tagsFQ.Add(t.Tag.getTagNumber(), t);
                     // ACQUIRING marks the transaction as admitted. The worker loop picks it up
                     // only after someone sets it to READY.
                     t.State = TransactionState.ACQUIRING;
