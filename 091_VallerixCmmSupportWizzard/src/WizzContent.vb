@@ -814,6 +814,7 @@ Public Class WizzContent
             System.Windows.Forms.Cursor.Current = Cursors.AppStarting
 
             Me.ButtonStart.Enabled = False
+            Me.cancel = False
             OnStart()
         Catch ex As System.Exception
             Throw ex

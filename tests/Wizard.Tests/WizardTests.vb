@@ -370,6 +370,28 @@ Public Class WizardTests
         report.Hide()
     End Sub
 
+    ' A Start after one cancelled at the move distance question (no acceleration: an endless
+    ' distance) waits for its gather again and keeps the measured curve.
+    <Fact>
+    Public Sub ReportMeasuringMoveGathersAgainAfterACancelledStart()
+        Dim cmc = host.Running(Of Cmc)()
+        cmc.Motors(CmcMotors.X).ScaleRes = 0.0001
+        cmc.Modes.CNC.MeasuringVelocityMaximum = 50
+        cmc.Modes.CNC.MeasuringAccelerationMaximum = 0
+        Dim report = host.Running(Of Vallerix.Cmm.Support.Reports.Report)()
+        report.Service_Tsmi.PerformClick()
+        HostFixture.Find(Of CheckBox)(report, "cbAutomatic").Checked = False
+        report.SetContent(Vallerix.Cmm.Support.Reports.ReportMes1.ClassKey)
+        Dim page = Shown(report, "ReportMes1")
+        Dim data = page.GetType.GetField("pData", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(page)
+        page.OnDoJob()
+        data.CsvX = Nothing
+        cmc.Modes.CNC.MeasuringAccelerationMaximum = 500
+        page.OnDoJob()
+        Assert.NotNull(data.CsvX)
+        report.Hide()
+    End Sub
+
     ''' <summary>The page the report shows (late bound).</summary>
     Private Shared Function Shown(ByVal report As Form, ByVal type As String) As Object
         Return report.Controls.Find("wPanelContent", True)(0).Controls.Cast(Of Control).Single(Function(c) c.GetType.Name = type)
