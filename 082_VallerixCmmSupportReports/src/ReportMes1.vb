@@ -314,10 +314,13 @@ Public Class ReportMes1
                             If mes1Vel_Linear_10Percent > tempVel Then
                                 velScaled10_11 = mes1Vel_Linear_10Percent / (ValiScale * 1000)
                                 TalkCmc.Axes(motor).Ixx16MaximumProgramVelocity = velScaled10_11
+                                If twin_motor <> CmcMotors.None AndAlso wtd.TwinDriveEnabled Then
+                                    TalkCmc.Axes(twin_motor).Ixx16MaximumProgramVelocity = velScaled10_11
+                                End If
                                 tempVel = mes1Vel_Linear_10Percent
                             End If
-                            ' After 'Yes', moveVel stays at the desired velocity, and Ixx16 is
-                            ' raised to it when it exceeds tempVel.
+                            ' After 'Yes', moveVel stays at the desired velocity, and Ixx16 (the
+                            ' twin's too) is raised to it when it exceeds tempVel.
                             mes1Vel = mes1Vel_Linear_10Percent
                         ElseIf vr = MsgBoxResult.No Then
                             ' After 'No', the move velocity is capped at the configured maximum.

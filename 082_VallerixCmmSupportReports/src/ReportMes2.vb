@@ -245,6 +245,9 @@ Public Class ReportMes2
                             If httrapvel > ixx16max Then
                                 ixx16maxrev = httrapvel / (ratio * 1000)
                                 TalkCmc.Axes(Me.motor).Ixx16MaximumProgramVelocity = ixx16maxrev
+                                If twin_motor AndAlso wtd.TwinDriveEnabled = True Then
+                                    TalkCmc.Axes(twin_motor).Ixx16MaximumProgramVelocity = ixx16maxrev
+                                End If
                                 ixx16max = httrapvel
                             End If
                             ixx6max = httrapvel

@@ -277,14 +277,17 @@ Partial Public Class ReportPos1
                                                      "Press 'Yes' to override maximum velocity, 'No' to try to move with desired velocity or 'Cancel' to abort move." & vbCrLf & _
                                                      "Desired velocity: " & velocity_value & " " & v_unit & "/s" & vbCrLf & _
                                                      "Maximum velocity: " & velocity_max_value & " " & v_unit & "/s", MsgBoxStyle.Question Or MsgBoxStyle.YesNoCancel, Report.source & "-Report " & Me.Title)
-                    ' "Yes" raises only the main axis Ixx16, and only when the desired velocity
-                    ' exceeds vel_max. It then moves at the desired velocity. "No" moves at
+                    ' "Yes" raises Ixx16 (the main axis's and the twin's), and only when the desired
+                    ' velocity exceeds vel_max. It then moves at the desired velocity. "No" moves at
                     ' velocity_max_value.
                     If res = MsgBoxResult.Yes Then
                         If velocity_value > vel_max Then
                             'I change here just vel because acc is fine
                             velocity_aps = velocity_value / (resConvFactor * 1000)
                             TalkCmc.Axes(Me.motor).Ixx16MaximumProgramVelocity = velocity_aps
+                            If (Me.twin_motor <> 0) AndAlso (wtd.TwinDriveEnabled = True) Then
+                                TalkCmc.Axes(Me.twin_motor).Ixx16MaximumProgramVelocity = velocity_aps
+                            End If
                             'With new pos trajectory, here tww values changed therefore is why acc_max is needed. With this you can be aware to dont change acc_max value
                             vel_max = velocity_value 'increase vel_max to this value
                         End If

@@ -290,7 +290,7 @@ Partial Public Class ReportPos2
 
                 Dim response As MsgBoxResult
                 ' Asked only when the velocity percentage setting exceeds 100. Yes raises the
-                ' program velocity limit of the main motor only. No falls back to the maximum.
+                ' program velocity limit of the main motor and its twin. No falls back to the maximum.
                 ' Cancel leaves before anything is downloaded.
                 If myVelM > velmm Then
                     response = MsgBox("Desired positioning velocity is greater than the maximum velocity set in the axis settings." & vbCrLf & _
@@ -308,6 +308,7 @@ Partial Public Class ReportPos2
                                 .Ixx16MaximumProgramVelocity = spm
                                 mavel = myVelM
                             End With
+                            If twin_motor <> 0 AndAlso wtd.TwinDriveEnabled Then TalkCmc.Axes.Item(twin_motor).Ixx16MaximumProgramVelocity = spm
                         End If
                         velmm = myVelM
                     ElseIf response = MsgBoxResult.No Then

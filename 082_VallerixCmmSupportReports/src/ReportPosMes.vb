@@ -334,6 +334,7 @@ Public Class ReportPosMes
                         If vp > max_vel Then
                             v1Jerk = vp / (scaleRes * 1000)
                             TalkCmc.Axes(motor).Ixx16MaximumProgramVelocity = v1Jerk
+                            If twin_motor <> 0 AndAlso wtd.TwinDriveEnabled Then TalkCmc.Axes(twin_motor).Ixx16MaximumProgramVelocity = v1Jerk
                             max_vel = vp
                         End If
                         pv = vp
@@ -358,6 +359,7 @@ Public Class ReportPosMes
                         If vm > max_vel Then
                             v1Jerk = vm / (scaleRes * 1000)
                             TalkCmc.Axes(motor).Ixx16MaximumProgramVelocity = v1Jerk
+                            If twin_motor <> 0 AndAlso wtd.TwinDriveEnabled Then TalkCmc.Axes(twin_motor).Ixx16MaximumProgramVelocity = v1Jerk
                             max_vel = vm
                         End If
                         vmmax = vm

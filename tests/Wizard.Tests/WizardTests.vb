@@ -14,6 +14,8 @@ Public Class HostFixture
 
     ''' <summary>The captions of the message boxes the tools showed; each is closed (answered No).</summary>
     Public ReadOnly Messages As New List(Of String)
+    ''' <summary>When set, a message box with a button of this text is answered with it instead.</summary>
+    Public Answer As String
     Private WithEvents closer As New Timer With {.Interval = 100, .Enabled = True}
 
     Public Sub New()
@@ -28,7 +30,8 @@ Public Class HostFixture
     Private Sub closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles closer.Tick
         For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType.Name.Contains("MessageBox")).ToList()
             Messages.Add(f.Text)
-            f.Close()
+            Dim button = f.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text.Replace("&", "") = Answer)
+            If button IsNot Nothing Then button.PerformClick() Else f.Close()
         Next
     End Sub
 
@@ -368,6 +371,44 @@ Public Class WizardTests
             Assert.DoesNotContain("> &0", log.ToString())
         Next
         report.Hide()
+    End Sub
+
+    ' With the twin drive on and a velocity setting of 200 %, Yes to the override raises the twin
+    ' motor's program velocity limit (Ixx16) with the selected motor's, on every page that asks.
+    <Fact>
+    Public Sub ReportVelocityOverrideRaisesTheTwinMotorsLimitToo()
+        Dim cmc = host.Running(Of Cmc)()
+        cmc.Motors(CmcMotors.X).ScaleRes = 0.0001
+        cmc.Modes.CNC.PositioningVelocityMaximum = 100
+        cmc.Modes.CNC.MeasuringVelocityMaximum = 100
+        ' No acceleration: after the override question each job stops at the (endless) move distance.
+        cmc.Modes.CNC.PositioningAccelerationMaximum = 0 : cmc.Modes.CNC.MeasuringAccelerationMaximum = 0
+        cmc.Options.TwinDrive.TwinXEnabled = True
+        Dim report = host.Running(Of Vallerix.Cmm.Support.Reports.Report)()
+        Dim names = {"Pos1VelocityLinearPercent", "Pos2VelocityLinearPercent", "PosMesVelocityPosLinearPercent", "Mes1VelocityLinearPercent", "Mes2VelocityLinearPercent"}
+        Dim stored = names.Select(Function(n) report.Service_Settings(n)).ToArray()
+        Try
+            For Each n In names : report.Service_Settings(n) = 200 : Next
+            report.Service_Tsmi.PerformClick()
+            HostFixture.Find(Of CheckBox)(report, "cbAutomatic").Checked = False
+            For Each key In {Vallerix.Cmm.Support.Reports.ReportPos1.ClassKey, Vallerix.Cmm.Support.Reports.ReportPos2.ClassKey, Vallerix.Cmm.Support.Reports.ReportPosMes.ClassKey,
+                             Vallerix.Cmm.Support.Reports.ReportMes1.ClassKey, Vallerix.Cmm.Support.Reports.ReportMes2.ClassKey}
+                report.SetContent(key)
+                Dim page = report.Controls.Find("wPanelContent", True)(0).Controls(0)
+                HostFixture.Find(Of Vallerix.Cmm.Support.Wizzard.WizzTwinDrive)(page, "wtd").cbTwinDriveEnable.Checked = True
+                ' Only the job's override question is answered Yes (not the page change's mode question).
+                host.Answer = "Yes"
+                DirectCast(page, Vallerix.Cmm.Support.Reports.RepContent).OnDoJob()
+                host.Answer = Nothing
+                ' 200 mm/s at 0.0001 mm/count: 2000 counts/ms.
+                Assert.Equal({2000.0, 2000.0}, {cmc.Axes(CmcAxes.X).Ixx16MaximumProgramVelocity, cmc.Axes(CmcAxes.R).Ixx16MaximumProgramVelocity})
+            Next
+        Finally
+            host.Answer = Nothing
+            cmc.Options.TwinDrive.TwinXEnabled = False
+            For i = 0 To names.Length - 1 : report.Service_Settings(names(i)) = stored(i) : Next
+            report.Hide()
+        End Try
     End Sub
 
     ' A Start after one cancelled at the move distance question (no acceleration: an endless
