@@ -145,8 +145,9 @@ Namespace Communication
         Protected Property MsCommEventEnabled() As Boolean
             Get
                 ' The enabled state is read back from ReceivedBytesThreshold rather than kept in a
-                ' separate flag.
-                If (pMsComm.ReceivedBytesThreshold = 0) Then
+                ' separate flag. SerialPort takes no threshold below 1, so a threshold that no
+                ' buffer reaches turns DataReceived off.
+                If (pMsComm.ReceivedBytesThreshold = Integer.MaxValue) Then
                     Return False
                 Else
                     Return True
@@ -156,7 +157,7 @@ Namespace Communication
                 If Value Then
                     pMsComm.ReceivedBytesThreshold = 1
                 Else
-                    pMsComm.ReceivedBytesThreshold = 0
+                    pMsComm.ReceivedBytesThreshold = Integer.MaxValue
                 End If
             End Set
         End Property
