@@ -1329,11 +1329,11 @@ Public Class DataGathering
                             Case Else
                                 Dim gatherType As Integer = t(z)
                                 Dim unsigned As Boolean
-                                ' &HFFFFFFFF is the Integer -1 here, so this test is True for any
-                                ' non-zero type. This branch only sees types other than 0 to 5, so
-                                ' the flag is always True, and any field wider than one bit is
-                                ' sign-extended below.
-                                If gatherType And &HFFFFFFFF Then unsigned = True Else unsigned = False
+                                ' The low bits hold 6 for an unsigned field and 7 for a signed one
+                                ' (MemoryPmacAddress.ToGatherTypePpmac), so bit 0 tells them apart
+                                ' as it does for types 0 to 3. Only signed fields wider than one bit
+                                ' are sign-extended below.
+                                If gatherType And 1 Then unsigned = False Else unsigned = True
                                 ' This is a packed bit-field type. Bits 6-10 hold 32 minus the
                                 ' field length, and bits 11-15 hold the bit offset. For example,
                                 ' if those bits read 16 and 8, the field is 16 bits starting at
@@ -1347,7 +1347,7 @@ Public Class DataGathering
                                 Dim uu As UInteger = (System.Math.Pow(2, length) - 1) << offset
                                 u = u And uu
                                 u = u >> offset
-                                If length > 1 And unsigned Then
+                                If length > 1 And Not unsigned Then
                                     ' Sign extension: shifting left by 32 - length puts the
                                     ' field's top bit in bit 31, and the arithmetic right shift
                                     ' copies it back down. For length 16 and u = &HFFFF this gives
