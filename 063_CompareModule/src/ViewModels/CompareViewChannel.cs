@@ -604,7 +604,9 @@ namespace CompareModule.ViewModels
 
                 var runs = new List<GraphSeries>();
                 int i = 0;
-                foreach (ITestRun run in m_test.TestDoc.Result.Runs)
+                // As in UpdateUnits: applied slope removal or offset is drawn from the working copy.
+                var test = (IsSlopeRemovalApplied || IsZPOApplied) ? m_testCopyforOperation : m_test;
+                foreach (ITestRun run in test.TestDoc.Result.Runs)
                 {
                     int runCount = i++;
                     if (m_test.TestDoc.Method.TargetInfo.IsBidirectional)
@@ -626,7 +628,7 @@ namespace CompareModule.ViewModels
                     {
                         // Targets stay in their stored unit here, while CreateRuns converts them
                         // to the target unit.
-                        linePlot.Points.Add(new DataPoint(run.NominalTargets[j].Quantity, readings[j].Value.ValueOf.ToUnit(m_currentUnit).Quantity));
+                        linePlot.Points.Add(new DataPoint(run.NominalTargets[j].Quantity, readings[j].Value.ValueOf.ToUnit(m_currentUnit).Quantity * (!IsInvertApplied ? 1 : -1)));
                     }
 
                     var series = new GraphSeries(linePlot) { Name = runName, Visible = true, Type = GraphTypes.Line };
