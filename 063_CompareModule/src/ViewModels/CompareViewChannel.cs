@@ -626,9 +626,8 @@ namespace CompareModule.ViewModels
                     var readings = run.ChannelMeasurements[Name];
                     for (int j = 0; j < readings.Count; j++)
                     {
-                        // Targets stay in their stored unit here, while CreateRuns converts them
-                        // to the target unit.
-                        linePlot.Points.Add(new DataPoint(run.NominalTargets[j].Quantity, readings[j].Value.ValueOf.ToUnit(m_currentUnit).Quantity * (!IsInvertApplied ? 1 : -1)));
+                        // Targets are converted to the target unit, as in CreateRuns.
+                        linePlot.Points.Add(new DataPoint(run.NominalTargets[j].ToUnit(m_targetUnit).Quantity, readings[j].Value.ValueOf.ToUnit(m_currentUnit).Quantity * (!IsInvertApplied ? 1 : -1)));
                     }
 
                     var series = new GraphSeries(linePlot) { Name = runName, Visible = true, Type = GraphTypes.Line };
