@@ -632,6 +632,11 @@ namespace CompareModule.ViewModels
 
                     var series = new GraphSeries(linePlot) { Name = runName, Visible = true, Type = GraphTypes.Line };
 
+                    if (run.ApproachDirection == ApproachDirectionKind.Reverse)
+                    {
+                        series.Direction = GraphDirectionSense.Reverse;
+                    }
+
                     series.PropertyChanged += Series_PropertyChanged;
                     runs.Add(series);
                 }
