@@ -890,6 +890,10 @@ namespace CompareModule.ViewModels
                 m_isApplyZPOwithOutDialogBox = true;
                 ApplyZeroPointOffset();
             }
+            else
+            {
+                m_testCopyforOperation = m_test.Clone() as AnalysisTestDocument;
+            }
 
             // The working copy is no longer detrended, so a later slope removal dialog does not
             // pick up the saved method.
@@ -1041,6 +1045,7 @@ namespace CompareModule.ViewModels
             }
             else
             {
+                m_testCopyforOperation = m_test.Clone() as AnalysisTestDocument;
                 UpdateWithUnits();
             }
             IsSlopeRemovalApplied = false;
