@@ -613,9 +613,9 @@ namespace CompareModule.ViewModels
                     {
                         runCount = runCount / 2;
                     }
-                    // Names here are built in fixed English form, unlike CreateRuns, so the
-                    // visibility carry-over in CreateRuns compares text after the first space.
-                    string runName = "Run " + runCount + " " + run.ApproachDirection;
+                    // Names are built as in CreateRuns, whose visibility carry-over finds each old
+                    // series by the text after the first space.
+                    string runName = (run as TestRun).ToString(m_stringService.GetSettingsCultureString("LblRuns"));
                     var linePlot = new LonsbroughLineSeries(runName, specification) { StrokeThickness = 1, XAxisKey = "X", YAxisKey = YAxis.Key };
 
                  
