@@ -192,6 +192,22 @@ namespace AnalysisApp.Tests
         }
 
         [Fact]
+        public void UpdateCheckDateIsStoredWhereTheProductKeyIsMissing()
+        {
+            var storage = new RegistryStorage();
+            try
+            {
+                storage.SoftwareVersionCheckDate = DateTime.Today.AddDays(7);
+
+                Assert.Equal(DateTime.Today.AddDays(7), storage.SoftwareVersionCheckDate);
+            }
+            finally
+            {
+                Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(@"Software\Meltazo plc", false);
+            }
+        }
+
+        [Fact]
         public void ShippedConfigRegistersWhatTheViewsAndModulesResolve()
         {
             var container = ApiHost.ConfiguredContainer();

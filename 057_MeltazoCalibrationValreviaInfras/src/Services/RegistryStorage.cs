@@ -69,10 +69,9 @@ namespace Meltazo.Calibration.Valrevia.Infrastructure.Library.Services
         private void SetSoftwareVersionCheckDateFromCurrentUser(DateTime value)
         {
             Convert.ToString(value);
-            // Writing requires the "Meltazo CARTO" key to exist; when it does not, this throws a
-            // NullReferenceException. The value is stored as a string using the current culture's
-            // DateTime formatting.
-            Registry.CurrentUser.OpenSubKey("Software").OpenSubKey("Meltazo plc").OpenSubKey("Meltazo CARTO", true).SetValue("SoftwareVersionCheckDate", value);
+            // The "Meltazo CARTO" key is created when it does not exist yet. The value is stored
+            // as a string using the current culture's DateTime formatting.
+            Registry.CurrentUser.CreateSubKey(@"Software\Meltazo plc\Meltazo CARTO").SetValue("SoftwareVersionCheckDate", value);
         }
 
         /// <summary>
