@@ -126,9 +126,9 @@ namespace Meltazo.Calibration.CombinedReport.ViewModel
                 m_channelNames.MoveCurrentToPosition(0);
             }
 
-            // This resets the name picked by the first channel selection, while the lists built
-            // for that channel remain shown.
-            m_currentChannelName = string.Empty;
+            // Keeps the name picked by the first channel selection, whose lists are shown; with
+            // no channels the name is empty.
+            m_currentChannelName = m_currentChannelName ?? string.Empty;
             this.OnPropertyChanged(() => this.AnalysisModuleDetails);
             this.OnPropertyChanged(() => this.TargetAnalysisModuleDetails);
         }
