@@ -58,4 +58,27 @@ public class CalibrateTests
             }
         }
     }
+
+    // The calibration server's loop hands compensated points to its subscriber by tag: an
+    // exception in one pass does not end it for the points queued after.
+    [Fact]
+    public void CompensationGoesOnAfterASubscriberThrows()
+    {
+        var cal = new Vallerix.Cmm.Server.Calibration.Calibration();
+        var answered = new System.Collections.Concurrent.BlockingCollection<int>();
+        cal.o_Merged += (tag, ret, pts) => { };
+        cal.o_CompensatedPoints += (tag, ret, pts) => { if (tag == 1) throw new InvalidOperationException(); answered.Add(tag); };
+        cal.i_Start();
+        try
+        {
+            cal.i_CompensatePoints(1, new Vallerix.Cmm.Driver.Interface.v400.tProbePoint[1], true);
+            cal.i_CompensatePoints(2, new Vallerix.Cmm.Driver.Interface.v400.tProbePoint[1], true);
+            Assert.True(answered.TryTake(out int tag, 3000));
+            Assert.Equal(2, tag);
+        }
+        finally
+        {
+            cal.i_Stop();
+        }
+    }
 }

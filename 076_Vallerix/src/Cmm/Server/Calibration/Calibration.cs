@@ -190,11 +190,12 @@ namespace Vallerix.Cmm.Server.Calibration
                     Thread.Sleep(MERGE_LOOP_INTERVAL);
 
                 }
-                catch (Exception)
+                catch (Exception e)
                 {
-                    // Any exception stops the server thread for good. Start must be called again
-                    // before queued data is processed.
-                    t_stop = true;
+                    // An exception ends only the pass that raised it: it is traced, and after the
+                    // usual pause the loop goes on with the data queued after it.
+                    trace(true, "t_Start", e.ToString());
+                    Thread.Sleep(MERGE_LOOP_INTERVAL);
                 }
             }
         }
