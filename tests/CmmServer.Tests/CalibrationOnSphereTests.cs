@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Threading;
 using Vallerix.Cmm.Driver.Interface.v400;
 using Vallerix.Cmm.Server.Calibration;
@@ -76,5 +77,41 @@ public class CalibrationOnSphereTests
             (ref double d) => RETURN_CODE.RET_SUCCESS, (ref tDeflection d) => RETURN_CODE.RET_SUCCESS, setDouble, setDouble, setDouble,
             m => RETURN_CODE.RET_SUCCESS, b => RETURN_CODE.RET_SUCCESS, (ref tDeflection d) => RETURN_CODE.RET_SUCCESS,
             null, null, null, null, ref dataQ, new CancellationToken(cancel)));
+    }
+
+    // The I++ properties carry numbers with a point, whatever the server's culture.
+    [Fact]
+    public void LspX1ReadsAndWritesTheProbeResponseLimitsWithAPointUnderACommaCulture()
+    {
+        CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+        Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+        try
+        {
+            var props = new Dictionary<string, string> { { "Tool.ScanPar.ProbeResponseScan.MoveInnerLimit", "0.41" }, { "Tool.ScanPar.ProbeResponseScan.MoveStopLimit", "0.4" } };
+            var set = new Dictionary<string, string>();
+            Func<int, tCmcPosition, RETURN_CODE> fails = (tag, p) => RETURN_CODE.FAILED;
+            Func<double, RETURN_CODE> setDouble = d => RETURN_CODE.RET_SUCCESS;
+            var tool = TCalibrationTool.Empty();
+            tool.PrimaryDirection = new TDirection(0, 0, -1);
+            var calibre = new TCalibreSphere { SteamDirection = new TDirection(0, 0, 1), IsSphereCenterDefined = true };
+            calibre.Sphere.Diameter = 25;
+            var result = new CalibrationResult();
+            var dataQ = new Queue<TactileData>();
+
+            new TLSPX1CalibrationOnSphere(new tPolynomialCoefficients()) { Calibre = calibre }.QualifyScanProbe(ref result, tool, new tCmcPosition { Z = -50 },
+                (string n, ref string v) => { if (props.ContainsKey(n)) v = props[n]; return RETURN_CODE.RET_SUCCESS; }, (n, v) => { set[n] = v; return RETURN_CODE.RET_SUCCESS; },
+                fails, (tag, a, b, c) => RETURN_CODE.FAILED, fails, b => RETURN_CODE.RET_SUCCESS, (t, c) => RETURN_CODE.RET_SUCCESS, fails, (b, f) => RETURN_CODE.RET_SUCCESS,
+                (ref double d) => RETURN_CODE.RET_SUCCESS, (ref tDeflection d) => RETURN_CODE.RET_SUCCESS, setDouble, setDouble, setDouble,
+                m => RETURN_CODE.RET_SUCCESS, b => RETURN_CODE.RET_SUCCESS, (ref tDeflection d) => RETURN_CODE.RET_SUCCESS,
+                null, null, null, null, ref dataQ, CancellationToken.None);
+
+            Assert.Equal("0.01", set["Tool.ScanPar.ProbeResponseScan.MoveOuterLimitInward"]);
+            // the machine's limits lie in the band, so they stay
+            Assert.False(set.ContainsKey("Tool.ScanPar.ProbeResponseScan.MoveInnerLimit"));
+        }
+        finally
+        {
+            Thread.CurrentThread.CurrentCulture = culture;
+        }
     }
 }

@@ -6,6 +6,7 @@ using Vallerix.Math.Geometry;
 using Vallerix.Math.Geometry.PathPlanning;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using System.Threading;
 
@@ -159,8 +160,8 @@ namespace Vallerix.Cmm.Server.Calibration
 			double OrigionalDeflection = 0.0;
 			string OriginalLocalSensorVelocityMilliMetersPerSecond = "3";
 			string OriginalSensorDataFrequency = "1000";
-			string OriginalInnerLimit = DEFAULT_INNER_LIMIT.ToString();
-			string OriginalStopLimit = DEFAULT_STOP_LIMIT.ToString();
+			string OriginalInnerLimit = DEFAULT_INNER_LIMIT.ToString(CultureInfo.InvariantCulture);
+			string OriginalStopLimit = DEFAULT_STOP_LIMIT.ToString(CultureInfo.InvariantCulture);
 			tDeflection CurrentDeflection = new tDeflection();
 
 			if ((o_GetProp == null) || (o_SetProp == null) || (o_Probe_GetDesiredDeflection == null) ||
@@ -190,8 +191,8 @@ namespace Vallerix.Cmm.Server.Calibration
 				double SecurityDistance = Calibre.Sphere.Radius + tool.TipRadius + ApproachDistance;
 				o_GetProp("Tool.ScanPar.Speed.Act", ref OriginalLocalSensorVelocityMilliMetersPerSecond);
 				o_GetProp("Tool.ScanPar.ProbePointsPerSecond.Act", ref OriginalSensorDataFrequency);
-				double SS = Convert.ToDouble(OriginalLocalSensorVelocityMilliMetersPerSecond);
-				double FS = Convert.ToDouble(OriginalSensorDataFrequency);
+				double SS = Convert.ToDouble(OriginalLocalSensorVelocityMilliMetersPerSecond, CultureInfo.InvariantCulture);
+				double FS = Convert.ToDouble(OriginalSensorDataFrequency, CultureInfo.InvariantCulture);
 				// Example: 1000 points/s at 3 mm/s over a 0.05 mm band (0.30 - 0.25) gives (1000 /
 				// 3) / (1000 / 0.05) = 0.0167. The threshold of 5 is compared against this value.
 				double Increment = (FS / SS) / (1000 / (MaxDeflection - MinDeflection));
@@ -204,23 +205,23 @@ namespace Vallerix.Cmm.Server.Calibration
 				o_Probe_SetMinimumDeflectionForMeas(DEFAULT_OUTER_LIMIT);
 
 				o_SetProp("Tool.ScanPar.ProbeResponseScan.ProbePointsOnOutMove", "0");
-				o_SetProp("Tool.ScanPar.ProbeResponseScan.MoveOuterLimitInward", DEFAULT_OUTER_LIMIT.ToString());
+				o_SetProp("Tool.ScanPar.ProbeResponseScan.MoveOuterLimitInward", DEFAULT_OUTER_LIMIT.ToString(CultureInfo.InvariantCulture));
 				o_GetProp("Tool.ScanPar.ProbeResponseScan.MoveInnerLimit", ref OriginalInnerLimit);
 				o_GetProp("Tool.ScanPar.ProbeResponseScan.MoveStopLimit", ref OriginalStopLimit);
-				double ipService = Convert.ToDouble(OriginalInnerLimit);
-				double stopService = Convert.ToDouble(OriginalStopLimit);
+				double ipService = Convert.ToDouble(OriginalInnerLimit, CultureInfo.InvariantCulture);
+				double stopService = Convert.ToDouble(OriginalStopLimit, CultureInfo.InvariantCulture);
 				//If inner limit is smaller than the stop limit, then replace with defaults.
 				if (ipService < stopService)
 				{
-					o_SetProp("Tool.ScanPar.ProbeResponseScan.MoveInnerLimit", DEFAULT_INNER_LIMIT.ToString());
-					o_SetProp("Tool.ScanPar.ProbeResponseScan.MoveStopLimit", DEFAULT_STOP_LIMIT.ToString());
+					o_SetProp("Tool.ScanPar.ProbeResponseScan.MoveInnerLimit", DEFAULT_INNER_LIMIT.ToString(CultureInfo.InvariantCulture));
+					o_SetProp("Tool.ScanPar.ProbeResponseScan.MoveStopLimit", DEFAULT_STOP_LIMIT.ToString(CultureInfo.InvariantCulture));
 				}
 				else if (ipService < MaxDeflection || ipService > MaxDeflectionAllowed || stopService < MinDeflection || stopService > MaxDeflectionAllowed)
 				{
-					o_SetProp("Tool.ScanPar.ProbeResponseScan.MoveInnerLimit", DEFAULT_INNER_LIMIT.ToString());
-					o_SetProp("Tool.ScanPar.ProbeResponseScan.MoveStopLimit", DEFAULT_STOP_LIMIT.ToString());
+					o_SetProp("Tool.ScanPar.ProbeResponseScan.MoveInnerLimit", DEFAULT_INNER_LIMIT.ToString(CultureInfo.InvariantCulture));
+					o_SetProp("Tool.ScanPar.ProbeResponseScan.MoveStopLimit", DEFAULT_STOP_LIMIT.ToString(CultureInfo.InvariantCulture));
 				}
-				o_SetProp("Tool.ScanPar.ProbeResponseScan.MoveOuterLimitOutward", DEFAULT_OUTER_LIMIT.ToString());
+				o_SetProp("Tool.ScanPar.ProbeResponseScan.MoveOuterLimitOutward", DEFAULT_OUTER_LIMIT.ToString(CultureInfo.InvariantCulture));
 
 				List<SphericalCoordinateLocation> points = SphericalCoordinatePointFactory.GenerateSpherePoints(SphericalCoordinatePointGenerationMode.Default);
 				// This throws if the generator returns no points.
