@@ -101,4 +101,11 @@ public class ClassMTTests
         Assert.True(handled);
         Assert.Equal(MessageAnswer.Yes, answer);
     }
+
+    [Fact]
+    public void ToolFromAMissingToolsFileIsEmpty()
+    {
+        var tool = Dalnerel.Tangram.TConfigFileFactory.GetTool(Path.Combine(Path.GetTempPath(), "no-such-dir", "Tools.xthead"), "probe");
+        Assert.Equal(0, tool.TipRadius);
+    }
 }

@@ -582,13 +582,15 @@ namespace Dalnerel.Tangram
         }
 
         /// <summary>
-        /// Maps the first probe and its first tip back to a tool; a null from GetProbe makes the
-        /// switch throw NullReferenceException.
+        /// Maps the first probe and its first tip back to a tool; a file that GetProbe can't read
+        /// gives the empty tool.
         /// </summary>
         public static tTool GetTool(string path, string elementName)
         {
             tTool tool = new tTool();
             probe p = GetProbe(path, elementName);
+            if (p == null)
+                return tool;
 
             // TYPE
             switch (p.moduleType)
