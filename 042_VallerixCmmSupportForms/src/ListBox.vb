@@ -147,9 +147,10 @@ Public Class ListBox
     Protected _SelectedIndex As Integer = -1
     Public Property SelectedIndex() As Integer
         Get
-            ' Pulls a stale index back to the last item after items were removed.
+            ' Pulls a stale index back to the last item after items were removed, or to -1 when
+            ' none is left.
             If Me._SelectedIndex >= Me._items.Count Then
-                Me._SelectedIndex = Me.LastItem
+                Me._SelectedIndex = Me._items.Count - 1
             End If
             If Me._SelectedIndex < -1 Then
                 Me._SelectedIndex = -1
@@ -455,6 +456,9 @@ Public Class ListBox
     End Sub
 
     Private Sub Dispatch_ItemsRemoved(ByVal sender As Object, ByVal e As ListEventArgs)
+        ' Clamped now: an empty list paints no row, so the getter would not run before an item is
+        ' added and that item would show the stale selection.
+        Me._SelectedIndex = Me.SelectedIndex
         Me.Invalidate()
         RaiseEvent ItemsRemoved(sender, e)
     End Sub

@@ -44,6 +44,18 @@ Public Class MacroWatchTests
         Assert.Equal(2, invalidated)
     End Sub
 
+    ' Deleting the only item with the Delete key leaves nothing selected, also once an item is added.
+    <Fact>
+    Public Sub MacroListSelectsNothingAfterItsOnlyItemIsDeleted()
+        Using lb As New Vallerix.Cmm.Support.Forms.ListBox
+            lb.Items.Add("Only (P7)")
+            lb.SelectedIndex = 0
+            GetType(Control).GetMethod("OnKeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lb, {New KeyEventArgs(Keys.Delete)})
+            lb.Items.Add("Added (P8)")
+            Assert.Equal(-1, lb.SelectedIndex)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub WatchAddsMacroPollsControllerSavesAndOpensWatchFiles()
         LoadMacros("Speed = P1")
