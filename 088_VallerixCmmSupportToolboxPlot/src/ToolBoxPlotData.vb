@@ -60,6 +60,7 @@ Public Class ToolBoxPlotStatus
 
     SyncLock _state_lock
       If _pollthread Is Nothing Then
+        _pollstop = False
         _pollthread = New System.Threading.Thread(AddressOf StatusPollThread)
         _pollthread.Name = "ToolBoxPlotStatus"
         _pollthread.Start()

@@ -32,6 +32,22 @@ Public Class PlotTests
         Assert.True(DataBaseSource.DataSources.ContainsKey("P12"))
     End Sub
 
+    ' A status panel made after the last one was disposed gets a poll thread that keeps running.
+    <Fact>
+    Public Sub StatusPanelPollsAgainAfterTheLastOneWasDisposed()
+        Dim bf = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static
+        Dim instances = CType(GetType(ToolBoxPlotStatus).GetField("_instances", bf).GetValue(Nothing), List(Of ToolBoxPlotStatus))
+        Dim others = instances.ToArray()
+        instances.Clear()
+        Dim first As New ToolBoxPlotStatus
+        first.Dispose()
+        Dim panel As New ToolBoxPlotStatus
+        instances.AddRange(others)
+        Threading.Thread.Sleep(200)
+        Assert.True(CType(GetType(ToolBoxPlotStatus).GetField("_pollthread", bf).GetValue(Nothing), Threading.Thread).IsAlive)
+        panel.Dispose()
+    End Sub
+
     ' An axis for an item not yet registered is refused and keeps no key, so the axis can be made
     ' once the item is registered.
     <Fact>
