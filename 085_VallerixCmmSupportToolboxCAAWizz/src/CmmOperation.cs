@@ -305,8 +305,8 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
         public bool IsMoving()
         {
             CMM_OP_STATUS ret = GetStatus();
-            // With no controller set this reports false. As a result, WaitUntilCmmStops returns at
-            // once, and WaitUntilCmmMoves keeps polling.
+            // With no controller set this reports false. As a result, WaitUntilCmmStops and
+            // WaitUntilCmmMoves return at once.
             if (ret != CMM_OP_STATUS.OK) return false;
             return (isMoving);
         }
@@ -338,7 +338,8 @@ namespace Vallerix.Cmm.Support.Toolbox.CAAWizzard
         /// </summary>
         public void WaitUntilCmmMoves(int poll_interval)
         {
-            while (!IsMoving()) Thread.Sleep(poll_interval);
+            // A move no longer in the controller's buffer (already run, or none sent) starts no more.
+            while (!IsMoving() && movesBufferCount > 0) Thread.Sleep(poll_interval);
         }
 
         #endregion

@@ -15,6 +15,12 @@ Public Class CAAWizzardTests
         Assert.Equal(CMM_OP_STATUS.OK, op.CalcStep(CAAData.CMMAxis.XAxis, axis.Dimension, 0, 100, 25, False, -1, pos, id))
         Assert.Equal(Tuple.Create(100.0, 4), Tuple.Create(pos, id))
     End Sub
+
+    <Fact>
+    Public Sub WaitingForAMoveWithoutAControllerReturns()
+        Dim op As New CmmOperation()
+        Assert.True(Threading.Tasks.Task.Run(Sub() op.WaitUntilCmmMoves(10)).Wait(5000))
+    End Sub
 End Class
 
 <Collection("host")>

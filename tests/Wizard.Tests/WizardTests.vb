@@ -232,6 +232,8 @@ Public Class WizardTests
         ' The wizard's CNC move of one axis (as its laser-sync step moves the axis to its home offset).
         Assert.Equal(Vallerix.Cmm.Support.Toolbox.CAAWizzard.CMM_OP_STATUS.OK, op.MakeMove(CmcModes.CNC, Vallerix.Cmm.Support.Toolbox.CAAWizzard.CAAData.CMMAxis.YAxis, True, 40, 10))
         HostFixture.WaitFor(Function() Not op.IsMoving())
+        ' Waiting for the start of a move that has already ended returns.
+        Assert.True(Threading.Tasks.Task.Run(Sub() op.WaitUntilCmmMoves(10)).Wait(5000))
         Assert.Equal(Vallerix.Cmm.Support.Toolbox.CAAWizzard.CMM_OP_STATUS.OK, op.ReadCmmRawPosition(pos))
         Assert.Equal({0.0, 40.0, 0.0}, pos.Take(3).ToArray())
     End Sub
