@@ -214,15 +214,16 @@ Public Class WizzMotorSelection
         End Set
     End Property
     ''' <summary>
-    ''' Only a motor present in Motors, not Nothing and IsValid counts; everything else returns
-    ''' False.
+    ''' Only a motor present in Motors, not Nothing and IsValid counts, and unless VisibleAxisTypes
+    ''' is Unknown, only one with an axis of those types; everything else returns False.
     ''' </summary>
     Private Function CanSelectMotor(ByVal Value As CmcMotors)
         If TalkCmc.Motors IsNot Nothing Then
             If TalkCmc.Motors.ContainsKey(Value) Then
                 Dim oMotor As Vallerix.Cmm.Driver.Devices.Motor = TalkCmc.Motors(Value)
                 If Not oMotor Is Nothing Then
-                    Return oMotor.IsValid
+                    Return oMotor.IsValid AndAlso (pVisibleAxisTypes = CmcAxisType.Unknown OrElse
+                        oMotor.Axes.Exists(Function(a) (a.Type And pVisibleAxisTypes) = pVisibleAxisTypes))
                 End If
             End If
         End If

@@ -435,6 +435,33 @@ Public Class WizardTests
         report.Hide()
     End Sub
 
+    ' The wizard's motor selection offers only the motors with an axis of the page's axis types.
+    <Fact>
+    Public Sub MotorSelectionOffersOnlyMotorsWithAnAxisOfThePagesTypes()
+        Dim cmc = host.Running(Of Cmc)()
+        Dim sel = MotorSelection()
+        cmc.Motors(CmcMotors.Z).Axes(0).Type = CmcAxisType.PositionLoop Or CmcAxisType.CurrentLoop
+        Try
+            sel.VisibleAxisTypes = CmcAxisType.CurrentLoop
+            Assert.Equal(CmcMotors.Z, sel.SelectedAxis)
+            sel.GoBack()
+            Assert.Equal(CmcMotors.Z, sel.SelectedAxis)
+        Finally
+            cmc.Motors(CmcMotors.Z).Axes(0).Type = CmcAxisType.PositionLoop
+            sel.VisibleAxisTypes = CmcAxisType.PositionLoop
+            sel.GoFirst()
+        End Try
+    End Sub
+
+    ''' <summary>The controller-setup wizard's motor selection, on its first motor (X).</summary>
+    Private Function MotorSelection() As Vallerix.Cmm.Support.Wizzard.WizzMotorSelection
+        Dim wizard = host.Running(Of Vallerix.Cmm.Support.Wizzard.Wizzard)()
+        wizard.Service_Tsmi.PerformClick()
+        Dim sel = HostFixture.Find(Of Vallerix.Cmm.Support.Wizzard.WizzMotorSelection)(wizard, "wAxisSelection")
+        sel.GoFirst()
+        Return sel
+    End Function
+
     ''' <summary>The page the report shows (late bound).</summary>
     Private Shared Function Shown(ByVal report As Form, ByVal type As String) As Object
         Return report.Controls.Find("wPanelContent", True)(0).Controls.Cast(Of Control).Single(Function(c) c.GetType.Name = type)
