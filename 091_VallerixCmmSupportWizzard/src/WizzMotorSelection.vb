@@ -144,10 +144,15 @@ Public Class WizzMotorSelection
     ''' </summary>
     Private Sub FindNext()
         Dim nM As CmcMotors = mSelMotor
+        Dim wrapped As Boolean = False
 
         If Not CanSelectMotor(nM) Then
             Do
                 If nM >= lMotor Then
+                    ' A second wrap means every motor was tried, also when the search skips the
+                    ' current one (M2 in combined mode); the setter then ignores the invalid nM.
+                    If wrapped Then Exit Do
+                    wrapped = True
                     nM = fMotor
                 Else
                     nM += 1

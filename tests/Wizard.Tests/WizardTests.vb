@@ -453,6 +453,23 @@ Public Class WizardTests
         End Try
     End Sub
 
+    ' In combined mode, with the selection on a motor the groups skip (Y) and no motor to offer,
+    ' the search for a motor ends and the selection stays.
+    <Fact>
+    Public Sub CombinedMotorSelectionWithNoMotorToOfferEnds()
+        Dim sel = MotorSelection()
+        sel.GoNext()
+        sel.CombMainAxisNeeded = True
+        Try
+            Assert.True(Threading.Tasks.Task.Run(Sub() sel.VisibleAxisTypes = CmcAxisType.VelocityLoop).Wait(5000))
+            Assert.Equal(CmcMotors.Y, sel.SelectedAxis)
+        Finally
+            sel.CombMainAxisNeeded = False
+            sel.VisibleAxisTypes = CmcAxisType.PositionLoop
+            sel.GoFirst()
+        End Try
+    End Sub
+
     ''' <summary>The controller-setup wizard's motor selection, on its first motor (X).</summary>
     Private Function MotorSelection() As Vallerix.Cmm.Support.Wizzard.WizzMotorSelection
         Dim wizard = host.Running(Of Vallerix.Cmm.Support.Wizzard.Wizzard)()
