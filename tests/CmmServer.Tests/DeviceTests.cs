@@ -105,4 +105,31 @@ public class DeviceTests
             tool.i_Stop();
         }
     }
+    [Fact]
+    public void ChangeToolAlignsAThreeAxisHeadToItsOwnBAndCAngles()
+    {
+        new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Kjoint.Joint("JointABC", null);
+        new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Automatic.Indexable.ABC.Module("HeadABC", null, "JointABC");
+        var tool = new Vallerix.Cmm.Server.Interface.Properties.Catalogue.Ktool.Base.Tool("ToolABC", null, "HeadABC");
+        var head = (Vallerix.Cmm.Server.Interface.Properties.Catalogue.Khead.Automatic.Indexable.IKheadABC)((Vallerix.Cmm.Server.Interface.Properties.Catalogue.IKhead)tool.getHead()).Head;
+        head.A.Max = head.B.Max = head.C.Max = 180;
+        head.A.Act = 10; head.B.Act = 20; head.C.Act = 30;
+        var tc = new ToolChanger();
+        AlignToolCommand align = null;
+        var done = new ManualResetEvent(false);
+        tc.o_GetTool += (c, respond) => { respond(new ToolResponse(c.getTag().getTagNumber(), tool)); respond(new Response(c.getTag(), responseNameType.Complete)); };
+        tc.o_AlignTool += (c, respond) => { align = (AlignToolCommand)c; respond(new Response(c.getTag(), responseNameType.Complete)); };
+        tc.o_SetTool += (c, respond) => respond(new Response(c.getTag(), responseNameType.Complete));
+        tc.i_Start();
+        try
+        {
+            tc.i_Command(new ChangeToolCommand(6, "ToolABC"), r => { if (r.getResponseName() == responseNameType.Complete) done.Set(); });
+            Assert.True(done.WaitOne(2000));
+            Assert.Equal(new[] { 10.0, 20, 30 }, new[] { align.getAlpha(), align.getBeta(), align.getGamma() });
+        }
+        finally
+        {
+            tc.i_Stop();
+        }
+    }
 }

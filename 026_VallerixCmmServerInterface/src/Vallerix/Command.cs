@@ -987,6 +987,7 @@ namespace Vallerix
                     private bool has2;
                     private double alpha;
                     private double beta;
+                    private double gamma;
                     private TargetVector vector1 = new TargetVector();
                     private TargetVector vector2 = new TargetVector();
                     public AlignToolCommand(int tgNum)
@@ -1038,6 +1039,10 @@ namespace Vallerix
                     {
                         beta = inBeta;
                     }
+                    public void setGamma(double inGamma)
+                    {
+                        gamma = inGamma;
+                    }
                     public bool getHas2()
                     {
                         return has2;
@@ -1073,6 +1078,10 @@ namespace Vallerix
                     public double getBeta()
                     {
                         return beta;
+                    }
+                    public double getGamma()
+                    {
+                        return gamma;
                     }
                     /// <summary>
                     /// Forms are "{tag} AlignTool(v1,alpha)" and "{tag}

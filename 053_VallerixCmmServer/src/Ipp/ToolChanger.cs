@@ -1346,10 +1346,9 @@ namespace Vallerix.Cmm.Server.Ipp
 
 						                            if (c6 != null)
 						                            {
-						                                // The C angle of an ABC head is passed through
-						                                // setBeta, so it replaces the B angle set just
-						                                // above. No setter for a third angle is called here.
-						                                aligntool.setBeta(c6.C.Act);
+						                                // The C angle of an ABC head goes with the A and B
+						                                // angles set above.
+						                                aligntool.setGamma(c6.C.Act);
 						                            }
 						                        }
 

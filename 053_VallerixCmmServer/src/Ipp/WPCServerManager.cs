@@ -2196,6 +2196,7 @@ namespace Vallerix.Cmm.Server.Ipp
                     tAlignment arg = new tAlignment();
                     arg.A = atc.getAlpha();
                     arg.B = atc.getBeta();
+                    arg.C = atc.getGamma();
 
                     TransactionInternal tq = new TransactionInternal(cmd, rd);              // create internal transaction
                     execQ.Add(tq.Tag.getTagNumber(), tq);
