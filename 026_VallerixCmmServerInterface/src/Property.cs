@@ -1179,7 +1179,8 @@ namespace Vallerix.Cmm.Server.Interface
             return null;
         }
         /// <summary>
-        /// Reads this object's properties from XML written by WriteXml. At depth 0 the outer
+        /// Reads this object's properties from XML written by WriteXml. At depth 0, or wherever the
+        /// reader stands on an outer element rather than on the type-name element, the outer
         /// element is consumed here, and dp counts it so that it is closed again after the inner
         /// elements.
         /// </summary>
@@ -1198,7 +1199,7 @@ namespace Vallerix.Cmm.Server.Interface
             }
             else
             {
-                if (reader.Depth == 0 | reader.Name == null)
+                if (reader.Depth == 0 | reader.Name != name)
                 {
                     reader.ReadStartElement();
                     dp += 1;

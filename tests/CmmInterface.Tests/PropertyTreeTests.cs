@@ -54,6 +54,16 @@ namespace CmmInterface.Tests
             Assert.Equal("1300", port);
         }
 
+        public class Holder { public TCPServer Tcp; }
+
+        [Fact]
+        public void TreeBelowTheDocumentRootSurvivesXml()
+        {
+            var holder = new Holder { Tcp = new TCPServer() };
+            holder.Tcp.TCP.Port = 1300;
+            Assert.Equal(1300, RoundTrip(holder, "holder").Tcp.TCP.Port);
+        }
+
         [Fact]
         public void ArrayPropertyTakesBackTheTextGetPropWrites()
         {

@@ -1477,9 +1477,9 @@ namespace Vallerix.Cmm.Driver
             /// so reading continues reading inner nodes from the root 
             /// Depth = 0 should be true for the hierarchical object root only, but in
             /// the current serialized version the we want to serialize starts a depth = 1
-            /// since the depth = 0 is the LogicalID. To support this, we use the name = null
-            /// condition, which suppose that the inner node has no name.
-            if (reader.Depth == 0 || reader.Name == null)
+            /// since the depth = 0 is the LogicalID. To support this, the node is also read
+            /// when it is not the <ClassName> node that WriteXml writes.
+            if (reader.Depth == 0 || reader.Name != GetType().Name)
             {
                 reader.ReadStartElement();
                 startCount++;
@@ -1693,7 +1693,8 @@ namespace Vallerix.Cmm.Driver
             string objNS = GetType().Namespace;
 
             // When XmlSerializer calls WriteXml it has already written an outer element, so this
-            // adds one more level inside it. ReadXml consumes that extra level only at Depth 0.
+            // adds one more level inside it. ReadXml consumes the outer element at Depth 0 and
+            // wherever the reader is not already on this wrapper.
             writer.WriteStartElement(objName);
             WriteInnerElements(writer);
             writer.WriteEndElement();
